@@ -1,0 +1,528 @@
+Option Explicit On
+Imports System.Drawing.Printing
+Imports Core
+Imports Resources
+
+Namespace ParameterManager
+Partial Public Class frmMain
+    Inherits System.Windows.Forms.Form
+
+
+    ''' <summary>
+    ''' Clicking the first column of a group header row toggles that group. The minus image marks an
+    ''' expanded group and the right-arrow image a collapsed one. Rows whose name cell equals
+    ''' OT_POSITION_NAMES(0) are never toggled.
+    ''' </summary>
+    Private Sub OnPrimaryGridCellClick(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.DataGridViewCellEventArgs)
+        Dim index As Integer
+        Dim i As Integer
+
+        Me.dgvMain.ClearSelection()
+
+        If Me.dgvRobotPositions.CurrentCell.ColumnIndex = 0 Then
+            index = dgvRobotPositions.CurrentRow.Index
+            If index >= 0 And index < Me.dgvRobotPositions.Rows.Count Then
+                If Not (Trim(dgvRobotPositions.Rows(index).Cells(2).Value.ToString) = AppState.OT_POSITION_NAMES(0)) Then
+
+                    ' Object.Equals on Image instances compares references, so only a cell holding
+                    ' the very image from imgTreeMinus or imgTreeRight is recognised. A cell
+                    ' showing any other image is left as it is.
+                    If Object.Equals(dgvRobotPositions.Rows(index).Cells(0).Value, Me.imgTreeMinus.Image) Then
+                        dgvRobotPositions.Rows(index).Cells(0).Value = Me.imgTreeRight.Image
+
+                        ' Collapsing hides the OT_POSITION_NO_PARAMS - 1 rows after the header.
+                        ' For example, with 8 and the header at row 16, rows 17 to 23 are hidden.
+                        For i = (index + 1) To (index + Catalog.OT_POSITION_NO_PARAMS - 1)
+                            dgvRobotPositions.Rows(i).Visible = False
+                        Next
+                    Else
+                        If Object.Equals(dgvRobotPositions.Rows(index).Cells(0).Value, Me.imgTreeRight.Image) Then
+
+                            dgvRobotPositions.Rows(index).Cells(0).Value = Me.imgTreeMinus.Image
+
+                            ' Expanding is handed to RefreshRowGroup rather than showing every row
+                            ' of the group.
+                            RefreshRowGroup(index)
+                        End If
+                    End If
+                End If
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Same toggle as the primary grid, but the group size comes from FormTemplates.RowCount and
+    ''' expansion goes through ApplyRowVisibility.
+    ''' </summary>
+    Private Sub OnSecondaryGridCellClick(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.DataGridViewCellEventArgs)
+        Dim index As Integer
+        Dim i As Integer
+
+        Me.dgvMain.ClearSelection()
+
+        If Me.dgvMotionProgPositions.CurrentCell.ColumnIndex = 0 Then
+            index = dgvMotionProgPositions.CurrentRow.Index
+            If index >= 0 And index < Me.dgvMotionProgPositions.Rows.Count Then
+                If Not (Trim(dgvMotionProgPositions.Rows(index).Cells(2).Value.ToString) = AppState.OT_MP_POSITION_NAMES(0)) Then
+
+                    If Object.Equals(dgvMotionProgPositions.Rows(index).Cells(0).Value, Me.imgTreeMinus.Image) Then
+                        dgvMotionProgPositions.Rows(index).Cells(0).Value = Me.imgTreeRight.Image
+
+                        For i = (index + 1) To (index + FormTemplates.RowCount - 1)
+                            dgvMotionProgPositions.Rows(i).Visible = False
+                        Next
+                    Else
+                        If Object.Equals(dgvMotionProgPositions.Rows(index).Cells(0).Value, Me.imgTreeRight.Image) Then
+
+                            dgvMotionProgPositions.Rows(index).Cells(0).Value = Me.imgTreeMinus.Image
+
+                            ApplyRowVisibility(index)
+                        End If
+                    End If
+                End If
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Returns 0 and writes p only when every check passes. Each failure returns its own code from
+    ''' -1 to -6 and leaves p unchanged. Defaults filled into the flags cell and column 5 stay in
+    ''' the grid even when a later check fails.
+    ''' </summary>
+    Private Function ValidateRowToRecord(ByVal rowIdx As Integer, ByRef p As AppState.ParamRow) As Integer
+        Dim tempErr As Integer
+        Dim tmpOtPos As AppState.ParamRow
+        Dim tmpString As String
+        Dim i As Integer
+
+        tmpOtPos = Nothing
+        tmpString = UiStrings.EmptyText()
+
+        ' Commits any pending edit so the checks read the typed text and not the last committed
+        ' value.
+        Me.dgvParamRows.EndEdit()
+
+        'Must contain Pos No
+        If IsNothing(Me.dgvParamRows.Rows(rowIdx).Cells(1).Value) Then
+            AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.PosNoMissing())
+            ValidateRowToRecord = -1
+            Exit Function
+        End If
+
+        'Pos No must be one of values from list
+        tmpOtPos.cType = -1
+        ' The type text must equal a PARAM_TYPE_NAMES entry exactly, without trimming. The
+        ' matching index becomes cType.
+        For i = 0 To UBound(AppState.PARAM_TYPE_NAMES)
+            If Me.dgvParamRows.Rows(rowIdx).Cells(1).Value.ToString = AppState.PARAM_TYPE_NAMES(i) Then
+                tmpOtPos.cType = i
+                Exit For
+            End If
+        Next
+        If tmpOtPos.cType < 0 Then
+            AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.PosNoNotValid())
+            ValidateRowToRecord = -2
+            Exit Function
+        End If
+
+        'Must contain Flags
+        If IsNothing(Me.dgvParamRows.Rows(rowIdx).Cells(3).Value) Then
+            ' The first row gets DefaultFlags. Later rows take the previous row's numeric flags
+            ' plus 100, so 200 gives 300 and non-numeric text gives 100.
+            If rowIdx <= 0 Then 'First row set default value
+                Me.dgvParamRows.Rows(rowIdx).Cells(3).Value = UiStrings.DefaultFlags()
+            Else
+                Me.dgvParamRows.Rows(rowIdx).Cells(3).Value = (Val(dgvParamRows.Rows(rowIdx - 1).Cells(3).Value) + 100)
+            End If
+        End If
+        tempErr = Val(Me.dgvParamRows.Rows(rowIdx).Cells(3).Value)
+        tmpString = Trim(Me.dgvParamRows.Rows(rowIdx).Cells(3).Value.ToString)
+        ' Under project 16 flags are free text and only need to be non-empty. Other projects need
+        ' a number from 1 to 65535, which fits the UShort below.
+        If (AppState.cProjId = 16 And tmpString = UiStrings.EmptyText()) Or (Not AppState.cProjId = 16 And (tempErr < 1 Or tempErr > 65535)) Then
+            AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.FlagsNotValid())
+            ValidateRowToRecord = -3
+            Exit Function
+        End If
+        ' Val reads only the leading number, so under project 16 non-numeric flags text is stored
+        ' as 0.
+        tmpOtPos.cFlags = CType(Val(dgvParamRows.Rows(rowIdx).Cells(3).Value), UShort)
+
+        'Must contain x value or rx value
+        If IsNothing(Me.dgvParamRows.Rows(rowIdx).Cells(4).Value) Then
+            AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.FrameMissing())
+            ValidateRowToRecord = -4
+            Exit Function
+        End If
+
+        tmpOtPos.cFrame = -1
+        ' AddressMode 0 looks the frame up in CoordFrameNames, any other mode in RotFormatNames.
+        ' cFrame is the index in whichever list was searched.
+        If AppState.ProjectSettings(AppState.cProjId).AddressMode = 0 Then
+            For i = 0 To UBound(AppState.ProjectLists(AppState.cProjId).CoordFrameNames)
+                If Me.dgvParamRows.Rows(rowIdx).Cells(4).Value.ToString = AppState.ProjectLists(AppState.cProjId).CoordFrameNames(i) Then
+                    tmpOtPos.cFrame = i
+                    Exit For
+                End If
+            Next
+        Else
+            For i = 0 To UBound(AppState.ProjectLists(AppState.cProjId).RotFormatNames)
+                If Me.dgvParamRows.Rows(rowIdx).Cells(4).Value.ToString = AppState.ProjectLists(AppState.cProjId).RotFormatNames(i) Then
+                    tmpOtPos.cFrame = i
+                    Exit For
+                End If
+            Next
+        End If
+        If tmpOtPos.cFrame < 0 Then
+            AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.FrameNotValid())
+            ValidateRowToRecord = -5
+            Exit Function
+        End If
+
+        If IsNothing(Me.dgvParamRows.Rows(rowIdx).Cells(5).Value) Then
+            Me.dgvParamRows.Rows(rowIdx).Cells(5).Value = UiStrings.DefaultValue()
+        End If
+        ' The 1 to 65535 range applies only when the frame is NumericFrameName. Any other frame
+        ' stores column 5 as entered.
+        If Trim(Me.dgvParamRows.Rows(rowIdx).Cells(4).Value.ToString) = UiStrings.NumericFrameName() AndAlso (Val(Me.dgvParamRows.Rows(rowIdx).Cells(5).Value) < 1 Or Val(Me.dgvParamRows.Rows(rowIdx).Cells(5).Value) > 65535) Then
+            AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.YValueNotValid())
+            ValidateRowToRecord = -6
+            Exit Function
+        End If
+        tmpOtPos.cYValue = Me.dgvParamRows.Rows(rowIdx).Cells(5).Value
+
+        'Read and check VarState
+        If Me.dgvParamRows.Columns(6).Visible Then
+            ' A state text matching no OT_POS_STATE_NAMES entry gives 2. When column 7 is visible
+            ' its number overrides this. With both columns hidden, cVarState keeps the zero of the
+            ' record reset above.
+            tmpOtPos.cVarState = 2
+            For i = 0 To UBound(AppState.OT_POS_STATE_NAMES)
+                If Me.dgvParamRows.Rows(rowIdx).Cells(6).Value.ToString = AppState.OT_POS_STATE_NAMES(i) Then
+                    tmpOtPos.cVarState = i
+                    Exit For
+                End If
+            Next
+        End If
+
+        If Me.dgvParamRows.Columns(7).Visible Then
+            tmpOtPos.cVarState = CInt(Val(Me.dgvParamRows.Rows(rowIdx).Cells(7).Value))
+        End If
+
+        p = tmpOtPos
+        ValidateRowToRecord = 0
+    End Function
+
+    ''' <summary>
+    ''' col is the name column, with the type cell at col + 1 and the value cell at col + 2. The
+    ''' edited column of the current cell decides which rules run.
+    ''' </summary>
+    Private Sub NormalizeRowCells(ByRef dgv As DataGridView, ByVal col As Integer)
+        Dim rowIdx As Integer = dgv.CurrentCell.RowIndex
+        Dim colIdx As Integer = dgv.CurrentCell.ColumnIndex
+        Dim typeCol As Integer = col + 1
+        Dim valueCol As Integer = col + 2
+        Dim tmpIdx As Integer = -1
+        Dim tmpString As String
+        Dim addrText As String
+
+        If Not IsNothing(dgv.Rows(rowIdx).Cells(col).Value) Then
+            tmpString = dgv.Rows(rowIdx).Cells(col).Value.ToString
+
+            If colIdx = col Then
+                ' Under project 4 the type cell follows the name: 1 when it contains BitMarker,
+                ' otherwise 0.
+                If AppState.cProjId = 4 Then
+                    If InStr(tmpString, UiStrings.BitMarker()) <> 0 Then
+                        dgv.Rows(rowIdx).Cells(typeCol).Value = 1
+                    Else
+                        dgv.Rows(rowIdx).Cells(typeCol).Value = 0
+                    End If
+                End If
+
+                If IsNothing(dgv.Rows(rowIdx).Cells(valueCol).Value) Then
+                    dgv.Rows(rowIdx).Cells(valueCol).Value = UiStrings.EmptyText()
+                End If
+
+                If AppState.cProjId = 19 And dgv.Rows(rowIdx).Cells(valueCol).Value.ToString = UiStrings.EmptyText() Then
+                    If InStr(tmpString, UiStrings.TextMarkerA()) > 0 Or InStr(tmpString, UiStrings.TextMarkerB()) > 0 Then
+                        dgv.Rows(rowIdx).Cells(valueCol).Value = UiStrings.TextTypeValue()
+                    ElseIf dgv.Rows(rowIdx).Cells(valueCol).Value.ToString = UiStrings.TextTypeValue() Then
+                        dgv.Rows(rowIdx).Cells(valueCol).Value = UiStrings.EmptyText()
+                    End If
+                End If
+            End If
+
+            ' After a value edit on a name containing AddressMarker, the value cell is rewritten
+            ' by ExtractAddressType and the index it reports picks the new name. Outside project 6
+            ' that index is shifted by one, so 2 selects list entry 3. An index of -1 leaves the
+            ' name unchanged.
+            If colIdx = valueCol AndAlso InStr(tmpString, UiStrings.AddressMarker()) > 0 AndAlso Not IsNothing(dgv.Rows(rowIdx).Cells(valueCol).Value) Then
+                addrText = dgv.Rows(rowIdx).Cells(valueCol).Value.ToString
+                tmpIdx = -1
+                If AppState.cProjId = 6 Then
+                    dgv.Rows(rowIdx).Cells(valueCol).Value = AppState.ExtractAddressType(addrText, tmpIdx, False)
+                Else
+                    dgv.Rows(rowIdx).Cells(valueCol).Value = AppState.ExtractAddressType(addrText, tmpIdx, True)
+                    If tmpIdx >= 0 Then
+                        tmpIdx = tmpIdx + 1
+                    End If
+                End If
+
+                If tmpIdx >= 0 Then
+                    If AppState.ProjectSettings(AppState.cProjId).AddressMode = 0 Then
+                        dgv.Rows(rowIdx).Cells(col).Value = AppState.ProjectLists(AppState.cProjId).CoordFrameNames(tmpIdx)
+                    Else
+                        dgv.Rows(rowIdx).Cells(col).Value = AppState.ProjectLists(AppState.cProjId).RotFormatNames(tmpIdx)
+                    End If
+                End If
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' col is the type column, followed by address, data and state columns. With repair set, an
+    ''' unknown type becomes 101 and an unknown state becomes 1, logged at level 1 while checking
+    ''' continues. Without it they fail. Codes: -1 type, -3 address, time or length, -4 state.
+    ''' </summary>
+    Private Function ValidateAndParseRow(ByRef dgv As DataGridView, ByVal gridNo As Integer, ByVal rowIdx As Integer, ByVal col As Integer, ByVal repair As Boolean, ByRef rec As AppState.GridRecord) As Integer
+        Dim tmpIdx As Integer
+        Dim tmpString As String
+        Dim i As Integer
+        Dim valueCol As Integer = col + 1
+        Dim dataCol As Integer = col + 2
+
+        ' RecordKind 10 always gets FixedTypeName written over whatever type was entered.
+        If rec.RecordKind = 10 Then
+            dgv.Rows(rowIdx).Cells(col).Value = UiStrings.FixedTypeName()
+        End If
+
+        'Must contain type
+        If IsNothing(dgv.Rows(rowIdx).Cells(col).Value) Then
+            AddInfor(2, rowIdx, UiStrings.LinePrefix() & CStr(rowIdx + 1) & UiStrings.TypeMissing())
+            ValidateAndParseRow = -1
+            Exit Function
+        End If
+
+        tmpIdx = FindComboIndex(dgv.Rows(rowIdx).Cells(col).Value.ToString)
+        If tmpIdx < 0 Then
+            If Not repair Then
+                AddInfor(2, rowIdx, UiStrings.LinePrefix() & CStr(rowIdx + 1) & UiStrings.TypeNotValid())
+                ValidateAndParseRow = -1
+                Exit Function
+            End If
+            AddInfor(1, rowIdx, UiStrings.LinePrefix() & CStr(rowIdx + 1) & UiStrings.TypeReplaced())
+            tmpIdx = 101
+        End If
+        rec.AddrType = CByte(tmpIdx)
+
+        If rec.AddrType = 103 Or rec.AddrType = 104 Or rec.AddrType = 106 Then
+            If gridNo = 1 Then
+                ' The area cell is hard-coded as column 1, not taken from col. A gridNo outside 1
+                ' to 4 leaves it alone.
+                dgv.Rows(rowIdx).Cells(1).Value = AppState.GridOneAreaNames(8)
+            ElseIf gridNo = 2 Then
+                dgv.Rows(rowIdx).Cells(1).Value = AppState.GridTwoAreaNames(9)
+            ElseIf gridNo = 3 Then
+                dgv.Rows(rowIdx).Cells(1).Value = AppState.GridThreeAreaNames(4)
+            ElseIf gridNo = 4 Then
+                dgv.Rows(rowIdx).Cells(1).Value = AppState.GridFourAreaNames(12)
+            End If
+        End If
+
+        'Address value
+        If Not dgv.Columns(valueCol).Visible And Not AppState.cProjId = 12 Then
+            dgv.Rows(rowIdx).Cells(valueCol).Value = UiStrings.EmptyText()
+        End If
+        If IsNothing(dgv.Rows(rowIdx).Cells(valueCol).Value) Then
+            dgv.Rows(rowIdx).Cells(valueCol).Value = UiStrings.EmptyText()
+        End If
+        tmpString = dgv.Rows(rowIdx).Cells(valueCol).Value.ToString.Trim
+        tmpString = Replace(tmpString, UiStrings.StripCharA(), UiStrings.ReplaceText())
+        tmpString = Replace(tmpString, UiStrings.StripCharB(), UiStrings.ReplaceText())
+
+        If AppState.cProjId = 4 Or AppState.cProjId = 5 Or AppState.cProjId = 7 Or AppState.cProjId = 15 Then
+            If tmpString = UiStrings.EmptyText() Then
+                tmpString = UiStrings.DefaultFlags()
+            End If
+        ElseIf AppState.cProjId = 12 Then
+            ' Under project 12 only type 6 needs an address. Every other type is forced to
+            ' DefaultValue.
+            If tmpString = UiStrings.EmptyText() And rec.AddrType = 6 Then
+                AddInfor(2, rowIdx, UiStrings.LinePrefix() & CStr(rowIdx + 1) & UiStrings.AddressMissing())
+                ValidateAndParseRow = -3
+                Exit Function
+            End If
+            If rec.AddrType <> 6 Then
+                tmpString = UiStrings.DefaultValue()
+            End If
+        ElseIf AppState.cProjId = 18 Then
+            ' Under project 18 only type 0 keeps its address, and zero or negative values become
+            ' MinimumValue.
+            If rec.AddrType <> 0 Then
+                tmpString = UiStrings.DefaultValue()
+            ElseIf Val(tmpString) <= 0 Then
+                tmpString = UiStrings.MinimumValue()
+            End If
+        ElseIf tmpString = UiStrings.EmptyText() Then
+            tmpString = UiStrings.DefaultValue()
+        End If
+
+        ' AddrValue holds an Integer when the text is numeric and the text itself otherwise, so
+        ' readers must handle both.
+        If AppState.IsNumericValue(tmpString, False, False) Then
+            rec.AddrValue = CInt(Val(tmpString))
+        Else
+            rec.AddrValue = tmpString
+        End If
+        dgv.Rows(rowIdx).Cells(valueCol).Value = tmpString
+
+        'Data value
+        If IsNothing(dgv.Rows(rowIdx).Cells(dataCol).Value) OrElse Trim(dgv.Rows(rowIdx).Cells(dataCol).Value.ToString) = UiStrings.EmptyText() Then
+            dgv.Rows(rowIdx).Cells(dataCol).Value = UiStrings.DefaultValue()
+        End If
+
+        ' tmpIdx is reused here as a flag, and zero or below resets the data cell. Type 101
+        ' outside grid 3 keeps data of 64000 or more, so 63999 is reset. In grid 3, type 101 is
+        ' reset for model types 1, 3 and 9. Types 103, 104 and 106 are always reset.
+        tmpIdx = 1
+        If rec.AddrType = 101 And Not gridNo = 3 And Val(dgv.Rows(rowIdx).Cells(dataCol).Value) < 64000 Then
+            tmpIdx = 0
+        End If
+        If rec.AddrType = 101 And gridNo = 3 And (AppState.DeviceConfig.ModelType = 1 Or AppState.DeviceConfig.ModelType = 3 Or AppState.DeviceConfig.ModelType = 9) Then
+            tmpIdx = -1
+        End If
+        If rec.AddrType = 103 Or rec.AddrType = 104 Or rec.AddrType = 106 Then
+            tmpIdx = -2
+        End If
+        If tmpIdx <= 0 Then
+            dgv.Rows(rowIdx).Cells(dataCol).Value = UiStrings.DefaultValue()
+        End If
+
+        'Must contain state
+        If IsNothing(dgv.Rows(rowIdx).Cells(dataCol + 1).Value) Then
+            AddInfor(2, rowIdx, UiStrings.LinePrefix() & CStr(rowIdx + 1) & UiStrings.StateMissing())
+            ValidateAndParseRow = -4
+            Exit Function
+        End If
+
+        ' 9 marks no match in OT_POS_STATE_NAMES.
+        rec.StateIndex = 9
+        For i = 0 To UBound(AppState.OT_POS_STATE_NAMES)
+            If Trim(dgv.Rows(rowIdx).Cells(dataCol + 1).Value.ToString) = AppState.OT_POS_STATE_NAMES(i) Then
+                rec.StateIndex = CByte(i)
+                Exit For
+            End If
+        Next
+        If rec.StateIndex = 9 Then
+            If Not repair Then
+                AddInfor(2, rowIdx, UiStrings.LinePrefix() & CStr(rowIdx + 1) & UiStrings.StateNotValid())
+                ValidateAndParseRow = -4
+                Exit Function
+            End If
+            rec.StateIndex = 1
+        End If
+
+        tmpIdx = 0
+        ' State 0 with a nonzero AccessMode is accepted only for the combinations listed. Any
+        ' non-negative tmpIdx means accepted, and the values are only markers. Project 17 shares
+        ' 16's rule.
+        If rec.StateIndex = 0 And rec.AccessMode > 0 Then
+            tmpIdx = -1
+            If rec.AddrType = 101 Then tmpIdx = 101
+            If AppState.cProjId = 2 And (rec.AddrType <= 3 Or rec.AddrType = 6) Then tmpIdx = 2
+            If AppState.cProjId = 3 And AppState.ProjectSettings(AppState.cProjId).AddressMode > 0 Then tmpIdx = 3
+            If AppState.cProjId = 4 And rec.AddrType <= 3 Then tmpIdx = 4
+            If AppState.cProjId = 5 And rec.AddrType <= 3 Then tmpIdx = 5
+            If AppState.cProjId = 6 And rec.AddrType = 0 Then tmpIdx = 6
+            If AppState.cProjId = 7 And rec.AddrType <= 3 Then tmpIdx = 7
+            If AppState.cProjId = 12 Then tmpIdx = 12
+            If AppState.cProjId = 14 Then tmpIdx = 14
+            If AppState.cProjId = 16 Then tmpIdx = 16
+            If AppState.cProjId = 17 Then tmpIdx = 16
+            If AppState.cProjId = 18 Then tmpIdx = 18
+        End If
+        If tmpIdx < 0 Then
+            AddInfor(2, rowIdx, UiStrings.LinePrefix() & CStr(rowIdx + 1) & UiStrings.StateNotAllowed())
+            ValidateAndParseRow = -4
+            Exit Function
+        End If
+
+        ' Forced after the state check, so a kind-10 row's entered state still had to pass it.
+        If rec.RecordKind = 10 Then
+            rec.StateIndex = 2
+        End If
+
+        ' Types below 101 are parsed and re-formatted so the cell shows the canonical text.
+        ' Project 12 type 6 parses the address column, and all others parse the data column.
+        If rec.AddrType < 101 Then
+            If AppState.cProjId = 12 And rec.AddrType = 6 Then
+                AppState.ParseAddressValue(AppState.cProjId, rec.AddrType, Trim(dgv.Rows(rowIdx).Cells(valueCol).Value.ToString), rec.AddrValue, rec.BitIndex, rec.StateIndex)
+                dgv.Rows(rowIdx).Cells(valueCol).Value = AppState.FormatAddressValue(AppState.cProjId, rec.AddrType, rec.AddrValue, rec.BitIndex, rec.StateIndex).Trim
+                rec.DataValue = Replace(dgv.Rows(rowIdx).Cells(dataCol).Value.ToString.Trim, UiStrings.StripCharA(), UiStrings.ReplaceText())
+                dgv.Rows(rowIdx).Cells(dataCol).Value = rec.DataValue.ToString
+            Else
+                AppState.ParseAddressValue(AppState.cProjId, rec.AddrType, Trim(dgv.Rows(rowIdx).Cells(dataCol).Value.ToString), rec.DataValue, rec.BitIndex, rec.StateIndex)
+                dgv.Rows(rowIdx).Cells(dataCol).Value = AppState.FormatAddressValue(AppState.cProjId, rec.AddrType, rec.DataValue, rec.BitIndex, rec.StateIndex).Trim
+            End If
+
+            ' BitIndex is kept only for state 0.
+            If rec.StateIndex <> 0 Then
+                rec.BitIndex = 0
+            End If
+
+            ' A trailing bracketed part is split off as the address. With one-character brackets,
+            ' 7 characters with the opening bracket at position 5 give character 6 as AddrValue
+            ' and the first 4 as DataValue. Empty brackets leave both unchanged.
+            If AppState.cProjId = 2 And AppState.ProjectSettings(AppState.cProjId).AddressMode <> 0 And rec.AddrType = 0 Then
+                tmpIdx = InStr(CStr(rec.DataValue), UiStrings.OpenBracket())
+                If tmpIdx > 0 And Mid(CStr(rec.DataValue), Len(rec.DataValue), 1) = UiStrings.CloseBracket() Then
+                    tmpString = Mid(CStr(rec.DataValue), tmpIdx + 1, Len(rec.DataValue) - tmpIdx - 1)
+                    If tmpString <> UiStrings.EmptyText() Then
+                        rec.AddrValue = tmpString
+                        rec.DataValue = Mid(CStr(rec.DataValue), 1, tmpIdx - 1)
+                    End If
+                End If
+            End If
+
+            If AppState.cProjId = 19 And rec.AddrType = 5 Then
+                ' The time text is only checked here; the parsed value is not stored.
+                tmpIdx = ValueConverter.ParseTimeText(dgv.Rows(rowIdx).Cells(dataCol).Value.ToString)
+                If tmpIdx < 0 Then
+                    AddInfor(2, rowIdx, UiStrings.LinePrefix() & CStr(rowIdx + 1) & UiStrings.TimeNotValid())
+                    ValidateAndParseRow = -3
+                    Exit Function
+                End If
+            End If
+        Else
+            If rec.AddrType = 101 Then
+                rec.DataValue = dgv.Rows(rowIdx).Cells(dataCol).Value
+                rec.BitIndex = 0
+            Else
+                rec.DataValue = Trim(dgv.Rows(rowIdx).Cells(dataCol).Value.ToString)
+                ' Types 103, 104 and 106 store data 0. Above 101 the entered state is overridden:
+                ' 2 for type 104, 6 for the others.
+                If rec.AddrType = 103 Or rec.AddrType = 104 Or rec.AddrType = 106 Then
+                    rec.DataValue = 0
+                End If
+                If rec.AddrType = 104 Then
+                    rec.StateIndex = 2
+                Else
+                    rec.StateIndex = 6
+                End If
+            End If
+            dgv.Rows(rowIdx).Cells(dataCol).Value = rec.DataValue.ToString
+        End If
+
+        ' Checked last, so the cells are already rewritten when a value over 64 characters fails.
+        If Len(rec.DataValue.ToString) > 64 Then
+            AddInfor(2, rowIdx, UiStrings.LinePrefix() & CStr(rowIdx + 1) & UiStrings.ValueTooLong())
+            ValidateAndParseRow = -3
+        Else
+            ValidateAndParseRow = 0
+        End If
+    End Function
+
+
+End Class
+End Namespace

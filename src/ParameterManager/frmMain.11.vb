@@ -1,0 +1,523 @@
+Imports Core
+Imports Resources
+
+Namespace ParameterManager
+Partial Public Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    ''' <summary>
+    ''' Checks row i, writes cleaned values back into the grid and returns 0 with Result filled, or
+    ''' a negative code for the first failing check. Result is set only on success, and cells
+    ''' already rewritten stay rewritten when a later check fails. Rows go in pairs, and even rows
+    ''' get Col0_IsMonster = 1.
+    ''' </summary>
+    Private Function ValidateRow(ByVal i As Integer, ByRef Result As AppState.RowData) As Integer
+        Dim tmpInt As Integer, ID As Integer
+        Dim Ret As AppState.RowData = Nothing
+        Dim tmpFG As Integer
+        Dim TmpVal As Double, TmpStr As String
+        Dim AIData(1) As String
+        Dim chk As Boolean
+        Dim DH() As String
+        chk = False
+        ' Commits the cell being edited so its new value is checked.
+        CurrentGrid().EndEdit()
+        ' Clears this row's flag, which is kept at index i + 16.
+        AppState.CheckHideState(i + 16) = 0
+        CurrentGrid().Rows(i).DefaultCellStyle.BackColor = Color.White
+        ' Even rows are numbered by pair, so row 4 shows 3.
+        If (i Mod 2) = 0 Then
+            CurrentGrid().Rows(i).HeaderCell.Value = Format(i / 2 + 1, UiStrings.RowNumberFormat()) + AppState.GetSortText(UiStrings.EvenRowPrefix(), UiStrings.EvenRowSuffix())
+            Ret.Col0_IsMonster = 1
+        Else
+            CurrentGrid().Rows(i).HeaderCell.Value = AppState.GetSortText(UiStrings.OddRowPrefix(), UiStrings.OddRowSuffix())
+            Ret.Col0_IsMonster = 0
+        End If
+
+        If IsNothing(CurrentGrid().Rows(i).Cells(0).Value) Then
+            AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrIndexMissing())
+            ValidateRow = -1 : Exit Function
+        End If
+        ' The index must be 1 to 255, so the Mod 256 below leaves a whole in-range value
+        ' unchanged.
+        If (Val(CurrentGrid().Rows(i).Cells(0).Value) < 1) Or (Val(CurrentGrid().Rows(i).Cells(0).Value) > 255) Then
+            AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrIndexRange())
+            ValidateRow = -1 : Exit Function
+        End If
+        Ret.Col0_NpcIdx = Val(CurrentGrid().Rows(i).Cells(0).Value) Mod 256
+
+        If IsNothing(CurrentGrid().Rows(i).Cells(1).Value) Then
+            AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrKindMissing())
+            ValidateRow = -2 : Exit Function
+        Else
+            ' The first item with a matching name gives the kind. With no match, Col1_kind_no
+            ' keeps its initial value.
+            Dim tSum As Integer = AppState.csItems.Count - 1
+            For tmpInt = 0 To tSum
+                If CurrentGrid().Rows(i).Cells(1).Value = AppState.csItems(tmpInt).Name Then Ret.Col1_kind_no = tmpInt : Exit For
+            Next
+        End If
+
+        If IsNothing(CurrentGrid().Rows(i).Cells(2).Value) Then
+            AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrDurationMissing())
+            ValidateRow = -6 : Exit Function
+        End If
+        Ret.Col2_Duration = AppState.GetDuration(CurrentGrid().Rows(i).Cells(2).Value)
+
+        If IsNothing(CurrentGrid().Rows(i).Cells(3).Value) Then
+            ' With csCheckDefault = 0, a missing count is filled with the default instead of
+            ' failing.
+            If (AppState.csCheckDefault = 0) Then
+                CurrentGrid().Rows(i).Cells(3).Value = UiStrings.DefaultCount()
+            Else
+                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrCountMissing())
+                ValidateRow = -4 : Exit Function
+            End If
+        End If
+        Ret.Col3_Max = Val(CurrentGrid().Rows(i).Cells(3).Value)
+
+        If IsNothing(CurrentGrid().Rows(i).Cells(4).Value) Then CurrentGrid().Rows(i).Cells(4).Value = UiStrings.DefaultBlank()
+        ' The three alternative separators are replaced case-sensitively, so later splits only
+        ' need Separator.
+        TmpStr = Replace(CurrentGrid().Rows(i).Cells(4).Value.ToString, UiStrings.AltSeparator1(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
+        TmpStr = Replace(TmpStr, UiStrings.AltSeparator2(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
+        Ret.Col4_name = Replace(TmpStr, UiStrings.AltSeparator3(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
+
+        ' A name value reading as zero or less, including non-numeric text, defaults to 40 for
+        ' durations above csDurationLimit and to 100 otherwise.
+        If Val(Ret.Col4_name) <= 0 Then
+            If Ret.Col2_Duration > AppState.csDurationLimit Then Ret.Col4_name = 40 Else Ret.Col4_name = 100
+        End If
+
+        ' Values above 4 are rounded up to the next multiple of 4, so 41 becomes 44. Values 1 to 4
+        ' stay as typed.
+        If Val(Ret.Col4_name) > 4 Then
+            tmpFG = Val(Ret.Col4_name) Mod 4
+        Else
+            tmpFG = 0
+        End If
+        If tmpFG > 0 Then
+            Ret.Col4_name += (4 - tmpFG)
+        End If
+        CurrentGrid().Rows(i).Cells(4).Value = Ret.Col4_name
+
+        If IsNothing(CurrentGrid().Rows(i).Cells(5).Value) Then
+            AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrOptionMissing())
+            ValidateRow = -7 : Exit Function
+        Else
+            If Ret.Col3_Max > 0 Then
+                TmpStr = AppState.GetSortText(UiStrings.MainOptionPrefix(), UiStrings.MainOptionSuffix())
+                If Not IsNothing(CurrentGrid().Rows(i).Cells(1).Value) Then
+                    AIData(0) = CurrentGrid().Rows(i).Cells(1).Value.ToString
+                End If
+                If Not IsNothing(CurrentGrid().Rows(i).Cells(3).Value) Then
+                    AIData(1) = CurrentGrid().Rows(i).Cells(3).Value.ToString
+                End If
+
+                ' chk set here decides later steps. When true, the link stays text and cell 8 must
+                ' hold a pair. When false, the link text is decoded by its prefix letter.
+                If (InStr(AIData(0), TmpStr) > 0) Or (InStr(AIData(1), TmpStr) > 0) Then
+                    chk = True
+                    ' Col5_kind is the 1-based position of the option in the chosen list, so 0
+                    ' means no match.
+                    For tmpInt = 0 To AppState.csItemOptions(Ret.Col1_kind_no).PrimaryNames.Count - 1
+                        If CurrentGrid().Rows(i).Cells(5).Value.ToString = AppState.csItemOptions(Ret.Col1_kind_no).PrimaryNames(tmpInt) Then
+                            Ret.Col5_kind = tmpInt + 1
+                            Exit For
+                        End If
+                    Next
+                Else
+                    chk = False
+                    For tmpInt = 0 To AppState.csItemOptions(Ret.Col1_kind_no).SecondaryNames.Count - 1
+                        If CurrentGrid().Rows(i).Cells(5).Value.ToString = AppState.csItemOptions(Ret.Col1_kind_no).SecondaryNames(tmpInt) Then
+                            Ret.Col5_kind = tmpInt + 1
+                            Exit For
+                        End If
+                    Next
+                End If
+            Else
+                Ret.Col5_kind = 0
+            End If
+        End If
+
+        ' For kind 12, option 7 and count 2 go together. Option 7 needs count 2, and count 2 needs
+        ' option 7 or above. Counts above 2 are not checked here.
+        If (Ret.Col1_kind_no = 12) And (Ret.Col3_Max < 2) And (Ret.Col5_kind = 7) Then
+            AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrGroupMismatch())
+            ValidateRow = -8 : Exit Function
+        ElseIf (Ret.Col1_kind_no = 12) And (Ret.Col3_Max = 2) And (Ret.Col5_kind < 7) Then
+            AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrGroupMismatch())
+            ValidateRow = -8 : Exit Function
+        End If
+
+        ' ID is the kind's position in _visibleColumnIds, or -1 when absent. Kind 17 always
+        ' passes.
+        ID = Array.IndexOf(_visibleColumnIds, Ret.Col1_kind_no)
+        If Ret.Col1_kind_no = 17 Then ID = 17
+
+        ' The modifier applies only to a known, visible kind with a positive count. Otherwise the
+        ' cell is blanked and the modifier is stored as 0.
+        If Ret.Col1_kind_no > 0 And Ret.Col3_Max > 0 And ID >= 0 Then
+            If IsNothing(CurrentGrid().Rows(i).Cells(6).Value) Then CurrentGrid().Rows(i).Cells(6).Value = UiStrings.DefaultBlank()
+            TmpStr = CurrentGrid().Rows(i).Cells(6).Value.ToString.Trim
+            TmpStr = Replace(TmpStr, UiStrings.AltSeparator1(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
+            TmpStr = Replace(TmpStr, UiStrings.AltSeparator2(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
+            TmpStr = Replace(TmpStr, UiStrings.AltSeparator3(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
+            tmpFG = 0
+            If IsNumeric(TmpStr) Then tmpFG = Val(TmpStr)
+            ' The cell text is replaced here, but tmpFG still holds the number typed, and the next
+            ' check needs it to be positive.
+            If (Ret.Col1_kind_no = 4) And (Ret.Col5_kind = 4) Then
+                TmpStr = UiStrings.PathValueText()
+            End If
+            If ((Ret.Col1_kind_no = 4) Or (Ret.Col1_kind_no = 5) Or (Ret.Col1_kind_no = 7)) And (tmpFG <= 0) Then
+                If Ret.Col5_kind = 4 Then
+                    AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrModifierMissing())
+                    ValidateRow = -8 : Exit Function
+                Else
+                    TmpStr = UiStrings.DefaultBlank()
+                End If
+            End If
+
+            ' Kind 12 with count 2 and option 7 keeps the modifier rounded down to a multiple of
+            ' 16, e.g. 37 to 32. Other options give 0.
+            If (Ret.Col1_kind_no = 12) And (Ret.Col3_Max = 2) Then
+                If Ret.Col5_kind = 7 Then
+                    chk = True
+                    tmpFG = ValueConverter.ParseUInt(TmpStr)
+                    tmpFG = (tmpFG \ 16) * 16
+                Else : tmpFG = 0
+                End If
+            End If
+            ' Text containing a separator is stored as text, and anything else is stored as the
+            ' number in tmpFG.
+            If InStr(TmpStr, UiStrings.Separator()) > 0 Then
+                Ret.Col6_Modify = TmpStr
+            Else : Ret.Col6_Modify = tmpFG
+            End If
+            CurrentGrid().Rows(i).Cells(6).Value = TmpStr
+        Else
+            Ret.Col6_Modify = 0
+            CurrentGrid().Rows(i).Cells(6).Value = UiStrings.DefaultBlank()
+        End If
+
+        ' The link is required for a known kind with a positive count, and NotDefined counts as
+        ' missing.
+        If Ret.Col1_kind_no > 0 And Ret.Col3_Max > 0 Then
+            If IsNothing(CurrentGrid().Rows(i).Cells(7).Value) Then
+                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLinkMissing())
+                ValidateRow = -9 : Exit Function
+            End If
+
+            If (Trim(CurrentGrid().Rows(i).Cells(7).Value.ToString) = UiStrings.NotDefined()) Then
+                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLinkMissing())
+                ValidateRow = -9 : Exit Function
+            End If
+
+            TmpStr = Replace(CurrentGrid().Rows(i).Cells(7).Value.ToString, UiStrings.AltSeparator1(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
+            TmpStr = Replace(TmpStr.Trim, UiStrings.AltSeparator2(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
+            TmpStr = Replace(TmpStr, UiStrings.AltSeparator3(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
+            ' Decodes a non-numeric link by its first letter, compared in upper case. Where the
+            ' result is split by 16, 37 becomes "2", separator, "5", and 32 becomes just "2".
+            If Not chk Then
+                If (Ret.Col1_kind_no = 2) And (Not AppState.IsNumberText(TmpStr, True, False)) Then
+                    ReDim DH(1)
+                    DH(0) = UCase(Mid(TmpStr, 1, 1))
+                    DH(1) = UiStrings.NotDefined()
+                    If (DH(0) = UiStrings.PrefixA()) Or (DH(0) = UiStrings.PrefixB()) Then
+                        DH(1) = Mid(TmpStr, 2, Len(TmpStr) - 1)
+                    ElseIf (DH(0) = UiStrings.PrefixC()) Or (DH(0) = UiStrings.PrefixD()) Or (DH(0) = UiStrings.PrefixE()) Then
+                        DH(1) = ValueConverter.ParseUInt(Mid(TmpStr, 2, Len(TmpStr) - 1))
+                    End If
+                    If DH(1) <> UiStrings.NotDefined() Then
+                        tmpFG = Val(DH(1))
+                        TmpStr = (tmpFG \ 16).ToString : If (tmpFG Mod 16) <> 0 Then TmpStr += UiStrings.Separator() + (tmpFG Mod 16).ToString
+                    Else
+                        If DH(0) = UiStrings.PrefixF() Then
+                            TmpStr = ValueConverter.ParseUInt(Mid(TmpStr, 2, Len(TmpStr) - 1)).ToString
+                        Else
+                            TmpStr = Mid(TmpStr, 2, Len(TmpStr) - 1)
+                        End If
+                    End If
+                ElseIf (Ret.Col1_kind_no = 9) And (Not AppState.IsNumberText(TmpStr, True, False)) Then
+                    ReDim DH(1)
+                    DH(0) = UCase(Mid(TmpStr, 1, 1))
+                    If (DH(0) = UiStrings.PrefixE()) Or (DH(0) = UiStrings.PrefixF()) Then
+                        TmpStr = ValueConverter.ParseUInt(Mid(TmpStr, 2, Len(TmpStr) - 1)).ToString
+                    Else
+                        TmpStr = Mid(TmpStr, 2, Len(TmpStr) - 1)
+                    End If
+                ElseIf (Ret.Col1_kind_no = 11) And (Not AppState.IsNumberText(TmpStr, True, False)) Then
+                    ReDim DH(1)
+                    DH(0) = UCase(Mid(TmpStr, 1, 1))
+                    If (DH(0) = UiStrings.PrefixG()) Or (DH(0) = UiStrings.PrefixF()) Then
+                        DH(1) = Mid(TmpStr, 2, Len(TmpStr) - 1)
+                        ' These prefixes take the number after the letter as 1-based, so 5 gives
+                        ' 4.
+                        tmpFG = CInt(Val(DH(1))) - 1
+                        TmpStr = tmpFG.ToString
+                    ElseIf (DH(0) = UiStrings.PrefixH()) Or (DH(0) = UiStrings.PrefixI()) Or (DH(0) = UiStrings.PrefixA()) Or (DH(0) = UiStrings.PrefixJ()) Or (DH(0) = UiStrings.PrefixK()) Or (DH(0) = UiStrings.PrefixL()) Then
+                        DH(1) = Mid(TmpStr, 2, Len(TmpStr) - 1)
+                        ' Here the 1-based number is also split by 16: 38 gives 37, written as
+                        ' "2", separator, "5".
+                        tmpFG = CInt(Val(DH(1))) - 1
+                        TmpStr = (tmpFG \ 16).ToString : If (tmpFG Mod 16) <> 0 Then TmpStr += UiStrings.Separator() + (tmpFG Mod 16).ToString
+                    End If
+                End If
+
+                ' Exactly two parts mark a value and sub-value pair. The sub-value must lie in 0
+                ' to 15, or 0 to 7 for _smallRangeKinds, and tmpFG = -1 keeps the link as text.
+                ' Anything else is read as one number.
+                DH = Split(TmpStr, UiStrings.Separator())
+                If UBound(DH) <> 1 Then
+                    tmpFG = Val(TmpStr)
+                Else
+                    tmpInt = 15
+                    If Array.IndexOf(_smallRangeKinds, Ret.Col1_kind_no) >= 0 Then tmpInt = 7
+                    If (Val(DH(1)) < 0) Or (Val(DH(1)) > tmpInt) Then
+                        AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrSubValueRange())
+                        ValidateRow = -9 : Exit Function
+                    Else
+                        tmpFG = -1
+                    End If
+                End If
+            End If
+
+            ' Overrides tmpFG from above. The stripped text is parsed and rounded down to a
+            ' multiple of 16, e.g. 37 to 32, so the link is stored as that number unless chk is
+            ' set.
+            If Ret.Col1_kind_no = 12 And Ret.Col3_Max = 1 And Ret.Col5_kind = 6 Then
+                TmpStr = Replace(TmpStr, UiStrings.StripText1(), UiStrings.NotDefined(), 1, -1, vbBinaryCompare)
+                TmpStr = Replace(TmpStr, UiStrings.StripText2(), UiStrings.NotDefined(), 1, -1, vbBinaryCompare)
+                tmpFG = ValueConverter.ParseUInt(TmpStr)
+                tmpFG = (tmpFG \ 16) * 16
+            End If
+            If chk Or (tmpFG < 0) Then
+                Ret.Col7_Link = TmpStr
+            Else : Ret.Col7_Link = tmpFG
+            End If
+        Else
+            TmpStr = UiStrings.NotDefined()
+        End If
+        ' Writes back the normalised link, or NotDefined when the row takes none.
+        CurrentGrid().Rows(i).Cells(7).Value = TmpStr
+
+        ' Cells 8 and 9 belong to the even row of each pair, so an odd row reads and writes them
+        ' on row i - 1, and messages give that row's number.
+        If Ret.Col0_IsMonster > 0 Then tmpFG = i Else tmpFG = i - 1
+
+        If IsNothing(CurrentGrid().Rows(tmpFG).Cells(8).Value) Then
+            AddInfor(2, i, UiStrings.ErrStart() & CStr(tmpFG + 1) & UiStrings.ErrValueMissing())
+            ValidateRow = -10 : Exit Function
+        End If
+        If Trim(CurrentGrid().Rows(tmpFG).Cells(8).Value.ToString) = UiStrings.NotDefined() Then
+            AddInfor(2, i, UiStrings.ErrStart() & CStr(tmpFG + 1) & UiStrings.ErrValueInvalid())
+            ValidateRow = -10 : Exit Function
+        End If
+        TmpStr = Replace(CurrentGrid().Rows(tmpFG).Cells(8).Value.ToString, UiStrings.AltSeparator1(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
+        TmpStr = Replace(TmpStr.Trim, UiStrings.AltSeparator2(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
+        Ret.Col8_Value = Replace(TmpStr, UiStrings.AltSeparator3(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
+        DH = Split(TmpStr, UiStrings.Separator())
+        If Val(DH(0)) < 0 Then
+            AddInfor(2, i, UiStrings.ErrStart() & CStr(tmpFG + 1) & UiStrings.ErrValueInvalid())
+            ValidateRow = -10 : Exit Function
+        End If
+
+        ' A primary option needs a value pair whose second part is 0 to 8, 10, 12 or 14.
+        If chk Then
+            If UBound(DH) <> 1 Then
+                AddInfor(2, i, UiStrings.ErrStart() & CStr(tmpFG + 1) & UiStrings.ErrValuePairRequired())
+                ValidateRow = -10 : Exit Function
+            Else
+                tmpInt = Val(DH(1))
+                If (tmpInt < 0) Or ((tmpInt > 8) And (tmpInt <> 10) And (tmpInt <> 12) And (tmpInt <> 14)) Then
+                    AddInfor(2, i, UiStrings.ErrStart() & CStr(tmpFG + 1) & UiStrings.ErrValuePairRange())
+                    ValidateRow = -10 : Exit Function
+                End If
+            End If
+        End If
+
+        ' Outside _smallRangeKinds the first part must be even: 7 becomes 6, and 1 becomes 2
+        ' rather than 0. Negative values were already rejected.
+        tmpInt = Val(DH(0))
+        If ((tmpInt Mod 2) > 0) And (Array.IndexOf(_smallRangeKinds, Ret.Col1_kind_no) < 0) Then
+            tmpInt -= 1
+            If tmpInt <= 0 Then tmpInt = 2
+        End If
+        ' For a primary option whose second part is not 0, 6, 7 or 10, the first part is raised to
+        ' at least the grid step and cut down to a multiple of it. With step 4, 2 becomes 4 and 10
+        ' becomes 8. ID is reused here and no longer holds the column position.
+        If (chk) Then
+            If (Val(DH(1)) <> 0) And (Val(DH(1)) <> 10) And (Val(DH(1)) <> 6) And (Val(DH(1)) <> 7) Then
+                ID = AppState.GetGridStep(DH(1))
+                If (tmpInt < ID) Then tmpInt = ID
+                If (tmpInt Mod ID) > 0 Then tmpInt -= (tmpInt Mod ID)
+            End If
+        End If
+        DH(0) = tmpInt.ToString
+
+        ' Only the first two parts are written back, and any further parts are dropped.
+        If UBound(DH) >= 1 Then
+            Ret.Col8_Value = DH(0) + UiStrings.Separator() + DH(1)
+        Else : Ret.Col8_Value = DH(0)
+        End If
+        CurrentGrid().Rows(tmpFG).Cells(8).Value = Ret.Col8_Value
+
+        ' For kind 16 with option 2 or lower, the name value is raised to the whole part of the
+        ' stored value when that is larger.
+        If (Ret.Col1_kind_no = 16) And (Ret.Col5_kind <= 2) AndAlso Fix(Val(Ret.Col8_Value)) > Ret.Col4_name Then
+            Ret.Col4_name = Fix(Val(Ret.Col8_Value))
+            CurrentGrid().Rows(i).Cells(4).Value = Ret.Col4_name
+        End If
+
+        ' Like cell 8, the minimum level comes from the even row of the pair. An empty cell is set
+        ' to 0.
+        If Ret.Col0_IsMonster > 0 Then
+            If IsNothing(CurrentGrid().Rows(i).Cells(9).Value) Then CurrentGrid().Rows(i).Cells(9).Value = 0
+            TmpStr = CurrentGrid().Rows(i).Cells(9).Value.ToString
+        Else
+            If IsNothing(CurrentGrid().Rows(i - 1).Cells(9).Value) Then CurrentGrid().Rows(i - 1).Cells(9).Value = 0
+            TmpStr = CurrentGrid().Rows(i - 1).Cells(9).Value.ToString
+        End If
+        Ret.Col9_Minlevel = Val(TmpStr.Trim)
+
+        ' The level list and minutes apply only up to csDurationLimit. Longer durations store
+        ' NotDefined in both cells.
+        If Ret.Col2_Duration <= AppState.csDurationLimit Then
+            If IsNothing(CurrentGrid().Rows(i).Cells(10).Value) Then
+                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelInvalid())
+                ValidateRow = -17 : Exit Function
+            End If
+            ' GetLevel returns 0 for a valid list, -1 for an invalid list and -2 for a bad
+            ' separator. Any other result is let through.
+            tmpFG = AppState.GetLevel(CurrentGrid().Rows(i).Cells(10).Value.ToString, Ret.Col10_Arr)
+            If tmpFG <> 0 Then
+                If tmpFG = -1 Then
+                    AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelInvalid())
+                    ValidateRow = -17 : Exit Function
+                ElseIf tmpFG = -2 Then
+                    AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelSeparator())
+                    ValidateRow = -17 : Exit Function
+                End If
+            End If
+            CurrentGrid().Rows(i).Cells(10).Value = Ret.Col10_Arr
+            ' The level list may never equal level 2 or 4 of group 0. The same levels of groups 1
+            ' and 2 are refused only while level 0 of that group is above zero.
+            If Ret.Col10_Arr = Catalog.Groups(0).Levels(2).Value.ToString Then
+                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict1())
+                ValidateRow = -17 : Exit Function
+            End If
+            If Ret.Col10_Arr = Catalog.Groups(0).Levels(4).Value.ToString Then
+                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict2())
+                ValidateRow = -17 : Exit Function
+            End If
+            If (Ret.Col10_Arr = Catalog.Groups(1).Levels(2).Value.ToString) And (Val(Catalog.Groups(1).Levels(0).Value) > 0) Then
+                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict3())
+                ValidateRow = -17 : Exit Function
+            End If
+            If (Ret.Col10_Arr = Catalog.Groups(1).Levels(4).Value.ToString) And (Val(Catalog.Groups(1).Levels(0).Value) > 0) Then
+                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict4())
+                ValidateRow = -17 : Exit Function
+            End If
+            If (Ret.Col10_Arr = Catalog.Groups(2).Levels(2).Value.ToString) And (Val(Catalog.Groups(2).Levels(0).Value) > 0) Then
+                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict5())
+                ValidateRow = -17 : Exit Function
+            End If
+            If (Ret.Col10_Arr = Catalog.Groups(2).Levels(4).Value.ToString) And (Val(Catalog.Groups(2).Levels(0).Value) > 0) Then
+                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict6())
+                ValidateRow = -17 : Exit Function
+            End If
+            CurrentGrid().Rows(i).Cells(10).Value = Ret.Col10_Arr
+
+            If IsNothing(CurrentGrid().Rows(i).Cells(11).Value) Then
+                CurrentGrid().Rows(i).Cells(11).Value = UiStrings.DefaultMinutes()
+            End If
+            If Val(CurrentGrid().Rows(i).Cells(11).Value) <= 0 Then
+                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrMinutesInvalid())
+                ValidateRow = -18 : Exit Function
+            End If
+        Else
+            CurrentGrid().Rows(i).Cells(10).Value = UiStrings.NotDefined()
+            CurrentGrid().Rows(i).Cells(11).Value = UiStrings.NotDefined()
+        End If
+
+        ' Read back from the cell, so both branches above, including NotDefined, end in the same
+        ' stored text.
+        Ret.Col10_Arr = Trim(CurrentGrid().Rows(i).Cells(10).Value.ToString)
+
+        Ret.Col11_FirstTime = Val(CurrentGrid().Rows(i).Cells(11).Value.ToString.Trim)
+
+        If IsNothing(CurrentGrid().Rows(i).Cells(12).Value) Then
+            CurrentGrid().Rows(i).Cells(12).Value = UiStrings.DefaultBlank()
+        End If
+        ' A NotDefined cell is reset to 0, and the row fails with -19 without a message being
+        ' added.
+        If (Trim(CStr(CurrentGrid().Rows(i).Cells(12).Value)) = UiStrings.NotDefined()) Then
+            CurrentGrid().Rows(i).Cells(12).Value = 0
+            ValidateRow = -19 : Exit Function
+        End If
+        Ret.Col12_JustUse = Val(CurrentGrid().Rows(i).Cells(12).Value)
+
+        If IsNothing(CurrentGrid().Rows(i).Cells(13).Value) Then
+            CurrentGrid().Rows(i).Cells(13).Value = UiStrings.DefaultBlank()
+        End If
+
+        ' Kinds 4, 5 and 7 reject NotDefined as the left value. Kind 4 with count 1 gets the
+        ' message for a missing code.
+        If (Ret.Col1_kind_no = 4 Or Ret.Col1_kind_no = 5 Or Ret.Col1_kind_no = 7) AndAlso _
+           (Trim(CStr(CurrentGrid().Rows(i).Cells(13).Value)) = UiStrings.NotDefined()) Then
+            If Not (Ret.Col1_kind_no = 4) Or Not (Ret.Col3_Max = 1) Then
+                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLeftMissing())
+            Else : AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLeftCodeMissing())
+            End If
+            ValidateRow = -20 : Exit Function
+        End If
+        ' Kind 4 with count 1 stores a four-digit code. Values below 9999 are scaled by 100, so 12
+        ' becomes 1200. That is split into the halves "12" and "00", which are parsed separately
+        ' and rejoined as high * 100 + low. Text starting with RawCodePrefix is taken whole.
+        If Not (Ret.Col1_kind_no = 4) Or Not (Ret.Col3_Max = 1) Then
+            Ret.Col13_Left = Val(CurrentGrid().Rows(i).Cells(13).Value)
+        Else
+            TmpVal = Val(CurrentGrid().Rows(i).Cells(13).Value)
+            If TmpVal < 9999 Then TmpVal *= 100
+            TmpStr = Mid(TmpVal.ToString + UiStrings.PadText(), 1, 4)
+            If (Mid(TmpStr, 1, 2)) <> UiStrings.RawCodePrefix() Then tmpFG = ValueConverter.ParseUInt(Mid(TmpStr, 1, 2)) * 100 + ValueConverter.ParseUInt(CDbl(Mid(TmpStr, 3, 2))) Else tmpFG = Val(TmpStr)
+            Ret.Col13_Left = tmpFG
+        End If
+        CurrentGrid().Rows(i).Cells(13).Value = Ret.Col13_Left.ToString
+
+        If IsNothing(CurrentGrid().Rows(i).Cells(14).Value) Then
+            CurrentGrid().Rows(i).Cells(14).Value = UiStrings.DefaultBlank()
+        End If
+
+        ' The double negation means kind 4, 5 or 7, the same rule as for the left value.
+        If Not (Not (Ret.Col1_kind_no = 4) And Not (Ret.Col1_kind_no = 5) And Not (Ret.Col1_kind_no = 7)) AndAlso _
+           (Trim(CStr(CurrentGrid().Rows(i).Cells(14).Value)) = UiStrings.NotDefined()) Then
+            If Not (Ret.Col1_kind_no = 4) Or Not (Ret.Col3_Max = 1) Then
+                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrRightMissing())
+            Else : AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrRightCodeMissing())
+            End If
+            ValidateRow = -21 : Exit Function
+        End If
+        If Not (Ret.Col1_kind_no = 4) Or Not (Ret.Col3_Max = 1) Then
+            Ret.Col14_Right = Val(CurrentGrid().Rows(i).Cells(14).Value)
+        Else
+            TmpVal = Val(CurrentGrid().Rows(i).Cells(14).Value)
+            If TmpVal < 9999 Then TmpVal *= 100
+            TmpStr = Mid(TmpVal.ToString + UiStrings.PadText(), 1, 4)
+            If (Mid(TmpStr, 1, 2)) <> UiStrings.RawCodePrefix() Then tmpFG = ValueConverter.ParseUInt(Mid(TmpStr, 1, 2)) * 100 + ValueConverter.ParseUInt(Mid(TmpStr, 3, 2)) Else tmpFG = Val(TmpStr)
+            Ret.Col14_Right = tmpFG
+        End If
+        CurrentGrid().Rows(i).Cells(14).Value = Ret.Col14_Right.ToString
+
+        Ret.Col15_Note = Trim(CurrentGrid().Rows(i).Cells(15).Value)
+        If Trim(Ret.Col15_Note).Length > 0 Then
+            CurrentGrid().Rows(i).Cells(15).Value = Space(2) + Ret.Col15_Note
+        End If
+
+        Result = Ret
+        ValidateRow = 0
+    End Function
+
+End Class
+End Namespace

@@ -1,0 +1,466 @@
+Imports Core
+Imports Resources
+
+Namespace ParameterManager
+Partial Public Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    ''' <summary>
+    ''' Reset at the start of each validation run. The next actions stay disabled unless it is still
+    ''' 0 afterwards.
+    ''' </summary>
+    Private _validationFailures As Integer
+
+#Region " PRIVATE "
+
+    ''' <summary>
+    ''' Copies the parameter grid into Catalog.Groups, fills defaults and reports problems through
+    ''' AddInfor. Level 2 is an error and level 1 a warning. Returns 0 on success and -1 when any
+    ''' error was reported.
+    ''' </summary>
+    Private Function ValidateParameterGrid() As Integer
+
+        Dim m As Integer
+        Dim n As Integer
+        Dim sTmp() As String
+        Dim Index As Integer
+        Dim iRtn As Integer = 0
+        Dim PrintIP(1) As Integer
+        Dim WarnIP(2) As String
+        Dim sIP As String
+        Dim GroupIndex As Integer
+
+        ' Commits the cell being edited so its value is included in the check.
+        GetParameterGrid().EndEdit()
+        For m = 0 To GetParameterGrid().RowCount - 1
+
+            GroupIndex = -1
+
+            ' Column 1 holds the group name, then the parameter name, and sometimes a third part
+            ' that is joined back onto the name.
+            sTmp = Split(GetParameterGrid().Rows(m).Cells(1).Value, UiStrings.Separator())
+            'sTmp(0) -> Groups에서 검색
+            For n = 0 To AppState.GroupCount - 1
+                If sTmp(0).Trim = Catalog.Groups(n).Name Then GroupIndex = n 'Index Save
+            Next
+
+            If GroupIndex >= 0 Then
+                'sTmp(1) -> 파라메타 이름 temp(2) -> 값 분리
+                If UBound(sTmp) = 2 Then sIP = sTmp(1).Trim & UiStrings.Separator() & sTmp(2).Trim Else sIP = sTmp(1).Trim
+
+                If sIP = UiStrings.ParamAlias() Then sIP = UiStrings.ParamAliasTarget()
+
+                For n = 0 To UBound(Catalog.Groups(GroupIndex).Param)
+                    ' Alternate separators are normalised before any splitting below, so the value
+                    ' parsing sees only the standard separators.
+                    GetParameterGrid().Rows(m).Cells(2).Value = Replace(GetParameterGrid().Rows(m).Cells(2).Value, UiStrings.AltSeparator(), UiStrings.Separator(), 1, -1, CompareMethod.Binary)
+                    GetParameterGrid().Rows(m).Cells(2).Value = Replace(GetParameterGrid().Rows(m).Cells(2).Value, UiStrings.AltSubSeparator(), UiStrings.SubSeparator(), 1, -1, CompareMethod.Binary)
+
+                    If InStr(GetParameterGrid().Rows(m).Cells(1).Value.ToString, UiStrings.ComputerNameKey(), CompareMethod.Binary) > 0 Then
+                        If IsNothing(GetParameterGrid().Rows(m).Cells(2).Value) Then GetParameterGrid().Rows(m).Cells(2).Value = UiStrings.DefaultText()
+
+                        ' Except for UseType 18, only the text after the last separator is kept as
+                        ' the computer name.
+                        If AppState.UseType <> 18 Then
+                            sTmp = Split(GetParameterGrid().Rows(m).Cells(2).Value.ToString, UiStrings.Separator())
+                            If UBound(sTmp) >= 0 Then GetParameterGrid().Rows(m).Cells(2).Value = sTmp(UBound(sTmp))
+
+                        End If
+                    End If
+
+                    If sIP = Catalog.Groups(GroupIndex).Param(n).Name Then
+
+                        ' A parameter without a choice list stores the raw cell text. With a list
+                        ' it stores the index of the matching entry, and if nothing matches, uData
+                        ' keeps its previous value.
+                        If IsNothing(Catalog.Groups(GroupIndex).Param(n).cData) Then 'cData
+
+                            If InStr(sIP, UiStrings.ChannelKey(), CompareMethod.Binary) > 0 Then
+                                ' Channel values below 50 are raised to 50.
+                                If Val(GetParameterGrid().Rows(m).Cells(2).Value) < 50 Then GetParameterGrid().Rows(m).Cells(2).Value = 50
+                            End If
+                            Catalog.Groups(GroupIndex).Param(n).uData = GetParameterGrid().Rows(m).Cells(2).Value
+                        Else
+                            For Index = 0 To UBound(Catalog.Groups(GroupIndex).Param(n).cData)
+                                If Trim(GetParameterGrid().Rows(m).Cells(2).Value) = Catalog.Groups(GroupIndex).Param(n).cData(Index) Then
+                                    Catalog.Groups(GroupIndex).Param(n).uData = Index : Exit For
+                                End If
+                            Next
+                        End If
+
+                        If sIP = UiStrings.PrinterPortName() Then
+                            ' A missing or non-positive printer port defaults to 102. A valid port
+                            ' is 1 to 65535 and not 7001.
+                            If Val(Catalog.Groups(GroupIndex).Param(n).uData) <= 0 Then Catalog.Groups(GroupIndex).Param(n).uData = 102
+                            PrintIP(0) = Val(Catalog.Groups(GroupIndex).Param(n).uData)
+                            If PrintIP(0) <= 0 Or PrintIP(0) > 65535 Or PrintIP(0) = 7001 Then
+                                AddInfor(2, m * Catalog.RowCount + n, UiStrings.PrinterPortError())
+                                iRtn = -1
+                            End If
+                        End If
+
+                        If sIP = UiStrings.ScanPortName() Then
+                            ' A missing or non-positive scan port defaults to 502, with the same
+                            ' range and 7001 exclusion as the printer port.
+                            If Val(Catalog.Groups(GroupIndex).Param(n).uData) <= 0 Then Catalog.Groups(GroupIndex).Param(n).uData = 502
+                            PrintIP(1) = Val(Catalog.Groups(GroupIndex).Param(n).uData)
+                            If PrintIP(1) <= 0 Or PrintIP(1) > 65535 Or PrintIP(1) = 7001 Then
+                                AddInfor(2, m * Catalog.RowCount + n, UiStrings.ScanPortError())
+                                iRtn = -1
+                            End If
+                        End If
+
+                        If InStr(sIP, UiStrings.HostNameKey()) > 0 Then
+                            ' Host-name warnings apply only when the value is 1, the alarm grid is
+                            ' empty and UseType is neither 0 nor 6.
+                            If Val(Catalog.Groups(GroupIndex).Param(n).uData) = 1 And GetAlarmGrid().Rows.Count < 1 And AppState.UseType <> 6 _
+                                        And AppState.UseType <> 0 Then
+                                If sIP = UiStrings.PcNameParam() Then AddInfor(1, m * Catalog.RowCount + n, UiStrings.PcNameWarn())
+                                If sIP = UiStrings.DeviceNameParam() Then AddInfor(1, m * Catalog.RowCount + n, UiStrings.DeviceNameWarn())
+                            End If
+                        End If
+
+                        ' This parameter depends on the one just before it in the group, so it
+                        ' must never be the group's first entry. It is forced to 0 when that one
+                        ' is 1 with SMB mode index 3 and the error log unchecked, or when that one
+                        ' is 3 or more.
+                        If InStr(sIP, UiStrings.CsvDateKey()) > 0 Then
+
+                            If Val(Catalog.Groups(GroupIndex).Param(n - 1).uData) = 1 And GetSmbModeComboBox().SelectedIndex = 3 And GetErrLogCheckBox().Checked = False Then
+                                Catalog.Groups(GroupIndex).Param(n).uData = 0
+                                Exit For
+                            ElseIf Val(Catalog.Groups(GroupIndex).Param(n - 1).uData) >= 3 Then
+                                Catalog.Groups(GroupIndex).Param(n).uData = 0
+                                Exit For
+                            End If
+
+                            If Catalog.Groups(GroupIndex).Param(n).uData = 0 Then
+                                If sIP = UiStrings.CustomerIdParam() Then AddInfor(1, m * Catalog.RowCount + n, UiStrings.CustomerIdWarn())
+                                If sIP = UiStrings.GroupIdParam() Then AddInfor(1, m * Catalog.RowCount + n, UiStrings.GroupIdWarn())
+                            End If
+                            Exit For
+                        End If
+                        ' A row matches at most one parameter, so the scan stops at the first name
+                        ' match.
+                        Exit For
+
+                    End If
+                Next
+                ' The first port error stops the row scan, and the later checks are skipped.
+                If iRtn < 0 Then Exit For
+            End If
+
+        Next m
+
+        If iRtn < 0 Then ValidateParameterGrid = iRtn : Exit Function
+
+        ' Printer and scan ports may not share a number on ServerOs 1. A 0 means that port row was
+        ' never matched, so it is not compared.
+        If PrintIP(0) = PrintIP(1) And PrintIP(0) <> 0 And AppState.ServerOs = 1 Then
+            AddInfor(2, m * Catalog.RowCount + n, UiStrings.RealPortError() & PrintIP(0).ToString)
+            iRtn = -1
+        End If
+
+        If iRtn < 0 Then ValidateParameterGrid = iRtn : Exit Function
+
+        For m = 0 To UBound(Catalog.Groups)
+            ' Groups after the first are skipped when Param(0) is 0, meaning nothing is selected.
+            ' Group 0 is always checked.
+            If m > 0 And Val(Catalog.Groups(m).Param(0).uData) = 0 Then Continue For '0->아무것도 선택 X
+            If m <= 2 Then
+                For n = 0 To Catalog.RowCount - 1
+                    If IsNothing(Catalog.Groups(m).Param(n).uData) Then Catalog.Groups(m).Param(n).uData = UiStrings.DefaultText()
+
+                    If Catalog.Groups(m).Param(n).Sel_Name = UiStrings.ScanParamIp() Or
+                       Catalog.Groups(m).Param(n).Sel_Name = UiStrings.ScanParamHost() Or _
+                       Catalog.Groups(m).Param(n).Sel_Name = UiStrings.ScanParamDns() Then
+
+                        sTmp = Split(Catalog.Groups(m).Param(n).uData, UiStrings.Separator())
+
+                        ' IP, host and DNS values must split into exactly four parts, each from 0
+                        ' to 255.
+                        If m < 3 And UBound(sTmp) <> 3 Then
+                            AddInfor(2, m * Catalog.RowCount + Index, Catalog.Groups(m).Name + UiStrings.EthernetWarnPrefix() + Catalog.Groups(m).Param(n).Name + UiStrings.EthernetWarnFormat())
+                            iRtn = -1 : Exit For
+                        End If
+
+                        For Index = 0 To UBound(sTmp)
+                            If Val(sTmp(Index)) < 0 Or Val(sTmp(Index)) > 255 Then
+                                AddInfor(2, m * Catalog.RowCount + Index, Catalog.Groups(m).Name + UiStrings.EthernetWarnPrefix() + Catalog.Groups(m).Param(n).Name + UiStrings.EthernetWarnRange())
+                                iRtn = -1 : Exit For
+                            End If
+                        Next
+
+                        If iRtn < 0 Then Exit For
+
+                        If m < 3 Then
+                            If Catalog.Groups(m).Param(n).Sel_Name = UiStrings.ScanParamIp() Then
+                                ' Only the first three parts are kept, so the checks below flag
+                                ' two groups on the same three-part prefix even when the last part
+                                ' differs.
+                                WarnIP(m) = sTmp(0) & UiStrings.Separator() & sTmp(1) & UiStrings.Separator() & sTmp(2)
+                            End If
+
+                        End If
+                    End If
+
+                    If AppState.ServerOs <> 2 Then
+                        If Catalog.Groups(m).Param(n).Sel_Name = UiStrings.EthernetName() And AppState.UseType = 4 Then
+                            sTmp = Split(Catalog.Groups(m).Param(n).uData.ToString, UiStrings.SubSeparator())
+                            ' For UseType 4 outside ServerOs 2, an Ethernet value whose second
+                            ' field is 1 needs at least six fields.
+                            If UBound(sTmp) >= 1 AndAlso Val(sTmp(1)) = 1 And UBound(sTmp) < 5 Then
+                                AddInfor(2, m * Catalog.RowCount + Index, Catalog.Groups(m).Name + UiStrings.EthernetWarnPrefix() + Catalog.Groups(m).Param(n).Name + UiStrings.EthernetWarnMac())
+                                iRtn = -1 : Exit For
+                            End If
+                        End If
+                    End If
+
+                Next n
+                ' Any address error skips the duplicate and mode checks that follow.
+                If iRtn < 0 Then GoTo Exit_Func
+            End If
+        Next m
+
+        ' Duplicates are errors, except on ServerOs 2 where they are only warnings. Group 0 is
+        ' always compared, and groups 1 and 2 only when they are enabled.
+        If WarnIP(0) = WarnIP(1) And Val(Catalog.Groups(1).Param(0).uData) > 0 Then
+            If AppState.ServerOs = 2 Then
+                AddInfor(1, 0, Catalog.Groups(0).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(1).Name & UiStrings.DuplicateIpWarn())
+            Else
+                AddInfor(2, 0, Catalog.Groups(0).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(1).Name & UiStrings.DuplicateIpError())
+                iRtn = -1
+            End If
+        End If
+        If WarnIP(0) = WarnIP(2) And Val(Catalog.Groups(2).Param(0).uData) > 0 Then
+            If AppState.ServerOs = 2 Then
+                AddInfor(1, 0, Catalog.Groups(0).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(2).Name & UiStrings.DuplicateIpWarn())
+            Else
+                AddInfor(2, 0, Catalog.Groups(0).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(2).Name & UiStrings.DuplicateIpError())
+                iRtn = -1
+            End If
+        End If
+        ' Groups 1 and 2 sharing the default IP are not treated as duplicates.
+        If WarnIP(1) = WarnIP(2) And Val(Catalog.Groups(1).Param(0).uData) > 0 And Val(Catalog.Groups(2).Param(0).uData) > 0 And
+           WarnIP(1) <> UiStrings.DefaultIp() Then
+            If AppState.ServerOs = 2 Then
+                AddInfor(1, 0, Catalog.Groups(1).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(2).Name & UiStrings.DuplicateIpWarn())
+            Else
+                AddInfor(2, 0, Catalog.Groups(1).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(2).Name & UiStrings.DuplicateIpError())
+                iRtn = -1
+            End If
+        End If
+
+        ' On ServerOs 2 the device names from GetNetDisp are also compared by index, 0 to 2, one
+        ' per group.
+        If AppState.ServerOs = 2 Then
+            Dim Device_IP() As String = Nothing
+            Dim Device_name() As String = Nothing
+
+            GetNetDisp(Device_IP, Device_name)
+            If Device_name(0) = Device_name(1) And Val(Catalog.Groups(1).Param(0).uData) > 0 Then
+                AddInfor(2, 0, Catalog.Groups(0).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(1).Name & UiStrings.DuplicateHostError())
+                iRtn = -1
+            End If
+            If Device_name(0) = Device_name(2) And Val(Catalog.Groups(2).Param(0).uData) > 0 Then
+                AddInfor(2, 0, Catalog.Groups(0).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(2).Name & UiStrings.DuplicateHostError())
+                iRtn = -1
+            End If
+            If Device_name(1) = Device_name(2) And Val(Catalog.Groups(1).Param(0).uData) > 0 And Val(Catalog.Groups(2).Param(0).uData) > 0 And
+                WarnIP(1) <> UiStrings.DefaultIp() Then
+                AddInfor(2, 0, Catalog.Groups(1).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(2).Name & UiStrings.DuplicateHostError())
+                iRtn = -1
+            End If
+        End If
+
+        If IsNothing(AppState.RepIdentifer) Then AppState.RepIdentifer = UiStrings.DefaultText()
+
+        If Len(AppState.RepIdentifer) > 2 Then
+            ' Takes the last two characters. For a 10-character identifier, Mid starts at 9 and
+            ' reads characters 9 and 10.
+            sIP = Mid(AppState.RepIdentifer, Len(AppState.RepIdentifer) - 1, 2)
+
+            ' The warning is raised only when group 1's first parameter is not 1.
+            If Val(Catalog.Groups(1).Param(0).uData) <> 1 And (sIP = UiStrings.LinuxNoHostName() Or sIP = UiStrings.MacNoHostName()) Then
+                AddInfor(1, 0, UiStrings.RepIdWarn())
+            End If
+        End If
+
+        ' Group 3 parameters 6 and 10 may not both be 3, and the next check stops them both being
+        ' 4.
+        If Val(Catalog.Groups(3).Param(6).uData) = 3 And
+           Val(Catalog.Groups(3).Param(6).uData) = Val(Catalog.Groups(3).Param(10).uData) Then
+            AddInfor(2, 0, UiStrings.DeviceModeError()) : iRtn = -1
+        End If
+
+        If Val(Catalog.Groups(3).Param(6).uData) = 4 And
+           Val(Catalog.Groups(3).Param(6).uData) = Val(Catalog.Groups(3).Param(10).uData) Then
+            AddInfor(2, 0, UiStrings.DeviceNoneError()) : iRtn = -1
+        End If
+
+Exit_Func:
+        ValidateParameterGrid = iRtn
+    End Function
+
+    ''' <summary>
+    ''' Copies the template grid into FormTemplates.Templates and checks the IP and mail settings.
+    ''' Returns 0, or -1 on an error or when both mail settings are on.
+    ''' </summary>
+    Private Function ValidateTemplateGrid() As Integer
+
+        Dim k, m, n As Integer
+        Dim sTmp() As String
+        Dim sCode As String
+        Dim Index As Integer
+        Dim MailSet(1) As Boolean
+        Dim iRtn As Integer = 0
+        Dim GroupIndex As Integer
+
+        MailSet(0) = False : MailSet(1) = False
+
+        GetTemplateGrid().EndEdit()
+        For m = 0 To GetTemplateGrid().RowCount - 1
+            GroupIndex = -1
+            sTmp = Split(GetTemplateGrid().Rows(m).Cells(1).Value, UiStrings.Separator())
+            'sTmp(0) -> Templates에서 검색
+            For n = 0 To AppState.TemplateLimit - 11
+                If sTmp(0).Trim = FormTemplates.Templates(n).Name Then GroupIndex = n 'Index Save
+            Next
+            If GroupIndex >= 0 Then
+                'sTmp(1) -> 파라메타 이름 temp(2) -> 값 분리
+                If UBound(sTmp) = 2 Then sCode = sTmp(1).Trim & UiStrings.Separator() & sTmp(2).Trim Else sCode = sTmp(1).Trim
+
+                For k = 0 To UBound(FormTemplates.Templates(GroupIndex).Param)
+                    If sCode = FormTemplates.Templates(GroupIndex).Param(k).Name Then
+                        If IsNothing(FormTemplates.Templates(GroupIndex).Param(k).cData) Then
+                            FormTemplates.Templates(GroupIndex).Param(k).uData = GetTemplateGrid().Rows(m).Cells(2).Value
+                            Exit For
+                        End If
+
+                        ' Every matching entry is applied, so the last match wins. AlarmIpUse
+                        ' stores the entry text instead of its index.
+                        For Index = 0 To UBound(FormTemplates.Templates(GroupIndex).Param(k).cData)
+                            If Trim(GetTemplateGrid().Rows(m).Cells(2).Value) = FormTemplates.Templates(GroupIndex).Param(k).cData(Index) Then
+
+                                FormTemplates.Templates(GroupIndex).Param(k).uData = Index
+                                If FormTemplates.Templates(GroupIndex).Param(k).Sel_Name = UiStrings.AlarmIpUse() Then
+                                    FormTemplates.Templates(GroupIndex).Param(k).uData = FormTemplates.Templates(GroupIndex).Param(k).cData(Index)
+                                End If
+                            End If
+                        Next
+                        Exit For
+
+                    End If
+                Next
+            End If
+        Next
+
+        ' Param(0) is a three-way choice folded into two flags. 0 gives (0,0), 1 gives (1,0) and 2
+        ' gives (1,1).
+        For m = 0 To UBound(FormTemplates.Templates)
+            If Val(FormTemplates.Templates(m).Param(0).uData) = 0 Then
+                FormTemplates.Templates(m).Param(0).uData = 0
+                FormTemplates.Templates(m).Param(1).uData = 0
+            Else
+
+                If Val(FormTemplates.Templates(m).Param(0).uData) = 1 Then
+                    FormTemplates.Templates(m).Param(0).uData = 1
+                    FormTemplates.Templates(m).Param(1).uData = 0
+                End If
+
+                If Val(FormTemplates.Templates(m).Param(0).uData) = 2 Then
+                    FormTemplates.Templates(m).Param(0).uData = 1
+                    FormTemplates.Templates(m).Param(1).uData = 1
+                End If
+
+                For n = 0 To FormTemplates.RowCount - 1
+                    ' IP use values below 50 are raised to 50.
+                    If FormTemplates.Templates(m).Param(n).Sel_Name = UiStrings.IpUse() Then
+                        If Val(FormTemplates.Templates(m).Param(n).uData) < 50 Then
+                            FormTemplates.Templates(m).Param(n).uData = 50
+                        End If
+                    End If
+
+                    If AppState.ServerOs <> 2 Then
+                        If FormTemplates.Templates(m).Param(n).Sel_Name = UiStrings.IpGetInfo() And Val(FormTemplates.Templates(m).Param(n).uData) = 1 Then
+                            ' MailSet holds one flag each for templates 0 and 1.
+                            MailSet(m) = True
+
+                            ' When both sender fields, five and six rows on, are 0, an info-level
+                            ' note is added rather than a warning.
+                            If Val(FormTemplates.Templates(m).Param(n + 5).uData) = 0 And
+                               Val(FormTemplates.Templates(m).Param(n + 6).uData) = 0 Then
+
+                                If m = 0 Then AddInfor(0, m * FormTemplates.RowCount + Index, FormTemplates.Templates(m).Name + UiStrings.SenderMailWarn())
+                                If m = 1 Then AddInfor(0, m * FormTemplates.RowCount + Index, FormTemplates.Templates(m).Name + UiStrings.SenderMailWarn2())
+
+                            End If
+
+                        End If
+
+                        ' On ServerOs 1 a template may not use mode m + 4, so template 0 rejects 4
+                        ' and template 1 rejects 5.
+                        If FormTemplates.Templates(m).Param(n).Sel_Name = UiStrings.ModeParam() AndAlso AppState.ServerOs = 1 AndAlso
+                           Val(FormTemplates.Templates(m).Param(n).uData) = m + 4 Then
+                            AddInfor(2, m * FormTemplates.RowCount + Index, FormTemplates.Templates(m).Name + UiStrings.ModeWarnPrefix() + FormTemplates.Templates(m).Param(n).Name + UiStrings.ModeWarnSuffix())
+                            iRtn = -1
+                        End If
+
+                    End If
+                Next
+            End If
+        Next
+
+        ' Mail turned on for both templates is reported at warning level but still makes the
+        ' result -1.
+        If MailSet(0) = MailSet(1) And MailSet(0) <> 0 Then
+            AddInfor(1, 0, UiStrings.MailBothWarn())
+            iRtn = -1
+        End If
+
+        Return iRtn
+
+    End Function
+
+#End Region
+
+#Region " SYSTEM "
+
+    Private Sub HandleRefreshRequest(ByVal o As System.Object, ByVal e As System.EventArgs)
+        RunValidation(Nothing, Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' Reloads the grids and resets the failure count before checking, so messages reflect the
+    ''' current data only. The next actions are enabled only when ValidateAndCollect returns 0 and
+    ''' no failures were counted.
+    ''' </summary>
+    Private Sub RunValidation(ByVal o As System.Object, ByVal e As System.EventArgs)
+        ReloadAllGrids(Nothing, Nothing)
+        _validationFailures = 0
+        GetSystemGrid().ClearSelection() : GetParameterGrid().ClearSelection() : GetTemplateGrid().ClearSelection() : GetAlarmGrid().ClearSelection()
+        GetSdGrid().ClearSelection() : GetSfGrid().ClearSelection() : GetMqttGrid().ClearSelection() : GetSlGrid().ClearSelection() : GetUrlGrid().ClearSelection()
+        If ValidateAndCollect(0) = 0 Then
+            If _validationFailures = 0 Then
+                ' Exactly one final message is shown. The identify and print-port warnings still
+                ' let the actions below be enabled.
+                If (AppState.ServerOs = 1 And GetErrLogCheckBox().Checked = False And AppState.IdentifyCount <= 0) Then
+                    AddInfor(1, 0, UiStrings.IdentifyWarn())
+                ElseIf AppState.ServerOs = 2 And AppState.PrintPortCount <= 0 Then
+                    AddInfor(1, 0, UiStrings.SwPrintWarn())
+                Else
+                    AddInfor(0, 0, UiStrings.BoardOk())
+                End If
+
+
+                GetPlusButton().Enabled = True
+                get_AddMenuItem().Enabled = True
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+End Class
+End Namespace

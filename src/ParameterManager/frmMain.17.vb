@@ -1,0 +1,466 @@
+Imports System.IO
+Imports System.Text
+Imports System.Resources
+Imports System.Math
+Imports System.Runtime
+Imports System.Drawing
+Imports Core
+Imports Resources
+Namespace ParameterManager
+Partial Public Class frmMain
+   Inherits Form
+
+   Private Sub OpenTagFile_Click(e As Object, o As EventArgs)
+      LoadFileDialog.FileName = UiStrings.S001
+      Try
+         With LoadFileDialog
+            .Title = UiStrings.S134
+            .Filter = UiStrings.S135
+            If (AppState.PRGR_Path = UiStrings.S001) Then AppState.PRGR_Path = UiStrings.Global_Path
+            If (AppState.PRJ_Path <> UiStrings.S001) Then _
+                                                  .InitialDirectory = AppState.PRJ_Path Else _
+                                                  .InitialDirectory = AppState.PRGR_Path
+         End With
+         If (LoadFileDialog.ShowDialog() <> DialogResult.OK) Then Return
+      Catch ex As Exception
+         Console.WriteLine(UiStrings.S136, ex.Message)
+         TagRows.Rows.Clear()
+         ' A failure while preparing or showing the dialog clears the tag grid and logs the
+         ' message. AddInfor gets 2 for failures and 0 for success throughout this form.
+         AddInfor(2, 0, UiStrings.S137 & ex.Message)
+         Return
+      End Try
+      ' LoadTagFile reads from PRJ_Path, so it must be set first. It is also offered as the
+      ' initial directory next time.
+      AppState.PRJ_Path = LoadFileDialog.FileName
+      TagRows.Rows.Clear()
+      Dim r As Integer = LoadTagFile()
+      If (r = -1) Then
+         AddInfor(2, 0, UiStrings.S138)
+         Return
+      End If
+      If (r = -2) Then
+         AddInfor(2, 0, UiStrings.S039)
+         Return
+      End If
+      If (r = -3) Then
+         AddInfor(2, 0, UiStrings.S139)
+         Return
+      End If
+      If (r = -4) Then
+         AddInfor(2, 0, UiStrings.S140)
+         Return
+      End If
+      ' The send list is rebuilt only on success. After a -4 result TagList is empty, but
+      ' cboSendData still holds the previous names.
+      MyServices.Forms.frmEthernet.cboSendData.Items.Clear()
+      For i As Integer = 0 To AppState.TagList.Count - 1
+         MyServices.Forms.frmEthernet.cboSendData.Items.Add(AppState.TagList(i).TagName)
+      Next
+      AddInfor(0, 0, UiStrings.S141 & CStr(AppState.TagList.Count) & UiStrings.S142)
+   End Sub
+   ''' <summary>
+   ''' Return codes: the number of tags loaded on success, -1 if the file could not be read, -2 if
+   ''' it has no lines, -3 if no line contains S121 or S124, and -4 if no line gave a tag.
+   ''' OpenTagFile_Click maps each code to its own message.
+   ''' </summary>
+   Public Function LoadTagFile() As Integer
+      '-----------------------------------
+      '       Load Tag from File tag file
+      '       Return value: >0 number of tag load
+      '-------------------------------------
+      Dim tb, n As Integer
+      Dim dataLine() As String
+      Dim rTag As AppState.TagEntry
+      Dim bname As String
+      Dim filter As Integer
+      Dim lsData As New List(Of String)
+      filter = -1
+      lsData.Clear()
+      Try
+         Dim sw As New StreamReader(AppState.PRJ_Path, System.Text.Encoding.UTF8)
+         ' Peek returns -1 at end of stream, which ends the loop. Every line is kept in lsData so
+         ' the parse below works from memory after the reader is closed.
+         Do While sw.Peek() > 0
+            bname = sw.ReadLine()
+            lsData.Add(bname)
+            ' Any single line holding either marker accepts the whole file. filter is only ever -1
+            ' or 12.
+            If InStr(bname, UiStrings.S121) > 0 Then
+               filter = 12
+            End If
+            If InStr(bname, UiStrings.S124) > 0 Then
+               filter = 12
+            End If
+            n = n + 1
+         Loop
+         sw.Close()
+         sw.Dispose()
+         tb = n
+      Catch ex As Exception
+         Return -1
+      End Try
+      If (tb <= 0) Then
+         Console.WriteLine(UiStrings.S125, tb)
+         Return -2
+      End If
+      If (filter <= 0) Then
+         Console.WriteLine(UiStrings.S126, filter)
+         Return -3
+      End If
+      ' TagList is emptied before parsing, so a -4 result leaves it empty.
+      AppState.TagList.Clear()
+      If (filter = 12) Then
+         For i As Integer = 0 To tb - 1
+            bname = Replace(lsData(i), UiStrings.S051, UiStrings.S001)
+            dataLine = Split(bname, UiStrings.FieldSeparator)
+            bname = LCase(dataLine(0).Trim())
+            ' Lines whose first field starts with S098 are skipped.
+            If (Mid(bname, 1, 1) <> UiStrings.S098) Then
+               If (bname = UiStrings.IgnoredName1 Or bname = UiStrings.IgnoredName2) Then GoTo nexti
+               ' At least six fields are needed because indexes 0, 2, 3 and 5 are read below.
+               If (UBound(dataLine) < 5) Then GoTo nexti
+               'Symple line form file
+               rTag.TagName = Trim(dataLine(0))
+               bname = LCase(dataLine(2).Trim)
+               Select Case bname
+                  Case UiStrings.TypeKey01
+                     rTag.TagModule = 0
+                  Case UiStrings.TypeKey02
+                     rTag.TagModule = 1
+                  Case UiStrings.TypeKey03
+                     rTag.TagModule = 2
+                  Case UiStrings.TypeKey04
+                     rTag.TagModule = 3
+                  Case UiStrings.TypeKey05
+                     rTag.TagModule = 3
+                  Case UiStrings.TypeKey06
+                     rTag.TagModule = 4
+                  Case UiStrings.TypeKey07
+                     rTag.TagModule = 5
+                  Case UiStrings.TypeKey08
+                     rTag.TagModule = 5
+                  Case UiStrings.TypeKey09
+                     rTag.TagModule = 6
+                  Case UiStrings.TypeKey10
+                     rTag.TagModule = 6
+                  Case UiStrings.TypeKey11
+                     rTag.TagModule = 7
+                  Case UiStrings.TypeKey12
+                     rTag.TagModule = 7
+                  Case UiStrings.TypeKey13
+                     rTag.TagModule = 8
+               End Select
+               ' Val gives 0 for non-numeric text, and CByte rounds, so "12.6" becomes 13. A value
+               ' above 255 or below zero raises OverflowException, which is not caught in this
+               ' function.
+               rTag.TagLen = CByte(Val(dataLine(3)))
+               ' Lengths from 129 to 255 are clamped, so "200" is stored as 128.
+               If rTag.TagLen > 128 Then rTag.TagLen = 128
+               bname = dataLine(5).Trim
+               ' This drops the first three characters of the sixth field. A field of three
+               ' characters or fewer leaves an empty comment.
+               rTag.TagComment = Mid(bname, 4)
+               AppState.TagList.Add(rTag)
+            End If
+nexti:
+         Next i
+      End If
+      TagRows.Rows.Clear()
+      If (AppState.TagList.Count <= 0) Then
+         Return -4
+      Else
+         Return AppState.TagList.Count
+      End If
+   End Function
+   Private Sub ShowUpload_Click(e As Object, o As EventArgs)
+      ' icoUpload_Click runs first. The upload form opens only if PRO_Status is 0 afterwards, and
+      ' an already visible form is brought to the front instead.
+      icoUpload_Click(Nothing, Nothing)
+      If (AppState.PRO_Status = 0) Then
+         If Not MyServices.Forms.frmUpload.Visible Then
+            MyServices.Forms.frmUpload.Show()
+         Else
+            MyServices.Forms.frmUpload.Activate()
+         End If
+      End If
+   End Sub
+   Private Sub LinkFirstGridRow_Click(e As Object, o As EventArgs)
+      Dim result As Integer
+      Dim s As String = UiStrings.S001
+      Dim s1 As String = UiStrings.S001
+      Dim row As Integer = -1
+      Dim c As Integer = -1
+      Dim ip As Integer = -1
+      Dim tmp1 As String = UiStrings.S001
+
+      'Check Connection
+      If dgRegIP.Visible Then
+         If RegIPRows.SelectedRows.Count >= 1 Then
+            row = RegIPRows.SelectedRows.Item(0).Index
+            c = RegIPRows.CurrentCell.ColumnIndex
+            ' A read starts only when the current cell is in column 0, the column holding the
+            ' register number.
+            If (row >= 0) And _
+               (row < RegIPRows.RowCount) _
+               And (c = 0) Then
+               ip = CInt(Val(RegIPRows.Rows(row).Cells(c).Value))
+               AppState.LinkTagSize(RegIPRows.Rows(row).Cells(5).Value)
+               ' With no mode chosen, index 0 is used.
+               If ((GetSqlStrModeComboBox.SelectedIndex < 0)) Then GetSqlStrModeComboBox.SelectedIndex = 0
+               If (ip > 0) Then
+                  'Check Connection
+                  result = TryLink(s1)
+                  ' On a failed link the handler returns before ClsLink. ClsLink is reached only
+                  ' after TryLink returned 0.
+                  If (result <> 0) Then
+                     MsgBox(UiStrings.S053 & CStr(result), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S080)
+                     Return
+                  End If
+                  ' The grid value is one-based and SerLineValue_Load takes ip - 1, so row value 5
+                  ' reads index 4. A non-numeric cell gives ip 0, and then nothing is read.
+                  result = SerLineValue_Load(ip - 1, 0, s, 0)
+                  If (result <> 0) Then
+                     AddInfor(2, 0, UiStrings.S169 & Format(ip, UiStrings.S054) & UiStrings.S148 & result.ToString)
+                  Else
+                     tmp1 = UiStrings.S169 & Format(ip, UiStrings.S054) & UiStrings.S055 & RegIPRows.Rows(row).Cells(7).Value & UiStrings.S170 & s
+                     ' For double-word types the log also gives the length of the returned text.
+                     If (Trim(CStr(RegIPRows.Rows(row).Cells(5).Value)) = UiStrings.genType_Double_Word) Then tmp1 = tmp1 + UiStrings.S171 & CStr(Len(s)) + UiStrings.S176
+                     AddInfor(0, 0, tmp1)
+                  End If
+                  ClsLink()
+               End If
+            End If
+         End If
+      End If
+   End Sub
+   Private Sub LinkSecondGridRow_Click(e As Object, o As EventArgs)
+      Dim result As Integer
+      Dim s As String = UiStrings.S001
+      Dim s1 As String = UiStrings.S001
+      Dim row As Integer = -1
+      Dim c As Integer = -1
+      Dim ip As Integer = -1
+      Dim tmp1 As String = UiStrings.S001
+      If dgSysParam.Visible Then
+         If GetMqttGrid.SelectedRows.Count >= 1 Then
+            row = GetMqttGrid.SelectedRows.Item(0).Index
+            If (row >= 0) And (row < GetMqttGrid.RowCount) Then
+               c = GetMqttGrid.CurrentCell.ColumnIndex
+               If (c = 0) Then
+                  ip = CInt(Val(GetMqttGrid.Rows(row).Cells(c).Value))
+                  ' The name and type are taken from columns 3 and 7 here, while LinkTagSize is
+                  ' still given column 5.
+                  AppState.LinkTagSize(GetMqttGrid.Rows(row).Cells(5).Value)
+                  If ((GetMqttStrModeComboBox.SelectedIndex < 0)) Then GetMqttStrModeComboBox.SelectedIndex = 0
+                  If (ip > 0) Then
+                     'Check Connection
+                     result = TryLink(s1)
+                     If (result <> 0) Then
+                        MsgBox(UiStrings.S053 & CStr(result), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S080)
+                        Return
+                     End If
+                     result = SerLineValue_Load(ip - 1, 0, s, 0)
+                     If (result <> 0) Then
+                        AddInfor(2, 0, UiStrings.S169 & Format(ip, UiStrings.S054) & UiStrings.S148 & result.ToString)
+                     Else
+                        tmp1 = UiStrings.S169 & Format(ip, UiStrings.S054) & UiStrings.S055 & GetMqttGrid.Rows(row).Cells(3).Value & UiStrings.S170 & s
+                        If (Trim(CStr(GetMqttGrid.Rows(row).Cells(7).Value)) = UiStrings.genType_Double_Word) Then tmp1 = tmp1 + UiStrings.S171 & CStr(Len(s)) + UiStrings.S176
+                        AddInfor(0, 0, tmp1)
+                     End If
+                     ClsLink()
+                  End If
+               End If
+            End If
+         End If
+      End If
+   End Sub
+   Private Sub LinkThirdGridRow_Click(e As Object, o As EventArgs)
+      Dim result As Integer
+      Dim s As String = UiStrings.S001
+      Dim s1 As String = UiStrings.S001
+      Dim row As Integer = -1
+      Dim c As Integer = -1
+      Dim ip As Integer = -1
+      Dim size As Integer = 0
+      Dim tmp As String = UiStrings.S001
+      Dim ch As Integer = 0
+      If dgThemVar.Visible Then
+         If ThemVarRows.SelectedRows.Count >= 1 Then
+            row = ThemVarRows.SelectedRows.Item(0).Index
+            If (row >= 0) And (row < ThemVarRows.RowCount) Then
+               c = ThemVarRows.CurrentCell.ColumnIndex
+               If (c = 0) Then
+                  ip = CInt(Val(ThemVarRows.Rows(row).Cells(c).Value))
+                  ' Mode index 4 forces size 0 without calling LinkTagSize.
+                  If (GetSmbModeComboBox.SelectedIndex <> 4) Then
+                     size = AppState.LinkTagSize(ThemVarRows.Rows(row).Cells(5).Value)
+                  Else
+                     size = 0
+                  End If
+                  If (ip > 0) Then
+                     'Check Connection
+                     result = TryLink(s1)
+                     If (result <> 0) Then
+                        MsgBox(UiStrings.S053 & CStr(result), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S080)
+                        Return
+                     End If
+                     'CheckByte
+                     If (size > 8) Then size = 0
+                     ' ch becomes 1 only when column 5 contains S103 and column 2 or 6 contains
+                     ' S104. Otherwise the read uses 0.
+                     If InStr(ThemVarRows.Rows(row).Cells(5).Value.ToString, UiStrings.S103) > 0 Then
+                        If (InStr(ThemVarRows.Rows(row).Cells(2).Value.ToString, UiStrings.S104) > 0) Or (InStr(ThemVarRows.Rows(row).Cells(6).Value.ToString, UiStrings.S104) > 0) Then
+                           ch = 1
+                        End If
+                     End If
+                     result = SerLineValue_Load(ip - 1, ch, s, size)
+                     If (result <> 0) Then
+                        AddInfor(2, 0, UiStrings.S169 & Format(ip, UiStrings.S054) & UiStrings.S148 & result.ToString)
+                     Else
+                        If (size <> 0) Then
+                           tmp = UiStrings.S169 & Format(ip, UiStrings.S054) + UiStrings.S063 & s & UiStrings.S171 & size.ToString & UiStrings.S062
+                        Else
+                           tmp = UiStrings.S169 & Format(ip, UiStrings.S054) + UiStrings.S063 & s
+                           If (Trim(CStr(ThemVarRows.Rows(row).Cells(5).Value)) = UiStrings.genType_Double_Word) Then tmp = tmp + UiStrings.S171 & CStr(Len(s)) + UiStrings.S176
+                        End If
+                        AddInfor(0, 0, tmp)
+                     End If
+                     ClsLink()
+                  End If
+               End If
+            End If
+         End If
+      End If
+   End Sub
+   Private Sub LinkFourthGridRow_Click(e As Object, o As EventArgs)
+      Dim result As Integer
+      Dim s As String = UiStrings.S001
+      Dim s1 As String = UiStrings.S001
+      Dim row As Integer = -1
+      Dim c As Integer = -1
+      Dim ip As Integer = -1
+      Dim tmp1 As String = UiStrings.S001
+      'Check Connection
+      If GetUrlPanel.Visible Then
+         If GetUrlGrid.SelectedRows.Count >= 1 Then
+            row = GetUrlGrid.SelectedRows.Item(0).Index
+            If (row >= 0) And (row < GetUrlGrid.RowCount) Then
+               c = GetUrlGrid.CurrentCell.ColumnIndex
+               If (c = 0) Then
+                  ip = CInt(Val(GetUrlGrid.Rows(row).Cells(c).Value))
+                  AppState.LinkTagSize(GetUrlGrid.Rows(row).Cells(5).Value)
+                  If ((GetUrlStrModeComboBox.SelectedIndex < 0)) Then GetUrlStrModeComboBox.SelectedIndex = 0
+                  If (ip > 0) Then
+                     'Check Connection
+                     result = TryLink(s1)
+                     If (result <> 0) Then
+                        MsgBox(UiStrings.S053 & CStr(result), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S080)
+                        Return
+                     End If
+                     result = SerLineValue_Load(ip - 1, 0, s, 0)
+                     If (result <> 0) Then
+                        AddInfor(2, 0, UiStrings.S169 & Format(ip, UiStrings.S054) & UiStrings.S148 & result.ToString)
+                     Else
+                        tmp1 = UiStrings.S169 & Format(ip, UiStrings.S054) & UiStrings.S055 & GetUrlGrid.Rows(row).Cells(2).Value & UiStrings.S170 & s
+                        If (Trim(CStr(GetUrlGrid.Rows(row).Cells(6).Value)) = UiStrings.genType_Double_Word) Then tmp1 = tmp1 + UiStrings.S171 & CStr(Len(s)) + UiStrings.S176
+                        AddInfor(0, 0, tmp1)
+                     End If
+                     ClsLink()
+                  End If
+               End If
+            End If
+         End If
+      End If
+   End Sub
+   Private Sub MoveSelectedRowUp_Click(e As Object, o As EventArgs)
+      ' Rows can only be moved while the write-list selector is enabled.
+      If Not cboMoveWriteList.Enabled Then
+         MsgBox(UiStrings.S015, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S106)
+         Return
+      End If
+      Dim DstRow As Integer = 0
+      Dim srcData As New List(Of Object)
+      Dim dstData As New List(Of Object)
+      If dgRegIP.Visible Then
+         ' Each Return inside a grid block leaves the whole handler, so later grid blocks are not
+         ' reached.
+         If RegIPRows.RowCount <= 1 Then Return
+         If (RegIPRows.SelectedRows.Count < 1) Then
+            MsgBox(UiStrings.S102, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S005)
+            Return
+         End If
+         DstRow = RegIPRows.SelectedRows.Item(0).Index
+         ' Row 0 is already at the top and cannot move up.
+         If (DstRow = 0) Then Return
+         For i As Integer = 0 To RegIPRows.ColumnCount - 1
+            dstData.Add(RegIPRows.Rows(DstRow - 1).Cells(i).Value)
+            srcData.Add(RegIPRows.Rows(DstRow).Cells(i).Value)
+         Next
+         RegIPRows.Rows(DstRow - 1).SetValues(srcData.ToArray())
+         RegIPRows.Rows(DstRow).SetValues(dstData.ToArray())
+         ' SetValues swapped every column, including column 0. Writing the old column 0 values
+         ' back keeps that column tied to the position, so only the rest of the row moves. Rows
+         ' numbered 3 and 4 swap their contents but still read 3 then 4.
+         RegIPRows.Rows(DstRow - 1).Cells(0).Value = dstData(0)
+         RegIPRows.Rows(DstRow).Cells(0).Value = srcData(0)
+         ' The selection follows the moved row to its new position.
+         RegIPRows.Rows(DstRow - 1).Selected = True
+      End If
+      If dgSysParam.Visible Then
+         If GetMqttGrid.RowCount <= 1 Then Return
+         If (GetMqttGrid.SelectedRows.Count < 1) Then
+            MsgBox(UiStrings.S102, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S005)
+            Return
+         End If
+         DstRow = GetMqttGrid.SelectedRows.Item(0).Index
+         If (DstRow = 0) Then Return
+         For i As Integer = 0 To GetMqttGrid.ColumnCount - 1
+            dstData.Add(GetMqttGrid.Rows(DstRow - 1).Cells(i).Value)
+            srcData.Add(GetMqttGrid.Rows(DstRow).Cells(i).Value)
+         Next
+         GetMqttGrid.Rows(DstRow - 1).SetValues(srcData.ToArray())
+         GetMqttGrid.Rows(DstRow).SetValues(dstData.ToArray())
+         GetMqttGrid.Rows(DstRow - 1).Cells(0).Value = dstData(0)
+         GetMqttGrid.Rows(DstRow).Cells(0).Value = srcData(0)
+         GetMqttGrid.Rows(DstRow - 1).Selected = True
+      End If
+      If dgThemVar.Visible Then
+         If ThemVarRows.RowCount <= 1 Then Return
+         If (ThemVarRows.SelectedRows.Count < 1) Then
+            MsgBox(UiStrings.S102, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S005)
+            Return
+         End If
+         DstRow = ThemVarRows.SelectedRows.Item(0).Index
+         If (DstRow = 0) Then Return
+         For i As Integer = 0 To ThemVarRows.ColumnCount - 1
+            dstData.Add(ThemVarRows.Rows(DstRow - 1).Cells(i).Value)
+            srcData.Add(ThemVarRows.Rows(DstRow).Cells(i).Value)
+         Next
+         ThemVarRows.Rows(DstRow - 1).SetValues(srcData.ToArray())
+         ThemVarRows.Rows(DstRow).SetValues(dstData.ToArray())
+         ThemVarRows.Rows(DstRow - 1).Cells(0).Value = dstData(0)
+         ThemVarRows.Rows(DstRow).Cells(0).Value = srcData(0)
+         ThemVarRows.Rows(DstRow - 1).Selected = True
+      End If
+      If GetUrlPanel.Visible Then
+         If GetUrlGrid.RowCount <= 1 Then Return
+         If (GetUrlGrid.SelectedRows.Count < 1) Then
+            MsgBox(UiStrings.S102, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S005)
+            Return
+         End If
+         DstRow = GetUrlGrid.SelectedRows.Item(0).Index
+         If (DstRow = 0) Then Return
+         For i As Integer = 0 To GetUrlGrid.ColumnCount - 1
+            dstData.Add(GetUrlGrid.Rows(DstRow - 1).Cells(i).Value)
+            srcData.Add(GetUrlGrid.Rows(DstRow).Cells(i).Value)
+         Next
+         GetUrlGrid.Rows(DstRow - 1).SetValues(srcData.ToArray())
+         GetUrlGrid.Rows(DstRow).SetValues(dstData.ToArray())
+         GetUrlGrid.Rows(DstRow - 1).Cells(0).Value = dstData(0)
+         GetUrlGrid.Rows(DstRow).Cells(0).Value = srcData(0)
+         GetUrlGrid.Rows(DstRow - 1).Selected = True
+      End If
+   End Sub
+End Class
+End Namespace

@@ -1,0 +1,574 @@
+Imports Core
+Imports Resources
+
+Namespace ParameterManager
+Partial Public Class frmMain
+    Inherits Form
+
+    ''' <summary>
+    ''' Builds the database grid, one row per data point. Under On Error Resume Next a failing
+    ''' statement is skipped and filling goes on, so a bad record can leave cells empty rather than
+    ''' stop the load. The return value comes from the last FillParameterRow call, or 0 when no row
+    ''' is filled.
+    ''' </summary>
+    Function Fill_SqlGrd() As Integer
+        On Error Resume Next
+        Dim I As Integer
+        Dim tmp_int As Int16 = 0
+        SqlShowDB()
+
+        SQL_grd.Rows.Clear()
+        ' The database view is cleared and shown first, so for any ModbusType other than 1 the
+        ' grid is left empty.
+        If AppState.ModbusType <> 1 Then Return 0
+
+        For I = 0 To AppState.ItemNumber - 1
+
+            ' ItemNumber may exceed MaxItem. The message reports the first item past the limit as
+            ' I + 1, and no later items are loaded.
+            If I >= AppState.MaxItem Then
+                AddInfor(1, 0, UiStrings.Msg_StructOver & CStr(I + 1))
+                Exit For
+            End If
+
+            If I >= SQL_grd.Rows.Count Then
+                SQL_grd.Rows.Add()
+            End If
+
+            SQL_grd.Rows(I).DefaultCellStyle.BackColor = Color.White
+
+            '*********************************************************************************************
+            SQL_grd.Rows(I).Cells(0).Value = Format(I + 1, UiStrings.Msg_StringFmt)
+
+            'Cell's Comobox
+            Dim SQL_cmb As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
+            With SQL_cmb
+                .FlatStyle = FlatStyle.Popup
+                .Style.ForeColor = Color.Navy
+                .Items.Clear()
+                .Items.AddRange(AppState.maddress)
+                ' ModbusMode values do not follow the order of the maddress list, so each mode is
+                ' mapped to its list position. Modes 0 and 4, and any unknown mode, all show the
+                ' first entry.
+                Select Case AppState.PLCAddr(I).ModbusMode
+                    Case 0
+                        .Value = .Items(0)
+                    Case 1
+                        .Value = .Items(4)
+                    Case 2
+                        .Value = .Items(6)
+                    Case 3
+                        .Value = .Items(1)
+                    Case 4
+                        .Value = .Items(0)
+                    Case 5
+                        .Value = .Items(5)
+                    Case 6
+                        .Value = .Items(3)
+                    Case 7
+                        .Value = .Items(2)
+                    Case 8
+                        .Value = .Items(7)
+                    Case 9
+                        .Value = .Items(8)
+                    Case 10
+                        .Value = .Items(9)
+                    Case Else
+                        .Value = .Items(0)
+                End Select
+            End With
+            SQL_grd.Rows(I).Cells(1) = SQL_cmb
+
+            tmp_int = FillParameterRow(SQL_grd, 1, I, 2)
+
+            'criNum selectindex to ComboNum
+            If AppState.PLCAddr(I).Interflag = 6 And SqlStrModeComboBox.Tag < 0 Then
+                ' Only the low byte of Src_Addr2 picks the index, e.g. &H0203 gives 3.
+                SqlStrModeComboBox.SelectedIndex = AppState.PLCAddr(I).Src_Addr2 Mod &H100
+                SqlStrModeComboBox.Tag = SqlStrModeComboBox.SelectedIndex
+            End If
+
+            SQL_grd.Rows(I).Cells(6).Value = AppState.PLCAddr(I).Src_Addr
+            SQL_grd.Rows(I).Cells(7).Value = Replace(AppState.PLCAddr(I).Name, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
+
+            Dim Stauscmb As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
+            With Stauscmb
+                .FlatStyle = FlatStyle.Popup
+                .Style.ForeColor = Color.Navy
+                .Items.Clear()
+                .Items.AddRange(AppState.statusstr)
+                .Value = AppState.StatusTostr(AppState.PLCAddr(I).Enable)
+            End With
+            SQL_grd.Rows(I).Cells(8) = Stauscmb
+
+            ' Addresses from &H800 (2048) up are shown less that offset, e.g. 2100 shows as 52.
+            ' Lower addresses show LocalAddr instead. Column 10 always shows LocalAddr.
+            If AppState.PLCAddr(I).Addr < 2048 Then
+                SQL_grd.Rows(I).Cells(9).Value = AppState.PLCAddr(I).LocalAddr
+                SQL_grd.Rows(I).Cells(10).Value = AppState.PLCAddr(I).LocalAddr
+            Else
+                SQL_grd.Rows(I).Cells(9).Value = AppState.PLCAddr(I).Addr - &H800
+                SQL_grd.Rows(I).Cells(10).Value = AppState.PLCAddr(I).LocalAddr
+            End If
+            SQL_grd.Rows(I).Cells(11).Value = AppState.PLCAddr(I).Length
+            SQL_grd.Rows(I).Cells(12).Value = FormatRecordText(AppState.PLCAddr(I), SqlStrModeComboBox.Tag)
+
+        Next
+
+        SQL_grd.Columns(0).ToolTipText = UiStrings.Msg_NumberOfItem & CStr(SQL_grd.RowCount)
+
+        Return tmp_int
+    End Function
+
+    Private Function LoadPrimaryDetails() As Integer
+        ' UCase makes the match case-insensitive, so Msg_Auto has to be upper case to match.
+        Select Case UCase(AppState.MqttPlcset.BrokerIp)
+            Case UiStrings.Msg_Auto
+                MqttBrokerComboBox.Text = AppState.StatusTostr(UiStrings.Msg_AutoKey, UiStrings.Msg_AutoText)
+            Case Else
+                MqttBrokerComboBox.Text = Replace(AppState.MqttPlcset.BrokerIp, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
+        End Select
+
+        MqttPortBox.Text = AppState.MqttPlcset.BrokerPort.ToString
+        MQTT_txt_sub.Text = Replace(AppState.MqttPlcset.SubTopic, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
+        MqttUserNameBox.Text = Replace(AppState.MqttPlcset.UserName, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
+        MqttPasswordBox.Text = Replace(AppState.MqttPlcset.Password, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
+        ' Qos outside 0 to 2 leaves the first entry selected.
+        MqttQosComboBox.SelectedIndex = 0
+        Select Case AppState.MqttPlcset.Qos
+            Case 0 To 2
+                MqttQosComboBox.SelectedIndex = AppState.MqttPlcset.Qos
+        End Select
+        MqttRetainComboBox.SelectedIndex = 0
+        ' Any nonzero Retain shows as the second entry.
+        If AppState.MqttPlcset.Retain <> 0 Then MqttRetainComboBox.SelectedIndex = 1
+        MQTT_txt_timeout.Text = CStr(AppState.MqttPlcset.Sndcmdtimeout)
+        MqttPingBrokerCheckBox.Checked = AppState.MqttPlcset.PingBroker > 0
+        MqttClearSessionComboBox.SelectedIndex = 0
+        Select Case AppState.MqttPlcset.ClearSession
+            Case 0 To 1
+                MqttClearSessionComboBox.SelectedIndex = AppState.MqttPlcset.ClearSession
+        End Select
+
+        ' A Tag of -1 lets the first Interflag 6 row in FillMqttGrid choose the string mode.
+        MqttStrModeComboBox.SelectedIndex = 0
+        MqttStrModeComboBox.Tag = -1
+        FillMqttGrid()
+
+        Return 0
+    End Function
+
+    ''' <summary>
+    ''' Builds the broker grid with the same row rules as the database grid, but with a different
+    ''' mode list and column layout.
+    ''' </summary>
+    Private Function FillMqttGrid() As Integer
+        On Error Resume Next
+        Dim I As Integer
+        Dim tmp_int As Int16 = 0
+        MqttShowDB()
+
+        MqttGrid.Rows.Clear()
+        If AppState.ModbusType <> 1 Then Return 0
+
+        For I = 0 To AppState.ItemNumber - 1
+
+            If I >= AppState.MaxItem Then
+                AddInfor(1, 0, UiStrings.Msg_StructOver & CStr(I + 1))
+                Exit For
+            End If
+
+            If I >= MqttGrid.Rows.Count Then
+                MqttGrid.Rows.Add()
+            End If
+
+            MqttGrid.Rows(I).DefaultCellStyle.BackColor = Color.White
+
+            '*********************************************************************************************
+            MqttGrid.Rows(I).Cells(0).Value = Format(I + 1, UiStrings.Msg_StringFmt)
+
+            'Cell's Comobox
+            Dim MQTT_cmb As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
+            With MQTT_cmb
+                .FlatStyle = FlatStyle.Popup
+                .Style.ForeColor = Color.Navy
+                .Items.Clear()
+                .Items.AddRange(AppState.modestr)
+                ' Modes 3, 5 and 7 are not listed here and fall to the first entry, like unknown
+                ' modes.
+                Select Case AppState.PLCAddr(I).ModbusMode
+                    Case 0
+                        .Value = .Items(2)
+                    Case 1
+                        .Value = .Items(7)
+                    Case 2
+                        .Value = .Items(5)
+                    Case 4
+                        .Value = .Items(0)
+                    Case 6
+                        .Value = .Items(4)
+                    Case 8
+                        .Value = .Items(8)
+                    Case 9
+                        .Value = .Items(9)
+                    Case 10
+                        .Value = .Items(10)
+                    Case 11
+                        .Value = .Items(3)
+                    Case 12
+                        .Value = .Items(1)
+                    Case 13
+                        .Value = .Items(6)
+                    Case Else
+                        .Value = .Items(0)
+                End Select
+            End With
+            MqttGrid.Rows(I).Cells(1) = MQTT_cmb
+
+            ' A missing Src_Addr is replaced in the stored settings, not just in the grid, so the
+            ' default stays after this load.
+            If IsNothing(AppState.PLCAddr(I).Src_Addr) Then
+                AppState.PLCAddr(I).Src_Addr = UiStrings.Msg_MQTT_AddressDefault
+            End If
+
+            MqttGrid.Rows(I).Cells(2).Value = Trim(AppState.PLCAddr(I).Src_Addr.ToString)
+            MqttGrid.Rows(I).Cells(3).Value = AppState.PLCAddr(I).Name
+
+            tmp_int = FillParameterRow(MqttGrid, 2, I, 4)
+
+            'criNum selectindex to ComboNum
+            If AppState.PLCAddr(I).Interflag = 6 And MqttStrModeComboBox.Tag < 0 Then
+                MqttStrModeComboBox.SelectedIndex = AppState.PLCAddr(I).Src_Addr2 Mod &H100
+                MqttStrModeComboBox.Tag = MqttStrModeComboBox.SelectedIndex
+            End If
+
+            Dim Stauscmb As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
+            With Stauscmb
+                .FlatStyle = FlatStyle.Popup
+                .Style.ForeColor = Color.Navy
+                .Items.Clear()
+                .Items.AddRange(AppState.statusstr)
+                .Value = AppState.StatusTostr(AppState.PLCAddr(I).Enable)
+            End With
+            MqttGrid.Rows(I).Cells(8) = Stauscmb
+
+            ' Same &H800 offset rule as the database grid. Here there is only one address column.
+            If AppState.PLCAddr(I).Addr < 2048 Then
+                MqttGrid.Rows(I).Cells(9).Value = AppState.PLCAddr(I).LocalAddr
+            Else
+                MqttGrid.Rows(I).Cells(9).Value = AppState.PLCAddr(I).Addr - &H800
+            End If
+            MqttGrid.Rows(I).Cells(10).Value = AppState.PLCAddr(I).Length
+            MqttGrid.Rows(I).Cells(11).Value = FormatRecordText(AppState.PLCAddr(I), MqttStrModeComboBox.Tag)
+
+        Next
+
+        MqttGrid.Columns(0).ToolTipText = UiStrings.Msg_NumberOfItem & CStr(MqttGrid.RowCount)
+
+        Return tmp_int
+    End Function
+
+    'SMB
+    Private Function LoadGeneralDetails() As Integer
+        txt_UrlType.Text = AppState.SmbPlcset.Name
+        txt_UrlHostname.Text = AppState.SmbPlcset.Host.ToString
+        txt_Urldomain.Text = AppState.SmbPlcset.Domain
+        SmbPeriodBox.Text = AppState.SmbPlcset.Period.ToString
+        ' Only a stored value of exactly 1 checks these boxes. Any other value leaves them
+        ' unchecked.
+        SendExWordCheckBox.Checked = AppState.SmbPlcset.SendExWord = 1
+        SendExByteCheckBox.Checked = AppState.SmbPlcset.SendExByte = 1
+        ReadExWordCheckBox.Checked = AppState.SmbPlcset.ReadExWord = 1
+        ReadExByteCheckBox.Checked = AppState.SmbPlcset.ReadExByte = 1
+
+        Try
+            ' Modes other than 2, 5, 7, 8 and 9 leave the selection as it was. Setting an index
+            ' the box does not have throws, which is caught and only written to the console.
+            Select Case AppState.SmbPlcset.Mode
+                Case 2
+                    SmbModeComboBox.SelectedIndex = 0
+                Case 5
+                    SmbModeComboBox.SelectedIndex = 1
+                Case 7
+                    SmbModeComboBox.SelectedIndex = 2
+                Case 8
+                    SmbModeComboBox.SelectedIndex = 3
+                Case 9
+                    SmbModeComboBox.SelectedIndex = 4
+            End Select
+        Catch ex As Exception
+            Console.WriteLine(UiStrings.Msg_SmbModeError & ex.Message)
+        End Try
+        ' Mode is set before the grid is filled, so anything that reacts to the mode selection
+        ' runs before the rows exist.
+        FillSmbGrid()
+        Return 0
+    End Function
+
+    'SMB
+    Private Function FillSmbGrid() As Integer
+        On Error Resume Next
+        Dim I As Integer
+        Dim tmp_int As Int16 = 0
+        SmbShowDB()
+
+        SMB_grd.Rows.Clear()
+        If AppState.ModbusType <> 1 Then Return 0
+
+        For I = 0 To AppState.ItemNumber - 1
+
+            If I >= AppState.MaxItem Then
+                AddInfor(1, 0, UiStrings.Msg_StructOver & CStr(I + 1))
+                Exit For
+            End If
+
+            If I >= SMB_grd.Rows.Count Then
+                SMB_grd.Rows.Add()
+            End If
+
+            SMB_grd.Rows(I).DefaultCellStyle.BackColor = Color.White
+
+            '*********************************************************************************************
+            SMB_grd.Rows(I).Cells(0).Value = Format(I + 1, UiStrings.Msg_StringFmt)
+
+            'Cell's Comobox
+            Dim UrlModecmb As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
+            With UrlModecmb
+                .FlatStyle = FlatStyle.Popup
+                .Style.ForeColor = Color.Navy
+
+                .Items.Clear()
+                .Items.AddRange(AppState.smbmodestr)
+                ' Modes 1 to 5 and 7 other than 1 are not listed and show the first entry, like
+                ' mode 0.
+                Select Case AppState.PLCAddr(I).ModbusMode
+                    Case 0
+                        .Value = .Items(0)
+                    Case 1
+                        .Value = .Items(1)
+                    Case 6
+                        .Value = .Items(2)
+                    Case 8
+                        .Value = .Items(3)
+                    Case 9
+                        .Value = .Items(4)
+                    Case 10
+                        .Value = .Items(5)
+                    Case Else
+                        .Value = .Items(0)
+                End Select
+            End With
+            SMB_grd.Rows(I).Cells(1) = UrlModecmb
+
+            tmp_int = FillParameterRow(SMB_grd, 3, I, 2)
+
+            Dim DatatypeCmb As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
+            With DatatypeCmb
+                .FlatStyle = FlatStyle.Popup
+                .Style.ForeColor = Color.Navy
+                .Items.Clear()
+                ' Src_Addr holds the data-type index as text. Val reads its leading number, so
+                ' non-numeric text gives index 0. An index outside Datatype fails, and On Error
+                ' Resume Next leaves this cell's value unset.
+                .Items.AddRange(AppState.Datatype)
+                .Value = AppState.Datatype(Val(AppState.PLCAddr(I).Src_Addr))
+            End With
+            SMB_grd.Rows(I).Cells(6) = DatatypeCmb
+
+            SMB_grd.Rows(I).Cells(7).Value = AppState.PLCAddr(I).Name
+
+            Dim Stauscmb As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
+            With Stauscmb
+                .FlatStyle = FlatStyle.Popup
+                .Style.ForeColor = Color.Navy
+                .Items.Clear()
+                .Items.AddRange(AppState.statusstr)
+                .Value = AppState.StatusTostr(AppState.PLCAddr(I).Enable)
+            End With
+            SMB_grd.Rows(I).Cells(8) = Stauscmb
+
+            If AppState.PLCAddr(I).Addr < 2048 Then
+                SMB_grd.Rows(I).Cells(9).Value = AppState.PLCAddr(I).LocalAddr
+            Else
+                SMB_grd.Rows(I).Cells(9).Value = AppState.PLCAddr(I).Addr - &H800
+            End If
+            SMB_grd.Rows(I).Cells(10).Value = AppState.PLCAddr(I).Length
+            ' This grid always formats with a fixed data-acquisition text instead of a string-mode
+            ' box Tag.
+            SMB_grd.Rows(I).Cells(11).Value = FormatRecordText(AppState.PLCAddr(I), UiStrings.Msg_SAE_DataAcq)
+
+        Next
+
+        SMB_grd.Columns(0).ToolTipText = UiStrings.Msg_NumberOfItem & CStr(SMB_grd.RowCount)
+
+        Return tmp_int
+    End Function
+
+    Private Sub UpdateColumnsForMode(sender As Object, e As EventArgs)
+        ' Index 4 is the entry LoadGeneralDetails selects for Mode 9. In that mode the data-type
+        ' column is hidden, the extended word and byte options are disabled, and the name column
+        ' gets the other header.
+        Select Case SmbModeComboBox.SelectedIndex
+            Case 4
+                SMB_grd.Columns(6).Visible = False
+                SendExByteCheckBox.Enabled = False
+                SendExWordCheckBox.Enabled = False
+                ReadExByteCheckBox.Enabled = False
+                ReadExWordCheckBox.Enabled = False
+                SMB_grd.Columns(7).HeaderText = AppState.StatusTostr(UiStrings.Msg_SmbAltHeaderKey, UiStrings.Msg_SmbAltHeader)
+                SMB_grd.Columns(7).ToolTipText = AppState.StatusTostr(UiStrings.Msg_SmbAltTipKey, UiStrings.Msg_SmbAltTip)
+
+            Case Else
+                SMB_grd.Columns(6).Visible = True
+                SendExByteCheckBox.Enabled = True
+                SendExWordCheckBox.Enabled = True
+                ReadExByteCheckBox.Enabled = True
+                ReadExWordCheckBox.Enabled = True
+                SMB_grd.Columns(7).HeaderText = AppState.StatusTostr(UiStrings.Msg_SmbNameHeaderKey, UiStrings.Msg_SmbNameHeader)
+                SMB_grd.Columns(7).ToolTipText = AppState.StatusTostr(UiStrings.Msg_SmbNameTipKey, UiStrings.Msg_SmbNameTip)
+
+        End Select
+        ' The panel is enabled only for indexes 0 to 2, i.e. Modes 2, 5 and 7. With no selection
+        ' the index is -1, so the panel is enabled too.
+        BinSendPanel.Enabled = SmbModeComboBox.SelectedIndex < 3
+
+    End Sub
+
+    Private Function LoadUrlDetails() As Integer
+        Select Case UCase(AppState.UrlPlcset.Address)
+            Case UiStrings.Msg_Auto
+                UrlAddrNameComboBox.Text = AppState.StatusTostr(UiStrings.Msg_AutoKey, UiStrings.Msg_AutoText)
+            Case Else
+                UrlAddrNameComboBox.Text = AppState.UrlPlcset.Address
+        End Select
+        RecvTimeBox.Text = AppState.UrlPlcset.RecvTime.ToString
+        ' Values outside the range each box offers leave its current selection unchanged. The same
+        ' applies to PostPut and Ssl below.
+        If AppState.UrlPlcset.DataMode >= 0 And AppState.UrlPlcset.DataMode <= 2 Then
+            UrlDataModeCombo.SelectedIndex = AppState.UrlPlcset.DataMode
+        End If
+
+        If AppState.UrlPlcset.PostPut >= 0 And AppState.UrlPlcset.PostPut <= 1 Then
+            UrlPostPutComboBox.SelectedIndex = AppState.UrlPlcset.PostPut
+        End If
+
+        If AppState.UrlPlcset.Ssl >= 0 And AppState.UrlPlcset.Ssl <= 2 Then
+            UrlSslComboBox.SelectedIndex = AppState.UrlPlcset.Ssl
+        End If
+        UrlPeriodPortBox.Text = CStr(AppState.UrlPlcset.Period)
+        UrlSerialLineBox.Text = CStr(AppState.UrlPlcset.SerialLine)
+        UrlStrModeComboBox.SelectedIndex = 0
+        ' A Tag of -1 lets the first Interflag 6 row in FillUrlGrid choose the string mode.
+        UrlStrModeComboBox.Tag = -1
+        FillUrlGrid()
+        Return 0
+    End Function
+
+    Private Function FillUrlGrid() As Integer
+        On Error Resume Next
+        Dim I As Integer
+        Dim tmp_int As Int16 = 0
+        UrlShowDB()
+
+        UrlGrid.Rows.Clear()
+        If AppState.ModbusType <> 1 Then Return 0
+
+        For I = 0 To AppState.ItemNumber - 1
+
+            If I >= AppState.MaxItem Then
+                AddInfor(1, 0, UiStrings.Msg_StructOver & CStr(I + 1))
+                Exit For
+            End If
+
+            If I >= UrlGrid.Rows.Count Then
+                UrlGrid.Rows.Add()
+            End If
+
+            UrlGrid.Rows(I).DefaultCellStyle.BackColor = Color.White
+
+            '*********************************************************************************************
+            UrlGrid.Rows(I).Cells(0).Value = Format(I + 1, UiStrings.Msg_StringFmt)
+
+            'Cell's Comobox
+            Dim UrlModecmb As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
+            With UrlModecmb
+                .FlatStyle = FlatStyle.Popup
+                .Style.ForeColor = Color.Navy
+                .Items.Clear()
+                .Items.AddRange(AppState.urlmodestr)
+                ' In this list the entry for mode 0 is at position 4. Unknown modes map to the
+                ' same entry.
+                Select Case AppState.PLCAddr(I).ModbusMode
+                    Case 0
+                        .Value = .Items(4)
+                    Case 1
+                        .Value = .Items(10)
+                    Case 2
+                        .Value = .Items(8)
+                    Case 3
+                        .Value = .Items(1)
+                    Case 4
+                        .Value = .Items(2)
+                    Case 5
+                        .Value = .Items(5)
+                    Case 6
+                        .Value = .Items(7)
+                    Case 7
+                        .Value = .Items(0)
+                    Case 8
+                        .Value = .Items(11)
+                    Case 9
+                        .Value = .Items(12)
+                    Case 10
+                        .Value = .Items(13)
+                    Case 11
+                        .Value = .Items(6)
+                    Case 12
+                        .Value = .Items(3)
+                    Case 13
+                        .Value = .Items(9)
+                    Case Else
+                        .Value = .Items(4)
+                End Select
+            End With
+            UrlGrid.Rows(I).Cells(1) = UrlModecmb
+            UrlGrid.Rows(I).Cells(2).Value = AppState.PLCAddr(I).Name
+
+            tmp_int = FillParameterRow(UrlGrid, 4, I, 3)
+
+            'criNum selectindex to ComboNum
+            If AppState.PLCAddr(I).Interflag = 6 And UrlStrModeComboBox.Tag < 0 Then
+                UrlStrModeComboBox.SelectedIndex = AppState.PLCAddr(I).Src_Addr2 Mod &H100
+                UrlStrModeComboBox.Tag = UrlStrModeComboBox.SelectedIndex
+            End If
+
+            Dim Stauscmb As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
+            With Stauscmb
+                .FlatStyle = FlatStyle.Popup
+                .Style.ForeColor = Color.Navy
+
+                .Items.Clear()
+                .Items.AddRange(AppState.statusstr)
+                .Value = AppState.StatusTostr(AppState.PLCAddr(I).Enable)
+            End With
+            UrlGrid.Rows(I).Cells(7) = Stauscmb
+
+            ' Same &H800 offset rule as the database grid. Column 9 always shows LocalAddr.
+            If AppState.PLCAddr(I).Addr < 2048 Then
+                UrlGrid.Rows(I).Cells(8).Value = AppState.PLCAddr(I).LocalAddr
+                UrlGrid.Rows(I).Cells(9).Value = AppState.PLCAddr(I).LocalAddr
+            Else
+                UrlGrid.Rows(I).Cells(8).Value = AppState.PLCAddr(I).Addr - &H800
+                UrlGrid.Rows(I).Cells(9).Value = AppState.PLCAddr(I).LocalAddr
+            End If
+            UrlGrid.Rows(I).Cells(10).Value = AppState.PLCAddr(I).Length
+            UrlGrid.Rows(I).Cells(11).Value = FormatRecordText(AppState.PLCAddr(I), UrlStrModeComboBox.Tag)
+
+        Next
+
+        UrlGrid.Columns(0).ToolTipText = UiStrings.Msg_NumberOfItem & CStr(UrlGrid.RowCount)
+
+        Return tmp_int
+    End Function
+End Class
+End Namespace

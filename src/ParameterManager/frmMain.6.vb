@@ -1,0 +1,726 @@
+Imports Core
+Imports Resources
+
+Namespace ParameterManager
+Partial Public Class frmMain
+    Inherits Form
+
+    ''' <summary>
+    ''' Row of dtgSetAdd whose column 0 was last edited. OnCellValueChanged sets it, and the Enter
+    ''' handler consumes it and resets it to -1. Before any edit it is 0, so an early Enter finds
+    ''' nothing to copy because row 0 has no earlier rows.
+    ''' </summary>
+    Private _pendingRowIndex As Integer
+
+    ''' <summary>
+    ''' Returns -1 unless the unit type is 1. Otherwise it writes the flag into
+    ''' gCfgChannel(gDeviceType).isAmr and returns it, so every call changes AppState.
+    ''' </summary>
+    Private Function ResolveTypeFlag() As Integer
+        Dim result As Integer
+        Dim n As Integer, m As Integer, x As Integer
+        Dim rowIndex As Integer
+        Dim strCheck As String, temp() As String
+
+        If AppState.gUnitType <> 1 Then
+            result = -1
+        ElseIf AppState.gDeviceType = 16 Or AppState.gDeviceType = 18 Then
+            AppState.gCfgChannel(AppState.gDeviceType).isAmr = 1
+            result = AppState.gCfgChannel(AppState.gDeviceType).isAmr
+        ElseIf AppState.gDeviceType <> 2 And AppState.gDeviceType <> 3 And AppState.gDeviceType <> 17 Then
+            AppState.gCfgChannel(AppState.gDeviceType).isAmr = 0
+            result = AppState.gCfgChannel(AppState.gDeviceType).isAmr
+        Else
+            If AppState.gDeviceType = 2 Then
+                n = 14
+                m = 1
+                x = 4
+                AppState.gCfgChannel(AppState.gDeviceType).isAmr = 0
+            End If
+            If AppState.gDeviceType = 3 Then
+                n = 14
+                m = 1
+                x = 2
+                AppState.gCfgChannel(AppState.gDeviceType).isAmr = 0
+            End If
+            If AppState.gDeviceType = 17 Then
+                n = 13
+                m = 2
+                x = 1
+                AppState.gCfgChannel(AppState.gDeviceType).isAmr = 1
+            End If
+            For i As Integer = 0 To 2 Step 1
+                ' For type 2 with RowsPerSet = 20, rows 14, 34 and 54 are read. The grid must hold
+                ' at least n + 2 * RowsPerSet + 1 rows.
+                rowIndex = n + i * Catalog.RowsPerSet
+                If Not IsNothing(dtgDeviceInfo.Rows(rowIndex).Cells(2).Value) Then
+                    strCheck = dtgDeviceInfo.Rows(rowIndex).Cells(2).Value.ToString()
+                    If Trim(strCheck) <> UiStrings.StrNull() Then
+                        ' Both alternative separators are folded into FieldSeparator so one Split
+                        ' handles either notation.
+                        strCheck = Replace(strCheck, UiStrings.SeparatorA(), UiStrings.FieldSeparator())
+                        strCheck = Replace(strCheck, UiStrings.SeparatorB(), UiStrings.FieldSeparator())
+                        temp = Split(strCheck, UiStrings.FieldSeparator())
+                        ' The UBound check skips values with too few fields. Val gives 0 for
+                        ' non-numeric text and x is never 0, so such fields never match.
+                        If UBound(temp) >= m AndAlso Val(temp(m)) = x Then
+                            ' Type 17 is inverted: it defaults to 1 and a match clears it, while
+                            ' types 2 and 3 default to 0 and a match sets it.
+                            If AppState.gDeviceType = 17 Then
+                                AppState.gCfgChannel(AppState.gDeviceType).isAmr = 0
+                                Exit For
+                            End If
+                            AppState.gCfgChannel(AppState.gDeviceType).isAmr = 1
+                            Exit For
+                        End If
+                    End If
+                End If
+            Next
+            result = AppState.gCfgChannel(AppState.gDeviceType).isAmr
+        End If
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' Update dât cho khung xem thông tin
+    ''' </summary>
+    Private Sub HandleCellValidatingClear(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellCancelEventArgs)
+        Dim curRow As Integer
+        Dim curCol As Integer
+
+        ' Reads the grid's current cell rather than the event arguments, so a current row and cell
+        ' must exist.
+        curRow = dtgShowInfo.CurrentRow.Index
+        curCol = dtgShowInfo.CurrentCell.ColumnIndex
+        dtgShowAction.ClearSelection()
+
+        If (curRow >= 0 And curRow < dtgShowInfo.Rows.Count) Then
+            If curCol = 2 Then
+                ' Only column 2 of a row whose label holds ViewPartLabel refreshes the hint panel,
+                ' and column 1 must not be Nothing.
+                If (InStr(dtgShowInfo.Rows(curRow).Cells(1).Value.ToString, UiStrings.ViewPartLabel()) <> 0) Then
+                    dtgShowAction.Rows.Clear()
+                    Call AddInfor(1, 0, AppState.gInfoViewPart)
+                End If
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' xử lý sự kiện nhấp chut vào data gridview
+    ''' </summary>
+    Private Sub OnPageCellClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
+        Dim curRow As Integer
+        Dim curCol As Integer
+
+        curRow = dtgShowInfo.CurrentRow.Index
+        curCol = dtgShowInfo.CurrentCell.ColumnIndex
+
+        If (curRow >= 0 And curRow < dtgShowInfo.Rows.Count) Then
+            If curCol = 2 Then
+                Dim kRow As Integer
+                Dim eReg As Integer
+
+                ' Each template spans RowCount rows; with RowCount 10, row 23 belongs to template
+                ' 2.
+                kRow = curRow \ FormTemplates.RowCount
+                eReg = 0
+                Call ApplyRowVisibility(curRow)
+
+                If InStr(dtgShowInfo.Rows(curRow).Cells(1).Value.ToString, UiStrings.ExtendFlagLabel()) <> 0 Then
+                    If (InStr(dtgShowInfo.Rows(curRow).Cells(2).Value.ToString, UiStrings.EnabledLabel()) <> 0) Then
+                        If AppState.gDeviceType <> 0 Then
+                            ' A non-zero device type selects the last option of entry 6, and type
+                            ' 0 selects the first. The value goes into the row directly above, so
+                            ' this row cannot be row 0.
+                            Call AddInfor(0, 0, UiStrings.ExtendInfoFull()) : eReg = FormTemplates.Templates(kRow).Entries(6).Options.Count - 1
+                            dtgShowInfo.Rows(curRow - 1).Cells(curCol).Value = FormTemplates.Templates(kRow).Entries(6).Options(eReg)
+                        Else
+                            Call AddInfor(0, 0, UiStrings.ExtendInfoBasic())
+                            dtgShowInfo.Rows(curRow - 1).Cells(curCol).Value = FormTemplates.Templates(kRow).Entries(6).Options(0)
+                        End If
+                    End If
+                End If
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Acts only on a group header row. Mode 0 hides the other RowCount - 1 rows of its block, and
+    ''' modes 1 and 2 show them per template with identical results.
+    ''' </summary>
+    Private Sub ApplyRowVisibility(ByVal curRow As Integer)
+        If (InStr(dtgShowInfo.Rows(curRow).Cells(1).Value.ToString, UiStrings.ExtendGroupLabel()) <> 0) Then
+            Dim k As Integer
+            Dim l As Integer
+
+            k = curRow \ FormTemplates.RowCount
+            l = curRow Mod FormTemplates.RowCount
+
+            ' Unit type 2 always forces mode 1, overwriting what the user picked.
+            If AppState.gUnitType = 2 And dtgShowInfo.Rows(curRow).Cells(2).Value <> AppState.gExtendModes(1) Then
+                dtgShowInfo.Rows(curRow).Cells(2).Value = AppState.gExtendModes(1)
+            End If
+
+            Dim strs As String
+            strs = Trim(dtgShowInfo.Rows(curRow).Cells(2).Value.ToString)
+            If strs = AppState.gExtendModes(0) Then
+                Dim ik As Integer
+
+                ' Rows up to curRow + RowCount - 1 must exist.
+                For ik = curRow + 1 To (curRow + FormTemplates.RowCount - 1) Step 1
+                    dtgShowInfo.Rows(ik).Visible = False
+                Next
+
+                dtgShowInfo.Rows(curRow).Cells(0).Value = picCollapse.Image
+            Else
+                If (strs = AppState.gExtendModes(1)) Then
+                    Dim ie As Integer
+                    Dim ip As Integer
+
+                    dtgShowInfo.Rows(curRow).Cells(0).Value = picExpand.Image
+
+                    For ie = curRow + 1 To (curRow + FormTemplates.RowCount - 1) Step 1
+                        ' The entry index is the row's offset in its block; with RowCount 10, row
+                        ' 25 uses entry 5.
+                        ip = (ie Mod FormTemplates.RowCount)
+
+                        ' Unit type 2 hides offsets 6, 7 and 9 regardless of the template.
+                        If AppState.gUnitType = 2 And ip = 6 Then
+                            dtgShowInfo.Rows(ie).Visible = False
+                        ElseIf AppState.gUnitType = 2 And ip = 7 Then
+                            dtgShowInfo.Rows(ie).Visible = False
+                        ElseIf AppState.gUnitType = 2 And ip = 9 Then
+                            dtgShowInfo.Rows(ie).Visible = False
+                        Else
+                            dtgShowInfo.Rows(ie).Visible = FormTemplates.Templates(k).Entries(ip).Visible
+                        End If
+                    Next
+
+                    ' The row right after the header is hidden last, overriding whatever the loop
+                    ' set for it.
+                    dtgShowInfo.Rows(curRow + 1).Visible = False
+                Else
+                    If (strs = AppState.gExtendModes(2)) Then
+                        Dim il As Integer
+                        Dim ia As Integer
+
+                        dtgShowInfo.Rows(curRow).Cells(0).Value = picExpand.Image
+
+                        For il = curRow + 1 To (curRow + FormTemplates.RowCount - 1) Step 1
+                            ia = (il Mod FormTemplates.RowCount)
+
+                            If AppState.gUnitType = 2 And ia = 6 Then
+                                dtgShowInfo.Rows(il).Visible = False
+                            ElseIf AppState.gUnitType = 2 And ia = 7 Then
+                                dtgShowInfo.Rows(il).Visible = False
+                            ElseIf AppState.gUnitType = 2 And ia = 9 Then
+                                dtgShowInfo.Rows(il).Visible = False
+                            Else
+                                dtgShowInfo.Rows(il).Visible = FormTemplates.Templates(k).Entries(ia).Visible
+                            End If
+                        Next
+
+                        dtgShowInfo.Rows(curRow + 1).Visible = False
+                    End If
+                End If
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' xử lý sự kiện rời khỏi combo giá trị
+    ''' </summary>
+    Private Sub ResetCellBackColor(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellCancelEventArgs)
+        Dim curRow As Integer
+        Dim curCol As Integer
+
+        curRow = dtgShowInfoAdv.CurrentRow.Index
+        curCol = dtgShowInfoAdv.CurrentCell.ColumnIndex
+        dtgShowAction.ClearSelection()
+
+        If (curRow >= 0 And curRow < dtgShowInfoAdv.Rows.Count) Then
+            dtgShowInfoAdv.Rows(curRow).Cells(curCol).Style.BackColor = Color.White
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' xử lý sự kiện nhấp chuột ngoài dât gridview
+    ''' </summary>
+    Private Sub OnCellClickClearSelection(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
+        dtgShowAction.ClearSelection()
+    End Sub
+
+    ''' <summary>
+    ''' xử lý sự kiện thay đổi giá trị cho khung advance
+    ''' </summary>
+    Private Sub MapCellValueFromLookup(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
+        Dim curRow As Integer
+        Dim curCol As Integer
+        Dim i As Integer
+
+        curRow = dtgShowInfoAdv.CurrentRow.Index
+        curCol = dtgShowInfoAdv.CurrentCell.ColumnIndex
+        If (curRow >= 0 And curRow < dtgShowInfoAdv.Rows.Count) Then
+            If curCol = 1 Then
+                ' gCfgSelectName and gCfgSelectFlg are parallel arrays bounded by the flag array,
+                ' so the name array must be at least as long. No match leaves column 2 unchanged.
+                For i = 0 To UBound(AppState.gCfgSelectFlg)
+                    If dtgShowInfoAdv.Rows(curRow).Cells(1).Value = AppState.gCfgSelectName(i) Then
+                        dtgShowInfoAdv.Rows(curRow).Cells(2).Value = AppState.gCfgSelectFlg(i)
+                        Exit For
+                    End If
+                Next
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' xử lý kich thích thông tin thay đổi giá trị
+    ''' </summary>
+    Private Sub CommitCellEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellCancelEventArgs)
+        If (dtgSetAdd.Rows.Count >= 1) Then
+            Dim curRow As Integer
+            Dim curCol As Integer
+
+            curRow = dtgSetAdd.CurrentRow.Index
+            curCol = dtgSetAdd.CurrentCell.ColumnIndex
+            dtgShowAction.ClearSelection()
+
+            If (curRow >= 0 And curRow < dtgSetAdd.Rows.Count) Then
+                ' The 10 pt font marks the cell being edited; OnCellValueChanged sets it back to 9
+                ' pt.
+                dtgSetAdd.Rows(curRow).Cells(curCol).Style.Font = New Font(UiStrings.GridFontName(), 10.0F)
+                dtgSetAdd.Rows(curRow).Cells(curCol).Style.BackColor = Color.White
+
+                ' The channel-number hint appears only for column 0 edits from the third row on.
+                If (curCol = 0 And curRow > 1) Then
+                    dtgShowAction.Rows.Clear()
+                    Call AddInfor(0, 0, UiStrings.ChannelNoWarning())
+                End If
+
+                Dim retIdChan As Integer = -1
+
+                If curCol = 1 Then
+                    If IsNothing(dtgSetAdd.Rows(curRow).Cells(1).Value) Then Exit Sub
+
+                    For i As Integer = 0 To AppState.gCfgChannel.Count - 1 Step 1
+                        If dtgSetAdd.Rows(curRow).Cells(1).Value = AppState.gCfgChannel(i).name Then
+                            retIdChan = i
+                            Exit For
+                        End If
+                    Next
+
+                    If (retIdChan >= 0) Then
+                        ' The channel index is ORed in rather than assigned, so bit 256 and any
+                        ' earlier low bits survive.
+                        AppState.gChanConfig(curRow) = AppState.gChanConfig(curRow) Or retIdChan
+                    Else
+                        Exit Sub
+                    End If
+                End If
+
+                If curCol = 4 Then
+                    If Not IsNothing(dtgSetAdd.Rows(curRow).Cells(2).Value) Then
+                        If InStr(dtgSetAdd.Rows(curRow).Cells(2).Value.ToString, UiStrings.EnabledLabel()) <> 0 Then
+                            ' Bit 256 marks a row whose column 2 lacks EnabledLabel, and Mod 256
+                            ' keeps the channel index. For example, 3 becomes 259 when disabled
+                            ' and goes back to 3 when enabled.
+                            AppState.gChanConfig(curRow) = AppState.gChanConfig(curRow) Mod 256
+                        Else
+                            AppState.gChanConfig(curRow) = AppState.gChanConfig(curRow) Mod 256 + 256
+                        End If
+                    End If
+                End If
+            End If
+        End If
+    End Sub
+
+    Private Sub OnCellClickShowDialog(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
+        If (dtgSetAdd.Rows.Count <= 0) Then Exit Sub
+        dtgShowAction.ClearSelection()
+        If IsNothing(dtgSetAdd.CurrentRow) Then Exit Sub
+        If IsNothing(dtgSetAdd.CurrentCell) Then Exit Sub
+        Dim curCell As String = UiStrings.StrNull()
+        Dim curRow As Integer
+        Dim curCol As Integer
+
+        curRow = dtgSetAdd.CurrentRow.Index
+        curCol = dtgSetAdd.CurrentCell.ColumnIndex
+
+        If curRow < 0 Or curRow >= dtgSetAdd.Rows.Count Then Exit Sub
+
+        ' An empty column 3 runs the value-changed logic so its dropdown exists before use.
+        If (curCol = 3 And IsNothing(dtgSetAdd.Rows(curRow).Cells(curCol).Value)) Then
+            OnCellValueChanged(Nothing, Nothing)
+        End If
+
+        If (curCol = 7 And Not IsNothing(dtgSetAdd.Rows(curRow).Cells(5).Value)) Then
+            curCell = CStr(dtgSetAdd.Rows(curRow).Cells(5).Value)
+
+            ' The IO setup dialog opens modally only when column 5 holds the data input or output
+            ' label.
+            If (InStr(curCell, UiStrings.DataInputLabel()) > 0 Or InStr(curCell, UiStrings.DataOutputLabel()) > 0) Then
+                MyServices.Forms.IOSetup.ShowDialog()
+            End If
+        End If
+    End Sub
+
+    Private Sub OnCellDoubleClickAddEntry(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
+        dtgShowAction.ClearSelection()
+
+        ' A double-click on an empty grid adds a row instead of editing one.
+        If dtgSetAdd.Rows.Count <= 0 Then
+            Call icoAdd_Click(Nothing, Nothing)
+            dtgShowAction.Rows.Clear()
+            Call AddInfor(0, 0, UiStrings.EmptyListMessage())
+            Exit Sub
+        End If
+
+        Dim curRow As Integer = dtgSetAdd.CurrentRow.Index
+
+        If curRow >= 0 Then
+            Dim curCol As Integer = dtgSetAdd.CurrentCell.ColumnIndex
+
+            If curCol >= 0 Then
+                dtgShowAction.Rows.Clear()
+
+                ' The header cell value must not be Nothing.
+                If InStr(dtgSetAdd.Rows(curRow).HeaderCell.Value.ToString, UiStrings.HeaderMarker()) <> 0 Then
+                    If curCol = 8 Or curCol = 9 Then
+                        Call AddInfor(1, 0, UiStrings.HeaderHintMessage())
+                    End If
+                End If
+            End If
+        End If
+    End Sub
+
+    Private Sub OnEnterKeyDuplicateRow(ByVal sender As Object, ByVal e As KeyEventArgs)
+        If dtgSetAdd.Rows.Count >= 1 AndAlso e.KeyCode = Keys.Enter Then
+            Dim curRow As Integer = _pendingRowIndex
+
+            If curRow < 0 Or curRow >= dtgSetAdd.Rows.Count Then Exit Sub
+
+            Dim idValue As Integer = CInt(Val(dtgSetAdd.Rows(curRow).Cells(0).Value))
+
+            ' Only IDs 1 to 255 are copied. Empty or non-numeric text gives 0 through Val and
+            ' exits.
+            If idValue < 1 Or idValue > 255 Then Exit Sub
+
+            ' Only rows above curRow are searched, and the first one with the same ID supplies the
+            ' settings.
+            For i As Integer = 0 To curRow Step 1
+                If i <> curRow And AppState.gMbConfig(i).mId = idValue Then
+                    AppState.gMbConfig(curRow).mId = idValue
+                    AppState.gMbConfig(curRow).mNo = AppState.gMbConfig(i).mNo
+                    AppState.gMbConfig(curRow).mBau = AppState.gMbConfig(i).mBau
+                    AppState.gMbConfig(curRow).mHandle = AppState.gMbConfig(i).mHandle
+                    AppState.gMbConfig(curRow).baudName = AppState.gMbConfig(i).baudName
+                    AppState.gMbConfig(curRow).mUID = AppState.gMbConfig(i).mUID
+                    AppState.gMbConfig(curRow).mPhanBg = AppState.gMbConfig(i).mPhanBg
+                    AppState.gMbConfig(curRow).mPhanMap = AppState.gMbConfig(i).mPhanMap
+
+                    ' Zone mode follows only when the source mBau is above 10 or the copied mNo is
+                    ' 6; otherwise the row keeps its own.
+                    If AppState.gMbConfig(i).mBau > 10 Or AppState.gMbConfig(curRow).mNo = 6 Then
+                        AppState.gMbConfig(curRow).mZoneMod = AppState.gMbConfig(i).mZoneMod
+                    End If
+
+                    ' Baud and double-current values are copied only for mNo 4, 5 and 7.
+                    If AppState.gMbConfig(curRow).mNo = 4 Or AppState.gMbConfig(curRow).mNo = 5 Or AppState.gMbConfig(curRow).mNo = 7 Then
+                        AppState.gMbConfig(curRow).mBaud = AppState.gMbConfig(i).mBaud
+                        AppState.gMbConfig(curRow).mDblCur = AppState.gMbConfig(i).mDblCur
+                    End If
+
+                    ' Name and parameter are blanked so the copy does not carry the source row's
+                    ' text.
+                    AppState.gMbConfig(curRow).mName = UiStrings.StrNull()
+                    AppState.gMbConfig(curRow).mPara = UiStrings.StrNull()
+
+                    PopulateGrid(curRow)
+
+                    ' Clearing the index makes a second Enter do nothing until column 0 is edited
+                    ' again. If no earlier row matched, the index stays set.
+                    _pendingRowIndex = -1
+                    Exit Sub
+                End If
+
+            Next
+
+        End If
+    End Sub
+
+    Private Sub OnCellValueChanged(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
+        Dim curRow As Integer
+        Dim curCol As Integer
+
+        If (dtgSetAdd.Rows.Count >= 1) Then
+            curRow = dtgSetAdd.CurrentRow.Index
+            curCol = dtgSetAdd.CurrentCell.ColumnIndex
+
+            If (curRow >= 0 And curRow < dtgSetAdd.Rows.Count) Then
+                dtgSetAdd.Rows(curRow).Cells(curCol).Style.Font = New Font(UiStrings.GridFontName(), 9.0F)
+
+                Dim radioChanId As Integer = -1
+                Dim contactChanId As Integer = -1
+                Dim strDataGrid(1) As String
+                Dim valConfig As Integer = AppState.gChanConfig(curRow)
+                Dim conflictRow As Integer = -1
+                Dim strShowValueAdd As String = UiStrings.StrNull()
+                Dim strTileNotic As String = UiStrings.StrNull()
+
+                If curCol = 0 Then
+                    _pendingRowIndex = curRow
+                End If
+
+                ' The per-row config is zeroed on every value change, before any of the early
+                ' exits below.
+                AppState.gChanConfig(curRow) = 0
+
+                If (Not IsNothing(dtgSetAdd.Rows(curRow).Cells(0).Value) And (curCol = 1 Or curCol = 2 Or curCol = 10 Or curCol = 11)) Then
+                    For i As Integer = 0 To dtgSetAdd.Rows.Count - 1 Step 1
+                        If Not IsNothing(dtgSetAdd.Rows(i).Cells(0).Value) Then
+                            If (Not IsNothing(dtgSetAdd.Rows(i).Cells(curCol).Value)) Then
+                                If (Not IsNothing(dtgSetAdd.Rows(curRow).Cells(curCol).Value)) Then
+                                    ' Rows match on Val of column 0, so "3", " 3" and "3.0" count
+                                    ' as the same channel. Only the first row with different
+                                    ' trimmed text is reported.
+                                    If (i <> curRow And Val(dtgSetAdd.Rows(i).Cells(0).Value) = Val(dtgSetAdd.Rows(curRow).Cells(0).Value)) Then
+                                        If (Trim(dtgSetAdd.Rows(i).Cells(curCol).Value.ToString) <> Trim(dtgSetAdd.Rows(curRow).Cells(curCol).Value.ToString)) Then
+                                            conflictRow = i
+                                            Exit For
+                                        End If
+                                    End If
+                                End If
+                            End If
+                        End If
+                    Next
+
+                    ' Empty cells become StrNull so the ToString calls below cannot hit Nothing.
+                    If IsNothing(dtgSetAdd.Rows(curRow).Cells(curCol).Value) Then dtgSetAdd.Rows(curRow).Cells(curCol).Value = UiStrings.StrNull()
+
+                    ' A conflict prompts only when IsValueMeterMainSub accepts the new value;
+                    ' other values may differ across rows without notice.
+                    If (conflictRow >= 0 And AppState.IsValueMeterMainSub(Trim(dtgSetAdd.Rows(curRow).Cells(curCol).Value.ToString)) = True) Then
+                        If AppState.gViewInforNotice = 0 Then
+                            strTileNotic = UiStrings.ConflictNoticeStart() + dtgSetAdd.Rows(curRow).Cells(0).Value.ToString + UiStrings.ConflictNoticeColumn() + Replace(dtgSetAdd.Columns(curCol).HeaderCell.Value.ToString, UiStrings.HeaderSuffix(), UiStrings.StrNull()) + UiStrings.ConflictNoticeValue() + dtgSetAdd.Rows(curRow).Cells(curCol).Value.ToString + UiStrings.ConflictNoticeEnd()
+                            strShowValueAdd = UiStrings.ConflictNoticeTitle()
+                        Else
+                            strTileNotic = UiStrings.ConflictNoticeStart() + dtgSetAdd.Rows(curRow).Cells(0).Value.ToString + UiStrings.ConflictNoticeColumn() + Replace(dtgSetAdd.Columns(curCol).HeaderCell.Value.ToString, UiStrings.HeaderSuffix(), UiStrings.StrNull()) + UiStrings.ConflictNoticeValue() + dtgSetAdd.Rows(curRow).Cells(curCol).Value.ToString + UiStrings.ConflictNoticeEnd()
+                            strShowValueAdd = UiStrings.ConflictNoticeTitle()
+                        End If
+
+                        ' Yes copies the new value to every other row with the same channel
+                        ' number, not only the conflicting one.
+                        If MsgBox(strTileNotic, vbYesNo + vbQuestion, strShowValueAdd) = vbYes Then
+                            For i As Integer = 0 To dtgSetAdd.Rows.Count - 1 Step 1
+                                If Not IsNothing(dtgSetAdd.Rows(i).Cells(0).Value) Then
+                                    If (i <> curRow And Val(dtgSetAdd.Rows(i).Cells(0).Value) = Val(dtgSetAdd.Rows(curRow).Cells(0).Value)) Then
+                                        dtgSetAdd.Rows(i).Cells(curCol).Value = dtgSetAdd.Rows(curRow).Cells(curCol).Value
+                                    End If
+                                End If
+                            Next
+                        End If
+                    End If
+                End If
+
+                If (curCol <= 7) Then
+                    If (Not IsNothing(dtgSetAdd.Rows(curRow).Cells(1).Value)) Then
+                        For i As Integer = 0 To AppState.gCfgChannel.Count - 1 Step 1
+                            If dtgSetAdd.Rows(curRow).Cells(1).Value = AppState.gCfgChannel(i).name Then
+                                radioChanId = i
+                                Exit For
+                            End If
+                        Next
+                    End If
+
+                    If (Not IsNothing(dtgSetAdd.Rows(curRow).Cells(2).Value)) Then
+                        contactChanId = AppState.IsRadioCameraButton(dtgSetAdd.Rows(curRow).Cells(2).Value.ToString)
+                    End If
+
+                    ' Column 3's list is rebuilt when column 1 or 2 changes or column 3 is empty.
+                    ' An unknown channel name exits here and skips every later step.
+                    If ((curCol = 1 Or curCol = 2) Or IsNothing(dtgSetAdd.Rows(curRow).Cells(3).Value)) Then
+                        If radioChanId < 0 Then Exit Sub
+
+                        Dim cbInput As DataGridViewComboBoxCell
+                        cbInput = New DataGridViewComboBoxCell()
+                        cbInput.FlatStyle = FlatStyle.Popup
+                        cbInput.Style.ForeColor = Color.Navy
+                        cbInput.Style.Alignment = DataGridViewContentAlignment.MiddleLeft
+
+                        ' Below 10, the input catalog is used and column 4 defaults to 100;
+                        ' otherwise option labels are used and the default is 40. Val reads empty
+                        ' or text as 0, so only a zero-like column 4 is replaced.
+                        If contactChanId < 10 Then
+                            Catalog.CreateDevicePrecise(AppState.gUnitType, radioChanId)
+                            cbInput.Items.AddRange(Catalog.gCfgInputsInRange(radioChanId).ToArray())
+
+                            If Val(dtgSetAdd.Rows(curRow).Cells(4).Value) = 0 Then
+                                dtgSetAdd.Rows(curRow).Cells(4).Value = 100
+                            End If
+                        Else
+                            FormTemplates.PopulateOptionLabels(AppState.gUnitType, radioChanId)
+                            cbInput.Items.AddRange(FormTemplates.OptionLabels(radioChanId).ToArray())
+
+                            If Val(dtgSetAdd.Rows(curRow).Cells(4).Value) = 0 Then
+                                dtgSetAdd.Rows(curRow).Cells(4).Value = 40
+                            End If
+                        End If
+
+                        ' Assigning a new cell object replaces the whole cell, so the list always
+                        ' matches the current channel.
+                        dtgSetAdd.Rows(curRow).Cells(3) = cbInput
+                    End If
+
+                    If (curCol = 1 Or curCol = 3 Or IsNothing(dtgSetAdd.Rows(curRow).Cells(5).Value)) Then
+                        If radioChanId < 0 Then Exit Sub
+
+                        Dim cbFunc As DataGridViewComboBoxCell
+                        cbFunc = New DataGridViewComboBoxCell()
+                        cbFunc.FlatStyle = FlatStyle.Popup
+                        cbFunc.Style.ForeColor = Color.Navy
+
+                        If IsNothing(dtgSetAdd.Rows(curRow).Cells(3).Value) Then
+                            dtgSetAdd.Rows(curRow).Cells(3).Value = UiStrings.StrNull()
+                        End If
+
+                        ' Marker and key texts come in two sets chosen by gViewInforNotice, and
+                        ' both checks below use the same set.
+                        If AppState.gViewInforNotice = 0 Then
+                            strTileNotic = UiStrings.KeyMarkerFirst()
+                            strShowValueAdd = UiStrings.KeySettingFirst()
+                        Else
+                            strTileNotic = UiStrings.KeyMarkerSecond()
+                            strShowValueAdd = UiStrings.KeySettingSecond()
+                        End If
+
+                        ' A function list is offered only when column 3 holds a value without the
+                        ' marker text; otherwise column 5 is fixed to the single BindingText
+                        ' entry.
+                        If (dtgSetAdd.Rows(curRow).Cells(3).Value.ToString <> UiStrings.StrNull() And InStr(dtgSetAdd.Rows(curRow).Cells(3).Value.ToString, strTileNotic) <= 0) Then
+                            If Not IsNothing(dtgSetAdd.Rows(curRow).Cells(1).Value) Then strDataGrid(0) = dtgSetAdd.Rows(curRow).Cells(1).Value.ToString
+
+                            If Not IsNothing(dtgSetAdd.Rows(curRow).Cells(3).Value) Then strDataGrid(1) = dtgSetAdd.Rows(curRow).Cells(3).Value.ToString
+
+                            ' If column 1 or 3 contains the key-setting text, the full function
+                            ' list is shown, with channel 18 limited to its first entry. Otherwise
+                            ' the "none" list is shown.
+                            If InStr(strDataGrid(0), strShowValueAdd) > 0 Or InStr(strDataGrid(1), strShowValueAdd) > 0 Then
+                                If radioChanId = 18 Then
+                                    cbFunc.Items.Add(AppState.gCfgWrdFunc(radioChanId).strWrdFunc(0))
+                                Else
+                                    cbFunc.Items.AddRange(AppState.gCfgWrdFunc(radioChanId).strWrdFunc)
+                                End If
+                            Else
+                                cbFunc.Items.AddRange(AppState.gCfgWrdFunc(radioChanId).strWrdNone)
+                            End If
+                        Else
+                            cbFunc.Items.Add(UiStrings.BindingText())
+                            cbFunc.Value = UiStrings.BindingText()
+                        End If
+
+                        dtgSetAdd.Rows(curRow).Cells(5) = cbFunc
+                    End If
+
+                    ' The column 11 default is filled only after a column 3 edit and only while
+                    ' column 11 is empty, so a value the user entered is kept.
+                    If (curCol = 3 And (IsNothing(dtgSetAdd.Rows(curRow).Cells(11).Value) OrElse dtgSetAdd.Rows(curRow).Cells(11).Value.ToString().Trim() = UiStrings.StrNull())) Then
+                        ' A contactChanId of exactly 10 still reaches these defaults, even though
+                        ' it took the option-label branch above.
+                        If contactChanId > 10 Then Exit Sub
+                        If IsNothing(dtgSetAdd.Rows(curRow).Cells(3).Value) Then dtgSetAdd.Rows(curRow).Cells(3).Value = UiStrings.StrNull()
+                        strShowValueAdd = dtgSetAdd.Rows(curRow).Cells(3).Value.ToString
+
+                        If strShowValueAdd = UiStrings.StrNull() Then Exit Sub
+
+                        ' Channels without a case here, such as 0, 8, 10, 13, 14 and 17 to 19,
+                        ' leave column 11 empty.
+                        Select Case radioChanId
+                            Case 1
+                                dtgSetAdd.Rows(curRow).Cells(11).Value = 4998
+
+                            Case 2
+                                dtgSetAdd.Rows(curRow).Cells(11).Value = 4998
+
+                            Case 3
+                                strTileNotic = AppState.ResolveLabel(UiStrings.KeySettingFirst(), UiStrings.KeySettingSecond())
+
+                                If InStr(strShowValueAdd, strTileNotic) <= 0 Then
+                                    dtgSetAdd.Rows(curRow).Cells(11).Value = 9600
+                                Else
+                                    dtgSetAdd.Rows(curRow).Cells(11).Value = 44818
+                                End If
+
+                            Case 4
+                                dtgSetAdd.Rows(curRow).Cells(11).Value = 102
+
+                            Case 5
+                                dtgSetAdd.Rows(curRow).Cells(11).Value = 102
+
+                            Case 6
+                                dtgSetAdd.Rows(curRow).Cells(11).Value = 502
+
+                                If (IsNothing(dtgSetAdd.Rows(curRow).Cells(12).Value) OrElse dtgSetAdd.Rows(curRow).Cells(12).Value.ToString.Trim() = UiStrings.StrNull()) Then
+                                    dtgSetAdd.Rows(curRow).Cells(12).Value = 1
+                                End If
+
+                            Case 7
+                                dtgSetAdd.Rows(curRow).Cells(11).Value = 102
+
+                            Case 9
+                                dtgSetAdd.Rows(curRow).Cells(11).Value = 8501
+
+                            Case 11
+                                dtgSetAdd.Rows(curRow).Cells(11).Value = 18245
+
+                            ' For channel 12 the I/O label decides. The I/O variant forces column
+                            ' 12 to 0 even over a user value, while the other variant only fills
+                            ' an empty column 12 with 1.
+                            Case 12
+                                strTileNotic = AppState.ResolveLabel(UiStrings.DataInputLabel(), UiStrings.DataOutputLabel())
+
+                                If InStr(strShowValueAdd, strTileNotic) <= 0 Then
+                                    dtgSetAdd.Rows(curRow).Cells(11).Value = 502
+
+                                    If (IsNothing(dtgSetAdd.Rows(curRow).Cells(12).Value) OrElse dtgSetAdd.Rows(curRow).Cells(12).Value.ToString.Trim() = UiStrings.StrNull()) Then
+                                        dtgSetAdd.Rows(curRow).Cells(12).Value = 1
+                                    End If
+                                Else
+                                    dtgSetAdd.Rows(curRow).Cells(11).Value = 12939
+                                    dtgSetAdd.Rows(curRow).Cells(12).Value = 0
+                                End If
+
+                            Case 15
+                                dtgSetAdd.Rows(curRow).Cells(11).Value = 44818
+
+                            Case 16
+                                dtgSetAdd.Rows(curRow).Cells(11).Value = 44818
+
+                            Case 20
+                                dtgSetAdd.Rows(curRow).Cells(11).Value = 8193
+                        End Select
+
+                    End If
+
+                    ' numCheck starts at -1, and column 5 changes only if it comes back
+                    ' non-negative, where it then indexes strWrdNone.
+                    If (curCol = 7 And radioChanId = 6) Then
+                        If (IsNothing(dtgSetAdd.CurrentCell.Value)) Then dtgSetAdd.CurrentCell.Value = UiStrings.StrNull()
+                        Dim numCheck As Integer = -1
+
+                        strShowValueAdd = dtgSetAdd.CurrentCell.Value.ToString
+                        dtgSetAdd.Rows(curRow).Cells(curCol).Value = AppState.ResolveLabel(strShowValueAdd, numCheck, False)
+
+                        If (numCheck >= 0) Then
+                            dtgSetAdd.Rows(curRow).Cells(5).Value = AppState.gCfgWrdFunc(radioChanId).strWrdNone(numCheck)
+                        End If
+                    End If
+                End If
+
+            End If
+        End If
+    End Sub
+
+End Class
+End Namespace
