@@ -366,27 +366,27 @@ Partial Public Class frmMain
         tmp = PopulateComboItems(CelCarr)
 
         ' Its result is what this function returns.
-        Dim res As Integer = SetComboCellValue(AppState.ParamRecords(row).Code, CelCarr)
+        Dim res As Integer = SetComboCellValue(AppState.ParamRecords(row).AddrType, CelCarr)
         dtgr.Rows(row).Cells(col) = CelCarr
 
         ' Codes below 101 show an address and a described value. Codes from 101 up show address 0.
-        If AppState.ParamRecords(row).Code < 101 Then
-            If AppState.DeviceType = 12 And AppState.ParamRecords(row).Code = 6 Then
+        If AppState.ParamRecords(row).AddrType < 101 Then
+            If AppState.DeviceType = 12 And AppState.ParamRecords(row).AddrType = 6 Then
                 ' For device 12 code 6 the address is described and the raw value goes in the
                 ' value column.
-                dtxt = AppState.DescribeValue(AppState.DeviceType, AppState.ParamRecords(row).Code, AppState.ParamRecords(row).Address, AppState.ParamRecords(row).Size, AppState.ParamRecords(row).Format)
+                dtxt = AppState.DescribeValue(AppState.DeviceType, AppState.ParamRecords(row).AddrType, AppState.ParamRecords(row).AddrValue, AppState.ParamRecords(row).BitIndex, AppState.ParamRecords(row).StateIndex)
                 dtgr.Rows(row).Cells(cmb2).Value = dtxt
-                dtgr.Rows(row).Cells(cmb3).Value = AppState.ParamRecords(row).Value
+                dtgr.Rows(row).Cells(cmb3).Value = AppState.ParamRecords(row).DataValue
             Else
-                If IsNothing(AppState.ParamRecords(row).Address) Then
+                If IsNothing(AppState.ParamRecords(row).AddrValue) Then
                     ' A missing address is stored back as 0.
-                    AppState.ParamRecords(row).Address = 0
+                    AppState.ParamRecords(row).AddrValue = 0
                 End If
-                dtgr.Rows(row).Cells(cmb2).Value = AppState.ParamRecords(row).Address.ToString
-                dtxt = AppState.DescribeValue(AppState.DeviceType, AppState.ParamRecords(row).Code, AppState.ParamRecords(row).Value, AppState.ParamRecords(row).Size, AppState.ParamRecords(row).Format)
+                dtgr.Rows(row).Cells(cmb2).Value = AppState.ParamRecords(row).AddrValue.ToString
+                dtxt = AppState.DescribeValue(AppState.DeviceType, AppState.ParamRecords(row).AddrType, AppState.ParamRecords(row).DataValue, AppState.ParamRecords(row).BitIndex, AppState.ParamRecords(row).StateIndex)
                 ' Device 2, code 0, with a non-zero protocol shows the value followed by the
                 ' address in brackets.
-                If AppState.DeviceType = 2 And AppState.DeviceInfo(AppState.DeviceType).ProtocolMode <> 0 And AppState.ParamRecords(row).Code = 0 And Len(AppState.ParamRecords(row).Address.ToString) > 0 Then dtxt = AppState.ParamRecords(row).Value & UiStrings.OpenBracket() & AppState.ParamRecords(row).Address & UiStrings.CloseBracket()
+                If AppState.DeviceType = 2 And AppState.DeviceInfo(AppState.DeviceType).ProtocolMode <> 0 And AppState.ParamRecords(row).AddrType = 0 And Len(AppState.ParamRecords(row).AddrValue.ToString) > 0 Then dtxt = AppState.ParamRecords(row).DataValue & UiStrings.OpenBracket() & AppState.ParamRecords(row).AddrValue & UiStrings.CloseBracket()
                 dtgr.Rows(row).Cells(cmb3).Value = dtxt
             End If
         Else
@@ -394,17 +394,17 @@ Partial Public Class frmMain
             tmp = 1
             ' Code 101 outside group 3 shows 0 below 64000, e.g. 500 shows 0 and 64000 shows as
             ' is.
-            If AppState.ParamRecords(row).Code = 101 And idx <> 3 And Val(AppState.ParamRecords(row).Value) < 64000 Then tmp = 0 ' version 1.3.2.c
+            If AppState.ParamRecords(row).AddrType = 101 And idx <> 3 And Val(AppState.ParamRecords(row).DataValue) < 64000 Then tmp = 0 ' version 1.3.2.c
             ' In group 3, code 101 shows 0 for protocols 1, 3 and 9.
-            If AppState.ParamRecords(row).Code = 101 And idx = 3 And (AppState.DeviceConfig.Protocol = 1 Or AppState.DeviceConfig.Protocol = 3 Or AppState.DeviceConfig.Protocol = 9) Then tmp = -1 ' version 1.3.2.c
+            If AppState.ParamRecords(row).AddrType = 101 And idx = 3 And (AppState.DeviceConfig.Protocol = 1 Or AppState.DeviceConfig.Protocol = 3 Or AppState.DeviceConfig.Protocol = 9) Then tmp = -1 ' version 1.3.2.c
             ' Codes 103, 104 and 106 always show 0.
-            If AppState.ParamRecords(row).Code = 103 Or AppState.ParamRecords(row).Code = 104 Or AppState.ParamRecords(row).Code = 106 Then tmp = -2
+            If AppState.ParamRecords(row).AddrType = 103 Or AppState.ParamRecords(row).AddrType = 104 Or AppState.ParamRecords(row).AddrType = 106 Then tmp = -2
             If tmp <= 0 Then
                 dtgr.Rows(row).Cells(cmb3).Value = 0
-            Else : dtgr.Rows(row).Cells(cmb3).Value = AppState.ParamRecords(row).Value
+            Else : dtgr.Rows(row).Cells(cmb3).Value = AppState.ParamRecords(row).DataValue
             End If
 
-            If AppState.ParamRecords(row).Code = 103 Or AppState.ParamRecords(row).Code = 104 Or AppState.ParamRecords(row).Code = 106 Then
+            If AppState.ParamRecords(row).AddrType = 103 Or AppState.ParamRecords(row).AddrType = 104 Or AppState.ParamRecords(row).AddrType = 106 Then
                 ' These codes also take their label from the label table of group 1 to 4. Any
                 ' other group keeps the label.
                 If idx = 1 Then dtgr.Rows(row).Cells(1).Value = AppState.GroupLabels1(8)
@@ -419,8 +419,8 @@ Partial Public Class frmMain
         If AppState.DeviceType = 19 Then dtgr.Columns(cmb3).SortMode = DataGridViewColumnSortMode.NotSortable
 
         ' An invalid format shows FormatNames(1).
-        If (AppState.ParamRecords(row).Format >= 0) And (AppState.ParamRecords(row).Format <= UBound(AppState.FormatNames)) Then
-            dtgr.Rows(row).Cells(cmb4).Value = AppState.FormatNames(AppState.ParamRecords(row).Format)
+        If (AppState.ParamRecords(row).StateIndex >= 0) And (AppState.ParamRecords(row).StateIndex <= UBound(AppState.FormatNames)) Then
+            dtgr.Rows(row).Cells(cmb4).Value = AppState.FormatNames(AppState.ParamRecords(row).StateIndex)
         Else : dtgr.Rows(row).Cells(cmb4).Value = AppState.FormatNames(1)
         End If
         Return res

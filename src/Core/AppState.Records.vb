@@ -1,0 +1,1175 @@
+Namespace Core
+Partial Module AppState
+
+    ''' <summary>
+    ''' One data point of an upload grid (SQL, MQTT, SMB/custom or URL). The grids of the four
+    ''' targets name the same fields differently, so the other names are aliases of one field.
+    ''' </summary>
+    Public Structure GridRecord
+        ''' <summary>Row kind 0 to 13; each grid's mode list maps its entries onto it.</summary>
+        Public Kind As Integer
+        ''' <summary>0 for a value read from the device, 1 for a value written to it.</summary>
+        Public Direction As Integer
+        ''' <summary>Address area: an output-name index of the device library, or 101 to 106 for commands.</summary>
+        Public AddrType As Integer
+        ''' <summary>Integer when the address text is numeric, otherwise the text.</summary>
+        Public AddrValue As Object
+        Public DataValue As Object
+        ''' <summary>Sub-value of a value such as "12.3"; kept only for state 0.</summary>
+        Public BitIndex As Integer
+        ''' <summary>Index in FormatNames.</summary>
+        Public StateIndex As Integer
+        Public StrMode As Integer
+        Public Src_Addr As String
+        Public Name As String
+        ''' <summary>Status, an index in statusstr.</summary>
+        Public Enable As Integer
+        ''' <summary>The enabled check box, 1 or 0.</summary>
+        Public Length As Integer
+        Public Addr As Integer
+        Public LocalAddr As Integer
+        ''' <summary>Parameter text left after the prefixes were read into Code.</summary>
+        Public Text As String
+        Public Code As Integer
+        ''' <summary>Power of ten shown for device 19.</summary>
+        Public Level As Integer
+
+        Public Property TypeCode As Integer
+            Get
+                Return Kind : End Get
+            Set(v As Integer)
+                Kind = v : End Set
+        End Property
+        Public Property PM_Para_GBDisType As Integer
+            Get
+                Return Kind : End Get
+            Set(v As Integer)
+                Kind = v : End Set
+        End Property
+        Public Property bbk As Integer
+            Get
+                Return Kind : End Get
+            Set(v As Integer)
+                Kind = v : End Set
+        End Property
+        Public Property RecordKind As Integer
+            Get
+                Return Kind : End Get
+            Set(v As Integer)
+                Kind = v : End Set
+        End Property
+        Public Property ModbusMode As Integer
+            Get
+                Return Kind : End Get
+            Set(v As Integer)
+                Kind = v : End Set
+        End Property
+        Public Property DataKind As Integer
+            Get
+                Return Direction : End Get
+            Set(v As Integer)
+                Direction = v : End Set
+        End Property
+        Public Property PM_Para_ValueType As Integer
+            Get
+                Return Direction : End Get
+            Set(v As Integer)
+                Direction = v : End Set
+        End Property
+        Public Property AccessMode As Integer
+            Get
+                Return Direction : End Get
+            Set(v As Integer)
+                Direction = v : End Set
+        End Property
+        Public Property ValueFormat As Integer
+            Get
+                Return AddrType : End Get
+            Set(v As Integer)
+                AddrType = v : End Set
+        End Property
+        Public Property PM_Para_ItemType As Integer
+            Get
+                Return AddrType : End Get
+            Set(v As Integer)
+                AddrType = v : End Set
+        End Property
+        Public Property Category As Integer
+            Get
+                Return AddrType : End Get
+            Set(v As Integer)
+                AddrType = v : End Set
+        End Property
+        Public Property Interflag As Integer
+            Get
+                Return AddrType : End Get
+            Set(v As Integer)
+                AddrType = v : End Set
+        End Property
+        Public Property DataType As Integer
+            Get
+                Return AddrType : End Get
+            Set(v As Integer)
+                AddrType = v : End Set
+        End Property
+        Public Property StringMode As Integer
+            Get
+                Return StrMode : End Get
+            Set(v As Integer)
+                StrMode = v : End Set
+        End Property
+        Public Property PM_Para_ItemHexId As Integer
+            Get
+                Return StrMode : End Get
+            Set(v As Integer)
+                StrMode = v : End Set
+        End Property
+        Public Property Src_Addr2 As Integer
+            Get
+                Return StrMode : End Get
+            Set(v As Integer)
+                StrMode = v : End Set
+        End Property
+        Public Property PrimaryValue As String
+            Get
+                Return Src_Addr : End Get
+            Set(v As String)
+                Src_Addr = v : End Set
+        End Property
+        Public Property SecondaryValue As String
+            Get
+                Return Name : End Get
+            Set(v As String)
+                Name = v : End Set
+        End Property
+        Public Property ColumnName As String
+            Get
+                Return Name : End Get
+            Set(v As String)
+                Name = v : End Set
+        End Property
+        Public Property PM_Para_PName As String
+            Get
+                Return Name : End Get
+            Set(v As String)
+                Name = v : End Set
+        End Property
+        Public Property PropertyCode As Integer
+            Get
+                Return Enable : End Get
+            Set(v As Integer)
+                Enable = v : End Set
+        End Property
+        Public Property PM_Para_ULTId As Integer
+            Get
+                Return Enable : End Get
+            Set(v As Integer)
+                Enable = v : End Set
+        End Property
+        Public Property Enabled As Integer
+            Get
+                Return Length : End Get
+            Set(v As Integer)
+                Length = v : End Set
+        End Property
+        Public Property EnabledFlag As Integer
+            Get
+                Return Length : End Get
+            Set(v As Integer)
+                Length = v : End Set
+        End Property
+        Public Property PM_Para_ItemMult As Integer
+            Get
+                Return Length : End Get
+            Set(v As Integer)
+                Length = v : End Set
+        End Property
+        Public Property Address As Integer
+            Get
+                Return Addr : End Get
+            Set(v As Integer)
+                Addr = v : End Set
+        End Property
+        Public Property ObjectAddress As Integer
+            Get
+                Return Addr : End Get
+            Set(v As Integer)
+                Addr = v : End Set
+        End Property
+        Public Property PM_Para_ItemStartBit16 As Integer
+            Get
+                Return Addr : End Get
+            Set(v As Integer)
+                Addr = v : End Set
+        End Property
+        Public Property Index As Integer
+            Get
+                Return LocalAddr : End Get
+            Set(v As Integer)
+                LocalAddr = v : End Set
+        End Property
+        Public Property ObjectIndex As Integer
+            Get
+                Return LocalAddr : End Get
+            Set(v As Integer)
+                LocalAddr = v : End Set
+        End Property
+        Public Property PM_Para_ItemBit As Integer
+            Get
+                Return LocalAddr : End Get
+            Set(v As Integer)
+                LocalAddr = v : End Set
+        End Property
+        Public Property bbm As String
+            Get
+                Return Text : End Get
+            Set(v As String)
+                Text = v : End Set
+        End Property
+        Public Property bbj As Integer
+            Get
+                Return Code : End Get
+            Set(v As Integer)
+                Code = v : End Set
+        End Property
+    End Structure
+
+    ''' <summary>
+    ''' One row of the IO parameter grid (type, flags, frame, value, state), and the row
+    ''' definitions read from a parameter file (label, target, code, text).
+    ''' </summary>
+    Public Structure ParamRow
+        Public TypeIndex As Integer
+        Public Address As Integer
+        Public ModeIndex As Integer
+        Public DataValue As Object
+        Public FormatIndex As Integer
+        Public LabelIndex As Integer
+        Public TargetIndex As Integer
+        Public Code As Integer
+        Public Text As String
+
+        Public Property [cType] As Integer
+            Get
+                Return TypeIndex : End Get
+            Set(v As Integer)
+                TypeIndex = v : End Set
+        End Property
+        Public Property IdxSrc As Integer
+            Get
+                Return Address : End Get
+            Set(v As Integer)
+                Address = v : End Set
+        End Property
+        Public Property cFlags As Integer
+            Get
+                Return Address : End Get
+            Set(v As Integer)
+                Address = v : End Set
+        End Property
+        Public Property cFrame As Integer
+            Get
+                Return ModeIndex : End Get
+            Set(v As Integer)
+                ModeIndex = v : End Set
+        End Property
+        Public Property cYValue As Object
+            Get
+                Return DataValue : End Get
+            Set(v As Object)
+                DataValue = v : End Set
+        End Property
+        Public Property cVarState As Integer
+            Get
+                Return FormatIndex : End Get
+            Set(v As Integer)
+                FormatIndex = v : End Set
+        End Property
+    End Structure
+
+    ''' <summary>
+    ''' One checked row of the channel grid (16 columns, rows in pairs), with the scan-list fields
+    ''' the export adds (offset, pairing mark and buffer number).
+    ''' </summary>
+    Public Structure RowData
+        ''' <summary>1 on the first (even) row of a pair.</summary>
+        Public Col0_IsMonster As Integer
+        ''' <summary>Device number 1 to 255.</summary>
+        Public Col0_NpcIdx As Integer
+        ''' <summary>Channel type, an index in gCfgChannel.</summary>
+        Public Col1_kind_no As Integer
+        ''' <summary>Interface, an index in NameOptions.</summary>
+        Public Col2_Duration As Integer
+        Public Col3_Max As Integer
+        ''' <summary>Data length, a multiple of 4 above 4.</summary>
+        Public Col4_name As String
+        Public Col5_kind As Integer
+        Public Col6_Modify As Object
+        Public Col7_Link As Object
+        Public Col8_Value As String
+        Public Col9_Minlevel As Integer
+        ''' <summary>Network address of the device.</summary>
+        Public Col10_Arr As String
+        ''' <summary>Port or baud rate.</summary>
+        Public Col11_FirstTime As Integer
+        Public Col12_JustUse As Integer
+        Public Col13_Left As Integer
+        Public Col14_Right As Integer
+        Public Col15_Note As String
+        ''' <summary>Start offset of the pair in the scan buffer.</summary>
+        Public sUseSeq As Integer
+        ''' <summary>0 not paired, 1 paired, 2 grouped into a buffer.</summary>
+        Public sBack As Integer
+        Public sbuf_n As Integer
+
+        Public Property sOFF As Integer
+            Get
+                Return Col0_NpcIdx : End Get
+            Set(v As Integer)
+                Col0_NpcIdx = v : End Set
+        End Property
+        Public Property slabel As Integer
+            Get
+                Return Col1_kind_no : End Get
+            Set(v As Integer)
+                Col1_kind_no = v : End Set
+        End Property
+        Public Property sDelay As String
+            Get
+                Return Col4_name : End Get
+            Set(v As String)
+                Col4_name = v : End Set
+        End Property
+        Public Property sWB As Object
+            Get
+                Return Col7_Link : End Get
+            Set(v As Object)
+                Col7_Link = v : End Set
+        End Property
+        Public Property sExtend As String
+            Get
+                Return Col10_Arr : End Get
+            Set(v As String)
+                Col10_Arr = v : End Set
+        End Property
+        Public Property sHold As Integer
+            Get
+                Return Col11_FirstTime : End Get
+            Set(v As Integer)
+                Col11_FirstTime = v : End Set
+        End Property
+    End Structure
+
+    ''' <summary>A preset row of the channel grid as loaded; PopulateGrid shows it.</summary>
+    Public Structure PresetRow
+        Public Number As Integer
+        Public TypeIndex As Integer
+        Public NameIndex As Integer
+        Public SubTypeIndex As Integer
+        Public Channel As Integer
+        Public ParamIndex As Integer
+        Public BlockStart As String
+        Public BlockEnd As String
+        Public Offset As String
+        Public OffsetLength As Integer
+        Public OffsetFlag As Integer
+        Public EntryAddress As String
+        Public EntryType As Integer
+        Public DisplayFlag As Integer
+        Public HighValue As Integer
+        Public LowValue As Integer
+        Public Comment As String
+
+        Public Property mId As Integer
+            Get
+                Return Number : End Get
+            Set(v As Integer)
+                Number = v : End Set
+        End Property
+        Public Property mNo As Integer
+            Get
+                Return TypeIndex : End Get
+            Set(v As Integer)
+                TypeIndex = v : End Set
+        End Property
+        Public Property mBau As Integer
+            Get
+                Return NameIndex : End Get
+            Set(v As Integer)
+                NameIndex = v : End Set
+        End Property
+        Public Property mPhanBg As Integer
+            Get
+                Return SubTypeIndex : End Get
+            Set(v As Integer)
+                SubTypeIndex = v : End Set
+        End Property
+        Public Property mPhanMap As Integer
+            Get
+                Return Channel : End Get
+            Set(v As Integer)
+                Channel = v : End Set
+        End Property
+        Public Property mZoneMod As Integer
+            Get
+                Return ParamIndex : End Get
+            Set(v As Integer)
+                ParamIndex = v : End Set
+        End Property
+        Public Property mPara As String
+            Get
+                Return BlockEnd : End Get
+            Set(v As String)
+                BlockEnd = v : End Set
+        End Property
+        Public Property mHandle As String
+            Get
+                Return EntryAddress : End Get
+            Set(v As String)
+                EntryAddress = v : End Set
+        End Property
+        Public Property baudName As Integer
+            Get
+                Return EntryType : End Get
+            Set(v As Integer)
+                EntryType = v : End Set
+        End Property
+        Public Property mUID As Integer
+            Get
+                Return DisplayFlag : End Get
+            Set(v As Integer)
+                DisplayFlag = v : End Set
+        End Property
+        Public Property mBaud As Integer
+            Get
+                Return HighValue : End Get
+            Set(v As Integer)
+                HighValue = v : End Set
+        End Property
+        Public Property mDblCur As Integer
+            Get
+                Return LowValue : End Get
+            Set(v As Integer)
+                LowValue = v : End Set
+        End Property
+        Public Property mName As String
+            Get
+                Return Comment : End Get
+            Set(v As String)
+                Comment = v : End Set
+        End Property
+    End Structure
+
+    ''' <summary>A channel (device driver) type of the box.</summary>
+    Public Structure ChannelDef
+        Public Name As String
+        ''' <summary>1 when the channel reads meters.</summary>
+        Public isAmr As Integer
+
+        Public Property DisplayName As String
+            Get
+                Return Name : End Get
+            Set(v As String)
+                Name = v : End Set
+        End Property
+    End Structure
+
+    ''' <summary>Function lists of a channel type: with the key setting, and without it.</summary>
+    Public Structure ChannelFunctions
+        Public strWrdFunc() As String
+        Public strWrdNone() As String
+
+        Public Property PrimaryNames As String()
+            Get
+                Return strWrdFunc : End Get
+            Set(v As String())
+                strWrdFunc = v : End Set
+        End Property
+        Public Property ExtendedOptions As String()
+            Get
+                Return strWrdFunc : End Get
+            Set(v As String())
+                strWrdFunc = v : End Set
+        End Property
+        Public Property SecondaryNames As String()
+            Get
+                Return strWrdNone : End Get
+            Set(v As String())
+                strWrdNone = v : End Set
+        End Property
+        Public Property Options As String()
+            Get
+                Return strWrdNone : End Get
+            Set(v As String())
+                strWrdNone = v : End Set
+        End Property
+    End Structure
+
+    ''' <summary>Per device type: the protocol (address) mode and which output-name list it uses.</summary>
+    Public Structure DeviceInfoRec
+        Public ProtocolMode As Integer
+        Public LibType As Integer
+
+        Public Property AddressMode As Integer
+            Get
+                Return ProtocolMode : End Get
+            Set(v As Integer)
+                ProtocolMode = v : End Set
+        End Property
+    End Structure
+
+    ''' <summary>Per device type: the mode (frame) lists of the IO grid for protocol mode 0 and 1.</summary>
+    Public Structure DeviceModeLists
+        Public BasicModes() As String
+        Public ExtendedModes() As String
+
+        Public Property CoordFrameNames As String()
+            Get
+                Return BasicModes : End Get
+            Set(v As String())
+                BasicModes = v : End Set
+        End Property
+        Public Property RotFormatNames As String()
+            Get
+                Return ExtendedModes : End Get
+            Set(v As String())
+                ExtendedModes = v : End Set
+        End Property
+    End Structure
+
+    ''' <summary>Per device type: the address-area names offered in the grids' type combos.</summary>
+    Public Structure DeviceLib
+        Public OutputNames() As String
+        Public AltOutputNames() As String
+    End Structure
+
+    Public Structure ModelInfo
+        ''' <summary>0 writes a relation's option from OptionTables, otherwise its own text.</summary>
+        Public TextMode As Integer
+    End Structure
+
+    Public Structure OptionTable
+        Public Options() As String
+    End Structure
+
+    ''' <summary>One relation of a type-1 file: kind (0 to 3, an index in KindNames), option, parameter and value.</summary>
+    Public Structure RelationRec
+        Public Kind As Integer
+        Public OptionIndex As Integer
+        Public OptionText As Object
+        Public Param As Object
+        Public Value As Object
+    End Structure
+
+    ''' <summary>One tag of a tag file.</summary>
+    Public Structure TagEntry
+        Public TagName As String
+        Public TagModule As Integer
+        Public TagLen As Byte
+        Public TagComment As String
+    End Structure
+
+    ''' <summary>
+    ''' One sequence record of a type-1 file. FieldN is the Nth value of the file line; ParamN is
+    ''' the name the export uses for the same value.
+    ''' </summary>
+    Public Structure SequenceRec
+        Public Field1 As Double
+        Public Field2 As Double
+        Public Field3 As String
+        Public Field4 As Double
+        Public Field5 As Double
+        Public Field6 As String
+        Public Field7 As String
+        Public Field8 As Double
+        Public Field9 As Double
+        Public Field10 As Double
+        Public Field11 As Double
+        Public Field12 As Double
+        Public Field13 As String
+        Public Field14 As String
+
+        Public ReadOnly Property Param1 As Double
+            Get
+                Return Field1 : End Get
+        End Property
+        Public ReadOnly Property Param2 As Double
+            Get
+                Return Field2 : End Get
+        End Property
+        Public ReadOnly Property Param3 As Double
+            Get
+                Return Field4 : End Get
+        End Property
+        Public ReadOnly Property Param4 As Double
+            Get
+                Return Field5 : End Get
+        End Property
+        Public ReadOnly Property Param5 As String
+            Get
+                Return Field6 : End Get
+        End Property
+        Public ReadOnly Property Param6 As String
+            Get
+                Return Field7 : End Get
+        End Property
+        Public ReadOnly Property Param7 As Double
+            Get
+                Return Field8 : End Get
+        End Property
+        Public ReadOnly Property Param8 As Double
+            Get
+                Return Field9 : End Get
+        End Property
+        Public ReadOnly Property Param9 As Double
+            Get
+                Return Field10 : End Get
+        End Property
+        Public ReadOnly Property Param10 As String
+            Get
+                Return Field14 : End Get
+        End Property
+        Public ReadOnly Property Param11 As Double
+            Get
+                Return Field11 : End Get
+        End Property
+        Public ReadOnly Property Param12 As Double
+            Get
+                Return Field12 : End Get
+        End Property
+        Public ReadOnly Property Param13 As String
+            Get
+                Return Field13 : End Get
+        End Property
+        Public ReadOnly Property Param14 As String
+            Get
+                Return Field3 : End Get
+        End Property
+    End Structure
+
+    ''' <summary>Row set of switch mode 1. FieldN is the Nth value of its file line.</summary>
+    Public Class RowSetA
+        Public Field1 As String = ""
+        Public Field2 As Double
+        Public Field3 As String = ""
+        Public Field4 As String = ""
+        Public Field5 As String = ""
+        Public Field6 As String = ""
+        Public Field7 As Double
+        Public Field8 As Double
+        Public Field9 As Double
+        Public Field10 As Double
+        Public Field11 As String = ""
+        Public Field12 As Double
+        Public Field13 As String = ""
+        Public Field14 As String = ""
+        Public Field15 As Double
+        Public Field16 As Double
+
+        Public ReadOnly Property Param1 As String
+            Get
+                Return Field1 : End Get
+        End Property
+        Public ReadOnly Property Param2 As String
+            Get
+                Return Field5 : End Get
+        End Property
+        Public ReadOnly Property Param3 As String
+            Get
+                Return Field3 : End Get
+        End Property
+        Public ReadOnly Property Param4 As String
+            Get
+                Return Field6 : End Get
+        End Property
+        Public ReadOnly Property Param5 As String
+            Get
+                Return Field4 : End Get
+        End Property
+        Public ReadOnly Property Param6 As Double
+            Get
+                Return Field2 : End Get
+        End Property
+        Public ReadOnly Property Param7 As Double
+            Get
+                Return Field9 : End Get
+        End Property
+        Public ReadOnly Property Param8 As Double
+            Get
+                Return Field8 : End Get
+        End Property
+        Public ReadOnly Property Param9 As Double
+            Get
+                Return Field10 : End Get
+        End Property
+        Public ReadOnly Property Param10 As Double
+            Get
+                Return Field16 : End Get
+        End Property
+        Public ReadOnly Property Param11 As Double
+            Get
+                Return Field12 : End Get
+        End Property
+        Public ReadOnly Property Param12 As String
+            Get
+                Return Field11 : End Get
+        End Property
+        Public ReadOnly Property Param13 As String
+            Get
+                Return Field13 : End Get
+        End Property
+        Public ReadOnly Property Param14 As String
+            Get
+                Return Field14 : End Get
+        End Property
+        Public ReadOnly Property Param15 As Double
+            Get
+                Return Field15 : End Get
+        End Property
+        Public ReadOnly Property Param16 As Double
+            Get
+                Return Field7 : End Get
+        End Property
+    End Class
+
+    ''' <summary>Row set of switch mode 2.</summary>
+    Public Class RowSetB
+        Public Field1 As String = ""
+        Public Field2 As Double
+        Public Field3 As String = ""
+        Public Field4 As String = ""
+        Public Field5 As Double
+        Public Field6 As Double
+        Public Field7 As String = ""
+        Public Field8 As Double
+        Public Field9 As Double
+        Public Field10 As String = ""
+        Public Field11 As String = ""
+        Public Field12 As Double
+        Public Field13 As String = ""
+
+        Public ReadOnly Property Param1 As String
+            Get
+                Return Field1 : End Get
+        End Property
+        Public ReadOnly Property Param2 As Double
+            Get
+                Return Field2 : End Get
+        End Property
+        Public ReadOnly Property Param3 As String
+            Get
+                Return Field7 : End Get
+        End Property
+        Public ReadOnly Property Param4 As String
+            Get
+                Return Field3 : End Get
+        End Property
+        Public ReadOnly Property Param5 As String
+            Get
+                Return Field4 : End Get
+        End Property
+        Public ReadOnly Property Param6 As Double
+            Get
+                Return Field6 : End Get
+        End Property
+        Public ReadOnly Property Param7 As Double
+            Get
+                Return Field5 : End Get
+        End Property
+        Public ReadOnly Property Param8 As Double
+            Get
+                Return Field8 : End Get
+        End Property
+        Public ReadOnly Property Param9 As Double
+            Get
+                Return Field12 : End Get
+        End Property
+        Public ReadOnly Property Param10 As String
+            Get
+                Return Field10 : End Get
+        End Property
+        Public ReadOnly Property Param11 As String
+            Get
+                Return Field11 : End Get
+        End Property
+        Public ReadOnly Property Param12 As String
+            Get
+                Return Field13 : End Get
+        End Property
+        Public ReadOnly Property Param13 As Double
+            Get
+                Return Field9 : End Get
+        End Property
+    End Class
+
+    ''' <summary>Row set of switch mode 3.</summary>
+    Public Class RowSetC
+        Public Field1 As String = ""
+        Public Field2 As Double
+        Public Field3 As Double
+        Public Field4 As Double
+        Public Field5 As Double
+        Public Field6 As Double
+        Public Field7 As Double
+        Public Field8 As Double
+        Public Field9 As Double
+
+        Public ReadOnly Property Param1 As String
+            Get
+                Return Field1 : End Get
+        End Property
+        Public ReadOnly Property Param2 As Double
+            Get
+                Return Field2 : End Get
+        End Property
+        Public ReadOnly Property Param3 As Double
+            Get
+                Return Field5 : End Get
+        End Property
+        Public ReadOnly Property Param4 As Double
+            Get
+                Return Field3 : End Get
+        End Property
+        Public ReadOnly Property Param5 As Double
+            Get
+                Return Field4 : End Get
+        End Property
+        Public ReadOnly Property Param6 As Double
+            Get
+                Return Field7 : End Get
+        End Property
+        Public ReadOnly Property Param7 As Double
+            Get
+                Return Field6 : End Get
+        End Property
+        Public ReadOnly Property Param8 As Double
+            Get
+                Return Field9 : End Get
+        End Property
+        Public ReadOnly Property Param9 As Double
+            Get
+                Return Field8 : End Get
+        End Property
+    End Class
+
+    ''' <summary>Row set of switch mode 4; its file order is the parameter order.</summary>
+    Public Class RowSetD
+        Public Field1 As String = ""
+        Public Field2 As Double
+        Public Field3 As Double
+        Public Field4 As Double
+        Public Field5 As String = ""
+        Public Field6 As String = ""
+        Public Field7 As Double
+        Public Field8 As Double
+        Public Field9 As String = ""
+        Public Field10 As String = ""
+        Public Field11 As Double
+
+        Public ReadOnly Property Param1 As String
+            Get
+                Return Field1 : End Get
+        End Property
+        Public ReadOnly Property Param2 As Double
+            Get
+                Return Field2 : End Get
+        End Property
+        Public ReadOnly Property Param3 As Double
+            Get
+                Return Field3 : End Get
+        End Property
+        Public ReadOnly Property Param4 As Double
+            Get
+                Return Field4 : End Get
+        End Property
+        Public ReadOnly Property Param5 As String
+            Get
+                Return Field5 : End Get
+        End Property
+        Public ReadOnly Property Param6 As String
+            Get
+                Return Field6 : End Get
+        End Property
+        Public ReadOnly Property Param7 As Double
+            Get
+                Return Field7 : End Get
+        End Property
+        Public ReadOnly Property Param8 As Double
+            Get
+                Return Field8 : End Get
+        End Property
+        Public ReadOnly Property Param9 As String
+            Get
+                Return Field9 : End Get
+        End Property
+        Public ReadOnly Property Param10 As String
+            Get
+                Return Field10 : End Get
+        End Property
+        Public ReadOnly Property Param11 As Double
+            Get
+                Return Field11 : End Get
+        End Property
+    End Class
+
+    ''' <summary>
+    ''' SQL upload settings. The load code reads the same values through AppSettings
+    ''' (SqlSettingsView) and the check code through SetpointSettings.
+    ''' </summary>
+    Public Class SqlSettings
+        Public Server As String = ""
+        Public Port As Integer = 3306
+        Public Database As String = ""
+        Public User As String = ""
+        Public Password As String = ""
+        ''' <summary>0 MySQL, 1 SQL Server, 2 and 3 other servers.</summary>
+        Public DbType As Integer
+        Public Period As Integer
+        ''' <summary>Bit 0 is the auto-by-key flag.</summary>
+        Public Options As Integer
+        Public AutoColumn As Integer
+        ''' <summary>1 or 2 once rows of the first or second row-type group are present.</summary>
+        Public GroupALevel As Integer
+        Public GroupBLevel As Integer
+        Public Server2 As String = ""
+        Public User2 As String = ""
+        Public Key2 As String = ""
+        Public Port2 As Integer
+        ''' <summary>Above 0, rows may be saved without any enabled row.</summary>
+        Public SetpointRequired As Integer
+
+        Public Property DualSetpointA As Integer
+            Get
+                Return GroupALevel : End Get
+            Set(v As Integer)
+                GroupALevel = v : End Set
+        End Property
+        Public Property DualSetpointB As Integer
+            Get
+                Return GroupBLevel : End Get
+            Set(v As Integer)
+                GroupBLevel = v : End Set
+        End Property
+    End Class
+
+    ''' <summary>The names the settings load uses for SqlSettings.</summary>
+    Public Class SqlSettingsView
+        Private ReadOnly _s As SqlSettings
+        Public Sub New(ByVal s As SqlSettings)
+            _s = s
+        End Sub
+        Public ReadOnly Property OccupationText As String
+            Get
+                Return _s.Server : End Get
+        End Property
+        Public ReadOnly Property OccupationEst As Integer
+            Get
+                Return _s.Port : End Get
+        End Property
+        Public ReadOnly Property OccupationStd As String
+            Get
+                Return _s.Database : End Get
+        End Property
+        Public ReadOnly Property OccupationBeep As String
+            Get
+                Return _s.User : End Get
+        End Property
+        Public ReadOnly Property OccupationAssist As String
+            Get
+                Return _s.Password : End Get
+        End Property
+        Public ReadOnly Property CounterLight As Integer
+            Get
+                Return _s.AutoColumn : End Get
+        End Property
+        Public Property DbType As Integer
+            Get
+                Return _s.DbType : End Get
+            Set(v As Integer)
+                _s.DbType = v : End Set
+        End Property
+        Public ReadOnly Property Period As Integer
+            Get
+                Return _s.Period : End Get
+        End Property
+        Public ReadOnly Property Flags As Integer
+            Get
+                Return _s.Options : End Get
+        End Property
+        Public ReadOnly Property Server As String
+            Get
+                Return _s.Server2 : End Get
+        End Property
+        Public ReadOnly Property User As String
+            Get
+                Return _s.User2 : End Get
+        End Property
+        Public ReadOnly Property Key As String
+            Get
+                Return _s.Key2 : End Get
+        End Property
+        Public ReadOnly Property Port As Integer
+            Get
+                Return _s.Port2 : End Get
+        End Property
+    End Class
+
+    ''' <summary>MQTT upload settings (also MqttPlcset and GroupingSettings).</summary>
+    Public Class MqttSettings
+        Public Broker As String = ""
+        Public Port As Integer = 1883
+        Public UserName As String = ""
+        Public Password As String = ""
+        Public ClientId As String = ""
+        Public Qos As Integer
+        Public Retain As Integer
+        Public KeepAlive As Integer = 60
+        Public PingBroker As Integer
+        Public ClearSession As Integer
+        ''' <summary>Above 0, rows may be saved without any enabled row.</summary>
+        Public GroupRequired As Integer
+
+        Public Property BrokerIp As String
+            Get
+                Return Broker : End Get
+            Set(v As String)
+                Broker = v : End Set
+        End Property
+        Public Property BrokerPort As Integer
+            Get
+                Return Port : End Get
+            Set(v As Integer)
+                Port = v : End Set
+        End Property
+        Public Property Sndcmdtimeout As Integer
+            Get
+                Return KeepAlive : End Get
+            Set(v As Integer)
+                KeepAlive = v : End Set
+        End Property
+        Public Property SubTopic As String
+            Get
+                Return ClientId : End Get
+            Set(v As String)
+                ClientId = v : End Set
+        End Property
+    End Class
+
+    ''' <summary>SMB/custom upload settings (also SmbPlcset and InputSettings).</summary>
+    Public Class SmbSettings
+        ''' <summary>2, 5, 7, 8 or 9, the five entries of the mode combo in that order.</summary>
+        Public ModeCode As Integer = 2
+        Public ListText As String = ""
+        Public DefaultValue As Integer
+        Public UnitText As String = ""
+        Public Period As Integer
+        Public SendExWord As Integer
+        Public SendExByte As Integer
+        Public ReadExWord As Integer
+        Public ReadExByte As Integer
+        ''' <summary>The enabled-row check applies only for kinds 1 and 3.</summary>
+        Public InputKind As Integer
+        Public InputRequired As Integer
+
+        Public Property Mode As Integer
+            Get
+                Return ModeCode : End Get
+            Set(v As Integer)
+                ModeCode = v : End Set
+        End Property
+        Public Property Name As String
+            Get
+                Return ListText : End Get
+            Set(v As String)
+                ListText = v : End Set
+        End Property
+        Public Property Host As Integer
+            Get
+                Return DefaultValue : End Get
+            Set(v As Integer)
+                DefaultValue = v : End Set
+        End Property
+        Public Property Domain As String
+            Get
+                Return UnitText : End Get
+            Set(v As String)
+                UnitText = v : End Set
+        End Property
+    End Class
+
+    ''' <summary>URL/HTTP upload settings (also UrlPlcset and SoftwareInputSettings).</summary>
+    Public Class UrlSettings
+        Public PM_Head_ItemName As String = ""
+        Public PM_Head_ItemLength As Integer = 100
+        Public PM_Head_ItemVer As Integer
+        Public PM_Head_ItemMode As Integer
+        Public PM_Head_ItemMax As Integer = 10
+        ''' <summary>Serial line; 0 lets the address name stay empty and allows 128 characters.</summary>
+        Public PM_Head_ItemCanID As Integer
+        Public PM_Head_ItemLinkType As Integer
+        Public SoftInputRequired As Integer
+
+        Public Property Address As String
+            Get
+                Return PM_Head_ItemName : End Get
+            Set(v As String)
+                PM_Head_ItemName = v : End Set
+        End Property
+        Public Property RecvTime As Integer
+            Get
+                Return PM_Head_ItemLength : End Get
+            Set(v As Integer)
+                PM_Head_ItemLength = v : End Set
+        End Property
+        Public Property PostPut As Integer
+            Get
+                Return PM_Head_ItemVer : End Get
+            Set(v As Integer)
+                PM_Head_ItemVer = v : End Set
+        End Property
+        Public Property Ssl As Integer
+            Get
+                Return PM_Head_ItemMode : End Get
+            Set(v As Integer)
+                PM_Head_ItemMode = v : End Set
+        End Property
+        Public Property Period As Integer
+            Get
+                Return PM_Head_ItemMax : End Get
+            Set(v As Integer)
+                PM_Head_ItemMax = v : End Set
+        End Property
+        Public Property SerialLine As Integer
+            Get
+                Return PM_Head_ItemCanID : End Get
+            Set(v As Integer)
+                PM_Head_ItemCanID = v : End Set
+        End Property
+        Public Property SoftInputAddress As Integer
+            Get
+                Return PM_Head_ItemCanID : End Get
+            Set(v As Integer)
+                PM_Head_ItemCanID = v : End Set
+        End Property
+        Public Property DataMode As Integer
+            Get
+                Return PM_Head_ItemLinkType : End Get
+            Set(v As Integer)
+                PM_Head_ItemLinkType = v : End Set
+        End Property
+    End Class
+
+    ''' <summary>The configured device's protocol (model type).</summary>
+    Public Class DeviceSetup
+        Public Protocol As Integer
+
+        Public Property ModelType As Integer
+            Get
+                Return Protocol : End Get
+            Set(v As Integer)
+                Protocol = v : End Set
+        End Property
+    End Class
+
+End Module
+End Namespace

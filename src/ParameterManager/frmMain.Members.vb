@@ -1,0 +1,163 @@
+Imports Core
+Imports Resources
+
+Namespace ParameterManager
+Partial Public Class frmMain
+    Inherits Form
+
+    ''' <summary>1 hides the second address column (10) of the SQL grid.</summary>
+    Private AgencyView As Integer
+    ''' <summary>Channel kinds whose bit number runs 0 to 7 and whose length may be odd.</summary>
+    Private ReadOnly _smallRangeKinds() As Integer = {}
+    ''' <summary>Count lists of the channel grid's type column, one per type; item k reads as k.</summary>
+    Private ReadOnly TypeLabels(20) As List(Of String)
+
+    Private Structure AddressColumn
+        Public HeadingCol, HeadingDis, Tip, ToolTip As String
+        Public visible As Integer
+    End Structure
+
+    Private ReadOnly Property GroupSize As Integer
+        Get
+            Return Catalog.RowCount
+        End Get
+    End Property
+    Private ReadOnly Property mGV As Integer
+        Get
+            Return AppState.cProjId
+        End Get
+    End Property
+
+
+    ''' <summary>Header and tooltip of the address column for a device type, by its address mode.</summary>
+    Private Function appC(ByVal type As Integer) As AddressColumn
+        Return New AddressColumn With {.HeadingCol = UiStrings.AddressHeading(), .ToolTip = UiStrings.AddressTip(),
+            .HeadingDis = UiStrings.AddressHeadingAlt(), .Tip = UiStrings.AddressTipAlt(), .visible = AppState.ProjectSettings(type).AddressMode}
+    End Function
+    Private Function appL(ByVal type As Integer) As AddressColumn
+        Return appC(type)
+    End Function
+
+
+    ''' <summary>Fills TypeLabels(typeIndex) with the counts 0 to 8 as text.</summary>
+    Private Function PopulateTypeLabels(ByVal mode As Integer, ByVal typeIndex As Integer) As Integer
+        TypeLabels(typeIndex) = Enumerable.Range(0, 9).Select(Function(n) n.ToString).ToList()
+        Return 0
+    End Function
+
+    ''' <summary>Adds a message to the message grid: column 0 the level (0 info, 1 warning, 2 error), 1 the row, 2 the text.</summary>
+    Friend Sub AddInfor(ByVal level As Integer, ByVal row As Integer, ByVal text As String)
+        InfoGrid.Rows.Add(level, row, text)
+    End Sub
+
+    ''' <summary>Allocates the form's working arrays; runs before the first grid is filled.</summary>
+    Private Sub LoadFormData()
+        ReDim _detailValues(3)
+        _visibleColumnIds = {4, 5, 7, 12}
+    End Sub
+
+    ''' <summary>Level 1 keeps the user on the first panel: switching panels is refused.</summary>
+    Private Sub ApplyAccessLevel(ByVal level As Integer)
+        NavigationPanel.Enabled = (level = 0)
+    End Sub
+
+    ''' <summary>Makes the saved selection the current device type.</summary>
+    Private Sub SelectEntry(ByVal entry As Integer)
+        AppState.cProjId = entry
+    End Sub
+
+    ''' <summary>Fills the grids and controls from the catalog and templates built for (group, device).</summary>
+    Private Sub LoadDeviceData(ByVal group As Integer, ByVal device As Integer, ByVal allGrids As Boolean)
+        ReDim _comboCells(Catalog.Bparametro.Sum(Function(s) s.Entries.Count()) + FormTemplates.Templates.Sum(Function(s) s.Entries.Count()))
+        LoadParameterGrids()
+        If Not allGrids Then Exit Sub
+        FillIndexedRows()
+        PopulateGrid()
+        LoadSettingsToControls()
+        LoadPrimaryDetails()
+        LoadGeneralDetails()
+        LoadUrlDetails()
+    End Sub
+
+    Private Sub ShowGeneralView(ByVal sender As Object, ByVal e As EventArgs)
+        ShowUploadView(0, 0, Nothing)
+    End Sub
+    Private Sub ShowDeviceView(ByVal sender As Object, ByVal e As EventArgs)
+        ShowUploadView(1, 3, CustomPanel)
+    End Sub
+    Private Sub ShowMqttView(ByVal sender As Object, ByVal e As EventArgs)
+        ShowUploadView(2, 2, MqttPanel)
+    End Sub
+    Private Sub ShowSqlView(ByVal sender As Object, ByVal e As EventArgs)
+        ShowUploadView(3, 1, SqlPanel)
+    End Sub
+    Private Sub ShowUrlView(ByVal sender As Object, ByVal e As EventArgs)
+        ShowUploadView(4, 4, GetUrlPanel)
+    End Sub
+    ''' <summary>Shows one upload target's panel; its grid is the one validation checks (AnalogParameterType).</summary>
+    Private Sub ShowUploadView(ByVal mode As Integer, ByVal gridType As Integer, ByVal panel As Panel)
+        ViewMode = mode
+        AppState.AnalogParameterType = gridType
+        SqlPanel.Visible = panel Is SqlPanel
+        MqttPanel.Visible = panel Is MqttPanel
+        CustomPanel.Visible = panel Is CustomPanel
+        GetUrlPanel.Visible = panel Is GetUrlPanel
+    End Sub
+
+    ''' <summary>Adds a row (a pair of rows in the channel grid) to the grid of the visible panel.</summary>
+    Private Sub icoAdd_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Dim grid As DataGridView = Nothing
+        If IoInPanel.Visible Then grid = IoInGrid
+        If UserOutputPanel.Visible Then grid = UserOutputGrid
+        If UploadPanel.Visible And SqlPanel.Visible Then grid = SqlGrid
+        If UploadPanel.Visible And MqttPanel.Visible Then grid = GetMqttGrid()
+        If UploadPanel.Visible And CustomPanel.Visible Then grid = CustomGrid
+        If UploadPanel.Visible And GetUrlPanel.Visible Then grid = GetUrlGrid()
+        If grid Is Nothing Then Exit Sub
+        grid.Rows.Add(If(grid Is UserOutputGrid, 2, 1))
+        SaveButton.Enabled = True
+        get_AddMenuItem.Enabled = True
+    End Sub
+
+    ''' <summary>IP address and device name of network groups 0 to 2, from their IP and Ethernet-name parameters.</summary>
+    Private Sub GetNetDisp(ByRef ips() As String, ByRef names() As String)
+        ReDim ips(2) : ReDim names(2)
+        For m As Integer = 0 To 2
+            For Each p In Catalog.Groups(m).Param
+                If p.Sel_Name = UiStrings.ScanParamIp() Then ips(m) = CStr(p.uData)
+                If p.Sel_Name = UiStrings.EthernetName() Then names(m) = Split(CStr(p.uData), UiStrings.SubSeparator())(0)
+            Next
+        Next
+    End Sub
+
+    ''' <summary>Gate name of a source file: its name without folder and extension.</summary>
+    Private Function GetGateName(ByVal sourcePath As String) As String
+        Return IO.Path.GetFileNameWithoutExtension(sourcePath)
+    End Function
+
+    ''' <summary>Scan row i as one export line: its fields joined by clsValueSplit, the note last.</summary>
+    Private Function GetScanLine(ByVal i As Integer) As String
+        With AppState.ScanRows(i)
+            Return String.Join(UiStrings.clsValueSplit, New Object() {.Col0_IsMonster, .Col0_NpcIdx, .Col1_kind_no, .Col2_Duration,
+                .Col3_Max, .Col4_name, .Col5_kind, .Col6_Modify, .Col7_Link, .Col8_Value, .Col9_Minlevel, .Col10_Arr,
+                .Col11_FirstTime, .Col12_JustUse, .Col13_Left, .Col14_Right, .sUseSeq, .sbuf_n, .Col15_Note})
+        End With
+    End Function
+
+    ''' <summary>Reads a line written by GetScanLine into ScanRows(index). Returns 0, or -1 for a line with too few fields.</summary>
+    Private Function GetScanData(ByVal index As Integer, ByVal line As String) As Integer
+        Dim f() As String = Split(line, UiStrings.clsValueSplit, 19)
+        If UBound(f) < 18 Then Return -1
+        Dim r As New AppState.RowData
+        With r
+            .Col0_IsMonster = f(0) : .Col0_NpcIdx = f(1) : .Col1_kind_no = f(2) : .Col2_Duration = f(3)
+            .Col3_Max = f(4) : .Col4_name = f(5) : .Col5_kind = f(6) : .Col6_Modify = f(7) : .Col7_Link = f(8)
+            .Col8_Value = f(9) : .Col9_Minlevel = f(10) : .Col10_Arr = f(11) : .Col11_FirstTime = f(12)
+            .Col12_JustUse = f(13) : .Col13_Left = f(14) : .Col14_Right = f(15) : .sUseSeq = f(16) : .sbuf_n = f(17)
+            .Col15_Note = f(18)
+        End With
+        AppState.ScanRows(index) = r
+        Return 0
+    End Function
+End Class
+End Namespace
