@@ -7,3 +7,21 @@ Public Class StartTests
         Assert.StartsWith(Core.Catalog.Groups(0).Name, f.dtgparmodel.Rows(0).Cells(1).Value.ToString)
     End Sub
 End Class
+
+Public Class ExitTests
+    <Fact>
+    Public Sub ExitAsksAndOnlyYesCloses()
+        Dim f = UiTest.StartMain()
+        UiTest.AnswerNext("No")
+        f.ExitMenuItem.PerformClick()
+        Assert.True(f.Visible)
+        UiTest.AnswerNext("Cancel")
+        f.ExitMenuItem.PerformClick()
+        Assert.True(f.Visible)
+        ' Yes lets the close go on (FinalizeApp would then end the process, so the handler is asked directly).
+        Dim e As New FormClosingEventArgs(CloseReason.UserClosing, False)
+        UiTest.AnswerNext("Yes")
+        GetType(ParameterManager.frmMain).GetMethod("ConfirmClose", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f, e})
+        Assert.False(e.Cancel)
+    End Sub
+End Class

@@ -1,3 +1,5 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Test helpers: the main form started as My.Application starts it, and an answer for the next
 ''' message box (a WinForms timer presses its button while the box runs its own loop).
