@@ -935,7 +935,7 @@ Partial Module AppState
     ' key names are matched without regard to case.
     Private ReadOnly Property SettingsPath As String
         Get
-            Return IO.Path.Combine(Application.StartupPath, SettingsFileName) : End Get
+            Return IO.Path.Combine(My.Application.Info.DirectoryPath, SettingsFileName) : End Get
     End Property
 
     Private Function ReadSettingLines() As List(Of String)
@@ -991,13 +991,10 @@ Partial Module AppState
         End If
     End Sub
 
-    ''' <summary>Writes the program settings into the [Settings] section of the settings file, keeping its other lines.</summary>
+    ''' <summary>Writes the current access level back into the settings file, keeping its other lines.</summary>
     Public Sub SaveSettings()
         Dim lines As List(Of String) = ReadSettingLines()
-        WriteSetting(lines, "Settings", "DeviceType", CStr(DeviceType))
-        WriteSetting(lines, "Settings", "ServerOs", CStr(ServerOs))
-        WriteSetting(lines, "Settings", "DefaultFolder", DefaultFolder)
-        WriteSetting(lines, "Settings", "FilePath", FilePath)
+        WriteSetting(lines, Resources.UiStrings.AccessSection, Resources.UiStrings.AccessKey, CStr(UserAccessLevel))
         File.WriteAllLines(SettingsPath, lines)
     End Sub
 #End Region

@@ -5,6 +5,7 @@ Partial Public Class frmMain
     Public Sub New()
         InitializeComponent()
         AddMenuOwner = Me
+        _baseTitle = Resources.UiStrings.AppTitle
 
         ' Form
         AddHandler Load, AddressOf InitializeLayout
