@@ -259,9 +259,9 @@ Partial Public Class frmMain
             Return -5
         End If
 
-        rec.Name = Trim(dgv.Rows(rowIndex).Cells(6).Value.ToString())
-        dgv.Rows(rowIndex).Cells(6).Value = rec.Name
-        If Len(rec.Name.ToString()) > 64 Then
+        rec.Src_Addr = Trim(dgv.Rows(rowIndex).Cells(6).Value.ToString())
+        dgv.Rows(rowIndex).Cells(6).Value = rec.Src_Addr
+        If Len(rec.Src_Addr.ToString()) > 64 Then
             AddInfor(2, rowIndex, UiStrings.MsgRowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgNameTooLong())
             Return -12
         End If
@@ -297,7 +297,7 @@ Partial Public Class frmMain
             AddInfor(2, rowIndex, UiStrings.MsgRowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgNoDataType())
             Return -4
         End If
-        rec.DataType = AppState.ParseDataType(dgv.Rows(rowIndex).Cells(8).Value.ToString())
+        rec.Enable = AppState.ParseDataType(dgv.Rows(rowIndex).Cells(8).Value.ToString())
 
         'index---------------------------------------------------------------------------------------
         If IsNothing(dgv.Rows(rowIndex).Cells(9).Value) Then dgv.Rows(rowIndex).Cells(9).Value = UiStrings.EmptyText()
