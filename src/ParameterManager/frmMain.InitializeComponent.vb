@@ -70,6 +70,11 @@ Partial Public Class frmMain
         AddHandler dtgSetAdd.CellClick, AddressOf OnCellClickShowDialog
         AddHandler dtgSetAdd.CellDoubleClick, AddressOf OnCellDoubleClickAddEntry
         AddHandler dtgSetAdd.KeyDown, AddressOf OnEnterKeyDuplicateRow
+        ' Upload targets
+        AddHandler SqlRadioButton.Click, AddressOf ShowSqlView
+        AddHandler MqttRadioButton.Click, AddressOf ShowMqttView
+        AddHandler CustomRadioButton.Click, AddressOf ShowDeviceView
+        AddHandler urlRadioButton.Click, AddressOf ShowUrlView
         ' Upload target grids
         AddHandler SqlGrid.CellClick, AddressOf OnGridCellClick
         AddHandler SqlGrid.CellBeginEdit, AddressOf OnGridCellBeginEdit
@@ -449,6 +454,17 @@ Partial Public Class frmMain
         Next
         For Each c As ComboBox In New ComboBox() {sqlDbTypeComboBox, sqlStrModeComboBox, mqttQosComboBox, mqttRetainComboBox, mqttClearSessionComboBox, mqttStrModeComboBox, smbModeComboBox, urlPostPutComboBox, urlSslComboBox, UrlDataModeCombo, urlStrModeComboBox}
             c.DropDownStyle = ComboBoxStyle.DropDownList
+        Next
+        ' Lists of the upload grids' combo columns, for rows added by hand (the Fill functions give
+        ' their rows their own cells); LoadDeviceData fills the item columns for the device type.
+        GridComboColumn3.Items.AddRange(Core.AppState.maddress) : GridComboColumn6.Items.AddRange(Core.AppState.modestr)
+        Column13.Items.AddRange(Core.AppState.smbmodestr) : paramComboColumn.Items.AddRange(Core.AppState.urlmodestr)
+        Column23.Items.AddRange(Core.AppState.Datatype)
+        For Each c As DataGridViewComboBoxColumn In New DataGridViewComboBoxColumn() {GridComboColumn16, GridComboColumn17, ComboColumn9, eventComboColumn}
+            c.Items.AddRange(Core.AppState.FormatNames)
+        Next
+        For Each c As DataGridViewComboBoxColumn In New DataGridViewComboBoxColumn() {GridComboColumn26, scopeComboColumn, ComboColumn10, actionComboColumn}
+            c.Items.AddRange(Core.AppState.statusstr)
         Next
         ' Rows are picked by clicking a cell (delete, move, copy and read use SelectedRows).
         For Each g As DataGridView In New DataGridView() {dtgsvparam, dtgSetAdd, SqlGrid, mqttGrid, CustomGrid, urlGrid}

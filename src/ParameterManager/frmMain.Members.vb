@@ -71,6 +71,9 @@ Partial Public Class frmMain
         ReDim _comboCells(Catalog.Bparametro.Sum(Function(s) s.Entries.Count()) + FormTemplates.Templates.Sum(Function(s) s.Entries.Count()))
         LoadParameterGrids()
         If Not allGrids Then Exit Sub
+        For Each c As DataGridViewComboBoxColumn In New DataGridViewComboBoxColumn() {GridComboColumn4, GridComboColumn7, ComboColumn5, valueComboColumn}
+            c.Items.Clear() : PopulateComboItems(c.CellTemplate)
+        Next
         FillIndexedRows()
         PopulateGrid()
         LoadSettingsToControls()
@@ -79,8 +82,9 @@ Partial Public Class frmMain
         LoadUrlDetails()
     End Sub
 
+    ''' <summary>View 0, before a target is chosen: the SQL panel the form starts with (InitializeLayout).</summary>
     Private Sub ShowGeneralView(ByVal sender As Object, ByVal e As EventArgs)
-        ShowUploadView(0, 0, Nothing)
+        ShowUploadView(0, 1, SqlPanel)
     End Sub
     Private Sub ShowDeviceView(ByVal sender As Object, ByVal e As EventArgs)
         ShowUploadView(1, 3, CustomPanel)
