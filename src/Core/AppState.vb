@@ -567,8 +567,8 @@ Partial Module AppState
     ''' </summary>
     Public FormatNames() As String = {"Bit", "Word", Resources.UiStrings.genType_Double_Word, "Float", "Byte", "Signed word", "String", "Double", "Signed double word"}
     Private ReadOnly FormatSizes() As Integer = {1, 2, 4, 4, 1, 2, 0, 8, 4}
-    ''' <summary>Commands, codes 101 to 105.</summary>
-    Public CommandNames() As String = {"Constant", "Expression", "Time stamp", "Counter", "Device status"}
+    ''' <summary>Commands, codes 101 to 105; 101 is the item ValidateAndParseRow gives kind-10 rows.</summary>
+    Public CommandNames() As String = {Resources.UiStrings.FixedTypeName, "Expression", "Time stamp", "Counter", "Device status"}
     ''' <summary>Types of the IO grid, with their descriptions.</summary>
     Public TypeNames() As String = {"Input", "Output", "Memory", "Counter", "Timer", "Register"}
     Public TypeDescriptions() As String = {"Digital input", "Digital output", "Internal memory", "Counter value", "Timer value", "Data register"}
@@ -784,7 +784,7 @@ Partial Module AppState
     Public Sub ParseAddressValue(ByVal deviceType As Integer, ByVal addrType As Integer, ByVal text As String, ByRef value As Object, ByRef subValue As Integer, ByRef state As Integer)
         Dim parts() As String = Split(Trim(text), ".")
         subValue = 0
-        If state = 0 And UBound(parts) = 1 AndAlso IsNumericValue(parts(0)) And IsNumericValue(parts(1)) Then
+        If state = 0 And UBound(parts) = 1 AndAlso IsNumericValue(parts(0)) AndAlso IsNumericValue(parts(1)) Then
             value = CInt(parts(0))
             subValue = CInt(parts(1))
         ElseIf IsNumericValue(text, False, True) Then
