@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
+Imports System.Text.RegularExpressions
 Imports Core
 Imports Resources
 
@@ -36,17 +37,26 @@ Partial Public Class frmMain
         End Try
     End Function
 
-    ''' <summary>Deletes every file in a folder of the box. Returns UiStrings.ResultOk() or the error text.</summary>
+    ''' <summary>Deletes every file in a folder of the box and in its subfolders. Returns UiStrings.ResultOk() or the error text.</summary>
     Friend Function FtpClearFolder(ByVal folder As String, ByVal host As String, ByVal keepAlive As Boolean) As String
         Try
-            Dim names As New List(Of String)
-            Using reader As New StreamReader(BoxFtp(folder & "/", WebRequestMethods.Ftp.ListDirectory, host, keepAlive).GetResponse().GetResponseStream())
-                Do While reader.Peek() >= 0
-                    names.Add(reader.ReadLine())
+            Dim lines As New List(Of String)
+            Using reader As New StreamReader(BoxFtp(folder & "/", WebRequestMethods.Ftp.ListDirectoryDetails, host, keepAlive).GetResponse().GetResponseStream())
+                Dim line As String = reader.ReadLine()
+                Do While line IsNot Nothing
+                    lines.Add(line)
+                    line = reader.ReadLine()
                 Loop
             End Using
-            For Each name As String In names
-                BoxFtp(folder & "/" & Path.GetFileName(name), WebRequestMethods.Ftp.DeleteFile, host, keepAlive).GetResponse().Close()
+            For Each line As String In lines
+                ' Unix listing: eight fields, then the name; a leading "d" marks a subfolder.
+                Dim name As String = folder & "/" & Regex.Match(line, "^(\S+\s+){8}(.*)$").Groups(2).Value
+                If line.StartsWith("d") Then
+                    Dim result As String = FtpClearFolder(name, host, keepAlive)
+                    If result <> UiStrings.ResultOk() Then Return result
+                Else
+                    BoxFtp(name, WebRequestMethods.Ftp.DeleteFile, host, keepAlive).GetResponse().Close()
+                End If
             Next
             Return UiStrings.ResultOk()
         Catch ex As Exception When TypeOf ex Is WebException OrElse TypeOf ex Is IOException
@@ -54,20 +64,10 @@ Partial Public Class frmMain
         End Try
     End Function
 
-    ''' <summary>Box folder for a file, by its name (the rule of OnBrowseFileClick).</summary>
-    Private Function BoxFolderFor(ByVal fileName As String) As String
-        Dim lowerName As String = LCase(fileName)
-        For Each key As String In {UiStrings.FolderAFileKey1(), UiStrings.FolderAFileKey2(), UiStrings.FolderAFileKey3(), UiStrings.FolderAFileKey4(), UiStrings.FolderAFileKey5()}
-            If InStr(lowerName, key) > 0 Then Return UiStrings.UploadFolderA()
-        Next
-        If InStr(lowerName, UiStrings.FolderBFileKey()) > 0 Then Return UiStrings.UploadFolderB()
-        Return UiStrings.UploadFolderDefault()
-    End Function
-
-    ''' <summary>Sends a file to its box folder and reports the result in the message grid (used by frmUpload).</summary>
+    ''' <summary>Sends a file to the box's top folder and reports the result in the message grid (used by frmUpload).</summary>
     Friend Sub UploadToBox(ByVal localPath As String)
         Dim fileName As String = Path.GetFileName(localPath)
-        Dim result As String = FileFtpToBox(localPath, BoxFolderFor(fileName), UiStrings.EmptyText(), False)
+        Dim result As String = FileFtpToBox(localPath, UiStrings.EmptyText(), UiStrings.EmptyText(), False)
         If result = UiStrings.ResultOk() Then
             AddInfor(0, 0, UiStrings.MsgUploadPrefix() & fileName & UiStrings.MsgUploadDone())
         Else
