@@ -165,10 +165,11 @@ Public Class Issue6BoxFileTests
         Dim f = UiTest.StartMain()
         Dim saved As String = Core.AppState.FilePath
         Core.AppState.FilePath = Issue6.TempFile("upload.par", "")
-        ' Mail notify on one extension only and no upload target, so the parameter check passes.
+        ' Mail notify on one extension only and no upload target checked, so the parameter check passes.
         Dim notify As Object = f.dtgpartamodel.Rows(18).Cells(2).Value
         f.dtgpartamodel.Rows(18).Cells(2).Value = Core.FormTemplates.SecondaryValues(0)
-        Issue6.ShowTarget(f, "ShowGeneralView")
+        Dim target As Integer = Core.AppState.AnalogParameterType
+        Core.AppState.AnalogParameterType = 0
         f.UploadMenu.PerformClick()
         Dim w = My.MyProject.Forms.frmUpload
         Assert.True(w.Visible)
@@ -176,6 +177,7 @@ Public Class Issue6BoxFileTests
         Assert.Equal(File.ReadAllText(Core.AppState.FilePath), File.ReadAllText(Path.Combine(_box.Root, "upload.par")))
         w.Hide()
         f.dtgpartamodel.Rows(18).Cells(2).Value = notify
+        Core.AppState.AnalogParameterType = target
         Core.AppState.FilePath = saved
     End Sub
 End Class
