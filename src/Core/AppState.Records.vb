@@ -358,27 +358,109 @@ Partial Module AppState
             Set(v As Integer)
                 Col11_FirstTime = v : End Set
         End Property
-    End Structure
-
-    ''' <summary>A preset row of the channel grid as loaded; PopulateGrid shows it.</summary>
-    Public Structure PresetRow
-        Public Number As Integer
-        Public TypeIndex As Integer
-        Public NameIndex As Integer
-        Public SubTypeIndex As Integer
-        Public Channel As Integer
-        Public ParamIndex As Integer
-        Public BlockStart As String
-        Public BlockEnd As String
-        Public Offset As String
-        Public OffsetLength As Integer
-        Public OffsetFlag As Integer
-        Public EntryAddress As String
-        Public EntryType As Integer
-        Public DisplayFlag As Integer
-        Public HighValue As Integer
-        Public LowValue As Integer
-        Public Comment As String
+        ' The names PopulateGrid and the Enter copy use for the same row (gMbConfig = ScanRows).
+        Public Property Number As Integer
+            Get
+                Return Col0_NpcIdx : End Get
+            Set(v As Integer)
+                Col0_NpcIdx = v : End Set
+        End Property
+        Public Property TypeIndex As Integer
+            Get
+                Return Col1_kind_no : End Get
+            Set(v As Integer)
+                Col1_kind_no = v : End Set
+        End Property
+        Public Property NameIndex As Integer
+            Get
+                Return Col2_Duration : End Get
+            Set(v As Integer)
+                Col2_Duration = v : End Set
+        End Property
+        Public Property SubTypeIndex As Integer
+            Get
+                Return Col3_Max : End Get
+            Set(v As Integer)
+                Col3_Max = v : End Set
+        End Property
+        Public Property Channel As String
+            Get
+                Return Col4_name : End Get
+            Set(v As String)
+                Col4_name = v : End Set
+        End Property
+        Public Property ParamIndex As Integer
+            Get
+                Return Col5_kind : End Get
+            Set(v As Integer)
+                Col5_kind = v : End Set
+        End Property
+        Public Property BlockStart As Object
+            Get
+                Return Col6_Modify : End Get
+            Set(v As Object)
+                Col6_Modify = v : End Set
+        End Property
+        Public Property BlockEnd As Object
+            Get
+                Return Col7_Link : End Get
+            Set(v As Object)
+                Col7_Link = v : End Set
+        End Property
+        Public Property Offset As String
+            Get
+                Return Col8_Value : End Get
+            Set(v As String)
+                Col8_Value = v : End Set
+        End Property
+        Public Property OffsetLength As Integer
+            Get
+                Return Col9_Minlevel : End Get
+            Set(v As Integer)
+                Col9_Minlevel = v : End Set
+        End Property
+        Public Property OffsetFlag As Integer
+            Get
+                Return Col0_IsMonster : End Get
+            Set(v As Integer)
+                Col0_IsMonster = v : End Set
+        End Property
+        Public Property EntryAddress As String
+            Get
+                Return Col10_Arr : End Get
+            Set(v As String)
+                Col10_Arr = v : End Set
+        End Property
+        Public Property EntryType As Integer
+            Get
+                Return Col11_FirstTime : End Get
+            Set(v As Integer)
+                Col11_FirstTime = v : End Set
+        End Property
+        Public Property DisplayFlag As Integer
+            Get
+                Return Col12_JustUse : End Get
+            Set(v As Integer)
+                Col12_JustUse = v : End Set
+        End Property
+        Public Property HighValue As Integer
+            Get
+                Return Col13_Left : End Get
+            Set(v As Integer)
+                Col13_Left = v : End Set
+        End Property
+        Public Property LowValue As Integer
+            Get
+                Return Col14_Right : End Get
+            Set(v As Integer)
+                Col14_Right = v : End Set
+        End Property
+        Public Property Comment As String
+            Get
+                Return Col15_Note : End Get
+            Set(v As String)
+                Col15_Note = v : End Set
+        End Property
 
         Public Property mId As Integer
             Get
@@ -404,10 +486,10 @@ Partial Module AppState
             Set(v As Integer)
                 SubTypeIndex = v : End Set
         End Property
-        Public Property mPhanMap As Integer
+        Public Property mPhanMap As String
             Get
                 Return Channel : End Get
-            Set(v As Integer)
+            Set(v As String)
                 Channel = v : End Set
         End Property
         Public Property mZoneMod As Integer

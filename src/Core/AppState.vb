@@ -271,7 +271,6 @@ Partial Module AppState
     Public MaxUnitRows As Integer = UnitRowCapacity
     ''' <summary>Checked channel rows; the export adds the scan-list offsets to them.</summary>
     Public ScanRows(UnitRowCapacity) As RowData
-    Public gMbConfig(UnitRowCapacity) As PresetRow
     ''' <summary>Per row: channel index in the low byte, 256 when the row is not enabled.</summary>
     Public gChanConfig(UnitRowCapacity) As Integer
     ''' <summary>Per-row hide flags, kept from index 16 on.</summary>
@@ -287,9 +286,13 @@ Partial Module AppState
         Get
             Return ScanRows : End Get
     End Property
-    Public ReadOnly Property PresetRows As PresetRow()
+    Public ReadOnly Property gMbConfig As RowData()
         Get
-            Return gMbConfig : End Get
+            Return ScanRows : End Get
+    End Property
+    Public ReadOnly Property PresetRows As RowData()
+        Get
+            Return ScanRows : End Get
     End Property
     Public Property MaxEntryNameIndex As Integer
         Get
@@ -320,8 +323,15 @@ Partial Module AppState
 
     ''' <summary>Interfaces of the box: 1 to 9 network, from 10 serial; entry 0 is unused.</summary>
     Public NameOptions() As String = {"None", "LAN1", "LAN2", "LAN3", "LAN4", "WAN1", "WAN2", "WLAN", "LTE", "VPN", "COM1", "COM2", "COM3", "COM4"}
-    Public gCfgSelectName() As String = {"None", "Read", "Write", "Read/Write"}
-    Public gCfgSelectFlg() As Integer = {0, 1, 2, 3}
+    ''' <summary>The IO grid's type column and the description it sets (MapCellValueFromLookup).</summary>
+    Public ReadOnly Property gCfgSelectName As String()
+        Get
+            Return TypeNames : End Get
+    End Property
+    Public ReadOnly Property gCfgSelectFlg As String()
+        Get
+            Return TypeDescriptions : End Get
+    End Property
 #End Region
 
 #Region "Parameter file records"
@@ -648,9 +658,12 @@ Partial Module AppState
         Dim plain() As String = {"Read", "Write", "Read/Write", "Read block", "Write block", "Read string", "Read/Write block", "Mapped block"}
         Dim modbus() As String = {"01 Read coils", "02 Read discrete inputs", "04 Read input registers", "03 Read holding registers",
             "05 Write coil", "06 Write register", "15 Write coils", "16 Write registers"}
+        ' Remote I/O (12) names its bit-block functions 6 and 7 by the data I/O label (the IO setup dialog).
+        Dim remoteIo() As String = {"Read", "Write", "Read/Write", "Read block", "Write block",
+            Resources.UiStrings.DataInputLabel & " in", Resources.UiStrings.DataInputLabel & " out", "Mapped block"}
         Dim funcs(DeviceTypeCount - 1) As ChannelFunctions
         For i As Integer = 0 To UBound(funcs)
-            funcs(i).strWrdNone = If(i = 6, modbus, plain)
+            funcs(i).strWrdNone = If(i = 6, modbus, If(i = 12, remoteIo, plain))
             funcs(i).strWrdFunc = Array.ConvertAll(funcs(i).strWrdNone, Function(s) "Key " & s)
         Next
         Return funcs

@@ -11,7 +11,7 @@ Module TextHelper
     ''' <summary>Section count plus 10: 12 gives sections 0 and 1.</summary>
     Public avb As Integer = 12
     Public awq() As String = {"Off", "On", "On, alarm"}
-    Public awm() As String = {"None", "TCP", "UDP"}
+    Public awm() As String = {"Disabled", "Enabled"}
     Public aww() As String = {"None", "SMTP", "SMTP SSL", "SMTP TLS"}
 
     ''' <summary>Returns a for the default language and b otherwise.</summary>

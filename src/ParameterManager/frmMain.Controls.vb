@@ -9,7 +9,6 @@ Partial Public Class frmMain
     Friend WithEvents mainSplit As SplitContainer
     Friend WithEvents HomePanel As Panel
     Friend WithEvents setupTablePanel As TableLayoutPanel
-    Friend WithEvents dtgShowInfoAdv As DataGridView
     Friend WithEvents IoInPanel As Panel
     Friend WithEvents dtgsvparam As DataGridView
     Friend WithEvents EditPanel As Panel
@@ -300,7 +299,7 @@ Partial Public Class frmMain
     Private Function UserOutputPanel() As Panel
         Return DetailsPanel
     End Function
-    ' Relation list of FileType 1 exports: the advanced list on the home panel.
+    ' Relation list of FileType 1 exports: the advanced list (the IO grid).
     Private Function GetStGDC_gds_rel() As DataGridView
         Return dtgShowInfoAdv
     End Function
@@ -315,6 +314,10 @@ Partial Public Class frmMain
         Return dtgsvparam
     End Function
     Private Function SummaryGrid() As DataGridView
+        Return dtgsvparam
+    End Function
+    ' The advanced list of frmMain.6: its type column (1) sets the description column (2).
+    Private Function dtgShowInfoAdv() As DataGridView
         Return dtgsvparam
     End Function
     Private Function SummaryPanel() As Panel

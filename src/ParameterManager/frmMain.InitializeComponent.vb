@@ -55,20 +55,24 @@ Partial Public Class frmMain
         AddHandler dtgparmodel.CellClick, AddressOf OnPrimaryGridCellClick
         AddHandler dtgparmodel.CellBeginEdit, AddressOf ValidateCellEdit
         AddHandler dtgparmodel.CellContentClick, AddressOf HandleCellContentClick
+        ' Mono raises no content click on a combo cell, so a chosen state applies when its edit ends.
+        AddHandler dtgparmodel.CellEndEdit, AddressOf HandleCellContentClick
         ' Template grid
         AddHandler dtgpartamodel.CellClick, AddressOf OnSecondaryGridCellClick
         AddHandler dtgpartamodel.CellClick, AddressOf OnPageCellClick
         AddHandler dtgpartamodel.CellBeginEdit, AddressOf HandleCellValidatingClear
-        ' Advanced list. The value handlers read the current cell, so they follow the user's edits
-        ' (CellEndEdit) and not the values code writes.
-        AddHandler dtgShowInfoAdv.CellBeginEdit, AddressOf ResetCellBackColor
-        AddHandler dtgShowInfoAdv.CellClick, AddressOf OnCellClickClearSelection
-        AddHandler dtgShowInfoAdv.CellEndEdit, AddressOf MapCellValueFromLookup
+        ' IO grid (the advanced list). The value handlers read the current cell, so they follow the
+        ' user's edits (CellEndEdit) and not the values code writes.
+        AddHandler dtgsvparam.CellBeginEdit, AddressOf ResetCellBackColor
+        AddHandler dtgsvparam.CellClick, AddressOf OnCellClickClearSelection
+        AddHandler dtgsvparam.CellEndEdit, AddressOf MapCellValueFromLookup
         ' Channel grid
         AddHandler dtgSetAdd.CellBeginEdit, AddressOf CommitCellEdit
         AddHandler dtgSetAdd.CellEndEdit, AddressOf OnCellValueChanged
         AddHandler dtgSetAdd.CellClick, AddressOf OnCellClickShowDialog
         AddHandler dtgSetAdd.CellDoubleClick, AddressOf OnCellDoubleClickAddEntry
+        ' Mono raises no cell double-click on a grid without rows.
+        AddHandler dtgSetAdd.DoubleClick, Sub(s, a) If dtgSetAdd.Rows.Count <= 0 Then OnCellDoubleClickAddEntry(s, Nothing)
         AddHandler dtgSetAdd.KeyDown, AddressOf OnEnterKeyDuplicateRow
         ' Upload target grids
         AddHandler SqlGrid.CellClick, AddressOf OnGridCellClick
@@ -83,6 +87,27 @@ Partial Public Class frmMain
         AddHandler urlGrid.CellClick, AddressOf OnGridCellClick2
         AddHandler urlGrid.CellBeginEdit, AddressOf OnGridEditingStarted
         AddHandler urlGrid.CellContentClick, AddressOf OnGridCellContentClick
+        For Each g As DataGridView In New DataGridView() {dtgsvparam, dtgparmodel, dtgpartamodel, dtgSetAdd, SqlGrid, mqttGrid, CustomGrid, urlGrid}
+            AddHandler g.RowsAdded, AddressOf DropReplacedCells
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Mono's Rows(i).Cells(n) = cell inserts the new cell before the old one instead of replacing
+    ''' it, shifting the row's later cells; the old cell is dropped here so the assignment replaces.
+    ''' </summary>
+    Private Sub DropReplacedCells(ByVal sender As Object, ByVal e As DataGridViewRowsAddedEventArgs)
+        Dim g As DataGridView = DirectCast(sender, DataGridView)
+        For r As Integer = e.RowIndex To e.RowIndex + e.RowCount - 1
+            Dim cells As DataGridViewCellCollection = g.Rows(r).Cells
+            AddHandler cells.CollectionChanged, Sub(s, a)
+                                                    If a.Action <> System.ComponentModel.CollectionChangeAction.Add OrElse cells.Count <= g.ColumnCount Then Exit Sub
+                                                    Dim n As Integer = DirectCast(a.Element, DataGridViewCell).ColumnIndex
+                                                    Dim old As DataGridViewCell = cells(n + 1)
+                                                    cells.RemoveAt(n + 1)
+                                                    If g.CurrentCell Is old Then g.CurrentCell = cells(n)
+                                                End Sub
+        Next
     End Sub
 
     Private Sub InitializeComponent()
@@ -144,7 +169,7 @@ Partial Public Class frmMain
         Me.CustomPanel = New Panel() : Me.urlPanel = New Panel() : Me.binSendPanel = New Panel() : Me.lowerPanel = New Panel() : Me.alarmsPanel = New Panel()
         Me.setupTablePanel.SuspendLayout() : Me.mainSplit.SuspendLayout() : Me.SuspendLayout()
         ' Grids
-        Me.dtgShowInfoAdv = New DataGridView() : Me.dtgsvparam = New DataGridView() : Me.dtgparmodel = New DataGridView()
+        Me.dtgsvparam = New DataGridView() : Me.dtgparmodel = New DataGridView()
         Me.dtgpartamodel = New DataGridView() : Me.dtgSetAdd = New DataGridView() : Me.SqlGrid = New DataGridView()
         Me.mqttGrid = New DataGridView() : Me.CustomGrid = New DataGridView() : Me.urlGrid = New DataGridView()
         Me.InfoGrid = New DataGridView() : Me.alarmGrid = New DataGridView()
@@ -266,20 +291,18 @@ Partial Public Class frmMain
             Me.mainSplit.Panel1.Controls.Add(p)
         Next
 
-        ' HomePanel: centred table with the advanced list; the box buttons are served by no code.
+        ' HomePanel: centred table; the box buttons are served by no code.
         Me.setupTablePanel.SetBounds(208, 64, 420, 220)
         Me.setupTablePanel.ColumnCount = 3 : Me.setupTablePanel.RowCount = 2
         Me.setupTablePanel.RowStyles.Add(New RowStyle(SizeType.Percent, 100)) : Me.setupTablePanel.RowStyles.Add(New RowStyle(SizeType.AutoSize))
-        Me.setupTablePanel.Controls.Add(dtgShowInfoAdv, 0, 0) : Me.setupTablePanel.SetColumnSpan(dtgShowInfoAdv, 3)
         Me.setupTablePanel.Controls.Add(boxType12Button, 0, 1) : Me.setupTablePanel.Controls.Add(boxType13Button, 1, 1) : Me.setupTablePanel.Controls.Add(downBoxButton, 2, 1)
         Me.boxType12Button.Text = "Box type 12" : Me.boxType13Button.Text = "Box type 13" : Me.downBoxButton.Text = "Download to box"
         Me.boxType12Button.Visible = False : Me.boxType13Button.Visible = False : Me.downBoxButton.Visible = False
         Me.HomePanel.Controls.Add(setupTablePanel)
-        Me.dtgShowInfoAdv.Dock = DockStyle.Fill
-        cols(dtgShowInfoAdv, "No.|Name|Value", New DataGridViewColumn() {New DataGridViewTextBoxColumn(), New DataGridViewTextBoxColumn(), New DataGridViewTextBoxColumn()})
 
         ' IoInPanel (scan list): IO grid
         cols(dtgsvparam, "No.|Type|Description|Address|Mode|Value|Format|Format no.", New DataGridViewColumn() {nameColumn, imageComboColumn, valueColumn, detailColumn, typeComboColumn, indexColumn, modeComboColumn, unitColumn})
+        Me.imageComboColumn.Items.AddRange(Core.AppState.TypeNames)
         ' EditPanel (network parameters): Catalog group grid
         cols(dtgparmodel, "|Parameter|Value", New DataGridViewColumn() {firstImageColumn, secondTextColumn, thirdTextColumn})
         ' ReportPanel (communication parameters): template grid
@@ -294,6 +317,8 @@ Partial Public Class frmMain
         ' label over its top-left header corner.
         cols(dtgSetAdd, "No.|Type|Name|Input|Channel|Function|Block start|Block end|Offset|Offset length|Address|Port|Display|High|Low|Comment",
              New DataGridViewColumn() {Column12, ComboColumn1, ComboColumn7, ComboColumn8, TextColumn2, Column8Combo, Column9, Column10, Column11, TextColumn9, Column18, Column19, Column20, Column21, Column22, Column24})
+        Me.ComboColumn1.Items.AddRange(Array.ConvertAll(Core.AppState.gCfgChannel, Function(c) c.Name))
+        Me.ComboColumn7.Items.AddRange(Core.AppState.NameOptions)
         Me.dtgSetAdd.RowHeadersWidth = 120
         Me.dtgSetAdd.ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.DisableResizing
         Me.dtgSetAdd.ColumnHeadersHeight = 46

@@ -79,8 +79,9 @@ Partial Public Class frmMain
         LoadUrlDetails()
     End Sub
 
+    ''' <summary>The view before any target is chosen: the SQL target, checked and shown at start.</summary>
     Private Sub ShowGeneralView(ByVal sender As Object, ByVal e As EventArgs)
-        ShowUploadView(0, 0, Nothing)
+        ShowUploadView(0, 1, SqlPanel)
     End Sub
     Private Sub ShowDeviceView(ByVal sender As Object, ByVal e As EventArgs)
         ShowUploadView(1, 3, CustomPanel)
@@ -115,6 +116,15 @@ Partial Public Class frmMain
         If UploadPanel.Visible And GetUrlPanel.Visible Then grid = GetUrlGrid()
         If grid Is Nothing Then Exit Sub
         grid.Rows.Add(If(grid Is UserOutputGrid, 2, 1))
+        If grid Is UserOutputGrid Then
+            ' A channel pair as PopulateGrid shows it: a numbered main row, then a sub row whose
+            ' offset cells belong to the main row.
+            Dim n As Integer = grid.Rows.Count - 2
+            AppState.PresetRows(n).OffsetFlag = 1
+            grid.Rows(n).HeaderCell.Value = Format(n / 2 + 1, UiStrings.IntegerFormat()) & AppState.Localize(UiStrings.RowLabelText(), UiStrings.RowLabelAltText())
+            grid.Rows(n + 1).HeaderCell.Value = AppState.Localize(UiStrings.HeaderLabelText(), UiStrings.HeaderLabelAltText())
+            grid.Rows(n + 1).Cells(8).ReadOnly = True : grid.Rows(n + 1).Cells(9).ReadOnly = True
+        End If
         SaveButton.Enabled = True
         get_AddMenuItem.Enabled = True
     End Sub

@@ -232,12 +232,12 @@ Module UiStrings
     Public ReadOnly Property IdentifyWarn As String = "No identify entry is set."
     Public ReadOnly Property SwPrintWarn As String = "No print port is set."
     Public ReadOnly Property BoardOk As String = "Parameter check passed."
-    Public ReadOnly Property TypeKeywordA As String = "Address"
-    Public ReadOnly Property TypeKeywordB As String = "Port"
+    Public ReadOnly Property TypeKeywordA As String = ScanParamIp
+    Public ReadOnly Property TypeKeywordB As String = " port"
     Public ReadOnly Property TypeAInfo As String = "Enter an IP address such as 192.168.0.10."
     Public ReadOnly Property TypeBInfo As String = "Enter a port number from 1 to 65535."
-    Public ReadOnly Property GroupKeywordA As String = "Enable"
-    Public ReadOnly Property GroupKeywordB As String = "Use"
+    Public ReadOnly Property GroupKeywordA As String = "use"
+    Public ReadOnly Property GroupKeywordB As String = "addressing"
     Public ReadOnly Property GroupKeywordC As String = "Mode"
     Public ReadOnly Property GroupKeywordD As String = "Type"
     Public ReadOnly Property GroupKeywordE As String = "Select"
@@ -801,8 +801,8 @@ Module UiStrings
     ' Parameter catalog (Core.Catalog): entry names are saved as keys, so they are lower case.
     Public ReadOnly Property CatLan As String = "LAN "
     Public ReadOnly Property CatLanAlt As String = "랜 "
-    Public ReadOnly Property CatUse As String = "use"
-    Public ReadOnly Property CatAddressing As String = "addressing"
+    Public ReadOnly Property CatUse As String = GroupKeywordA
+    Public ReadOnly Property CatAddressing As String = GroupKeywordB
     Public ReadOnly Property CatMask As String = "mask"
     Public ReadOnly Property CatDeviceMode As String = "device mode"
     Public ReadOnly Property CatDeviceMode2 As String = "second device mode"
