@@ -4,7 +4,7 @@ Imports ParameterManager
 ''' <summary>Panels, parameter and template grids, IO grid and channel list (issue 3).</summary>
 Public Class Issue3Tests
     Private Shared Function Inv(ByVal f As frmMain, ByVal name As String, ParamArray args() As Object) As Object
-        Return GetType(frmMain).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, args)
+        Return GetType(frmMain).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).Invoke(f, args)
     End Function
 
     ''' <summary>Clicks cell (r, c) as the mouse does: it becomes current, then the grid raises the event.</summary>
@@ -142,6 +142,28 @@ Public Class Issue3Tests
             Assert.Equal(-1, Inv(f, "ResolveTypeFlag"))
         Finally
             AppState.gUnitType = 1 : AppState.gDeviceType = 0
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AddressColumnShowsForListedDeviceTypesOnly()
+        Dim f = UiTest.StartMain()
+        Dim cases = {("SqlShowDB", f.SqlGrid, 3), ("MqttShowDB", f.mqttGrid, 5), ("SmbShowDB", f.CustomGrid, 3), ("UrlShowDB", f.urlGrid, 4)}
+        Try
+            For Each c In cases
+                For Each d In {4, 12, 0}
+                    AppState.cProjId = d
+                    Inv(f, c.Item1)
+                    Assert.Equal(d = 4, c.Item2.Columns(c.Item3).Visible)
+                Next
+                AppState.DeviceInfo(0).ProtocolMode = 1
+                Inv(f, c.Item1)
+                Assert.Equal(Resources.UiStrings.AddressHeadingAlt, c.Item2.Columns(c.Item3).HeaderCell.Value)
+                AppState.DeviceInfo(0).ProtocolMode = 0
+                Inv(f, c.Item1)
+            Next
+        Finally
+            AppState.cProjId = 0 : AppState.DeviceInfo(0).ProtocolMode = 0
         End Try
     End Sub
 
