@@ -29,7 +29,7 @@ Partial Module AppState
     Public DeviceId As String = ""
     Public SaveAsRequested As Boolean
     ''' <summary>0 plain, 1 with relations and sequences, 2 with a scan list.</summary>
-    Public FileType As Integer
+    Public FileType As Integer = 2
     Public PRO_Status As Integer
     Public RepIdentifer As String = ""
 

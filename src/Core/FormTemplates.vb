@@ -216,7 +216,7 @@ Module FormTemplates
             End With
             fieldIndex = 1
             With .bad(fieldIndex)
-                .azv = TextHelper.ays(Resources.UiStrings.crn, Resources.UiStrings.cro)
+                .azv = Resources.UiStrings.dai
                 .azw = Resources.UiStrings.dai
                 .azx = 1
                 ' Field 1 is the only field in either section with .azy set to False.
@@ -382,7 +382,7 @@ Module FormTemplates
             End With
             fieldIndex = 1
             With .bad(fieldIndex)
-                .azv = TextHelper.ays(Resources.UiStrings.crn, Resources.UiStrings.cro)
+                .azv = Resources.UiStrings.dai
                 .azw = Resources.UiStrings.dai
                 .azx = 1
                 .azy = False

@@ -18,16 +18,21 @@ Public Class CommSettings
     Friend ReadOnly txtDelayPort0 As New TextBox
 
     Public Sub New()
+        Text = Resources.UiStrings.CommTitle
         cmbBaudrate1.Items.AddRange(New String() {"1200", "2400", "4800", "9600", "19200", "38400", "57600", "115200"})
         Dim okButton As New Button With {.Text = DialogResult.OK.ToString(), .DialogResult = DialogResult.OK}
-        Dim cancelButton1 As New Button With {.Text = DialogResult.Cancel.ToString(), .DialogResult = DialogResult.Cancel}
-        Dim flow As New FlowLayoutPanel With {.Dock = DockStyle.Fill, .FlowDirection = FlowDirection.TopDown}
-        flow.Controls.AddRange(New Control() {cmb_PCAddress, cmbMasterAddress, cmbUnitType, cmbBaudrate1, cmbDemandTime1, txtDemandTime1,
-            cmbPulseWidth1, cmbRingSelectCoil1, cmbCriticalAlarm1, cmbChecksum1, cmbAutoDST1, txtRetryTime1, txtDelayPort0, okButton, cancelButton1})
-        ClientSize = New Size(260, 480)
-        Controls.Add(flow)
+        Dim inputs() As Control = {cmb_PCAddress, cmbMasterAddress, cmbUnitType, cmbBaudrate1, cmbDemandTime1, txtDemandTime1,
+            cmbPulseWidth1, cmbRingSelectCoil1, cmbCriticalAlarm1, cmbChecksum1, cmbAutoDST1, txtRetryTime1, txtDelayPort0}
+        Dim table As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 2, .AutoScroll = True}
+        For i As Integer = 0 To inputs.Length - 1
+            table.Controls.Add(New Label With {.Text = Resources.UiStrings.CommLabels(i), .AutoSize = True, .Anchor = AnchorStyles.Left}, 0, i)
+            table.Controls.Add(inputs(i), 1, i)
+        Next
+        table.Controls.Add(okButton, 1, inputs.Length)
+        ClientSize = New Size(300, 400)
+        Controls.Add(table)
         AcceptButton = okButton
-        CancelButton = cancelButton1
+        CancelButton = okButton
     End Sub
 
     ''' <summary>Drop-down list of the numbers 0 to count - 1, so an item's index is its value.</summary>

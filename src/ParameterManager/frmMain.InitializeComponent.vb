@@ -16,6 +16,7 @@ Partial Public Class frmMain
         AddHandler OpenMenuItem.Click, AddressOf OnOpenClick
         AddHandler SaveMenuItem.Click, AddressOf OnSaveClick
         AddHandler ExportCsvMenuItem.Click, AddressOf OnExportClick
+        AddHandler ImportCsvMenuItem.Click, AddressOf OnImportClick
         AddHandler ExitMenuItem.Click, AddressOf ExitClick
         ' View
         AddHandler BoxInfoMenuItem.Click, AddressOf OnHomeClick
@@ -34,6 +35,7 @@ Partial Public Class frmMain
         AddHandler OpenTagFileMenu.Click, AddressOf OpenTagFile_Click
         ' Parameter
         AddHandler ParameterCheckMenu.Click, AddressOf HandleRefreshRequest
+        AddHandler OtherParameterMenu.Click, AddressOf ShowCommSettings
         AddHandler UploadMenu.Click, AddressOf ShowUpload_Click
         ' Tool strip
         AddHandler SaveButton.Click, AddressOf OnSaveClick
@@ -239,7 +241,7 @@ Partial Public Class frmMain
         subMenu(HelpMenu, New ToolStripItem() {QuickUploadMenu, UploadParameterMenu, ModifyParameterMenu, MenuItemNine, RestartGatewayTestMenu, RelatedFunctionTestMenu, SeparatorTwelve, SystemUpdateMenu, RestoreMenu, MenuHelpAboutSeparator, MenuLanguage, MenuHelpAbout})
         Me.AppMenuStrip.Items.AddRange(New ToolStripItem() {FilesMenuItem, ViewMenuItem, EditMenuItem, ParameterMenu, ToolMenu, ScriptMenu, HelpMenu})
         ' Items no code serves are not shown.
-        For Each item As ToolStripItem In New ToolStripItem() {NewMenuItem, FindGate2MenuItem, IncExcSeparator, RepairCellsMenu, BrowseOpcMenu, DownloadMenu, SeparatorTwentyTwo, ClientVpnMenu, CalibrateTimeMenu, TransferBufferMenu, OtherParameterMenu, ToolMenu, ScriptMenu, HelpMenu}
+        For Each item As ToolStripItem In New ToolStripItem() {NewMenuItem, FindGate2MenuItem, IncExcSeparator, RepairCellsMenu, BrowseOpcMenu, DownloadMenu, SeparatorTwentyTwo, ClientVpnMenu, CalibrateTimeMenu, TransferBufferMenu, ToolMenu, ScriptMenu, HelpMenu}
             item.Visible = False
         Next
         ' The move buttons and CSV items belong to the overview panel; the home panel shows first.
@@ -250,6 +252,8 @@ Partial Public Class frmMain
         Me.moveUpButton.Visible = False : Me.moveDownButton.Visible = False : Me.MoveToolSeparator.Visible = False
         Me.ToolStripTextBox.ToolTipText = "Pack name"
         Me.cboMoveWriteList.Visible = False
+        ' Add is enabled by a passed parameter check (RunValidation).
+        Me.plusButton.Enabled = False : Me.AddMenuItem.Enabled = False
         ' mainStatusStrip: nothing writes the labels.
         Me.mainStatusStrip.Items.AddRange(New ToolStripItem() {statusLabel, extraStatusLabel, boxIdStatusLabel, boxIpStatusLabel, serialStatusLabel})
         For Each item As ToolStripItem In Me.mainStatusStrip.Items

@@ -144,20 +144,36 @@ Partial Public Class frmMain
         End With
     End Function
 
-    ''' <summary>Reads a line written by GetScanLine into ScanRows(index). Returns 0, or -1 for a line with too few fields.</summary>
+    ''' <summary>Reads a line written by GetScanLine into the channel row PresetRows(index), which PopulateGrid shows. Returns 0, or -1 for a line with too few fields.</summary>
     Private Function GetScanData(ByVal index As Integer, ByVal line As String) As Integer
         Dim f() As String = Split(line, UiStrings.clsValueSplit, 19)
-        If UBound(f) < 18 Then Return -1
-        Dim r As New AppState.RowData
-        With r
-            .Col0_IsMonster = f(0) : .Col0_NpcIdx = f(1) : .Col1_kind_no = f(2) : .Col2_Duration = f(3)
-            .Col3_Max = f(4) : .Col4_name = f(5) : .Col5_kind = f(6) : .Col6_Modify = f(7) : .Col7_Link = f(8)
-            .Col8_Value = f(9) : .Col9_Minlevel = f(10) : .Col10_Arr = f(11) : .Col11_FirstTime = f(12)
-            .Col12_JustUse = f(13) : .Col13_Left = f(14) : .Col14_Right = f(15) : .sUseSeq = f(16) : .sbuf_n = f(17)
-            .Col15_Note = f(18)
+        If UBound(f) < 18 Or index > UBound(AppState.PresetRows) Then Return -1
+        With AppState.PresetRows(index)
+            .OffsetFlag = Val(f(0)) : .Number = Val(f(1)) : .TypeIndex = Val(f(2)) : .NameIndex = Val(f(3)) : .SubTypeIndex = Val(f(4))
+            .Channel = Val(f(5)) : .ParamIndex = Val(f(6)) : .BlockStart = f(7) : .BlockEnd = f(8) : .Offset = f(9)
+            .OffsetLength = Val(f(10)) : .EntryAddress = f(11) : .EntryType = Val(f(12)) : .DisplayFlag = Val(f(13))
+            .HighValue = Val(f(14)) : .LowValue = Val(f(15)) : .Comment = f(18)
         End With
-        AppState.ScanRows(index) = r
         Return 0
     End Function
+
+    ''' <summary>File > Import: reads a saved parameter file and shows what it holds in the grids.</summary>
+    Private Sub OnImportClick(ByVal sender As Object, ByVal e As EventArgs)
+        With GetOpenFileDialog()
+            .FileName = UiStrings.clsEmpty
+            .Title = UiStrings.ImportTitle
+            .Filter = UiStrings.clsBrowse1_Filter
+            If .ShowDialog() <> DialogResult.OK Then Exit Sub
+            AppState.SourcePath = .FileName
+        End With
+        Array.Clear(AppState.PresetRows, 0, AppState.PresetRows.Length)
+        ParseParameterLines(New List(Of String)(IO.File.ReadAllLines(AppState.SourcePath)))
+        LoadDeviceData(AppState.CurrentGroup, AppState.CurrentDevice, True)
+    End Sub
+
+    ''' <summary>Parameter > Other parameters: the communication settings that the parameter check reads.</summary>
+    Private Sub ShowCommSettings(ByVal sender As Object, ByVal e As EventArgs)
+        MyServices.Forms.CommSettings.ShowDialog(Me)
+    End Sub
 End Class
 End Namespace

@@ -2,7 +2,7 @@ Namespace ParameterManager
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Private _baseTitle As String
+    Private _baseTitle As String = Resources.UiStrings.AppTitle
 
     Private Sub InitializeLayout(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim spcMain As SplitContainer

@@ -185,6 +185,7 @@ Module UiStrings
     Public ReadOnly Property clsBrowse1_Filter As String = "Parameter files (*.txt)|*.txt|All files (*.*)|*.*"
     Public ReadOnly Property clsBrowse1_FileName As String = "param_"
     Public ReadOnly Property clsExpFinl As String = "File saved: "
+    Public ReadOnly Property ImportTitle As String = "Read parameter file"
 
     ' ---- parameter grid (network groups)
     Public ReadOnly Property NoteMarker As String = "(*)"
@@ -707,6 +708,10 @@ Module UiStrings
     Public ReadOnly Property F1_863 As String = "."
     Public ReadOnly Property F1_864 As String = "Same channel number with different types: row "
     Public ReadOnly Property F1_865 As String = "240"
+    ''' <summary>Title and labels of the communication settings dialog, in the order of its controls.</summary>
+    Public ReadOnly Property CommTitle As String = "Other parameters"
+    Public ReadOnly Property CommLabels As String() = {"PC address", "Master address", "Unit type", "Baud rate", "Demand time", "Demand minutes (0-240)",
+        "Pulse width", "Ring select coil", "Critical alarm", "Checksum", "Daylight saving time", "Retry time", "Port delay (0-28800)"}
 
     ' ---- files to and from the box
     Public ReadOnly Property ResultOk As String = "OK"
