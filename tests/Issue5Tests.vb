@@ -42,6 +42,16 @@ Module Issue5Ui
                     End Sub, run)
     End Sub
 
+    ''' <summary>One channel (a pair of rows) in the channel grid, as a user types it.</summary>
+    Public Sub SetChannel(ByVal f As frmMain, ByVal no As String, ByVal comment As String)
+        Dim g = f.dtgSetAdd
+        g.Rows.Clear() : g.Rows.Add(2)
+        Dim cells() As String = {no, "Modbus TCP", "LAN1", "1", "8", "01 Read coils", "", "100", "0", "0", "192.168.0.50", "502", "1", "0", "0", comment}
+        For c As Integer = 0 To 15
+            g.Rows(0).Cells(c).Value = cells(c) : g.Rows(1).Cells(c).Value = cells(c)
+        Next
+    End Sub
+
     Public Sub Import(ByVal f As frmMain, ByVal path As String)
         WithFile(path, Sub() f.ImportCsvMenuItem.PerformClick())
     End Sub
@@ -92,12 +102,7 @@ Public Class Issue5Tests
         Dim f = Issue5Ui.Ready()
         Dim path = IO.Path.Combine(Issue5Ui.Dir, "export.txt")
         IO.File.Delete(path)
-        Dim g = f.dtgSetAdd
-        g.Rows.Clear() : g.Rows.Add(2)
-        Dim cells() As String = {"7", "Modbus TCP", "LAN1", "1", "8", "01 Read coils", "", "100", "0", "0", "192.168.0.50", "502", "1", "0", "0", "pump"}
-        For c As Integer = 0 To 15
-            g.Rows(0).Cells(c).Value = cells(c) : g.Rows(1).Cells(c).Value = cells(c)
-        Next
+        Issue5Ui.SetChannel(f, "7", "pump")
         Issue5Ui.WithFile(path, Sub() f.ExportCsvMenuItem.PerformClick())
         Dim lines = IO.File.ReadAllLines(path)
         Assert.StartsWith("1,7,6,1,1,8,1,", lines.First(Function(l) l.EndsWith(",pump")))
@@ -105,7 +110,7 @@ Public Class Issue5Tests
         Issue5Ui.WhileWindow(Sub(w) w.Close(), Sub() f.SaveMenuItem.PerformClick())
         Assert.Contains("net1.ip=192.168.0.11", IO.File.ReadAllLines(path))
         Assert.EndsWith(UiStrings.clsExpFinl & "export.txt", Issue5Ui.Messages(f))
-        g.Rows.Clear()
+        f.dtgSetAdd.Rows.Clear()
     End Sub
 
     <Fact>
@@ -124,12 +129,8 @@ Public Class Issue5Tests
         Dim path = IO.Path.Combine(Issue5Ui.Dir, "saved.txt")
         IO.File.Delete(path)
         f.dtgparmodel.Rows(2).Cells(2).Value = "192.168.0.77"
+        Issue5Ui.SetChannel(f, "9", "fan")
         Dim g = f.dtgSetAdd
-        g.Rows.Clear() : g.Rows.Add(2)
-        Dim cells() As String = {"9", "Modbus TCP", "LAN1", "1", "8", "01 Read coils", "", "100", "0", "0", "192.168.0.50", "502", "1", "0", "0", "fan"}
-        For c As Integer = 0 To 15
-            g.Rows(0).Cells(c).Value = cells(c) : g.Rows(1).Cells(c).Value = cells(c)
-        Next
         Issue5Ui.WithFile(path, Sub() f.ExportCsvMenuItem.PerformClick())
         GetType(frmMain).GetMethod("InitializeLayout", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
         g.Rows.Clear()
