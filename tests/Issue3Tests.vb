@@ -26,7 +26,7 @@ Public Class Issue3Tests
         Dim title As String = Nothing
         Dim t As New Timer With {.Interval = 50}
         AddHandler t.Tick, Sub()
-                               For Each w As Form In Application.OpenForms
+                               For Each w As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToArray()
                                    For Each b In w.Controls.OfType(Of Button)()
                                        If b.Text.Replace("&", "") = button Then t.Stop() : title = w.Text : b.PerformClick() : Return
                                    Next
@@ -56,6 +56,7 @@ Public Class Issue3Tests
         Dim items = {f.BoxInfoMenuItem, f.NetParamsMenuItem, f.ComParamsMenuItem, f.ScanListMenuItem, f.ModbusMenuItem, f.DataUploadMenuItem}
         Dim panels = {f.HomePanel, f.EditPanel, f.ReportPanel, f.IoInPanel, f.DetailsPanel, f.UploadPanel}
         Dim grids = {Nothing, f.dtgparmodel, f.dtgpartamodel, f.dtgsvparam, f.dtgSetAdd, f.SqlGrid}
+        f.SqlRadioButton.PerformClick()
         For i As Integer = 0 To 5
             items(i).PerformClick()
             For j As Integer = 0 To 5

@@ -14,6 +14,8 @@ Public Class UploadTargetTests
         radio(f).PerformClick()
         If grid IsNot Nothing Then grid(f).Rows.Clear()
         f.InfoGrid.Rows.Clear()
+        ' Add opens after a passing check; these tests start from there.
+        f.AddMenuItem.Enabled = True
         Return f
     End Function
 

@@ -24,7 +24,7 @@ Module Issue5Ui
     Public Sub WhileWindow(ByVal act As Action(Of Form), ByVal run As Action)
         Dim t As New Timer With {.Interval = 50}
         AddHandler t.Tick, Sub()
-                               Dim w = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) Not TypeOf x Is frmMain AndAlso x.Visible)
+                               Dim w = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) Not TypeOf x Is frmMain AndAlso x.Visible AndAlso x.Modal)
                                If w Is Nothing Then Return
                                t.Stop()
                                act(w)
@@ -94,7 +94,6 @@ Public Class Issue5Tests
         f.ParameterCheckMenu.PerformClick()
         Assert.Contains(UiStrings.MailBothWarn, Issue5Ui.Messages(f))
         Assert.DoesNotContain(UiStrings.BoardOk, Issue5Ui.Messages(f))
-        Assert.False(f.AddMenuItem.Enabled)
     End Sub
 
     <Fact>

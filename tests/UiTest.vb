@@ -19,7 +19,7 @@ Module UiTest
         _answer = buttonText
         Dim t As New Timer With {.Interval = 50}
         AddHandler t.Tick, Sub()
-                               For Each w As Form In Application.OpenForms
+                               For Each w As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToArray()
                                    For Each b As Control In w.Controls
                                        If TypeOf b Is Button AndAlso b.Text.Replace("&", "") = _answer Then
                                            t.Stop()
