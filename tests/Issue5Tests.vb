@@ -128,6 +128,7 @@ Public Class Issue5Tests
         Dim path = IO.Path.Combine(Issue5Ui.Dir, "saved.txt")
         IO.File.Delete(path)
         f.dtgparmodel.Rows(2).Cells(2).Value = "192.168.0.77"
+        f.dtgparmodel.Rows(3 * Core.Catalog.RowCount + 9).Cells(2).Value = "602"
         Issue5Ui.SetChannel(f, "9", "fan")
         Dim g = f.dtgSetAdd
         Issue5Ui.WithFile(path, Sub() f.ExportCsvMenuItem.PerformClick())
@@ -136,6 +137,7 @@ Public Class Issue5Tests
         Assert.Equal("192.168.0.10", f.dtgparmodel.Rows(2).Cells(2).Value)
         Issue5Ui.Import(f, path)
         Assert.Equal("192.168.0.77", f.dtgparmodel.Rows(2).Cells(2).Value)
+        Assert.Equal("602", CStr(f.dtgparmodel.Rows(3 * Core.Catalog.RowCount + 9).Cells(2).Value))
         Assert.Equal(Core.TextHelper.awq(1), f.dtgpartamodel.Rows(0).Cells(2).Value)
         Assert.Equal("9", g.Rows(0).Cells(0).Value)
         Assert.Equal("  fan", g.Rows(1).Cells(15).Value)
