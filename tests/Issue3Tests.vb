@@ -21,24 +21,6 @@ Public Class Issue3Tests
         g.EndEdit()
     End Sub
 
-    ''' <summary>Presses a button of the next dialog; the function returned stops waiting and gives the dialog's title (Nothing: none came).</summary>
-    Private Shared Function Answer(ByVal button As String) As Func(Of String)
-        Dim title As String = Nothing
-        Dim t As New Timer With {.Interval = 50}
-        AddHandler t.Tick, Sub()
-                               For Each w As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToArray()
-                                   For Each b In w.Controls.OfType(Of Button)()
-                                       If b.Text.Replace("&", "") = button Then t.Stop() : title = w.Text : b.PerformClick() : Return
-                                   Next
-                               Next
-                           End Sub
-        t.Start()
-        Return Function()
-                   t.Stop()
-                   Return title
-               End Function
-    End Function
-
     ''' <summary>The channel grid on its panel with n empty channel pairs (the loaded channels dropped).</summary>
     Private Shared Function Channels(ByVal f As frmMain, ByVal n As Integer) As DataGridView
         Array.Clear(AppState.ScanRows, 0, AppState.ScanRows.Length)
@@ -76,7 +58,7 @@ Public Class Issue3Tests
         Inv(f, "ApplyAccessLevel", 1)
         Try
             For Each item In {f.NetParamsMenuItem, f.ComParamsMenuItem, f.ScanListMenuItem, f.ModbusMenuItem, f.DataUploadMenuItem, f.BoxInfoMenuItem}
-                Dim box = Answer("OK")
+                Dim box = UiTest.AnswerNext("OK")
                 item.PerformClick()
                 Assert.Equal(Resources.UiStrings.AppTitle, box())
                 Assert.True(f.HomePanel.Visible)
@@ -349,16 +331,16 @@ Public Class Issue3Tests
         Dim g = Channels(f, 3)
         Edit(g, 0, 0, "1") : Edit(g, 2, 0, "1") : Edit(g, 4, 0, "2")
         Edit(g, 0, 11, "502") : Edit(g, 4, 11, "502")
-        Dim box = Answer("Yes")
+        Dim box = UiTest.AnswerNext("Yes")
         Edit(g, 2, 11, "600")
         Assert.Equal(Resources.UiStrings.ConflictNoticeTitle, box())
         Assert.Equal({"600", "600", "502"}, {CStr(g.Rows(0).Cells(11).Value), CStr(g.Rows(2).Cells(11).Value), CStr(g.Rows(4).Cells(11).Value)})
-        box = Answer("No")
+        box = UiTest.AnswerNext("No")
         Edit(g, 2, 11, "700")
         Assert.Equal(Resources.UiStrings.ConflictNoticeTitle, box())
         Assert.Equal("600", CStr(g.Rows(0).Cells(11).Value))
         ' The same value as the other row asks nothing.
-        box = Answer("Yes")
+        box = UiTest.AnswerNext("Yes")
         Edit(g, 0, 11, "700")
         Assert.Null(box())
         Channels(f, 0)
@@ -374,7 +356,7 @@ Public Class Issue3Tests
         Edit(g, 0, 3, "Input 1")
         Edit(g, 0, 5, AppState.gCfgWrdFunc(12).strWrdNone(5))
         g.Focus()
-        Dim box = Answer("Cancel")
+        Dim box = UiTest.AnswerNext("Cancel")
         Click(g, 0, 7)
         Assert.NotNull(box())
         Channels(f, 0)
