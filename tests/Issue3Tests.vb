@@ -8,13 +8,13 @@ Public Class Issue3Tests
     End Function
 
     ''' <summary>Clicks cell (r, c) as the mouse does: it becomes current, then the grid raises the event.</summary>
-    Private Shared Sub Click(ByVal g As DataGridView, ByVal r As Integer, ByVal c As Integer, Optional ByVal raise As String = "OnCellClick")
+    Friend Shared Sub Click(ByVal g As DataGridView, ByVal r As Integer, ByVal c As Integer, Optional ByVal raise As String = "OnCellClick")
         g.CurrentCell = g.Rows(r).Cells(c)
         GetType(DataGridView).GetMethod(raise, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {New DataGridViewCellEventArgs(c, r)})
     End Sub
 
     ''' <summary>Types (or picks) v into cell (r, c) and leaves it, raising CellBeginEdit and CellEndEdit.</summary>
-    Private Shared Sub Edit(ByVal g As DataGridView, ByVal r As Integer, ByVal c As Integer, ByVal v As String)
+    Friend Shared Sub Edit(ByVal g As DataGridView, ByVal r As Integer, ByVal c As Integer, ByVal v As String)
         g.CurrentCell = g.Rows(r).Cells(c)
         g.BeginEdit(True)
         If TypeOf g.EditingControl Is ComboBox Then CType(g.EditingControl, ComboBox).SelectedItem = v Else g.EditingControl.Text = v
@@ -217,6 +217,12 @@ Public Class Issue3Tests
         Click(t, 7, 2)
         Assert.Equal(FormTemplates.Templates(0).Items(6).Options(0), t.Rows(6).Cells(2).Value)
         Assert.Equal(Resources.UiStrings.ExtendInfoBasic, f.InfoGrid.Rows(f.InfoGrid.Rows.Count - 1).Cells(2).Value)
+        ' The second section's state: Off collapses it when the edit ends, On shows it again.
+        Dim n = FormTemplates.RowCount
+        Edit(t, n, 2, AppState.gExtendModes(0))
+        Assert.False(t.Rows(n + 2).Visible)
+        Edit(t, n, 2, AppState.gExtendModes(1))
+        Assert.True(t.Rows(n + 2).Visible)
         Inv(f, "LoadParameterGrids")
     End Sub
 
@@ -258,7 +264,7 @@ Public Class Issue3Tests
         AppState.ScanRows(1) = New AppState.RowData With {.Number = 3, .TypeIndex = 6, .NameIndex = 1, .Channel = "100", .EntryAddress = "192.168.0.50", .EntryType = 502}
         Inv(f, "PopulateGrid", -1)
         Assert.Equal({"01 Main", "└ Sub"}, {CStr(g.Rows(0).HeaderCell.Value), CStr(g.Rows(1).HeaderCell.Value)})
-        Assert.Equal({"3", "Modbus TCP", "LAN1", "1", "100", AppState.gCfgWrdFunc(6).strWrdNone(1), "192.168.0.50", "502", "  pump"},
+        Assert.Equal({"3", "Modbus TCP", "LAN1", "1: Input 1", "100", AppState.gCfgWrdFunc(6).strWrdNone(1), "192.168.0.50", "502", "  pump"},
                      {0, 1, 2, 3, 4, 5, 10, 11, 15}.Select(Function(c) CStr(g.Rows(0).Cells(c).Value)).ToArray())
         ' A new pair given channel number 3: Enter copies the channel's settings into it.
         f.plusButton.PerformClick()
@@ -281,7 +287,7 @@ Public Class Issue3Tests
         Assert.Equal(Catalog.gCfgInputsInRange(6), CType(g.Rows(0).Cells(3), DataGridViewComboBoxCell).Items.Cast(Of String))
         Assert.Equal("100", CStr(g.Rows(0).Cells(4).Value))
         Edit(g, 0, 2, "LAN1")
-        Edit(g, 0, 3, "Input 1")
+        Edit(g, 0, 3, "1: Input 1")
         Assert.Equal(AppState.gCfgWrdFunc(6).strWrdNone, CType(g.Rows(0).Cells(5), DataGridViewComboBoxCell).Items.Cast(Of String))
         Assert.Equal("502", CStr(g.Rows(0).Cells(11).Value))
         ' A serial interface takes the option list of the type.
@@ -310,13 +316,13 @@ Public Class Issue3Tests
         For Each c In {({"MC protocol (Q/L)", "4998"}), ({"FINS", "9600"}), ({"S7-300/400", "102"}), ({"Modbus TCP", "502"}), ({"BACnet/IP", Nothing}), ({"FOCAS", "8193"})}
             g.Rows(0).Cells(11).Value = Nothing
             Edit(g, 0, 1, c(0))
-            Edit(g, 0, 3, "Input 1")
+            Edit(g, 0, 3, "1: Input 1")
             Assert.Equal(c(1), CStr(g.Rows(0).Cells(11).Value))
         Next
         ' A port already set is kept, and a serial interface from COM2 on gets none.
         g.Rows(0).Cells(11).Value = 600
         Edit(g, 0, 1, "FINS")
-        Edit(g, 0, 3, "Input 2")
+        Edit(g, 0, 3, "2: Input 2")
         Assert.Equal("600", CStr(g.Rows(0).Cells(11).Value))
         g.Rows(0).Cells(11).Value = Nothing
         Edit(g, 0, 2, "COM2")
@@ -353,12 +359,18 @@ Public Class Issue3Tests
         Edit(g, 0, 0, "1")
         Edit(g, 0, 1, "Remote I/O")
         Edit(g, 0, 2, "LAN1")
-        Edit(g, 0, 3, "Input 1")
+        Edit(g, 0, 3, "1: Input 1")
         Edit(g, 0, 5, AppState.gCfgWrdFunc(12).strWrdNone(5))
+        Edit(g, 0, 7, "48")
         g.Focus()
-        Dim box = UiTest.AnswerNext("Cancel")
-        Click(g, 0, 7)
-        Assert.NotNull(box())
+        ' Clicked while its editor is open, the block end takes the dialog's value and keeps it when left.
+        g.BeginEdit(True)
+        Issue5Ui.WhileWindow(Sub(w)
+                                 w.Controls.OfType(Of TextBox).First().Text = "64"
+                                 CType(w.AcceptButton, Button).PerformClick()
+                             End Sub, Sub() Click(g, 0, 7))
+        g.CurrentCell = g.Rows(0).Cells(6)
+        Assert.Equal("64", CStr(g.Rows(0).Cells(7).Value))
         Channels(f, 0)
     End Sub
 End Class

@@ -30,7 +30,8 @@ Public Class frmCellEditor
         If cell Is Nothing Then Return DialogResult.None
         valueBox.Text = CStr(cell.Value)
         Dim result As DialogResult = MyBase.ShowDialog()
-        If result = DialogResult.OK Then cell.Value = valueBox.Text
+        ' The value also goes into the cell's open editor, so leaving the cell keeps it.
+        If result = DialogResult.OK Then cell.Value = valueBox.Text : cell.DataGridView.RefreshEdit()
         Return result
     End Function
 End Class

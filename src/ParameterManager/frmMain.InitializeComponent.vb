@@ -64,6 +64,8 @@ Partial Public Class frmMain
         AddHandler dtgpartamodel.CellClick, AddressOf OnSecondaryGridCellClick
         AddHandler dtgpartamodel.CellClick, AddressOf OnPageCellClick
         AddHandler dtgpartamodel.CellBeginEdit, AddressOf HandleCellValidatingClear
+        ' As in the parameter grid, a chosen state applies when its edit ends.
+        AddHandler dtgpartamodel.CellEndEdit, AddressOf OnPageCellClick
         ' IO grid (the advanced list). The value handlers read the current cell, so they follow the
         ' user's edits (CellEndEdit) and not the values code writes.
         AddHandler dtgsvparam.CellBeginEdit, AddressOf ResetCellBackColor
@@ -490,7 +492,7 @@ Partial Public Class frmMain
         GridComboColumn3.Items.AddRange(Core.AppState.maddress) : GridComboColumn6.Items.AddRange(Core.AppState.modestr)
         Column13.Items.AddRange(Core.AppState.smbmodestr) : paramComboColumn.Items.AddRange(Core.AppState.urlmodestr)
         Column23.Items.AddRange(Core.AppState.Datatype)
-        For Each c As DataGridViewComboBoxColumn In New DataGridViewComboBoxColumn() {GridComboColumn16, GridComboColumn17, ComboColumn9, eventComboColumn}
+        For Each c As DataGridViewComboBoxColumn In New DataGridViewComboBoxColumn() {GridComboColumn16, GridComboColumn17, ComboColumn9, eventComboColumn, modeComboColumn}
             c.Items.AddRange(Core.AppState.FormatNames)
         Next
         For Each c As DataGridViewComboBoxColumn In New DataGridViewComboBoxColumn() {GridComboColumn26, scopeComboColumn, ComboColumn10, actionComboColumn}

@@ -9,8 +9,12 @@ Partial Public Class frmMain
     Private AgencyView As Integer
     ''' <summary>Channel kinds whose bit number runs 0 to 7 and whose length may be odd.</summary>
     Private ReadOnly _smallRangeKinds() As Integer = {}
-    ''' <summary>Count lists of the channel grid's type column, one per type; item k reads as k.</summary>
-    Private ReadOnly TypeLabels(20) As List(Of String)
+    ''' <summary>Input lists of the channel grid's input column, one per type (Catalog.gCfgInputsInRange).</summary>
+    Private ReadOnly Property TypeLabels As List(Of String)()
+        Get
+            Return Catalog.gCfgInputsInRange
+        End Get
+    End Property
 
     Private Structure AddressColumn
         Public HeadingCol, HeadingDis, Tip, ToolTip As String
@@ -39,10 +43,8 @@ Partial Public Class frmMain
     End Function
 
 
-    ''' <summary>Fills TypeLabels(typeIndex) with the counts 0 to 8 as text.</summary>
     Private Function PopulateTypeLabels(ByVal mode As Integer, ByVal typeIndex As Integer) As Integer
-        TypeLabels(typeIndex) = Enumerable.Range(0, 9).Select(Function(n) n.ToString).ToList()
-        Return 0
+        Return Catalog.CreateDevicePrecise(mode, typeIndex)
     End Function
 
     ''' <summary>Adds a message to the message grid: column 0 the level (0 info, 1 warning, 2 error), 1 the row, 2 the text.</summary>
@@ -74,6 +76,11 @@ Partial Public Class frmMain
         For Each c As DataGridViewComboBoxColumn In New DataGridViewComboBoxColumn() {GridComboColumn4, GridComboColumn7, ComboColumn5, valueComboColumn}
             c.Items.Clear() : PopulateComboItems(c.CellTemplate)
         Next
+        ' The IO grid's mode list and format columns for rows added by hand, as FillIndexedRows sets them for the rows it shows.
+        Dim mode As Integer = AppState.DeviceInfo(AppState.DeviceType).ProtocolMode
+        typeComboColumn.Items.Clear()
+        typeComboColumn.Items.AddRange(If(mode = 0, AppState.DeviceModes(AppState.DeviceType).BasicModes, AppState.DeviceModes(AppState.DeviceType).ExtendedModes))
+        modeComboColumn.Visible = (mode = 1) : unitColumn.Visible = (AppState.DeviceType = 18)
         FillIndexedRows()
         PopulateGrid()
         LoadSettingsToControls()

@@ -838,7 +838,7 @@ Module UiStrings
     Public ReadOnly Property CatRangeHighHost As String = ".199"
     Public ReadOnly Property CatMaskDefault As String = "255.255.255.0"
     Public ReadOnly Property CatEthernetDefault As String = "eth"
-    Public ReadOnly Property CatInput As String = "Input "
+    Public ReadOnly Property CatInput As String = "{0}: Input {0}"
     Public ReadOnly Property AddressHeading As String = "Address"
     Public ReadOnly Property AddressHeadingAlt As String = "Display address"
     Public ReadOnly Property AddressTip As String = "Address of the data point in the device"
