@@ -153,7 +153,9 @@ Public Class Issue5Tests
         Core.AppState.GateName = ""
         Issue5Ui.Import(f, path)
         Assert.Equal(42, Core.AppState.Blocks(0).Field2)
-        Issue5Ui.Ready().ToolStripTextBox.Text = "pk"
+        ' The pack name box has room to type in.
+        Assert.True(Issue5Ui.Ready().ToolStripTextBox.Width > 0)
+        f.ToolStripTextBox.Text = "pk"
         Dim saved = IO.Path.Combine(Issue5Ui.Dir, "header.txt")
         IO.File.Delete(saved)
         Issue5Ui.WithFile(saved, Sub() f.ExportCsvMenuItem.PerformClick())

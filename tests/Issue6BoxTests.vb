@@ -3,7 +3,7 @@ Imports System.Net.Sockets
 Imports System.Reflection
 Imports Resources
 
-''' <summary>The box's FTP service: Debian's pyftpdlib on 127.0.0.1 at My.Settings.BoxFtpPort, serving a temp folder with the box's folders.</summary>
+''' <summary>The box's FTP service: Debian's pyftpdlib on 127.0.0.1 at the port tests/App.config gives the program, serving a temp folder with the box's folders.</summary>
 Public Class BoxFtpServer
     Implements IDisposable
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "box" & Guid.NewGuid().ToString("N"))
@@ -13,7 +13,7 @@ Public Class BoxFtpServer
         For Each d In {"mqtt/cert", "mqtt/key", "url/cert", "url/key", "urlser/cert"}
             Directory.CreateDirectory(Path.Combine(Root, d))
         Next
-        _server = Issue6.Start("/usr/bin/python3", "-m pyftpdlib -w -i 127.0.0.1 -p " & My.Settings.BoxFtpPort & " -d " & Root, My.Settings.BoxFtpPort)
+        _server = Issue6.Start("/usr/bin/python3", "-m pyftpdlib -w -i 127.0.0.1 -p " & Issue6.FtpPort & " -d " & Root, Issue6.FtpPort)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -23,8 +23,26 @@ Public Class BoxFtpServer
 End Class
 
 Module Issue6
+    ''' <summary>The box's ports that tests/App.config gives the program's settings.</summary>
+    Public Const FtpPort As Integer = 2184, ValuePort As Integer = 5084
+
+    ''' <summary>
+    ''' Mono reads settings from the entry assembly's config file, and the test host has none (the
+    ''' first read falls back to System.dll.config); the
+    ''' program's settings are pointed at App.Tests.dll.config (tests/App.config), as App.exe's are at App.exe.config.
+    ''' </summary>
+    Private Sub UseTestConfig()
+        If My.Settings.BoxFtpPort = FtpPort Then Return
+        Dim impl As Object = GetType(Configuration.LocalFileSettingsProvider).GetField("impl", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(My.Settings.Providers("LocalFileSettingsProvider"))
+        Dim field = Function(n As String) impl.GetType().GetField(n, BindingFlags.NonPublic Or BindingFlags.Instance)
+        CType(field("exeMapCurrent").GetValue(impl), Configuration.ExeConfigurationFileMap).ExeConfigFilename = AppDomain.CurrentDomain.SetupInformation.ConfigurationFile
+        field("values").SetValue(impl, Nothing)
+        My.Settings.Reload()
+    End Sub
+
     ''' <summary>Starts a program and waits until it accepts connections on 127.0.0.1:port.</summary>
     Public Function Start(ByVal file As String, ByVal args As String, ByVal port As Integer) As Process
+        UseTestConfig()
         Dim p As Process = Process.Start(New ProcessStartInfo(file, args) With {.UseShellExecute = False})
         For i As Integer = 1 To 100
             Try
@@ -43,10 +61,10 @@ Module Issue6
         p.WaitForExit()
     End Sub
 
-    ''' <summary>The value-read stand-in (stubs/BoxStub) at My.Settings.BoxValuePort, answering with these values.</summary>
+    ''' <summary>The value-read stand-in (stubs/BoxStub) at ValuePort, answering with these values.</summary>
     Public Function StartStub(ParamArray values() As String) As Process
         Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BoxStub.exe")
-        Return Start("mono", exe & " " & My.Settings.BoxValuePort & " " & String.Join(" ", values), My.Settings.BoxValuePort)
+        Return Start("mono", exe & " " & ValuePort & " " & String.Join(" ", values), ValuePort)
     End Function
 
     ''' <summary>Answers the next showing of this file dialog with a path (typed into its name box, then Open).</summary>

@@ -11,36 +11,28 @@ Namespace My
 End Namespace
 
 Namespace My
+    ''' <summary>The box's address and ports, application settings: Mono reads these from the applicationSettings section of App.exe.config.</summary>
     Partial Friend NotInheritable Class MySettings
         ''' <summary>Address of the box (FTP file service and value reads).</summary>
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("127.0.0.1")> _
-        Public Property BoxAddress() As String
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("127.0.0.1")> _
+        Public ReadOnly Property BoxAddress() As String
             Get
                 Return CType(Me("BoxAddress"), String)
             End Get
-            Set(value As String)
-                Me("BoxAddress") = value
-            End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("2121")> _
-        Public Property BoxFtpPort() As Integer
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("2121")> _
+        Public ReadOnly Property BoxFtpPort() As Integer
             Get
                 Return CType(Me("BoxFtpPort"), Integer)
             End Get
-            Set(value As Integer)
-                Me("BoxFtpPort") = value
-            End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("5020")> _
-        Public Property BoxValuePort() As Integer
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("5020")> _
+        Public ReadOnly Property BoxValuePort() As Integer
             Get
                 Return CType(Me("BoxValuePort"), Integer)
             End Get
-            Set(value As Integer)
-                Me("BoxValuePort") = value
-            End Set
         End Property
     End Class
 End Namespace

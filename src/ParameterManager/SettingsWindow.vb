@@ -1,5 +1,5 @@
 Namespace ParameterManager
-''' <summary>Shows and edits the program's settings (My.Settings, saved on exit).</summary>
+''' <summary>Shows the program's settings (My.Settings, from App.exe.config).</summary>
 Public Class SettingsWindow
     Inherits Form
 

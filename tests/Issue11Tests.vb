@@ -1,0 +1,40 @@
+Imports Core
+Imports ParameterManager
+
+''' <summary>A string row's byte order and the COM port option (issue 11).</summary>
+Public Class Issue11Tests
+    <Fact>
+    Public Sub StringRowKeepsItsByteOrder()
+        Dim f = UiTest.StartMain()
+        f.DataUploadMenuItem.PerformClick()
+        f.SqlRadioButton.PerformClick()
+        f.SqlGrid.Rows.Clear()
+        f.AddMenuItem.Enabled = True
+        f.AddMenuItem.PerformClick()
+        f.SqlGrid.Rows(0).SetValues(Nothing, AppState.RowTypes(0), "String", "", "7", "Word", "text", "col_text", AppState.statusstr(1), "3", "4", True, "")
+        f.SqlStrModeComboBox.SelectedItem = "CDAB"
+        f.SqlServerBox.Text = "db.local" : f.SqlDatabaseBox.Text = "plant" : f.SqlUserBox.Text = "sa" : f.SqlPasswordBox.Text = "pw"
+        f.InfoGrid.Rows.Clear()
+        f.AckMenuItem.PerformClick()
+        Try
+            Assert.Equal("", Issue5Ui.Messages(f))
+            AppState.ItemNumber = 1
+            GetType(frmMain).GetMethod("LoadSettingsToControls", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, Nothing)
+            Assert.Equal({"String", "CDAB"}, {CStr(f.SqlGrid.Rows(0).Cells(2).Value), f.SqlStrModeComboBox.Text})
+        Finally
+            AppState.ItemNumber = 0
+            f.SqlGrid.Rows.Clear()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ComPortOptionShowsAndSavesItsPort()
+        Dim f = Issue5Ui.Ready()
+        Dim path = IO.Path.Combine(Issue5Ui.Dir, "comport.txt")
+        IO.File.Delete(path)
+        Assert.Equal(11, Catalog.Groups(0).Items(19).Value)
+        Assert.Equal("COM1", f.dtgparmodel.Rows(19).Cells(2).Value)
+        Issue5Ui.WithFile(path, Sub() f.ExportCsvMenuItem.PerformClick())
+        Assert.Contains("net1.comport=11", IO.File.ReadAllLines(path))
+    End Sub
+End Class
