@@ -29,7 +29,10 @@ Public Class Issue11Tests
 
     <Fact>
     Public Sub ComPortOptionShowsAndSavesItsPort()
-        Dim f = Issue5Ui.Ready()
+        ' A fresh start holds the stored 11.
+        Dim f = UiTest.StartMain()
+        GetType(frmMain).GetMethod("InitializeLayout", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
+        Issue5Ui.Ready()
         Dim path = IO.Path.Combine(Issue5Ui.Dir, "comport.txt")
         IO.File.Delete(path)
         Assert.Equal(11, Catalog.Groups(0).Items(19).Value)
