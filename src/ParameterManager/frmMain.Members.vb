@@ -43,6 +43,7 @@ Partial Public Class frmMain
     End Function
 
 
+    ''' <summary>Fills TypeLabels(typeIndex): the input list that CreateDevicePrecise gives the type.</summary>
     Private Function PopulateTypeLabels(ByVal mode As Integer, ByVal typeIndex As Integer) As Integer
         Return Catalog.CreateDevicePrecise(mode, typeIndex)
     End Function
