@@ -10,8 +10,7 @@ Public Class Issue10Tests
     <Fact>
     Public Sub ChannelInputAndFunctionSurviveSaveImportAndEnterCopy()
         Dim f = Issue5Ui.Ready()
-        Dim path = IO.Path.Combine(Issue5Ui.Dir, "inputs.txt")
-        IO.File.Delete(path)
+        Dim path = Issue5Ui.NewFile("inputs.txt")
         Issue5Ui.SetChannel(f, "7", "valve")
         Dim g = f.dtgSetAdd
         f.ModbusMenuItem.PerformClick()
@@ -23,7 +22,7 @@ Public Class Issue10Tests
         AppState.AnalogParameterType = 0
         Issue5Ui.WithFile(path, Sub() f.ExportCsvMenuItem.PerformClick())
         Assert.StartsWith("1,7,6,1,2,8,4,0,100,", IO.File.ReadAllLines(path).First(Function(l) l.EndsWith(",valve")))
-        GetType(frmMain).GetMethod("InitializeLayout", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
+        Issue5Ui.FreshStart(f)
         g.Rows.Clear()
         Issue5Ui.Import(f, path)
         Assert.Equal({"2: Input 2", "03 Read holding registers", "100"}, Cells(g, 0, 3, 5, 7))
@@ -41,8 +40,7 @@ Public Class Issue10Tests
     <Fact>
     Public Sub AddedIoRowsAreStoredAndShownAfterImport()
         Dim f = Issue5Ui.Ready()
-        Dim path = IO.Path.Combine(Issue5Ui.Dir, "io.txt")
-        IO.File.Delete(path)
+        Dim path = Issue5Ui.NewFile("io.txt")
         f.dtgSetAdd.Rows.Clear()
         Issue5Ui.WithFile(path, Sub() f.ExportCsvMenuItem.PerformClick())
         Dim g = f.dtgsvparam

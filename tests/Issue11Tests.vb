@@ -31,10 +31,9 @@ Public Class Issue11Tests
     Public Sub ComPortOptionShowsAndSavesItsPort()
         ' A fresh start holds the stored 11.
         Dim f = UiTest.StartMain()
-        GetType(frmMain).GetMethod("InitializeLayout", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
+        Issue5Ui.FreshStart(f)
         Issue5Ui.Ready()
-        Dim path = IO.Path.Combine(Issue5Ui.Dir, "comport.txt")
-        IO.File.Delete(path)
+        Dim path = Issue5Ui.NewFile("comport.txt")
         Assert.Equal(11, Catalog.Groups(0).Items(19).Value)
         Assert.Equal("COM1", f.dtgparmodel.Rows(19).Cells(2).Value)
         Issue5Ui.WithFile(path, Sub() f.ExportCsvMenuItem.PerformClick())

@@ -16,6 +16,18 @@ Module Issue5Ui
         Return f
     End Function
 
+    ''' <summary>A path in Dir where no file stands yet.</summary>
+    Public Function NewFile(ByVal name As String) As String
+        Dim path = IO.Path.Combine(Dir, name)
+        IO.File.Delete(path)
+        Return path
+    End Function
+
+    ''' <summary>The form's start (its Load handler) run again: grids and catalog as a fresh start leaves them.</summary>
+    Public Sub FreshStart(ByVal f As frmMain)
+        GetType(frmMain).GetMethod("InitializeLayout", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
+    End Sub
+
     Public Function Messages(ByVal f As frmMain) As String
         Return String.Join(vbLf, f.InfoGrid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(2).Value)))
     End Function
@@ -99,8 +111,7 @@ Public Class Issue5Tests
     <Fact>
     Public Sub ExportWritesChannelsAndSaveOverwrites()
         Dim f = Issue5Ui.Ready()
-        Dim path = IO.Path.Combine(Issue5Ui.Dir, "export.txt")
-        IO.File.Delete(path)
+        Dim path = Issue5Ui.NewFile("export.txt")
         Issue5Ui.SetChannel(f, "7", "pump")
         Issue5Ui.WithFile(path, Sub() f.ExportCsvMenuItem.PerformClick())
         Dim lines = IO.File.ReadAllLines(path)
@@ -125,14 +136,13 @@ Public Class Issue5Tests
     <Fact>
     Public Sub ImportAfterFreshStartShowsSavedValues()
         Dim f = Issue5Ui.Ready()
-        Dim path = IO.Path.Combine(Issue5Ui.Dir, "saved.txt")
-        IO.File.Delete(path)
+        Dim path = Issue5Ui.NewFile("saved.txt")
         f.dtgparmodel.Rows(2).Cells(2).Value = "192.168.0.77"
         f.dtgparmodel.Rows(3 * Core.Catalog.RowCount + 9).Cells(2).Value = "602"
         Issue5Ui.SetChannel(f, "9", "fan")
         Dim g = f.dtgSetAdd
         Issue5Ui.WithFile(path, Sub() f.ExportCsvMenuItem.PerformClick())
-        GetType(frmMain).GetMethod("InitializeLayout", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
+        Issue5Ui.FreshStart(f)
         g.Rows.Clear()
         Assert.Equal("192.168.0.10", f.dtgparmodel.Rows(2).Cells(2).Value)
         Issue5Ui.Import(f, path)
@@ -156,8 +166,7 @@ Public Class Issue5Tests
         ' The pack name box has room to type in.
         Assert.True(Issue5Ui.Ready().ToolStripTextBox.Width > 0)
         f.ToolStripTextBox.Text = "pk"
-        Dim saved = IO.Path.Combine(Issue5Ui.Dir, "header.txt")
-        IO.File.Delete(saved)
+        Dim saved = Issue5Ui.NewFile("header.txt")
         Issue5Ui.WithFile(saved, Sub() f.ExportCsvMenuItem.PerformClick())
         Assert.StartsWith("VERSION=2,0,pk,,gate7,V", IO.File.ReadAllLines(saved)(0))
         f.ToolStripTextBox.Text = ""
