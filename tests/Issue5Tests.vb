@@ -163,8 +163,9 @@ Public Class Issue5Tests
         Core.AppState.GateName = ""
         Issue5Ui.Import(f, path)
         Assert.Equal(42, Core.AppState.Blocks(0).Field2)
-        ' The pack name box has room to type in.
-        Assert.True(Issue5Ui.Ready().ToolStripTextBox.Width > 0)
+        ' The empty pack name box has room to click and type in once the tool strip is laid out.
+        Issue5Ui.Ready().mainToolStrip.PerformLayout()
+        Assert.True(f.ToolStripTextBox.TextBox.Width > 0)
         f.ToolStripTextBox.Text = "pk"
         Dim saved = Issue5Ui.NewFile("header.txt")
         Issue5Ui.WithFile(saved, Sub() f.ExportCsvMenuItem.PerformClick())

@@ -283,7 +283,7 @@ Partial Public Class frmMain
         ' mainToolStrip
         Me.mainToolStrip.Items.AddRange(New ToolStripItem() {SaveButton, plusButton, IconDataCheck, MoveToolSeparator, moveUpButton, moveDownButton, ToolStripTextBox, cboMoveWriteList})
         Me.moveUpButton.Visible = False : Me.moveDownButton.Visible = False : Me.MoveToolSeparator.Visible = False
-        Me.ToolStripTextBox.ToolTipText = "Pack name" : Me.ToolStripTextBox.AutoSize = False : Me.ToolStripTextBox.Width = 120
+        Me.ToolStripTextBox.ToolTipText = "Pack name" : Me.ToolStripTextBox.TextBox.MinimumSize = New Size(120, 0)
         Me.cboMoveWriteList.Visible = False
         ' Add is enabled by a passed parameter check (RunValidation).
         Me.plusButton.Enabled = False : Me.AddMenuItem.Enabled = False
