@@ -18,9 +18,12 @@ Public Class Issue10Tests
         Issue3Tests.Edit(g, 0, 3, Catalog.gCfgInputsInRange(6)(2))
         Issue3Tests.Edit(g, 0, 5, "03 Read holding registers")
         Issue3Tests.Edit(g, 0, 7, "100")
+        ' A value pair typed with the full-width point.
+        g.Rows(0).Cells(8).Value = "2．4"
         f.DataUploadMenuItem.PerformClick()
         AppState.AnalogParameterType = 0
         Issue5Ui.WithFile(path, Sub() f.ExportCsvMenuItem.PerformClick())
+        Assert.Equal("2.4", g.Rows(0).Cells(8).Value)
         Assert.StartsWith("1,7,6,1,2,8,4,0,100,", IO.File.ReadAllLines(path).First(Function(l) l.EndsWith(",valve")))
         Issue5Ui.FreshStart(f)
         g.Rows.Clear()
@@ -65,6 +68,13 @@ Public Class Issue10Tests
             Issue5Ui.Import(f, path)
             Assert.Equal({"Output", "100", CStr(f.typeComboColumn.Items(2)), "5"}, Cells(g, 0, 1, 3, 4, 5))
             Assert.Equal({"Register", "200", "7"}, Cells(g, 1, 1, 3, 5))
+            ' Deleting the first of the two rows moves the second one's record up and clears the one after it.
+            f.ScanListMenuItem.PerformClick()
+            g.CurrentCell = g.Rows(0).Cells(1) : g.ClearSelection() : g.Rows(0).Selected = True
+            UiTest.AnswerNext("Yes")
+            f.DeleteMenu.PerformClick()
+            Assert.Equal({200, 0}, {AppState.IoInRows(0).Address, AppState.IoInRows(1).Address})
+            Assert.Equal({"Register"}, g.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(1).Value)))
         Finally
             Array.Clear(AppState.IoInRows, 0, AppState.IoInRows.Length)
             g.Rows.Clear()

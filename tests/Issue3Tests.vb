@@ -159,6 +159,15 @@ Public Class Issue3Tests
         Click(g, 0, 0)
         Assert.Same(f.imgTreeRight.Image, g.Rows(0).Cells(0).Value)
         Assert.False(g.Rows(2).Visible)
+        ' A click on a column header (row -1) toggles no group, whether a cell of column 0 or none is current.
+        For Each grid In {(g, "OnPrimaryGridCellClick"), (f.dtgpartamodel, "OnSecondaryGridCellClick")}
+            Dim shown = grid.Item1.Rows(0).Cells(0).Value
+            For Each current In {grid.Item1.Rows(0).Cells(0), Nothing}
+                grid.Item1.CurrentCell = current
+                Inv(f, grid.Item2, grid.Item1, New DataGridViewCellEventArgs(0, -1))
+                Assert.Same(shown, grid.Item1.Rows(0).Cells(0).Value)
+            Next
+        Next
         Click(g, 0, 0)
         Assert.Same(f.imgTreeMinus.Image, g.Rows(0).Cells(0).Value)
         Assert.True(g.Rows(2).Visible)

@@ -262,6 +262,11 @@ Public Class UploadTargetTests
             f.RepairCellsMenuItem.PerformClick()
             Assert.All(t.grid(f).Rows.Cast(Of DataGridViewRow), Sub(r) Assert.Equal("7", r.Cells(t.keyCols(0)).Value))
             Assert.Equal("abc", Column0(t.grid(f)))
+            ' An empty source cell empties the column.
+            t.grid(f).Rows(1).Cells(t.keyCols(0)).Value = Nothing
+            UiTest.AnswerNext("Yes")
+            f.RepairCellsMenuItem.PerformClick()
+            Assert.All(t.grid(f).Rows.Cast(Of DataGridViewRow), Sub(r) Assert.Null(r.Cells(t.keyCols(0)).Value))
         Next
     End Sub
 
@@ -294,6 +299,13 @@ Public Class UploadTargetTests
         f.mqttBrokerComboBox.Text = "broker.local" : f.mqttUserNameBox.Text = "u" : f.mqttPasswordBox.Text = ""
         Assert.Equal(-5, Run(f, "SaveMqttSettings"))
         Assert.Equal({"0|" & Resources.UiStrings.MsgNoBroker, "0|" & Resources.UiStrings.MsgNoMqttPassword}, Errors(f))
+        ' A negative port is refused like a missing one.
+        f.InfoGrid.Rows.Clear()
+        Dim port = f.mqttPortBox.Text
+        f.mqttPasswordBox.Text = "p" : f.mqttPortBox.Text = "-1"
+        Assert.Equal(-2, Run(f, "SaveMqttSettings"))
+        Assert.Equal({"0|" & Resources.UiStrings.MsgNoMqttPort}, Errors(f))
+        f.mqttPortBox.Text = port
     End Sub
 
     <Fact>
@@ -315,5 +327,22 @@ Public Class UploadTargetTests
         ' Row 1 passed every time: "[MODE:10]" became the code 10 * 256, the rest stayed text.
         Assert.Equal(2560, AppState.UploadRecords(0).Code)
         Assert.Equal("x", AppState.UploadRecords(0).Text)
+        ' Kind 7 keeps a one-character remainder after "[UNIT:3]", and index -1 wraps to 255.
+        f.SqlGrid.Rows(1).SetValues(good)
+        f.SqlGrid.Rows(1).Cells(1).Value = AppState.RowTypes(2) : f.SqlGrid.Rows(1).Cells(10).Value = "-1" : f.SqlGrid.Rows(1).Cells(12).Value = "[UNIT:3]5"
+        f.InfoGrid.Rows.Clear()
+        f.AckMenuItem.PerformClick()
+        Assert.Empty(Errors(f))
+        Assert.Equal({"5", "255"}, {AppState.UploadRecords(1).Text, CStr(AppState.UploadRecords(1).Index)})
+        ' The MQTT and SMB rows wrap object -1 to 255 too; an SMB row of a type without options may leave its option empty.
+        For Each t In {(Targets(1), "ValidateRowInput", New Object() {Nothing, AppState.modestr(2), "temp", "key1", "Word", "", "7", "Word", AppState.statusstr(1), "-1", True, ""}),
+                       (Targets(2), "ValidateDetailRow", New Object() {Nothing, AppState.smbmodestr(2), "Word", "", "7", "Word", Nothing, "temp", AppState.statusstr(1), "-1", True, ""})}
+            Choose(t.Item1.radio, t.Item1.grid)
+            f.AddMenuItem.PerformClick()
+            t.Item1.grid(f).Rows(0).SetValues(t.Item3)
+            Dim args = New Object() {0, Nothing, Nothing, 0}
+            Assert.Equal(0, Run(f, t.Item2, args))
+            Assert.Equal(255, CInt(CType(args(1), AppState.GridRecord).ObjectIndex))
+        Next
     End Sub
 End Class

@@ -158,11 +158,14 @@ Public Class Issue5Tests
     Public Sub HeaderLineAndFileWithoutHeaderKey()
         Dim f = Issue5Ui.Ready()
         Dim path = IO.Path.Combine(Issue5Ui.Dir, "gate7.txt")
-        IO.File.WriteAllLines(path, {"net1.ip=192.168.0.10", "SEQUENCE=,5,6"})
+        ' More row definitions than the row list holds fill the list, and the import goes on.
+        Dim rows = Enumerable.Range(1, Core.AppState.ParamRows.Length + 1).SelectMany(Function(i) {"input." & i & ".index=1", "input." & i & ".option=2", "input." & i & ".param=3", "input." & i & ".value=v" & i})
+        IO.File.WriteAllLines(path, rows.Concat({"net1.ip=192.168.0.10", "SEQUENCE=,5,6"}))
         Core.AppState.Blocks(0).Field2 = 42
         Core.AppState.GateName = ""
         Issue5Ui.Import(f, path)
         Assert.Equal(42, Core.AppState.Blocks(0).Field2)
+        Assert.Equal("v" & Core.AppState.ParamRows.Length, Core.AppState.ParamRows.Last().Text)
         ' The empty pack name box has room to click and type in once the tool strip is laid out.
         Issue5Ui.Ready().mainToolStrip.PerformLayout()
         Assert.True(f.ToolStripTextBox.TextBox.Width > 0)

@@ -203,17 +203,22 @@ End Class
 Public Class Issue6ValueTests
     ''' <summary>Picks point n in the SQL target's grid and presses Read value while the stand-in answers with values (none: not running).</summary>
     Private Sub Read(ByVal f As ParameterManager.frmMain, ByVal n As String, ParamArray values() As String)
-        Issue6.ShowTarget(f, "ShowSqlView")
-        f.SqlGrid.Rows.Clear()
-        f.SqlGrid.Rows.Add(1)
-        f.SqlGrid.Rows(0).Cells(0).Value = n
-        f.SqlGrid.CurrentCell = f.SqlGrid.Rows(0).Cells(0)
+        ReadIn(f, f.SqlGrid, n, values)
+    End Sub
+
+    ''' <summary>As Read, in the SQL grid or in the SMB grid (its other cells left empty).</summary>
+    Private Sub ReadIn(ByVal f As ParameterManager.frmMain, ByVal grid As DataGridView, ByVal n As String, ByVal values() As String)
+        Issue6.ShowTarget(f, If(grid Is f.SqlGrid, "ShowSqlView", "ShowDeviceView"))
+        grid.Rows.Clear()
+        grid.Rows.Add(1)
+        grid.Rows(0).Cells(0).Value = n
+        grid.CurrentCell = grid.Rows(0).Cells(0)
         Dim stub As Process = If(values.Length > 0, Issue6.StartStub(values), Nothing)
         Try
             f.IconDataCheck.PerformClick()
         Finally
             If stub IsNot Nothing Then Issue6.StopProcess(stub)
-            f.SqlGrid.Rows.Clear()
+            grid.Rows.Clear()
         End Try
     End Sub
 
@@ -222,6 +227,8 @@ Public Class Issue6ValueTests
         Dim f = UiTest.StartMain()
         Read(f, "2", "7", "21.5")
         Assert.Equal(UiStrings.S169 & "02" & UiStrings.S055 & UiStrings.S170 & "21.5", Issue6.LastMessage(f))
+        ReadIn(f, f.CustomGrid, "2", {"7", "21.5"})
+        Assert.Equal(UiStrings.S169 & "02" & UiStrings.S063 & "21.5", Issue6.LastMessage(f))
     End Sub
 
     <Fact>
@@ -243,10 +250,11 @@ Public Class Issue6TagFileTests
 
     <Fact>
     Public Sub TagFileListsItsTagsForSending()
-        Dim msg As String = Open(Issue6.TempFile("tags.csv", "Tag Name=Address=Type=Length=Scan=Comment" & vbLf & "Speed=1=int=2=1=// motor speed" & vbLf & "Label=2=string=200=1=// text"))
-        Assert.Equal(UiStrings.S141 & "2" & UiStrings.S142, msg)
-        Assert.Equal({"Speed", "Label"}, My.MyProject.Forms.frmEthernet.cboSendData.Items.Cast(Of String)())
-        Assert.Equal(128, CInt(Core.AppState.TagList(1).TagLen))
+        Dim msg As String = Open(Issue6.TempFile("tags.csv", "Tag Name=Address=Type=Length=Scan=Comment" & vbLf & "Speed=1=int=2=1=// motor speed" & vbLf & "Label=2=string=200=1=// text" &
+                                                 vbLf & "Long=3=string=300=1=// long" & vbLf & "Odd=4=int=-1=1=// odd"))
+        Assert.Equal(UiStrings.S141 & "4" & UiStrings.S142, msg)
+        Assert.Equal({"Speed", "Label", "Long", "Odd"}, My.MyProject.Forms.frmEthernet.cboSendData.Items.Cast(Of String)())
+        Assert.Equal({128, 128, 0}, Core.AppState.TagList.Skip(1).Select(Function(t) CInt(t.TagLen)))
     End Sub
 
     <Fact>

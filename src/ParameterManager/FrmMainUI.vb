@@ -19,8 +19,8 @@ Partial Public Class frmMain
 
         Me.dgvMain.ClearSelection()
 
-        If Me.dgvRobotPositions.CurrentCell.ColumnIndex = 0 Then
-            index = dgvRobotPositions.CurrentRow.Index
+        If eventArgs.ColumnIndex = 0 Then
+            index = eventArgs.RowIndex
             If index >= 0 And index < Me.dgvRobotPositions.Rows.Count Then
                 If Not (Trim(dgvRobotPositions.Rows(index).Cells(2).Value.ToString) = AppState.OT_POSITION_NAMES(0)) Then
 
@@ -60,8 +60,8 @@ Partial Public Class frmMain
 
         Me.dgvMain.ClearSelection()
 
-        If Me.dgvMotionProgPositions.CurrentCell.ColumnIndex = 0 Then
-            index = dgvMotionProgPositions.CurrentRow.Index
+        If eventArgs.ColumnIndex = 0 Then
+            index = eventArgs.RowIndex
             If index >= 0 And index < Me.dgvMotionProgPositions.Rows.Count Then
                 If Not (Trim(dgvMotionProgPositions.Rows(index).Cells(2).Value.ToString) = AppState.OT_MP_POSITION_NAMES(0)) Then
 
@@ -137,9 +137,10 @@ Partial Public Class frmMain
         End If
         tempErr = Val(Me.dgvParamRows.Rows(rowIdx).Cells(3).Value)
         tmpString = Trim(Me.dgvParamRows.Rows(rowIdx).Cells(3).Value.ToString)
-        ' Under project 16 flags are free text and only need to be non-empty. Other projects need
-        ' a number from 1 to 65535, which fits the UShort below.
-        If (AppState.cProjId = 16 And tmpString = UiStrings.EmptyText()) Or (Not AppState.cProjId = 16 And (tempErr < 1 Or tempErr > 65535)) Then
+        ' Under project 16 flags are free text that must be non-empty, and a leading number in it
+        ' must lie from 0 to 65535. Other projects need a number from 1 to 65535. Either fits the
+        ' UShort below.
+        If (AppState.cProjId = 16 And (tmpString = UiStrings.EmptyText() Or tempErr < 0 Or tempErr > 65535)) Or (Not AppState.cProjId = 16 And (tempErr < 1 Or tempErr > 65535)) Then
             AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.FlagsNotValid())
             ValidateRowToRecord = -3
             Exit Function
@@ -193,12 +194,12 @@ Partial Public Class frmMain
 
         'Read and check VarState
         If Me.dgvParamRows.Columns(6).Visible Then
-            ' A state text matching no OT_POS_STATE_NAMES entry gives 2. When column 7 is visible
-            ' its number overrides this. With both columns hidden, cVarState keeps the zero of the
-            ' record reset above.
+            ' A state text matching no OT_POS_STATE_NAMES entry, or an empty cell, gives 2. When
+            ' column 7 is visible its number overrides this. With both columns hidden, cVarState keeps
+            ' the zero of the record reset above.
             tmpOtPos.cVarState = 2
             For i = 0 To UBound(AppState.OT_POS_STATE_NAMES)
-                If Me.dgvParamRows.Rows(rowIdx).Cells(6).Value.ToString = AppState.OT_POS_STATE_NAMES(i) Then
+                If CStr(Me.dgvParamRows.Rows(rowIdx).Cells(6).Value) = AppState.OT_POS_STATE_NAMES(i) Then
                     tmpOtPos.cVarState = i
                     Exit For
                 End If
@@ -244,9 +245,9 @@ Partial Public Class frmMain
                     dgv.Rows(rowIdx).Cells(valueCol).Value = UiStrings.EmptyText()
                 End If
 
-                If AppState.cProjId = 19 And dgv.Rows(rowIdx).Cells(valueCol).Value.ToString = UiStrings.EmptyText() Then
+                If AppState.cProjId = 19 Then
                     If InStr(tmpString, UiStrings.TextMarkerA()) > 0 Or InStr(tmpString, UiStrings.TextMarkerB()) > 0 Then
-                        dgv.Rows(rowIdx).Cells(valueCol).Value = UiStrings.TextTypeValue()
+                        If dgv.Rows(rowIdx).Cells(valueCol).Value.ToString = UiStrings.EmptyText() Then dgv.Rows(rowIdx).Cells(valueCol).Value = UiStrings.TextTypeValue()
                     ElseIf dgv.Rows(rowIdx).Cells(valueCol).Value.ToString = UiStrings.TextTypeValue() Then
                         dgv.Rows(rowIdx).Cells(valueCol).Value = UiStrings.EmptyText()
                     End If

@@ -114,7 +114,7 @@ Namespace ParameterManager
                     Mid(CurrenGunCommand, 8, 1) = UiStrings.cqt() Then
                     GunCmdText = Val(Mid(CurrenGunCommand, 7, 1))
                     record.bbj = GunCmdText
-                    If Len(CurrenGunCommand) > 9 Then
+                    If Len(CurrenGunCommand) > 8 Then
                         record.bbm = Mid(CurrenGunCommand, 9, Len(CurrenGunCommand) - 8).Trim
                     Else
                         record.bbm = UiStrings.big()

@@ -317,7 +317,7 @@ Partial Public Class frmMain
         TmpStr = Replace(CurrentGrid().Rows(tmpFG).Cells(8).Value.ToString, UiStrings.AltSeparator1(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
         TmpStr = Replace(TmpStr.Trim, UiStrings.AltSeparator2(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
         Ret.Col8_Value = Replace(TmpStr, UiStrings.AltSeparator3(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
-        DH = Split(TmpStr, UiStrings.Separator())
+        DH = Split(Ret.Col8_Value, UiStrings.Separator())
         If Val(DH(0)) < 0 Then
             AddInfor(2, i, UiStrings.ErrStart() & CStr(tmpFG + 1) & UiStrings.ErrValueInvalid())
             ValidateRow = -10 : Exit Function

@@ -180,13 +180,13 @@ Partial Public Class frmMain
                         ' IP, host and DNS values must split into exactly four parts, each from 0
                         ' to 255.
                         If m < 3 And UBound(sTmp) <> 3 Then
-                            AddInfor(2, m * Catalog.RowCount + Index, Catalog.Groups(m).Name + UiStrings.EthernetWarnPrefix() + Catalog.Groups(m).Param(n).Name + UiStrings.EthernetWarnFormat())
+                            AddInfor(2, m * Catalog.RowCount + n, Catalog.Groups(m).Name + UiStrings.EthernetWarnPrefix() + Catalog.Groups(m).Param(n).Name + UiStrings.EthernetWarnFormat())
                             iRtn = -1 : Exit For
                         End If
 
                         For Index = 0 To UBound(sTmp)
                             If Val(sTmp(Index)) < 0 Or Val(sTmp(Index)) > 255 Then
-                                AddInfor(2, m * Catalog.RowCount + Index, Catalog.Groups(m).Name + UiStrings.EthernetWarnPrefix() + Catalog.Groups(m).Param(n).Name + UiStrings.EthernetWarnRange())
+                                AddInfor(2, m * Catalog.RowCount + n, Catalog.Groups(m).Name + UiStrings.EthernetWarnPrefix() + Catalog.Groups(m).Param(n).Name + UiStrings.EthernetWarnRange())
                                 iRtn = -1 : Exit For
                             End If
                         Next

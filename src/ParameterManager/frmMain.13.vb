@@ -29,7 +29,7 @@ Partial Public Class frmMain
 
 
         ' Have any General (packet) parameters been entered?
-        If AppState.GeneralParameterCount < 0 Then MsgBox(UiStrings.F1_818, MsgBoxStyle.Exclamation, UiStrings.F1_809) : ShowHomePanel(Nothing, Nothing) : Return -2
+        If AppState.GeneralParameterCount < 1 Then MsgBox(UiStrings.F1_818, MsgBoxStyle.Exclamation, UiStrings.F1_809) : ShowHomePanel(Nothing, Nothing) : Return -2
 
 
         ' Validate the Master parameters.

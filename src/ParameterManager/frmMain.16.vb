@@ -114,7 +114,7 @@ Partial Public Class frmMain
             ' Shift the stored records down by one so that record i still belongs to grid row i.
             ' Example: 5 rows, row 1 deleted, grid now has 4 rows; the loop copies 2 to 1, 3 to 2
             ' and 4 to 3, and slot 4 gets IdxSrc 0.
-            If rowIndex < IoInGrid.Rows.Count - 1 Then
+            If rowIndex <= IoInGrid.Rows.Count Then
                 For i As Integer = rowIndex To IoInGrid.Rows.Count - 1
                     Core.AppState.IoInRows(i) = Core.AppState.IoInRows(i + 1)
                 Next
@@ -460,7 +460,7 @@ Partial Public Class frmMain
             colIndex = SqlGrid.CurrentCell.ColumnIndex
             If rowIndex < 0 Or rowIndex > SqlGrid.RowCount - 1 Then Exit Sub
             If colIndex < 0 Or colIndex > SqlGrid.ColumnCount - 1 Then Exit Sub
-            header = SqlGrid.Columns(colIndex).HeaderText : cellText = SqlGrid.Rows(rowIndex).Cells(colIndex).Value.ToString
+            header = SqlGrid.Columns(colIndex).HeaderText : cellText = CStr(SqlGrid.Rows(rowIndex).Cells(colIndex).Value)
             If MsgBox(Resources.UiStrings.CopyColumnPrefix() & header & Resources.UiStrings.CopyValueMiddle() & cellText & Resources.UiStrings.CopyToAllSuffix(), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Resources.UiStrings.CopyTitle()) <> MsgBoxResult.Yes Then Exit Sub
             For i = 0 To SqlGrid.RowCount - 1
                 ' The source row is skipped, so it keeps its value unchanged.
@@ -476,7 +476,7 @@ Partial Public Class frmMain
             colIndex = GetMqttGrid.CurrentCell.ColumnIndex
             If rowIndex < 0 Or rowIndex > GetMqttGrid.RowCount - 1 Then Exit Sub
             If colIndex < 0 Or colIndex > GetMqttGrid.ColumnCount - 1 Then Exit Sub
-            header = GetMqttGrid.Columns(colIndex).HeaderText : cellText = GetMqttGrid.Rows(rowIndex).Cells(colIndex).Value.ToString
+            header = GetMqttGrid.Columns(colIndex).HeaderText : cellText = CStr(GetMqttGrid.Rows(rowIndex).Cells(colIndex).Value)
             If MsgBox(Resources.UiStrings.CopyColumnPrefix() & header & Resources.UiStrings.CopyValueMiddle() & cellText & Resources.UiStrings.CopyToAllSuffix(), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Resources.UiStrings.CopyTitle()) <> MsgBoxResult.Yes Then Exit Sub
             For i = 0 To GetMqttGrid.RowCount - 1
                 If i = rowIndex Then Continue For
@@ -489,7 +489,7 @@ Partial Public Class frmMain
             colIndex = CustomGrid.CurrentCell.ColumnIndex
             If rowIndex < 0 Or rowIndex > CustomGrid.RowCount - 1 Then Exit Sub
             If colIndex < 0 Or colIndex > CustomGrid.ColumnCount - 1 Then Exit Sub
-            header = CustomGrid.Columns(colIndex).HeaderText : cellText = CustomGrid.Rows(rowIndex).Cells(colIndex).Value.ToString
+            header = CustomGrid.Columns(colIndex).HeaderText : cellText = CStr(CustomGrid.Rows(rowIndex).Cells(colIndex).Value)
             If MsgBox(Resources.UiStrings.CopyColumnPrefix() & header & Resources.UiStrings.CopyValueMiddle() & cellText & Resources.UiStrings.CopyToAllSuffix(), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Resources.UiStrings.CopyTitle()) <> MsgBoxResult.Yes Then Exit Sub
             For i = 0 To CustomGrid.RowCount - 1
                 If i = rowIndex Then Continue For
@@ -502,7 +502,7 @@ Partial Public Class frmMain
             colIndex = GetUrlGrid.CurrentCell.ColumnIndex
             If rowIndex < 0 Or rowIndex > GetUrlGrid.RowCount - 1 Then Exit Sub
             If colIndex < 0 Or colIndex > GetUrlGrid.ColumnCount - 1 Then Exit Sub
-            header = GetUrlGrid.Columns(colIndex).HeaderText : cellText = GetUrlGrid.Rows(rowIndex).Cells(colIndex).Value.ToString
+            header = GetUrlGrid.Columns(colIndex).HeaderText : cellText = CStr(GetUrlGrid.Rows(rowIndex).Cells(colIndex).Value)
             If MsgBox(Resources.UiStrings.CopyColumnPrefix() & header & Resources.UiStrings.CopyValueMiddle() & cellText & Resources.UiStrings.CopyToAllSuffix(), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Resources.UiStrings.CopyTitle()) <> MsgBoxResult.Yes Then Exit Sub
             For i = 0 To GetUrlGrid.RowCount - 1
                 If i = rowIndex Then Continue For

@@ -121,6 +121,7 @@ Partial Public Class frmMain
                ' At least six fields are needed because indexes 0, 2, 3 and 5 are read below.
                If (UBound(dataLine) < 5) Then GoTo nexti
                'Symple line form file
+               rTag = Nothing
                rTag.TagName = Trim(dataLine(0))
                bname = LCase(dataLine(2).Trim)
                Select Case bname
@@ -152,9 +153,8 @@ Partial Public Class frmMain
                      rTag.TagModule = 8
                End Select
                ' Val gives 0 for non-numeric text, and CByte rounds, so "12.6" becomes 13. A value
-               ' above 255 or below zero raises OverflowException, which is not caught in this
-               ' function.
-               rTag.TagLen = CByte(Val(dataLine(3)))
+               ' below zero is taken as 0 and one above 255 as 255.
+               rTag.TagLen = CByte(Math.Min(Math.Max(Val(dataLine(3)), 0), 255))
                ' Lengths from 129 to 255 are clamped, so "200" is stored as 128.
                If rTag.TagLen > 128 Then rTag.TagLen = 128
                bname = dataLine(5).Trim
@@ -309,8 +309,8 @@ nexti:
                      If (size > 8) Then size = 0
                      ' ch becomes 1 only when column 5 contains S103 and column 2 or 6 contains
                      ' S104. Otherwise the read uses 0.
-                     If InStr(ThemVarRows.Rows(row).Cells(5).Value.ToString, UiStrings.S103) > 0 Then
-                        If (InStr(ThemVarRows.Rows(row).Cells(2).Value.ToString, UiStrings.S104) > 0) Or (InStr(ThemVarRows.Rows(row).Cells(6).Value.ToString, UiStrings.S104) > 0) Then
+                     If InStr(CStr(ThemVarRows.Rows(row).Cells(5).Value), UiStrings.S103) > 0 Then
+                        If (InStr(CStr(ThemVarRows.Rows(row).Cells(2).Value), UiStrings.S104) > 0) Or (InStr(CStr(ThemVarRows.Rows(row).Cells(6).Value), UiStrings.S104) > 0) Then
                            ch = 1
                         End If
                      End If

@@ -216,10 +216,11 @@ Partial Public Class frmMain
                                                                                     CMDACT.Text = ARR(1)
                                                                                 End If
 
-                                                                                If LCase(RN(2)).Trim = UiStrings.TextTag() Then
+                                                                                If LCase(RN(2)).Trim = UiStrings.TextTag() And RC <= UBound(AppState.ParamRows) Then
                                                                                     ' A row is stored only when all four lines matched
                                                                                     ' in order. RC counts the stored rows from zero,
-                                                                                    ' starting at the entry cleared above.
+                                                                                    ' starting at the entry cleared above. Rows past
+                                                                                    ' the list's end are not stored.
                                                                                     AppState.ParamRows(RC) = CMDACT
                                                                                     RC += 1
                                                                                 End If
@@ -265,7 +266,7 @@ Partial Public Class frmMain
         AppState.BlockCount = 0
         ' The previous block list is cleared and the count restarted, so list records from an
         ' earlier load do not remain.
-        Array.Clear(AppState.Blocks, 0, AppState.MaxBlockIndex)
+        Array.Clear(AppState.Blocks, 0, AppState.MaxBlockIndex + 1)
 
         ' Block records are taken only from the line after the last header key. Any earlier lines
         ' are not scanned for them.

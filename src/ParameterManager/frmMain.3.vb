@@ -329,11 +329,11 @@ Partial Public Class frmMain
                 dtgsvparam.Columns(6).Visible = (AppState.DeviceInfo(AppState.DeviceType).ProtocolMode = 1)
 
                 If dtgsvparam.Columns(6).Visible Then
-                    ' An invalid format index falls back to the format of parameter 2, so at least
-                    ' three parameters must exist.
+                    ' An invalid format index falls back to the format of parameter 2 when that one
+                    ' is valid; otherwise the cell stays empty.
                     If (AppState.IndexedParams(LKK).FormatIndex >= 0) And (AppState.IndexedParams(LKK).FormatIndex <= UBound(AppState.FormatNames)) Then
                         dtgsvparam.Rows(LKK).Cells(6).Value = AppState.FormatNames(AppState.IndexedParams(LKK).FormatIndex)
-                    Else
+                    ElseIf (AppState.IndexedParams(2).FormatIndex >= 0) And (AppState.IndexedParams(2).FormatIndex <= UBound(AppState.FormatNames)) Then
                         dtgsvparam.Rows(LKK).Cells(6).Value = AppState.FormatNames(AppState.IndexedParams(2).FormatIndex)
                     End If
                 End If

@@ -148,7 +148,7 @@ Partial Public Class frmMain
             DetailsGrid.Rows(index).DefaultCellStyle.BackColor = Color.White
 
             'Header
-            If PresetRows(index).OffsetFlag > 0 Then DetailsGrid.Rows(index).HeaderCell.Value = Format(index / 2 + 1, IntegerFormat()) & Localize(RowLabelText(), RowLabelAltText()) Else DetailsGrid.Rows(index).HeaderCell.Value = Localize(HeaderLabelText(), HeaderLabelAltText())
+            If PresetRows(index).OffsetFlag > 0 Then DetailsGrid.Rows(index).HeaderCell.Value = Format(index \ 2 + 1, IntegerFormat()) & Localize(RowLabelText(), RowLabelAltText()) Else DetailsGrid.Rows(index).HeaderCell.Value = Localize(HeaderLabelText(), HeaderLabelAltText())
             DetailsGrid.Rows(index).HeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleRight
 
             'Cells 0
@@ -225,7 +225,7 @@ Partial Public Class frmMain
                     ' These read cells 1 and 3 as assigned earlier in this pass, so this block
                     ' must stay after them.
                     If Not IsNothing(DetailsGrid.Rows(index).Cells(1).Value) Then cellTexts(0) = DetailsGrid.Rows(index).Cells(1).Value.ToString
-                    If Not IsNothing(DetailsGrid.Rows(index).Cells(3).Value) Then cellTexts(1) = DetailsGrid.Rows(index).Cells(3).Value.ToString
+                    If Not IsNothing(DetailsGrid.Rows(index).Cells(3).Value) Then cellTexts(1) = DetailsGrid.Rows(index).Cells(3).Value.ToString Else cellTexts(1) = EmptyText()
                     If InStr(cellTexts(0), keyword) > 0 Or InStr(cellTexts(1), keyword) > 0 Then
                         .Items.AddRange(ParameterOptions(PresetRows(index).TypeIndex).ExtendedOptions)
                         ' ParamIndex is 1-based. A value of 0 or one past the list selects the

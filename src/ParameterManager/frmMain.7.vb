@@ -311,7 +311,7 @@ Partial Public Class frmMain
         ' col 11. Wider grids take the address from col 9, the index from col 10, enabled from col
         ' 11 and the parameter from col 12. ret is reused as that column index.
         If dgv.Rows(rowIndex).Cells.Count < 13 Then
-            rec.Index = CUInt(Val(dgv.Rows(rowIndex).Cells(9).Value) Mod 256)
+            rec.Index = CUInt((Val(dgv.Rows(rowIndex).Cells(9).Value) Mod 256 + 256) Mod 256)
             ' Address is the index wrapped to 0..255 plus 2048, so it always lies in 2048..2303;
             ' e.g. "300" gives index 44 and address 2092.
             rec.Address = CInt(rec.Index + 2048)
@@ -321,9 +321,9 @@ Partial Public Class frmMain
             ' And binds tighter than Or, so this reads (device number 101..199) Or CompactMode =
             ' 1; in either case the index comes from col 9 like the address.
             If deviceNumber > 100 And deviceNumber < 200 Or AppState.CompactMode = 1 Then
-                rec.Index = CUInt(Val(dgv.Rows(rowIndex).Cells(9).Value) Mod 256)
+                rec.Index = CUInt((Val(dgv.Rows(rowIndex).Cells(9).Value) Mod 256 + 256) Mod 256)
             Else
-                rec.Index = CUInt(Val(dgv.Rows(rowIndex).Cells(10).Value) Mod 256)
+                rec.Index = CUInt((Val(dgv.Rows(rowIndex).Cells(10).Value) Mod 256 + 256) Mod 256)
             End If
             ret = 11
         End If
@@ -492,11 +492,12 @@ Partial Public Class frmMain
         AppState.MqttConfig.Broker = broker
 
         'port----------------------------------------------------------------------------
-        If Trim(MqttPortBox.Text) = UiStrings.EmptyText() Then
+        If Trim(MqttPortBox.Text) = UiStrings.EmptyText() Or Val(MqttPortBox.Text) < 0 Then
             AddInfor(2, 0, UiStrings.MsgNoMqttPort())
             Return -2
         End If
-        ' Unlike the SQL ports, this value is not wrapped with Mod 65536.
+        ' Unlike the SQL ports, this value is not wrapped with Mod 65536; a negative one was refused
+        ' above.
         AppState.MqttConfig.Port = CUInt(Val(MqttPortBox.Text))
 
         'user-----------------------------------------------------------------------------

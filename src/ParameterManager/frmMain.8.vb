@@ -150,7 +150,7 @@ Namespace ParameterManager
             ' Val reads the leading number and gives 0 for text, and the index wraps at 256. For
             ' example "300" gives index 44 and address 2092, and an empty cell gives index 0 and
             ' address 2048.
-            tb.ObjectIndex = CUInt(Val(tab.Rows(ir).Cells(9).Value) Mod 256)
+            tb.ObjectIndex = CUInt((Val(tab.Rows(ir).Cells(9).Value) Mod 256 + 256) Mod 256)
             tb.ObjectAddress = tb.ObjectIndex + 2048
 
             If CBool(tab.Rows(ir).Cells(10).Value) Then
@@ -473,7 +473,7 @@ Namespace ParameterManager
                 ' PrimaryValue takes the position of the first option name that matches the
                 ' trimmed cell text.
                 For i1 = 0 To UBound(AppState.OptionNames, 1)
-                    If Trim(tab.Rows(ir).Cells(6).Value.ToString) = AppState.OptionNames(i1) Then
+                    If Trim(CStr(tab.Rows(ir).Cells(6).Value)) = AppState.OptionNames(i1) Then
                         tb.PrimaryValue = i1
                         Exit For
                     End If
@@ -493,7 +493,7 @@ Namespace ParameterManager
             End If
 
             ' Both values are limited to 64 characters after separator replacement.
-            If Len(tb.PrimaryValue.ToString) > 64 Then
+            If Len(tb.PrimaryValue) > 64 Then
                 AddInfor(2, ir, UiStrings.RowErrorPrefix() + CStr(ir + 1) + UiStrings.AddressTooLongSuffix())
                 Return -3
             End If
@@ -518,7 +518,7 @@ Namespace ParameterManager
             If UBound(ks, 1) >= 0 Then
                 tab.Rows(ir).Cells(9).Value = ks(UBound(ks, 1))
             End If
-            tb.ObjectIndex = CUInt(Val(tab.Rows(ir).Cells(9).Value) Mod 256)
+            tb.ObjectIndex = CUInt((Val(tab.Rows(ir).Cells(9).Value) Mod 256 + 256) Mod 256)
             tb.ObjectAddress = tb.ObjectIndex + 2048
 
             If CBool(tab.Rows(ir).Cells(10).Value) Then

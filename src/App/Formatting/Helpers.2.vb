@@ -135,7 +135,7 @@ Partial Module Helpers
 					End If
 				Else
 					ReDim parts(1)
-					parts(0) = UCase(Mid(text, 1, 1))
+					parts(0) = Mid(text, 1, 1)
 					' Empty text makes the length -1 here, which raises an exception in Mid.
 					rest = Mid(text, 2, Len(text) - 1)
 					If parts(0) = "d" Or parts(0) = "D" Then
@@ -192,7 +192,7 @@ Partial Module Helpers
 				If version < 5 Then
 					parts = Split(text, ".")
 					value = Val(parts(0))
-					If UBound(parts) >= 2 Then
+					If UBound(parts) >= 1 Then
 						subValue = Val(parts(1))
 					Else
 						subValue = 0

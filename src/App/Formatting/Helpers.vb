@@ -28,8 +28,8 @@ Public PingDisabled As Boolean
     End If
     Dim x As Integer
     For x = 0 To 3
-        ' Each part is judged by Val, which reads only its leading digits.
-        If Val(sAryStr(x)) < 0 Or Val(sAryStr(x)) > 255 Then
+        ' An empty part is refused; any other is judged by Val, which reads only its leading digits.
+        If sAryStr(x) = "" Or Val(sAryStr(x)) < 0 Or Val(sAryStr(x)) > 255 Then
             IsValidIPv4Address = False
             Exit Function
         End If
@@ -215,7 +215,7 @@ End Function
             ' follows an open mark.
             If s0 > 0 And (e1 > 0 And e1 > s0) Then Exit For
             Next i
-    If s0 = 0 Or e1 = 0 Then Return -3
+    If s0 = 0 Or e1 <= s0 Then Return -3
     ' At most five characters may sit between the marks, because e1 - s0 also counts the close
     ' mark.
     If e1 - s0 > 6 Then Return -4
@@ -272,6 +272,8 @@ End Function
             ' from i1 + 1 to iLen.
             If i2 < &H30 Or i2 > &H39 Then Exit For
         Next i0
+    ' All digits: there is no prefix, so the whole text is the number.
+    If i0 > iLen Then i1 = 0
     If i1 < iLen Then
             iNum = Val(Mid(StmpB, i1 + 1, iLen - i1)) + 1
             StmpA = Mid(StmpB, 1, i1)
