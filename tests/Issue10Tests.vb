@@ -70,7 +70,7 @@ Public Class Issue10Tests
             Assert.Equal({"Register", "200", "7"}, Cells(g, 1, 1, 3, 5))
             ' Deleting the first of the two rows moves the second one's record up and clears the one after it.
             f.ScanListMenuItem.PerformClick()
-            g.CurrentCell = g.Rows(0).Cells(1) : g.ClearSelection() : g.Rows(0).Selected = True
+            UploadTargetTests.SelectRow(g, 0, 1)
             UiTest.AnswerNext("Yes")
             f.DeleteMenu.PerformClick()
             Assert.Equal({200, 0}, {AppState.IoInRows(0).Address, AppState.IoInRows(1).Address})

@@ -50,7 +50,7 @@ Public Class UploadTargetTests
         Return String.Concat(g.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)))
     End Function
 
-    Private Shared Sub SelectRow(ByVal g As DataGridView, ByVal row As Integer, Optional ByVal col As Integer = 0)
+    Friend Shared Sub SelectRow(ByVal g As DataGridView, ByVal row As Integer, Optional ByVal col As Integer = 0)
         g.CurrentCell = g.Rows(row).Cells(col)
         g.ClearSelection()
         g.Rows(row).Selected = True
