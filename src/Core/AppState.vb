@@ -707,7 +707,7 @@ Partial Module AppState
                 Case 19
                     libs(i).OutputNames = {"Energy", "Power", "Voltage", "Current", "Demand", "Time", "Status"}
                 Case Else
-                    ' String at 6, the address type whose byte order the upload rows keep (frmMain.4, 7, 8, 9).
+                    ' String at 6, the address type whose byte order the upload rows keep (frmMain.UploadGridFilling, SqlAndMqttSettings, MqttAndSmbRows, UrlSettings).
                     libs(i).OutputNames = {"Bit", "Byte", "Word", "Double word", "Float", "Double", "String"}
             End Select
             libs(i).AltOutputNames = libs(i).OutputNames

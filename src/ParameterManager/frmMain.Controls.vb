@@ -316,7 +316,7 @@ Partial Public Class frmMain
     Private Function SummaryGrid() As DataGridView
         Return dtgsvparam
     End Function
-    ' The advanced list of frmMain.6: its type column (1) sets the description column (2).
+    ' The advanced list of frmMain.ChannelGrid: its type column (1) sets the description column (2).
     Private Function dtgShowInfoAdv() As DataGridView
         Return dtgsvparam
     End Function

@@ -194,7 +194,7 @@ Partial Public Class frmMain
 
     ''' <summary>Parameter > Other parameters: the communication settings that the parameter check reads.</summary>
     Private Sub ShowCommSettings(ByVal sender As Object, ByVal e As EventArgs)
-        MyServices.Forms.CommSettings.ShowDialog(Me)
+        My.Forms.CommSettings.ShowDialog(Me)
     End Sub
 End Class
 End Namespace

@@ -361,7 +361,7 @@ Partial Public Class frmMain
             ' The IO setup dialog opens modally only when column 5 holds the data input or output
             ' label.
             If (InStr(curCell, UiStrings.DataInputLabel()) > 0 Or InStr(curCell, UiStrings.DataOutputLabel()) > 0) Then
-                MyServices.Forms.IOSetup.ShowDialog()
+                My.Forms.IOSetup.ShowDialog()
             End If
         End If
     End Sub

@@ -287,7 +287,7 @@ Partial Public Class frmMain
         End If
 
         ' If the PC Controller Address is less than zero, set it to zero.
-        AppState.PcAddress = MyServices.Forms.CommSettings.cmb_PCAddress.SelectedIndex
+        AppState.PcAddress = My.Forms.CommSettings.cmb_PCAddress.SelectedIndex
 
         ' SelectedIndex is -1 when nothing is chosen, so the address falls back to the first
         ' entry.
@@ -295,7 +295,7 @@ Partial Public Class frmMain
 
 
         ' Add the Checksum boolean to the CommPortOptions variable.
-        If MyServices.Forms.CommSettings.cmbChecksum1.Checked Then
+        If My.Forms.CommSettings.cmbChecksum1.Checked Then
             AppState.CommPortOptions = AppState.CommPortOptions Or 1
         Else
             ' The Checksum boolean is set to False. So make sure its flag is removed from CommPortOptions.
@@ -305,43 +305,43 @@ Partial Public Class frmMain
 
         ' Add the DST boolean to the DaylightSaving variable.
         AppState.DaylightSaving = 0
-        If MyServices.Forms.CommSettings.cmbAutoDST1.Checked Then AppState.DaylightSaving = 1
+        If My.Forms.CommSettings.cmbAutoDST1.Checked Then AppState.DaylightSaving = 1
         ' Val returns 0 for text that does not start with a number.
-        AppState.RetryTime = Val(MyServices.Forms.CommSettings.txtRetryTime1.Text)
+        AppState.RetryTime = Val(My.Forms.CommSettings.txtRetryTime1.Text)
 
 
         ' Save the combo-box's selected indexes.
-        AppState.UnitType = MyServices.Forms.CommSettings.cmbUnitType.SelectedIndex
-        AppState.MasterAddress = MyServices.Forms.CommSettings.cmbMasterAddress.SelectedIndex
-        AppState.BaudRate = MyServices.Forms.CommSettings.cmbBaudrate1.SelectedIndex
+        AppState.UnitType = My.Forms.CommSettings.cmbUnitType.SelectedIndex
+        AppState.MasterAddress = My.Forms.CommSettings.cmbMasterAddress.SelectedIndex
+        AppState.BaudRate = My.Forms.CommSettings.cmbBaudrate1.SelectedIndex
 
 
         ' This value is sent to the controller via the PC Direct Interface; change a null value to the first choice.
-        If MyServices.Forms.CommSettings.cmbDemandTime1.SelectedIndex < 0 Then MyServices.Forms.CommSettings.cmbDemandTime1.SelectedIndex = 0
+        If My.Forms.CommSettings.cmbDemandTime1.SelectedIndex < 0 Then My.Forms.CommSettings.cmbDemandTime1.SelectedIndex = 0
 
 
         ' Demand times over 240 are not supported.
-        If Val(MyServices.Forms.CommSettings.txtDemandTime1.Text) > 240 Then MyServices.Forms.CommSettings.txtDemandTime1.Text = UiStrings.F1_865
+        If Val(My.Forms.CommSettings.txtDemandTime1.Text) > 240 Then My.Forms.CommSettings.txtDemandTime1.Text = UiStrings.F1_865
         ' Packs the combo index above the text value, e.g. index 2 and text 30 give 2 * 256 + 30 =
         ' 542.
-        AppState.DemandTime = MyServices.Forms.CommSettings.cmbDemandTime1.SelectedIndex * 256 + Val(MyServices.Forms.CommSettings.txtDemandTime1.Text)
+        AppState.DemandTime = My.Forms.CommSettings.cmbDemandTime1.SelectedIndex * 256 + Val(My.Forms.CommSettings.txtDemandTime1.Text)
 
 
         ' Save the combo-box's selected indexes.
-        If MyServices.Forms.CommSettings.cmbPulseWidth1.SelectedIndex < 0 Then MyServices.Forms.CommSettings.cmbPulseWidth1.SelectedIndex = 0
-        AppState.PulseWidth = MyServices.Forms.CommSettings.cmbPulseWidth1.SelectedIndex
+        If My.Forms.CommSettings.cmbPulseWidth1.SelectedIndex < 0 Then My.Forms.CommSettings.cmbPulseWidth1.SelectedIndex = 0
+        AppState.PulseWidth = My.Forms.CommSettings.cmbPulseWidth1.SelectedIndex
 
         ' This value is sent to the controller via the PC Direct Interface; change a null value to the first choice.
-        If MyServices.Forms.CommSettings.cmbRingSelectCoil1.SelectedIndex < 0 Then MyServices.Forms.CommSettings.cmbRingSelectCoil1.SelectedIndex = 0
-        AppState.RingSelectCoil = MyServices.Forms.CommSettings.cmbRingSelectCoil1.SelectedIndex
+        If My.Forms.CommSettings.cmbRingSelectCoil1.SelectedIndex < 0 Then My.Forms.CommSettings.cmbRingSelectCoil1.SelectedIndex = 0
+        AppState.RingSelectCoil = My.Forms.CommSettings.cmbRingSelectCoil1.SelectedIndex
 
         ' This value is sent to the controller via the PC Direct Interface; change a null value to the second choice.
-        If MyServices.Forms.CommSettings.cmbCriticalAlarm1.SelectedIndex < 0 Then MyServices.Forms.CommSettings.cmbCriticalAlarm1.SelectedIndex = 1
+        If My.Forms.CommSettings.cmbCriticalAlarm1.SelectedIndex < 0 Then My.Forms.CommSettings.cmbCriticalAlarm1.SelectedIndex = 1
         ' With nothing selected the second entry (index 1) is used.
-        AppState.CriticalAlarm = MyServices.Forms.CommSettings.cmbCriticalAlarm1.SelectedIndex
+        AppState.CriticalAlarm = My.Forms.CommSettings.cmbCriticalAlarm1.SelectedIndex
 
         ' This value is sent to the controller via the PC Direct Interface; change a null value to zero.
-        AppState.DelayPort = Val(MyServices.Forms.CommSettings.txtDelayPort0.Text)
+        AppState.DelayPort = Val(My.Forms.CommSettings.txtDelayPort0.Text)
         If AppState.DelayPort < 0 Then AppState.DelayPort = 0
         ' The delay is clamped to 0 to 28800.
         If AppState.DelayPort > 28800 Then AppState.DelayPort = 28800
@@ -358,10 +358,10 @@ Partial Public Class frmMain
     Private Sub ShowSettingsWindow(ByVal e As System.Object, ByVal o As System.EventArgs)
 
         ' A visible window is only brought to the front, so Show is not called twice.
-        If Not MyServices.Forms.SettingsWindow.Visible Then
-            MyServices.Forms.SettingsWindow.Show()
+        If Not My.Forms.SettingsWindow.Visible Then
+            My.Forms.SettingsWindow.Show()
         Else
-            MyServices.Forms.SettingsWindow.Activate()
+            My.Forms.SettingsWindow.Activate()
         End If
 
     End Sub

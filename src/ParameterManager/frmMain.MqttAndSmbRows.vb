@@ -209,7 +209,7 @@ Namespace ParameterManager
             ' text.
             If AppState.AppMode = 12 And _
                 ((InStr(st, UiStrings.AssistantMarker1()) > 0) Or (InStr(st, UiStrings.AssistantMarker2()) > 0)) Then
-                MyServices.Forms.AssistantForm().ShowDialog()
+                My.Forms.AssistantForm().ShowDialog()
             End If
 
             tab = Nothing
@@ -572,7 +572,7 @@ Namespace ParameterManager
             Dim sDveAL As String = tab.Rows(ik).Cells(k - 2).Value.ToString
             If AppState.AppMode = 12 And _
                (InStr(sDveAL, UiStrings.AssistantMarker1()) > 0 Or InStr(sDveAL, UiStrings.AssistantMarker2()) > 0) Then
-                MyServices.Forms.AssistantForm().ShowDialog()
+                My.Forms.AssistantForm().ShowDialog()
             End If
 
             tab = Nothing

@@ -442,7 +442,7 @@ Partial Public Class frmMain
         ' lines.Count + 1 entries. For example, 3 lines give slots 0 to 3.
         Dim copyList(lines.Count) As String
         copyList(0) = UiStrings.clsVer & AppState.FileType & UiStrings.clsValueSplit & AppState.ModelIndex & UiStrings.clsHeader & CStGDC_pack_name.Text & UiStrings.clsHeader &
-            AppState.DeviceId & UiStrings.clsHeader & AppState.GateName & UiStrings.clsVer1 & Mid(MyServices.Application.Info.Version.ToString(), 1, 3)
+            AppState.DeviceId & UiStrings.clsHeader & AppState.GateName & UiStrings.clsVer1 & Mid(My.Application.Info.Version.ToString(), 1, 3)
         '写数据
         Dim Expfile As New StreamWriter(AppState.FilePath, False, Encoding.UTF8)
         ' The loop runs one step past the last line. Each pass first copies line i into slot i + 1

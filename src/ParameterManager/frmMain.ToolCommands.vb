@@ -53,9 +53,9 @@ Partial Public Class frmMain
       End If
       ' The send list is rebuilt only on success. After a -4 result TagList is empty, but
       ' cboSendData still holds the previous names.
-      MyServices.Forms.frmEthernet.cboSendData.Items.Clear()
+      My.Forms.frmEthernet.cboSendData.Items.Clear()
       For i As Integer = 0 To AppState.TagList.Count - 1
-         MyServices.Forms.frmEthernet.cboSendData.Items.Add(AppState.TagList(i).TagName)
+         My.Forms.frmEthernet.cboSendData.Items.Add(AppState.TagList(i).TagName)
       Next
       AddInfor(0, 0, UiStrings.S141 & CStr(AppState.TagList.Count) & UiStrings.S142)
    End Sub
@@ -178,10 +178,10 @@ nexti:
       ' an already visible form is brought to the front instead.
       icoUpload_Click(Nothing, Nothing)
       If (AppState.PRO_Status = 0) Then
-         If Not MyServices.Forms.frmUpload.Visible Then
-            MyServices.Forms.frmUpload.Show()
+         If Not My.Forms.frmUpload.Visible Then
+            My.Forms.frmUpload.Show()
          Else
-            MyServices.Forms.frmUpload.Activate()
+            My.Forms.frmUpload.Activate()
          End If
       End If
    End Sub

@@ -1,8 +1,6 @@
-Imports My.Resources
-Imports System.DirectoryServices
 Imports System.Math
 Imports System.Convert
-Imports String_Operation.Strings
+Imports Microsoft.VisualBasic.Strings
 Imports System.Reflection.Emit
 Imports System.Threading.Timer
 Imports System.Net.WebRequestMethods
