@@ -18,11 +18,11 @@ Public Class Issue11Tests
         f.AckMenuItem.PerformClick()
         Try
             Assert.Equal("", Issue5Ui.Messages(f))
-            AppState.ItemNumber = 1
+            AppState.AnalogEntryCount = 1
             GetType(frmMain).GetMethod("LoadSettingsToControls", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, Nothing)
             Assert.Equal({"String", "CDAB"}, {CStr(f.SqlGrid.Rows(0).Cells(2).Value), f.SqlStrModeComboBox.Text})
         Finally
-            AppState.ItemNumber = 0
+            AppState.AnalogEntryCount = 0
             f.SqlGrid.Rows.Clear()
         End Try
     End Sub

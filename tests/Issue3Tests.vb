@@ -106,7 +106,7 @@ Public Class Issue3Tests
         Assert.True(g.Rows(20).Visible)
         Dim t = f.dtgpartamodel
         Assert.Equal("ext1.extension", t.Rows(0).Cells(1).Value)
-        Assert.Equal(TextHelper.awq(1), t.Rows(0).Cells(2).Value)
+        Assert.Equal(TextHelper.ExtendModes(1), t.Rows(0).Cells(2).Value)
         Assert.False(t.Rows(1).Visible)
         Assert.Equal(FormTemplates.Templates(0).Items(3).Value, t.Rows(3).Cells(2).Value)
         Assert.Equal(3, g.Rows(0).Cells.Count)
@@ -116,15 +116,15 @@ Public Class Issue3Tests
     Public Sub ResolveTypeFlagMarksMeterChannelsOfUnitOne()
         Dim f = UiTest.StartMain()
         Try
-            AppState.gDeviceType = 16
+            AppState.DeviceType = 16
             Assert.Equal(1, Inv(f, "ResolveTypeFlag"))
             Assert.Equal(1, AppState.gCfgChannel(16).isAmr)
-            AppState.gDeviceType = 5
+            AppState.DeviceType = 5
             Assert.Equal(0, Inv(f, "ResolveTypeFlag"))
-            AppState.gUnitType = 2
+            AppState.ProtocolVersion = 2
             Assert.Equal(-1, Inv(f, "ResolveTypeFlag"))
         Finally
-            AppState.gUnitType = 1 : AppState.gDeviceType = 0
+            AppState.ProtocolVersion = 1 : AppState.DeviceType = 0
         End Try
     End Sub
 
@@ -135,7 +135,7 @@ Public Class Issue3Tests
         Try
             For Each c In cases
                 For Each d In {4, 12, 0}
-                    AppState.cProjId = d
+                    AppState.DeviceType = d
                     Inv(f, c.Item1)
                     Assert.Equal(d = 4, c.Item2.Columns(c.Item3).Visible)
                 Next
@@ -146,7 +146,7 @@ Public Class Issue3Tests
                 Inv(f, c.Item1)
             Next
         Finally
-            AppState.cProjId = 0 : AppState.DeviceInfo(0).ProtocolMode = 0
+            AppState.DeviceType = 0 : AppState.DeviceInfo(0).ProtocolMode = 0
         End Try
     End Sub
 
@@ -228,9 +228,9 @@ Public Class Issue3Tests
         Assert.Equal(Resources.UiStrings.ExtendInfoBasic, f.InfoGrid.Rows(f.InfoGrid.Rows.Count - 1).Cells(2).Value)
         ' The second section's state: Off collapses it when the edit ends, On shows it again.
         Dim n = FormTemplates.RowCount
-        Edit(t, n, 2, AppState.gExtendModes(0))
+        Edit(t, n, 2, TextHelper.ExtendModes(0))
         Assert.False(t.Rows(n + 2).Visible)
-        Edit(t, n, 2, AppState.gExtendModes(1))
+        Edit(t, n, 2, TextHelper.ExtendModes(1))
         Assert.True(t.Rows(n + 2).Visible)
         Inv(f, "LoadParameterGrids")
     End Sub

@@ -65,10 +65,10 @@ Public Class UploadTargetTests
         f.DataUploadMenuItem.PerformClick()
         Assert.True(f.SqlPanel.Visible And AppState.AnalogParameterType = 1)
         AppState.SqlConfig.Server = "db.local" : AppState.MqttConfig.Broker = "broker.local"
-        AppState.Config.ModeCode = 7 : AppState.tAutoItem.Address = "http://box/in"
+        AppState.SmbConfig.ModeCode = 7 : AppState.UrlConfig.Address = "http://box/in"
         AppState.PLCAddr(0) = New AppState.GridRecord With {.Kind = 1, .AddrType = 2, .DataValue = 7, .StateIndex = 1, .Src_Addr = "temp",
-            .Name = "col_temp", .Enable = 1, .Addr = 2051, .LocalAddr = 3, .Length = 1, .Text = ""}
-        AppState.ItemNumber = 1
+            .Name = "col_temp", .Enable = 1, .Addr = 2051, .LocalAddr = 3, .Enabled = 1, .Text = ""}
+        AppState.AnalogEntryCount = 1
         Try
             Run(f, "LoadDeviceData", 1, 1, True)
             Dim views = {(Targets(0), f.SqlServerBox.Text, "db.local", 6, "temp"), (Targets(1), f.mqttBrokerComboBox.Text, "broker.local", 2, "temp"),
@@ -85,9 +85,9 @@ Public Class UploadTargetTests
                 Assert.Equal("3", CStr(g.Rows(0).Cells(If(g Is f.urlGrid, 8, 9)).Value))
             Next
         Finally
-            AppState.ItemNumber = 0
+            AppState.AnalogEntryCount = 0
             AppState.SqlConfig = New AppState.SqlSettings : AppState.MqttConfig = New AppState.MqttSettings
-            AppState.Config = New AppState.SmbSettings : AppState.tAutoItem = New AppState.UrlSettings
+            AppState.SmbConfig = New AppState.SmbSettings : AppState.UrlConfig = New AppState.UrlSettings
             Run(f, "LoadDeviceData", 1, 1, True)
         End Try
     End Sub
@@ -95,7 +95,7 @@ Public Class UploadTargetTests
     <Fact>
     Public Sub AddedRowIsEditedThroughTheCellHandlers()
         Dim f = Choose(Function(x) x.SqlRadioButton, Function(x) x.SqlGrid)
-        AppState.cProjId = 4
+        AppState.DeviceType = 4
         Try
             ' Under device type 4 entering an item with "Bit" in its name sets the address to 1; the
             ' entered cell gets size 9, a cell being edited size 10.
@@ -120,13 +120,13 @@ Public Class UploadTargetTests
             Assert.Equal(0, f.mqttGrid.Rows(0).Cells(5).Value)
             Assert.Equal(9.0F, f.mqttGrid.CurrentCell.Style.Font.Size)
         Finally
-            AppState.cProjId = 0
+            AppState.DeviceType = 0
         End Try
     End Sub
 
     <Fact>
     Public Sub AddressEditorOpensOnType12DataBlocks()
-        AppState.cProjId = 12
+        AppState.DeviceType = 12
         Try
             ' SQL opens it as frmCellEditor, MQTT as AssistantForm, URL as cDRefer_World: the item
             ' is two columns left of the clicked value cell.
@@ -152,7 +152,7 @@ Public Class UploadTargetTests
                 Assert.Equal("DB1.4", g.Rows(0).Cells(t.Item2).Value)
             Next
         Finally
-            AppState.cProjId = 0
+            AppState.DeviceType = 0
         End Try
     End Sub
 
@@ -177,14 +177,14 @@ Public Class UploadTargetTests
              {New Object() {Nothing, AppState.RowTypes(0), "Word", "", "7", "Word", "temp", "col_temp", AppState.statusstr(1), "3", "4", True, "note"},
               New Object() {Nothing, AppState.RowTypes(9), "Byte", "", "64000", AppState.FormatNames(2), "calc", "col_calc", AppState.statusstr(2), "5", "6", False, "X*2"}}, "LoadSettingsToControls"),
             (Targets(1), {(CType(f.mqttBrokerComboBox, Control), "broker.local"), (f.mqttUserNameBox, "u"), (f.mqttPasswordBox, "p"), (f.mqttClientIdBox, "c")},
-             {New Object() {Nothing, AppState.modestr(2), "temp", "key1", "Word", "", "7", "Word", AppState.statusstr(1), "3", True, ""},
-              New Object() {Nothing, AppState.modestr(7), "hum", "key2", "Float", "", "8", "Float", AppState.statusstr(0), "4", False, ""}}, "LoadPrimaryDetails"),
+             {New Object() {Nothing, AppState.ItemTypeNames(2), "temp", "key1", "Word", "", "7", "Word", AppState.statusstr(1), "3", True, ""},
+              New Object() {Nothing, AppState.ItemTypeNames(7), "hum", "key2", "Float", "", "8", "Float", AppState.statusstr(0), "4", False, ""}}, "LoadPrimaryDetails"),
             (Targets(2), {(CType(f.txt_UrlType, Control), "10.0.0.5")},
-             {New Object() {Nothing, AppState.smbmodestr(0), "Word", "", "7", "Word", AppState.Datatype(2), "temp", AppState.statusstr(1), "3", True, ""},
-              New Object() {Nothing, AppState.smbmodestr(1), "Byte", "", "8", "Byte", AppState.Datatype(0), "hum", AppState.statusstr(1), "4", False, ""}}, "LoadGeneralDetails"),
+             {New Object() {Nothing, AppState.DetailTypeNames(0), "Word", "", "7", "Word", AppState.OptionNames(2), "temp", AppState.statusstr(1), "3", True, ""},
+              New Object() {Nothing, AppState.DetailTypeNames(1), "Byte", "", "8", "Byte", AppState.OptionNames(0), "hum", AppState.statusstr(1), "4", False, ""}}, "LoadGeneralDetails"),
             (Targets(3), {(CType(f.urlAddrNameComboBox, Control), "http://box/in")},
-             {New Object() {Nothing, AppState.urlmodestr(4), "temp", "Word", "", "7", "Word", AppState.statusstr(1), "3", "3", True, ""},
-              New Object() {Nothing, AppState.urlmodestr(10), "hum", "Byte", "", "8", "Byte", AppState.statusstr(1), "4", "4", False, ""}}, "LoadUrlDetails")}
+             {New Object() {Nothing, AppState.UrlTypeNames(4), "temp", "Word", "", "7", "Word", AppState.statusstr(1), "3", "3", True, ""},
+              New Object() {Nothing, AppState.UrlTypeNames(10), "hum", "Byte", "", "8", "Byte", AppState.statusstr(1), "4", "4", False, ""}}, "LoadUrlDetails")}
         Try
             For Each c In cases
                 Choose(c.Item1.radio, c.Item1.grid)
@@ -201,13 +201,13 @@ Public Class UploadTargetTests
                 Assert.Empty(Errors(f))
                 Dim entered = Texts(g)
                 c.Item2(0).Item1.Text = ""
-                AppState.ItemNumber = 2
+                AppState.AnalogEntryCount = 2
                 Run(f, c.Item4)
                 Assert.Equal(c.Item2(0).Item2, c.Item2(0).Item1.Text)
                 Assert.Equal(entered, Texts(g))
             Next
         Finally
-            AppState.ItemNumber = 0
+            AppState.AnalogEntryCount = 0
         End Try
     End Sub
 
@@ -325,24 +325,24 @@ Public Class UploadTargetTests
             Assert.Equal({"1|" & Resources.UiStrings.RowPrefix & "2" & c.Item3}, Errors(f))
         Next
         ' Row 1 passed every time: "[MODE:10]" became the code 10 * 256, the rest stayed text.
-        Assert.Equal(2560, AppState.UploadRecords(0).Code)
-        Assert.Equal("x", AppState.UploadRecords(0).Text)
+        Assert.Equal(2560, AppState.PLCAddr(0).Code)
+        Assert.Equal("x", AppState.PLCAddr(0).Text)
         ' Kind 7 keeps a one-character remainder after "[UNIT:3]", and index -1 wraps to 255.
         f.SqlGrid.Rows(1).SetValues(good)
         f.SqlGrid.Rows(1).Cells(1).Value = AppState.RowTypes(2) : f.SqlGrid.Rows(1).Cells(10).Value = "-1" : f.SqlGrid.Rows(1).Cells(12).Value = "[UNIT:3]5"
         f.InfoGrid.Rows.Clear()
         f.AckMenuItem.PerformClick()
         Assert.Empty(Errors(f))
-        Assert.Equal({"5", "255"}, {AppState.UploadRecords(1).Text, CStr(AppState.UploadRecords(1).Index)})
+        Assert.Equal({"5", "255"}, {AppState.PLCAddr(1).Text, CStr(AppState.PLCAddr(1).LocalAddr)})
         ' The MQTT and SMB rows wrap object -1 to 255 too; an SMB row of a type without options may leave its option empty.
-        For Each t In {(Targets(1), "ValidateRowInput", New Object() {Nothing, AppState.modestr(2), "temp", "key1", "Word", "", "7", "Word", AppState.statusstr(1), "-1", True, ""}),
-                       (Targets(2), "ValidateDetailRow", New Object() {Nothing, AppState.smbmodestr(2), "Word", "", "7", "Word", Nothing, "temp", AppState.statusstr(1), "-1", True, ""})}
+        For Each t In {(Targets(1), "ValidateRowInput", New Object() {Nothing, AppState.ItemTypeNames(2), "temp", "key1", "Word", "", "7", "Word", AppState.statusstr(1), "-1", True, ""}),
+                       (Targets(2), "ValidateDetailRow", New Object() {Nothing, AppState.DetailTypeNames(2), "Word", "", "7", "Word", Nothing, "temp", AppState.statusstr(1), "-1", True, ""})}
             Choose(t.Item1.radio, t.Item1.grid)
             f.AddMenuItem.PerformClick()
             t.Item1.grid(f).Rows(0).SetValues(t.Item3)
             Dim args = New Object() {0, Nothing, Nothing, 0}
             Assert.Equal(0, Run(f, t.Item2, args))
-            Assert.Equal(255, CInt(CType(args(1), AppState.GridRecord).ObjectIndex))
+            Assert.Equal(255, CInt(CType(args(1), AppState.GridRecord).LocalAddr))
         Next
     End Sub
 End Class

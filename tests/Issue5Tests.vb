@@ -148,7 +148,7 @@ Public Class Issue5Tests
         Issue5Ui.Import(f, path)
         Assert.Equal("192.168.0.77", f.dtgparmodel.Rows(2).Cells(2).Value)
         Assert.Equal("602", CStr(f.dtgparmodel.Rows(3 * Core.Catalog.RowCount + 9).Cells(2).Value))
-        Assert.Equal(Core.TextHelper.awq(1), f.dtgpartamodel.Rows(0).Cells(2).Value)
+        Assert.Equal(Core.TextHelper.ExtendModes(1), f.dtgpartamodel.Rows(0).Cells(2).Value)
         Assert.Equal("9", g.Rows(0).Cells(0).Value)
         Assert.Equal("  fan", g.Rows(1).Cells(15).Value)
         g.Rows.Clear()
@@ -161,10 +161,10 @@ Public Class Issue5Tests
         ' More row definitions than the row list holds fill the list, and the import goes on.
         Dim rows = Enumerable.Range(1, Core.AppState.ParamRows.Length + 1).SelectMany(Function(i) {"input." & i & ".index=1", "input." & i & ".option=2", "input." & i & ".param=3", "input." & i & ".value=v" & i})
         IO.File.WriteAllLines(path, rows.Concat({"net1.ip=192.168.0.10", "SEQUENCE=,5,6"}))
-        Core.AppState.Blocks(0).Field2 = 42
+        Core.AppState.Sequences(0).Field2 = 42
         Core.AppState.GateName = ""
         Issue5Ui.Import(f, path)
-        Assert.Equal(42, Core.AppState.Blocks(0).Field2)
+        Assert.Equal(42, Core.AppState.Sequences(0).Field2)
         Assert.Equal("v" & Core.AppState.ParamRows.Length, Core.AppState.ParamRows.Last().Text)
         ' The empty pack name box has room to click and type in once the tool strip is laid out.
         Issue5Ui.Ready().mainToolStrip.PerformLayout()

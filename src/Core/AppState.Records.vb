@@ -2,8 +2,7 @@ Namespace Core
 Partial Module AppState
 
     ''' <summary>
-    ''' One data point of an upload grid (SQL, MQTT, SMB/custom or URL). The grids of the four
-    ''' targets name the same fields differently, so the other names are aliases of one field.
+    ''' One data point of an upload grid (SQL, MQTT, SMB/custom or URL).
     ''' </summary>
     Public Structure GridRecord
         ''' <summary>Row kind 0 to 13; each grid's mode list maps its entries onto it.</summary>
@@ -25,7 +24,7 @@ Partial Module AppState
         ''' <summary>Status, an index in statusstr.</summary>
         Public Enable As Integer
         ''' <summary>The enabled check box, 1 or 0.</summary>
-        Public Length As Integer
+        Public Enabled As Integer
         Public Addr As Integer
         Public LocalAddr As Integer
         ''' <summary>Parameter text left after the prefixes were read into Code.</summary>
@@ -33,205 +32,6 @@ Partial Module AppState
         Public Code As Integer
         ''' <summary>Power of ten shown for device 19.</summary>
         Public Level As Integer
-
-        Public Property TypeCode As Integer
-            Get
-                Return Kind : End Get
-            Set(v As Integer)
-                Kind = v : End Set
-        End Property
-        Public Property PM_Para_GBDisType As Integer
-            Get
-                Return Kind : End Get
-            Set(v As Integer)
-                Kind = v : End Set
-        End Property
-        Public Property bbk As Integer
-            Get
-                Return Kind : End Get
-            Set(v As Integer)
-                Kind = v : End Set
-        End Property
-        Public Property RecordKind As Integer
-            Get
-                Return Kind : End Get
-            Set(v As Integer)
-                Kind = v : End Set
-        End Property
-        Public Property ModbusMode As Integer
-            Get
-                Return Kind : End Get
-            Set(v As Integer)
-                Kind = v : End Set
-        End Property
-        Public Property DataKind As Integer
-            Get
-                Return Direction : End Get
-            Set(v As Integer)
-                Direction = v : End Set
-        End Property
-        Public Property PM_Para_ValueType As Integer
-            Get
-                Return Direction : End Get
-            Set(v As Integer)
-                Direction = v : End Set
-        End Property
-        Public Property AccessMode As Integer
-            Get
-                Return Direction : End Get
-            Set(v As Integer)
-                Direction = v : End Set
-        End Property
-        Public Property ValueFormat As Integer
-            Get
-                Return AddrType : End Get
-            Set(v As Integer)
-                AddrType = v : End Set
-        End Property
-        Public Property PM_Para_ItemType As Integer
-            Get
-                Return AddrType : End Get
-            Set(v As Integer)
-                AddrType = v : End Set
-        End Property
-        Public Property Category As Integer
-            Get
-                Return AddrType : End Get
-            Set(v As Integer)
-                AddrType = v : End Set
-        End Property
-        Public Property Interflag As Integer
-            Get
-                Return AddrType : End Get
-            Set(v As Integer)
-                AddrType = v : End Set
-        End Property
-        Public Property DataType As Integer
-            Get
-                Return AddrType : End Get
-            Set(v As Integer)
-                AddrType = v : End Set
-        End Property
-        Public Property StringMode As Integer
-            Get
-                Return StrMode : End Get
-            Set(v As Integer)
-                StrMode = v : End Set
-        End Property
-        Public Property PM_Para_ItemHexId As Integer
-            Get
-                Return StrMode : End Get
-            Set(v As Integer)
-                StrMode = v : End Set
-        End Property
-        Public Property Src_Addr2 As Integer
-            Get
-                Return StrMode : End Get
-            Set(v As Integer)
-                StrMode = v : End Set
-        End Property
-        Public Property PrimaryValue As String
-            Get
-                Return Src_Addr : End Get
-            Set(v As String)
-                Src_Addr = v : End Set
-        End Property
-        Public Property SecondaryValue As String
-            Get
-                Return Name : End Get
-            Set(v As String)
-                Name = v : End Set
-        End Property
-        Public Property ColumnName As String
-            Get
-                Return Name : End Get
-            Set(v As String)
-                Name = v : End Set
-        End Property
-        Public Property PM_Para_PName As String
-            Get
-                Return Name : End Get
-            Set(v As String)
-                Name = v : End Set
-        End Property
-        Public Property PropertyCode As Integer
-            Get
-                Return Enable : End Get
-            Set(v As Integer)
-                Enable = v : End Set
-        End Property
-        Public Property PM_Para_ULTId As Integer
-            Get
-                Return Enable : End Get
-            Set(v As Integer)
-                Enable = v : End Set
-        End Property
-        Public Property Enabled As Integer
-            Get
-                Return Length : End Get
-            Set(v As Integer)
-                Length = v : End Set
-        End Property
-        Public Property EnabledFlag As Integer
-            Get
-                Return Length : End Get
-            Set(v As Integer)
-                Length = v : End Set
-        End Property
-        Public Property PM_Para_ItemMult As Integer
-            Get
-                Return Length : End Get
-            Set(v As Integer)
-                Length = v : End Set
-        End Property
-        Public Property Address As Integer
-            Get
-                Return Addr : End Get
-            Set(v As Integer)
-                Addr = v : End Set
-        End Property
-        Public Property ObjectAddress As Integer
-            Get
-                Return Addr : End Get
-            Set(v As Integer)
-                Addr = v : End Set
-        End Property
-        Public Property PM_Para_ItemStartBit16 As Integer
-            Get
-                Return Addr : End Get
-            Set(v As Integer)
-                Addr = v : End Set
-        End Property
-        Public Property Index As Integer
-            Get
-                Return LocalAddr : End Get
-            Set(v As Integer)
-                LocalAddr = v : End Set
-        End Property
-        Public Property ObjectIndex As Integer
-            Get
-                Return LocalAddr : End Get
-            Set(v As Integer)
-                LocalAddr = v : End Set
-        End Property
-        Public Property PM_Para_ItemBit As Integer
-            Get
-                Return LocalAddr : End Get
-            Set(v As Integer)
-                LocalAddr = v : End Set
-        End Property
-        Public Property bbm As String
-            Get
-                Return Text : End Get
-            Set(v As String)
-                Text = v : End Set
-        End Property
-        Public Property bbj As Integer
-            Get
-                Return Code : End Get
-            Set(v As Integer)
-                Code = v : End Set
-        End Property
     End Structure
 
     ''' <summary>
@@ -248,43 +48,6 @@ Partial Module AppState
         Public TargetIndex As Integer
         Public Code As Integer
         Public Text As String
-
-        Public Property [cType] As Integer
-            Get
-                Return TypeIndex : End Get
-            Set(v As Integer)
-                TypeIndex = v : End Set
-        End Property
-        Public Property IdxSrc As Integer
-            Get
-                Return Address : End Get
-            Set(v As Integer)
-                Address = v : End Set
-        End Property
-        Public Property cFlags As Integer
-            Get
-                Return Address : End Get
-            Set(v As Integer)
-                Address = v : End Set
-        End Property
-        Public Property cFrame As Integer
-            Get
-                Return ModeIndex : End Get
-            Set(v As Integer)
-                ModeIndex = v : End Set
-        End Property
-        Public Property cYValue As Object
-            Get
-                Return DataValue : End Get
-            Set(v As Object)
-                DataValue = v : End Set
-        End Property
-        Public Property cVarState As Integer
-            Get
-                Return FormatIndex : End Get
-            Set(v As Integer)
-                FormatIndex = v : End Set
-        End Property
     End Structure
 
     ''' <summary>
@@ -293,253 +56,34 @@ Partial Module AppState
     ''' </summary>
     Public Structure RowData
         ''' <summary>1 on the first (even) row of a pair.</summary>
-        Public Col0_IsMonster As Integer
+        Public OffsetFlag As Integer
         ''' <summary>Device number 1 to 255.</summary>
-        Public Col0_NpcIdx As Integer
+        Public Number As Integer
         ''' <summary>Channel type, an index in gCfgChannel.</summary>
-        Public Col1_kind_no As Integer
+        Public TypeIndex As Integer
         ''' <summary>Interface, an index in NameOptions.</summary>
-        Public Col2_Duration As Integer
-        Public Col3_Max As Integer
+        Public NameIndex As Integer
+        Public SubTypeIndex As Integer
         ''' <summary>Data length, a multiple of 4 above 4.</summary>
-        Public Col4_name As String
-        Public Col5_kind As Integer
-        Public Col6_Modify As Object
-        Public Col7_Link As Object
-        Public Col8_Value As String
-        Public Col9_Minlevel As Integer
+        Public Channel As String
+        Public ParamIndex As Integer
+        Public BlockStart As Object
+        Public BlockEnd As Object
+        Public Offset As String
+        Public OffsetLength As Integer
         ''' <summary>Network address of the device.</summary>
-        Public Col10_Arr As String
+        Public EntryAddress As String
         ''' <summary>Port or baud rate.</summary>
-        Public Col11_FirstTime As Integer
-        Public Col12_JustUse As Integer
-        Public Col13_Left As Integer
-        Public Col14_Right As Integer
-        Public Col15_Note As String
+        Public EntryType As Integer
+        Public DisplayFlag As Integer
+        Public HighValue As Integer
+        Public LowValue As Integer
+        Public Comment As String
         ''' <summary>Start offset of the pair in the scan buffer.</summary>
         Public sUseSeq As Integer
         ''' <summary>0 not paired, 1 paired, 2 grouped into a buffer.</summary>
         Public sBack As Integer
         Public sbuf_n As Integer
-
-        Public Property sOFF As Integer
-            Get
-                Return Col0_NpcIdx : End Get
-            Set(v As Integer)
-                Col0_NpcIdx = v : End Set
-        End Property
-        Public Property slabel As Integer
-            Get
-                Return Col1_kind_no : End Get
-            Set(v As Integer)
-                Col1_kind_no = v : End Set
-        End Property
-        Public Property sDelay As String
-            Get
-                Return Col4_name : End Get
-            Set(v As String)
-                Col4_name = v : End Set
-        End Property
-        Public Property sWB As Object
-            Get
-                Return Col7_Link : End Get
-            Set(v As Object)
-                Col7_Link = v : End Set
-        End Property
-        Public Property sExtend As String
-            Get
-                Return Col10_Arr : End Get
-            Set(v As String)
-                Col10_Arr = v : End Set
-        End Property
-        Public Property sHold As Integer
-            Get
-                Return Col11_FirstTime : End Get
-            Set(v As Integer)
-                Col11_FirstTime = v : End Set
-        End Property
-        ' The names PopulateGrid and the Enter copy use for the same row (gMbConfig = ScanRows).
-        Public Property Number As Integer
-            Get
-                Return Col0_NpcIdx : End Get
-            Set(v As Integer)
-                Col0_NpcIdx = v : End Set
-        End Property
-        Public Property TypeIndex As Integer
-            Get
-                Return Col1_kind_no : End Get
-            Set(v As Integer)
-                Col1_kind_no = v : End Set
-        End Property
-        Public Property NameIndex As Integer
-            Get
-                Return Col2_Duration : End Get
-            Set(v As Integer)
-                Col2_Duration = v : End Set
-        End Property
-        Public Property SubTypeIndex As Integer
-            Get
-                Return Col3_Max : End Get
-            Set(v As Integer)
-                Col3_Max = v : End Set
-        End Property
-        Public Property Channel As String
-            Get
-                Return Col4_name : End Get
-            Set(v As String)
-                Col4_name = v : End Set
-        End Property
-        Public Property ParamIndex As Integer
-            Get
-                Return Col5_kind : End Get
-            Set(v As Integer)
-                Col5_kind = v : End Set
-        End Property
-        Public Property BlockStart As Object
-            Get
-                Return Col6_Modify : End Get
-            Set(v As Object)
-                Col6_Modify = v : End Set
-        End Property
-        Public Property BlockEnd As Object
-            Get
-                Return Col7_Link : End Get
-            Set(v As Object)
-                Col7_Link = v : End Set
-        End Property
-        Public Property Offset As String
-            Get
-                Return Col8_Value : End Get
-            Set(v As String)
-                Col8_Value = v : End Set
-        End Property
-        Public Property OffsetLength As Integer
-            Get
-                Return Col9_Minlevel : End Get
-            Set(v As Integer)
-                Col9_Minlevel = v : End Set
-        End Property
-        Public Property OffsetFlag As Integer
-            Get
-                Return Col0_IsMonster : End Get
-            Set(v As Integer)
-                Col0_IsMonster = v : End Set
-        End Property
-        Public Property EntryAddress As String
-            Get
-                Return Col10_Arr : End Get
-            Set(v As String)
-                Col10_Arr = v : End Set
-        End Property
-        Public Property EntryType As Integer
-            Get
-                Return Col11_FirstTime : End Get
-            Set(v As Integer)
-                Col11_FirstTime = v : End Set
-        End Property
-        Public Property DisplayFlag As Integer
-            Get
-                Return Col12_JustUse : End Get
-            Set(v As Integer)
-                Col12_JustUse = v : End Set
-        End Property
-        Public Property HighValue As Integer
-            Get
-                Return Col13_Left : End Get
-            Set(v As Integer)
-                Col13_Left = v : End Set
-        End Property
-        Public Property LowValue As Integer
-            Get
-                Return Col14_Right : End Get
-            Set(v As Integer)
-                Col14_Right = v : End Set
-        End Property
-        Public Property Comment As String
-            Get
-                Return Col15_Note : End Get
-            Set(v As String)
-                Col15_Note = v : End Set
-        End Property
-
-        Public Property mId As Integer
-            Get
-                Return Number : End Get
-            Set(v As Integer)
-                Number = v : End Set
-        End Property
-        Public Property mNo As Integer
-            Get
-                Return TypeIndex : End Get
-            Set(v As Integer)
-                TypeIndex = v : End Set
-        End Property
-        Public Property mBau As Integer
-            Get
-                Return NameIndex : End Get
-            Set(v As Integer)
-                NameIndex = v : End Set
-        End Property
-        Public Property mPhanBg As Integer
-            Get
-                Return SubTypeIndex : End Get
-            Set(v As Integer)
-                SubTypeIndex = v : End Set
-        End Property
-        Public Property mPhanMap As String
-            Get
-                Return Channel : End Get
-            Set(v As String)
-                Channel = v : End Set
-        End Property
-        Public Property mZoneMod As Integer
-            Get
-                Return ParamIndex : End Get
-            Set(v As Integer)
-                ParamIndex = v : End Set
-        End Property
-        Public Property mPara As String
-            Get
-                Return BlockEnd : End Get
-            Set(v As String)
-                BlockEnd = v : End Set
-        End Property
-        Public Property mHandle As String
-            Get
-                Return EntryAddress : End Get
-            Set(v As String)
-                EntryAddress = v : End Set
-        End Property
-        Public Property baudName As Integer
-            Get
-                Return EntryType : End Get
-            Set(v As Integer)
-                EntryType = v : End Set
-        End Property
-        Public Property mUID As Integer
-            Get
-                Return DisplayFlag : End Get
-            Set(v As Integer)
-                DisplayFlag = v : End Set
-        End Property
-        Public Property mBaud As Integer
-            Get
-                Return HighValue : End Get
-            Set(v As Integer)
-                HighValue = v : End Set
-        End Property
-        Public Property mDblCur As Integer
-            Get
-                Return LowValue : End Get
-            Set(v As Integer)
-                LowValue = v : End Set
-        End Property
-        Public Property mName As String
-            Get
-                Return Comment : End Get
-            Set(v As String)
-                Comment = v : End Set
-        End Property
     End Structure
 
     ''' <summary>A channel (device driver) type of the box.</summary>
@@ -547,76 +91,24 @@ Partial Module AppState
         Public Name As String
         ''' <summary>1 when the channel reads meters.</summary>
         Public isAmr As Integer
-
-        Public Property DisplayName As String
-            Get
-                Return Name : End Get
-            Set(v As String)
-                Name = v : End Set
-        End Property
     End Structure
 
     ''' <summary>Function lists of a channel type: with the key setting, and without it.</summary>
     Public Structure ChannelFunctions
         Public strWrdFunc() As String
         Public strWrdNone() As String
-
-        Public Property PrimaryNames As String()
-            Get
-                Return strWrdFunc : End Get
-            Set(v As String())
-                strWrdFunc = v : End Set
-        End Property
-        Public Property ExtendedOptions As String()
-            Get
-                Return strWrdFunc : End Get
-            Set(v As String())
-                strWrdFunc = v : End Set
-        End Property
-        Public Property SecondaryNames As String()
-            Get
-                Return strWrdNone : End Get
-            Set(v As String())
-                strWrdNone = v : End Set
-        End Property
-        Public Property Options As String()
-            Get
-                Return strWrdNone : End Get
-            Set(v As String())
-                strWrdNone = v : End Set
-        End Property
     End Structure
 
     ''' <summary>Per device type: the protocol (address) mode and which output-name list it uses.</summary>
     Public Structure DeviceInfoRec
         Public ProtocolMode As Integer
         Public LibType As Integer
-
-        Public Property AddressMode As Integer
-            Get
-                Return ProtocolMode : End Get
-            Set(v As Integer)
-                ProtocolMode = v : End Set
-        End Property
     End Structure
 
     ''' <summary>Per device type: the mode (frame) lists of the IO grid for protocol mode 0 and 1.</summary>
     Public Structure DeviceModeLists
         Public BasicModes() As String
         Public ExtendedModes() As String
-
-        Public Property CoordFrameNames As String()
-            Get
-                Return BasicModes : End Get
-            Set(v As String())
-                BasicModes = v : End Set
-        End Property
-        Public Property RotFormatNames As String()
-            Get
-                Return ExtendedModes : End Get
-            Set(v As String())
-                ExtendedModes = v : End Set
-        End Property
     End Structure
 
     ''' <summary>Per device type: the address-area names offered in the grids' type combos.</summary>
@@ -996,7 +488,7 @@ Partial Module AppState
 
     ''' <summary>
     ''' SQL upload settings. The load code reads the same values through AppSettings
-    ''' (SqlSettingsView) and the check code through SetpointSettings.
+    ''' (SqlSettingsView) and the check code through SqlConfig.
     ''' </summary>
     Public Class SqlSettings
         Public Server As String = ""
@@ -1096,7 +588,7 @@ Partial Module AppState
         End Property
     End Class
 
-    ''' <summary>MQTT upload settings (also MqttPlcset and GroupingSettings).</summary>
+    ''' <summary>MQTT upload settings (also MqttConfig and MqttConfig).</summary>
     Public Class MqttSettings
         Public Broker As String = ""
         Public Port As Integer = 1883
@@ -1137,7 +629,7 @@ Partial Module AppState
         End Property
     End Class
 
-    ''' <summary>SMB/custom upload settings (also SmbPlcset and InputSettings).</summary>
+    ''' <summary>SMB/custom upload settings (also SmbConfig and SmbConfig).</summary>
     Public Class SmbSettings
         ''' <summary>2, 5, 7, 8 or 9, the five entries of the mode combo in that order.</summary>
         Public ModeCode As Integer = 2
@@ -1179,7 +671,7 @@ Partial Module AppState
         End Property
     End Class
 
-    ''' <summary>URL/HTTP upload settings (also UrlPlcset and SoftwareInputSettings).</summary>
+    ''' <summary>URL/HTTP upload settings (also UrlConfig and UrlConfig).</summary>
     Public Class UrlSettings
         Public PM_Head_ItemName As String = ""
         Public PM_Head_ItemLength As Integer = 100

@@ -47,97 +47,19 @@ Partial Module AppState
     Public ModelRow2Value As String = ""
     Public ModelRow19Value As String = ""
 
-    Public Property PrimaryNameText As String
-        Get
-            Return ModelRow2Value : End Get
-        Set(v As String)
-            ModelRow2Value = v : End Set
-    End Property
-    Public Property SecondaryNameText As String
-        Get
-            Return ModelRow19Value : End Get
-        Set(v As String)
-            ModelRow19Value = v : End Set
-    End Property
 #End Region
 
 #Region "Device type"
     ''' <summary>The box's device (driver) type, 0 to 20.</summary>
     Public DeviceType As Integer
     ''' <summary>Unit type; 2 is the reduced model that hides some entries.</summary>
-    Public gUnitType As Integer = 1
+    Public ProtocolVersion As Integer = 1
     Public UnitType As Integer
     Public DeviceConfig As New DeviceSetup
     Public ServerOs As Integer = 1
     Public ModbusType As Integer = 1
     Public CompactMode As Integer
 
-    Public Property cProjId As Integer
-        Get
-            Return DeviceType : End Get
-        Set(v As Integer)
-            DeviceType = v : End Set
-    End Property
-    Public Property AppMode As Integer
-        Get
-            Return DeviceType : End Get
-        Set(v As Integer)
-            DeviceType = v : End Set
-    End Property
-    Public Property T0004_DisType As Integer
-        Get
-            Return DeviceType : End Get
-        Set(v As Integer)
-            DeviceType = v : End Set
-    End Property
-    Public Property DevChoice As Integer
-        Get
-            Return DeviceType : End Get
-        Set(v As Integer)
-            DeviceType = v : End Set
-    End Property
-    Public Property DeviceModel As Integer
-        Get
-            Return DeviceType : End Get
-        Set(v As Integer)
-            DeviceType = v : End Set
-    End Property
-    Public Property FileVariant As Integer
-        Get
-            Return DeviceType : End Get
-        Set(v As Integer)
-            DeviceType = v : End Set
-    End Property
-    Public Property ModelIndex As Integer
-        Get
-            Return DeviceType : End Get
-        Set(v As Integer)
-            DeviceType = v : End Set
-    End Property
-    Public Property gDeviceType As Integer
-        Get
-            Return DeviceType : End Get
-        Set(v As Integer)
-            DeviceType = v : End Set
-    End Property
-    Public Property UseType As Integer
-        Get
-            Return DeviceType : End Get
-        Set(v As Integer)
-            DeviceType = v : End Set
-    End Property
-    Public Property ModelVersion As Integer
-        Get
-            Return gUnitType : End Get
-        Set(v As Integer)
-            gUnitType = v : End Set
-    End Property
-    Public Property ProtocolVersion As Integer
-        Get
-            Return gUnitType : End Get
-        Set(v As Integer)
-            gUnitType = v : End Set
-    End Property
 #End Region
 
 #Region "Catalog and template counts"
@@ -177,40 +99,12 @@ Partial Module AppState
 #Region "Upload targets and data points"
     Public SqlConfig As New SqlSettings
     Public MqttConfig As New MqttSettings
-    Public Config As New SmbSettings
-    Public tAutoItem As New UrlSettings
+    Public SmbConfig As New SmbSettings
+    Public UrlConfig As New UrlSettings
 
     Public ReadOnly Property AppSettings As SqlSettingsView
         Get
             Return New SqlSettingsView(SqlConfig) : End Get
-    End Property
-    Public ReadOnly Property SetpointSettings As SqlSettings
-        Get
-            Return SqlConfig : End Get
-    End Property
-    Public ReadOnly Property MqttPlcset As MqttSettings
-        Get
-            Return MqttConfig : End Get
-    End Property
-    Public ReadOnly Property GroupingSettings As MqttSettings
-        Get
-            Return MqttConfig : End Get
-    End Property
-    Public ReadOnly Property SmbPlcset As SmbSettings
-        Get
-            Return Config : End Get
-    End Property
-    Public ReadOnly Property InputSettings As SmbSettings
-        Get
-            Return Config : End Get
-    End Property
-    Public ReadOnly Property UrlPlcset As UrlSettings
-        Get
-            Return tAutoItem : End Get
-    End Property
-    Public ReadOnly Property SoftwareInputSettings As UrlSettings
-        Get
-            Return tAutoItem : End Get
     End Property
 
     ''' <summary>Capacity of the data-point array.</summary>
@@ -227,44 +121,12 @@ Partial Module AppState
     Public IdentifyCount As Integer
     Public PrintPortCount As Integer
 
-    Public Property MaxAnalogCount As Integer
-        Get
-            Return MaxItem : End Get
-        Set(v As Integer)
-            MaxItem = v : End Set
-    End Property
-    Public Property ItemNumber As Integer
-        Get
-            Return AnalogEntryCount : End Get
-        Set(v As Integer)
-            AnalogEntryCount = v : End Set
-    End Property
-    Public ReadOnly Property ParamRecords As GridRecord()
-        Get
-            Return PLCAddr : End Get
-    End Property
-    Public ReadOnly Property UploadRecords As GridRecord()
-        Get
-            Return PLCAddr : End Get
-    End Property
-    Public ReadOnly Property AnalogEntries As GridRecord()
-        Get
-            Return PLCAddr : End Get
-    End Property
 
     ''' <summary>Rows of the IO grid.</summary>
     Public IoInRows(IoRowCapacity - 1) As ParamRow
     ''' <summary>Row definitions read from a parameter file.</summary>
     Public ParamRows(IoRowCapacity - 1) As ParamRow
 
-    Public ReadOnly Property IndexedParams As ParamRow()
-        Get
-            Return IoInRows : End Get
-    End Property
-    Public ReadOnly Property DiscreteEntries As ParamRow()
-        Get
-            Return IoInRows : End Get
-    End Property
 #End Region
 
 #Region "Channel grid"
@@ -278,60 +140,18 @@ Partial Module AppState
     ''' <summary>0 fills a missing count with the default instead of failing.</summary>
     Public csCheckDefault As Integer
     ''' <summary>Highest network interface in NameOptions; later entries are serial ports.</summary>
-    Public csDurationLimit As Integer = 9
+    Public MaxEntryNameIndex As Integer = 9
     Public gViewInforNotice As Integer
     Public gInfoViewPart As String = "The view part sets which values the box shows on its display."
 
-    Public ReadOnly Property UserRows As RowData()
-        Get
-            Return ScanRows : End Get
-    End Property
-    Public ReadOnly Property gMbConfig As RowData()
-        Get
-            Return ScanRows : End Get
-    End Property
-    Public ReadOnly Property PresetRows As RowData()
-        Get
-            Return ScanRows : End Get
-    End Property
-    Public Property MaxEntryNameIndex As Integer
-        Get
-            Return csDurationLimit : End Get
-        Set(v As Integer)
-            csDurationLimit = v : End Set
-    End Property
 
     Public gCfgChannel() As ChannelDef = MakeChannels()
     Public gCfgWrdFunc() As ChannelFunctions = MakeChannelFunctions()
 
-    Public ReadOnly Property csItems As ChannelDef()
-        Get
-            Return gCfgChannel : End Get
-    End Property
-    Public ReadOnly Property TypeDefinitions As ChannelDef()
-        Get
-            Return gCfgChannel : End Get
-    End Property
-    Public ReadOnly Property csItemOptions As ChannelFunctions()
-        Get
-            Return gCfgWrdFunc : End Get
-    End Property
-    Public ReadOnly Property ParameterOptions As ChannelFunctions()
-        Get
-            Return gCfgWrdFunc : End Get
-    End Property
 
     ''' <summary>Interfaces of the box: 1 to 9 network, from 10 serial; entry 0 is unused.</summary>
     Public NameOptions() As String = {"None", "LAN1", "LAN2", "LAN3", "LAN4", "WAN1", "WAN2", "WLAN", "LTE", "VPN", "COM1", "COM2", "COM3", "COM4"}
     ''' <summary>The IO grid's type column and the description it sets (MapCellValueFromLookup).</summary>
-    Public ReadOnly Property gCfgSelectName As String()
-        Get
-            Return TypeNames : End Get
-    End Property
-    Public ReadOnly Property gCfgSelectFlg As String()
-        Get
-            Return TypeDescriptions : End Get
-    End Property
 #End Region
 
 #Region "Parameter file records"
@@ -344,32 +164,6 @@ Partial Module AppState
     Public SequenceCount As Integer
     Public Relations(UnitRowCapacity) As RelationRec
 
-    Public ReadOnly Property BlockA As RowSetA
-        Get
-            Return RowSet1 : End Get
-    End Property
-    Public ReadOnly Property BlockB As RowSetB
-        Get
-            Return RowSet2 : End Get
-    End Property
-    Public ReadOnly Property BlockC As RowSetC
-        Get
-            Return RowSet3 : End Get
-    End Property
-    Public ReadOnly Property BlockD As RowSetD
-        Get
-            Return RowSet4 : End Get
-    End Property
-    Public ReadOnly Property Blocks As SequenceRec()
-        Get
-            Return Sequences : End Get
-    End Property
-    Public Property BlockCount As Integer
-        Get
-            Return SequenceCount : End Get
-        Set(v As Integer)
-            SequenceCount = v : End Set
-    End Property
 
     ' The trailer values of a parameter file, in the order the export writes them.
     Public TotalTime As Integer
@@ -387,84 +181,6 @@ Partial Module AppState
     ''' <summary>1 to 4 selects the row set written; above 0 the sequences are written too.</summary>
     Public SwitchMode As Integer
 
-    Public Property HeaderValue1 As Integer
-        Get
-            Return TotalTime : End Get
-        Set(v As Integer)
-            TotalTime = v : End Set
-    End Property
-    Public Property HeaderValue2 As String
-        Get
-            Return PacketLength : End Get
-        Set(v As String)
-            PacketLength = v : End Set
-    End Property
-    Public Property HeaderValue3 As Integer
-        Get
-            Return SeqCount : End Get
-        Set(v As Integer)
-            SeqCount = v : End Set
-    End Property
-    Public Property HeaderValue4 As String
-        Get
-            Return StepCount : End Get
-        Set(v As String)
-            StepCount = v : End Set
-    End Property
-    Public Property HeaderValue5 As String
-        Get
-            Return PreSeqCount : End Get
-        Set(v As String)
-            PreSeqCount = v : End Set
-    End Property
-    Public Property HeaderValue6 As Integer
-        Get
-            Return LedGroupCount : End Get
-        Set(v As Integer)
-            LedGroupCount = v : End Set
-    End Property
-    Public Property HeaderValue7 As Integer
-        Get
-            Return LedStateLength : End Get
-        Set(v As Integer)
-            LedStateLength = v : End Set
-    End Property
-    Public Property HeaderValue8 As String
-        Get
-            Return SequenceLength : End Get
-        Set(v As String)
-            SequenceLength = v : End Set
-    End Property
-    Public Property HeaderValue9 As Integer
-        Get
-            Return PwmValueMode : End Get
-        Set(v As Integer)
-            PwmValueMode = v : End Set
-    End Property
-    Public Property HeaderValue10 As Integer
-        Get
-            Return LedCount : End Get
-        Set(v As Integer)
-            LedCount = v : End Set
-    End Property
-    Public Property HeaderValue11 As Integer
-        Get
-            Return RelayCount : End Get
-        Set(v As Integer)
-            RelayCount = v : End Set
-    End Property
-    Public Property HeaderValue12 As Integer
-        Get
-            Return PwmChannelCount : End Get
-        Set(v As Integer)
-            PwmChannelCount = v : End Set
-    End Property
-    Public Property HeaderValue13 As Integer
-        Get
-            Return SwitchMode : End Get
-        Set(v As Integer)
-            SwitchMode = v : End Set
-    End Property
 
     ''' <summary>File prefixes of the four relation kinds.</summary>
     Public KindNames() As String = {"led", "relay", "pwm", "switch"}
@@ -491,12 +207,6 @@ Partial Module AppState
     ''' <summary>This box's own host number; a host tag equal to it is not shown.</summary>
     Public LocalLinkCode As Integer = 1
 
-    Public Property axz As Integer
-        Get
-            Return LocalLinkCode : End Get
-        Set(v As Integer)
-            LocalLinkCode = v : End Set
-    End Property
 #End Region
 
 #Region "Name tables"
@@ -512,60 +222,8 @@ Partial Module AppState
     ''' <summary>SMB row types, by position: kinds 0, 1, 6, 8, 9, 10.</summary>
     Public DetailTypeNames() As String = KindList(0, 1, 6, 8, 9, 10)
     ''' <summary>URL row types, by position: kinds 7, 3, 4, 12, 0, 5, 11, 6, 2, 13, 1, 8, 9, 10.</summary>
-    Public Ty() As String = KindList(7, 3, 4, 12, 0, 5, 11, 6, 2, 13, 1, 8, 9, 10)
+    Public UrlTypeNames() As String = KindList(7, 3, 4, 12, 0, 5, 11, 6, 2, 13, 1, 8, 9, 10)
 
-    Public ReadOnly Property maddress As String()
-        Get
-            Return RowTypes : End Get
-    End Property
-    Public ReadOnly Property GridOneAreaNames As String()
-        Get
-            Return RowTypes : End Get
-    End Property
-    Public ReadOnly Property GroupLabels1 As String()
-        Get
-            Return RowTypes : End Get
-    End Property
-    Public ReadOnly Property SetpointNames As String()
-        Get
-            Return RowTypes : End Get
-    End Property
-    Public ReadOnly Property modestr As String()
-        Get
-            Return ItemTypeNames : End Get
-    End Property
-    Public ReadOnly Property GridTwoAreaNames As String()
-        Get
-            Return ItemTypeNames : End Get
-    End Property
-    Public ReadOnly Property GroupLabels2 As String()
-        Get
-            Return ItemTypeNames : End Get
-    End Property
-    Public ReadOnly Property smbmodestr As String()
-        Get
-            Return DetailTypeNames : End Get
-    End Property
-    Public ReadOnly Property GridThreeAreaNames As String()
-        Get
-            Return DetailTypeNames : End Get
-    End Property
-    Public ReadOnly Property GroupLabels3 As String()
-        Get
-            Return DetailTypeNames : End Get
-    End Property
-    Public ReadOnly Property urlmodestr As String()
-        Get
-            Return Ty : End Get
-    End Property
-    Public ReadOnly Property GridFourAreaNames As String()
-        Get
-            Return Ty : End Get
-    End Property
-    Public ReadOnly Property GroupLabels4 As String()
-        Get
-            Return Ty : End Get
-    End Property
 
     ''' <summary>Status of a data point; StatusTostr and ParseDataType convert it.</summary>
     Public statusstr() As String = {"Disabled", "Enabled", "On change"}
@@ -586,31 +244,7 @@ Partial Module AppState
     Public RowTypeNames() As String = Array.ConvertAll(TypeNames, Function(s) LCase(s))
     ''' <summary>States of a catalog group row: off, on, on with extras, name only.</summary>
 
-    Public ReadOnly Property OT_POS_STATE_NAMES As String()
-        Get
-            Return FormatNames : End Get
-    End Property
-    Public ReadOnly Property PARAM_TYPE_NAMES As String()
-        Get
-            Return TypeNames : End Get
-    End Property
-    Public ReadOnly Property Datatype As String()
-        Get
-            Return OptionNames : End Get
-    End Property
-    Public ReadOnly Property OT_POSITION_NAMES As String()
-        Get
-            Return Catalog.GroupStates : End Get
-    End Property
     ''' <summary>The choices of a template's first entry (off, on, on extended).</summary>
-    Public ReadOnly Property gExtendModes As String()
-        Get
-            Return TextHelper.awq : End Get
-    End Property
-    Public ReadOnly Property OT_MP_POSITION_NAMES As String()
-        Get
-            Return gExtendModes : End Get
-    End Property
 
     Public NoteToolTip As String = "This parameter has a note; see the manual of the box."
     Public WarningToolTip As String = "Changing this parameter can cut the connection to the box."
@@ -622,18 +256,6 @@ Partial Module AppState
     Public DeviceModes() As DeviceModeLists = MakeModeLists()
     Public DeviceLibs() As DeviceLib = MakeLibs()
 
-    Public ReadOnly Property DeviceInfos As DeviceInfoRec()
-        Get
-            Return DeviceInfo : End Get
-    End Property
-    Public ReadOnly Property ProjectSettings As DeviceInfoRec()
-        Get
-            Return DeviceInfo : End Get
-    End Property
-    Public ReadOnly Property ProjectLists As DeviceModeLists()
-        Get
-            Return DeviceModes : End Get
-    End Property
 
     Private Function KindList(ByVal ParamArray kinds() As Integer) As String()
         Return Array.ConvertAll(kinds, Function(k) KindTexts(k))

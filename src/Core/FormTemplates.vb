@@ -206,12 +206,12 @@ Module FormTemplates
                 .azw = Resources.UiStrings.cpv
                 .azx = 1
                 .azy = True
-                ReDim .azz(UBound(TextHelper.awq))
+                ReDim .azz(UBound(TextHelper.ExtendModes))
                 ' An entry equal to big is skipped, but its slot keeps its place and stays
                 ' Nothing. The array keeps the source length, and consumers must allow for empty
                 ' slots.
-                For idx = 0 To UBound(TextHelper.awq)
-                    If TextHelper.awq(idx) <> Resources.UiStrings.big Then .azz(idx) = TextHelper.awq(idx)
+                For idx = 0 To UBound(TextHelper.ExtendModes)
+                    If TextHelper.ExtendModes(idx) <> Resources.UiStrings.big Then .azz(idx) = TextHelper.ExtendModes(idx)
                 Next
             End With
             fieldIndex = 1
@@ -375,9 +375,9 @@ Module FormTemplates
                 .azw = Resources.UiStrings.cpv
                 .azx = 1
                 .azy = True
-                ReDim .azz(UBound(TextHelper.awq))
-                For idx = 0 To UBound(TextHelper.awq)
-                    If TextHelper.awq(idx) <> Resources.UiStrings.big Then .azz(idx) = TextHelper.awq(idx)
+                ReDim .azz(UBound(TextHelper.ExtendModes))
+                For idx = 0 To UBound(TextHelper.ExtendModes)
+                    If TextHelper.ExtendModes(idx) <> Resources.UiStrings.big Then .azz(idx) = TextHelper.ExtendModes(idx)
                 Next
             End With
             fieldIndex = 1

@@ -10,7 +10,7 @@ Module TextHelper
     Public avj As Integer = 0
     ''' <summary>Section count plus 10: 12 gives sections 0 and 1.</summary>
     Public avb As Integer = 12
-    Public awq() As String = {"Off", "On", "On, alarm"}
+    Public ExtendModes() As String = {"Off", "On", "On, alarm"}
     Public awm() As String = {"Disabled", "Enabled"}
     Public aww() As String = {"None", "SMTP", "SMTP SSL", "SMTP TLS"}
 

@@ -11,7 +11,7 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Clicking the first column of a group header row toggles that group. The minus image marks an
     ''' expanded group and the right-arrow image a collapsed one. Rows whose name cell equals
-    ''' OT_POSITION_NAMES(0) are never toggled.
+    ''' GroupStates(0) are never toggled.
     ''' </summary>
     Private Sub OnPrimaryGridCellClick(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.DataGridViewCellEventArgs)
         Dim index As Integer
@@ -22,7 +22,7 @@ Partial Public Class frmMain
         If eventArgs.ColumnIndex = 0 Then
             index = eventArgs.RowIndex
             If index >= 0 And index < Me.dgvRobotPositions.Rows.Count Then
-                If Not (Trim(dgvRobotPositions.Rows(index).Cells(2).Value.ToString) = AppState.OT_POSITION_NAMES(0)) Then
+                If Not (Trim(dgvRobotPositions.Rows(index).Cells(2).Value.ToString) = Catalog.GroupStates(0)) Then
 
                     ' Object.Equals on Image instances compares references, so only a cell holding
                     ' the very image from imgTreeMinus or imgTreeRight is recognised. A cell
@@ -63,7 +63,7 @@ Partial Public Class frmMain
         If eventArgs.ColumnIndex = 0 Then
             index = eventArgs.RowIndex
             If index >= 0 And index < Me.dgvMotionProgPositions.Rows.Count Then
-                If Not (Trim(dgvMotionProgPositions.Rows(index).Cells(2).Value.ToString) = AppState.OT_MP_POSITION_NAMES(0)) Then
+                If Not (Trim(dgvMotionProgPositions.Rows(index).Cells(2).Value.ToString) = TextHelper.ExtendModes(0)) Then
 
                     If Object.Equals(dgvMotionProgPositions.Rows(index).Cells(0).Value, Me.imgTreeMinus.Image) Then
                         dgvMotionProgPositions.Rows(index).Cells(0).Value = Me.imgTreeRight.Image
@@ -110,16 +110,16 @@ Partial Public Class frmMain
         End If
 
         'Pos No must be one of values from list
-        tmpOtPos.cType = -1
-        ' The type text must equal a PARAM_TYPE_NAMES entry exactly, without trimming. The
-        ' matching index becomes cType.
-        For i = 0 To UBound(AppState.PARAM_TYPE_NAMES)
-            If Me.dgvParamRows.Rows(rowIdx).Cells(1).Value.ToString = AppState.PARAM_TYPE_NAMES(i) Then
-                tmpOtPos.cType = i
+        tmpOtPos.TypeIndex = -1
+        ' The type text must equal a TypeNames entry exactly, without trimming. The
+        ' matching index becomes TypeIndex.
+        For i = 0 To UBound(AppState.TypeNames)
+            If Me.dgvParamRows.Rows(rowIdx).Cells(1).Value.ToString = AppState.TypeNames(i) Then
+                tmpOtPos.TypeIndex = i
                 Exit For
             End If
         Next
-        If tmpOtPos.cType < 0 Then
+        If tmpOtPos.TypeIndex < 0 Then
             AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.PosNoNotValid())
             ValidateRowToRecord = -2
             Exit Function
@@ -140,14 +140,14 @@ Partial Public Class frmMain
         ' Under project 16 flags are free text that must be non-empty, and a leading number in it
         ' must lie from 0 to 65535. Other projects need a number from 1 to 65535. Either fits the
         ' UShort below.
-        If (AppState.cProjId = 16 And (tmpString = UiStrings.EmptyText() Or tempErr < 0 Or tempErr > 65535)) Or (Not AppState.cProjId = 16 And (tempErr < 1 Or tempErr > 65535)) Then
+        If (AppState.DeviceType = 16 And (tmpString = UiStrings.EmptyText() Or tempErr < 0 Or tempErr > 65535)) Or (Not AppState.DeviceType = 16 And (tempErr < 1 Or tempErr > 65535)) Then
             AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.FlagsNotValid())
             ValidateRowToRecord = -3
             Exit Function
         End If
         ' Val reads only the leading number, so under project 16 non-numeric flags text is stored
         ' as 0.
-        tmpOtPos.cFlags = CType(Val(dgvParamRows.Rows(rowIdx).Cells(3).Value), UShort)
+        tmpOtPos.Address = CType(Val(dgvParamRows.Rows(rowIdx).Cells(3).Value), UShort)
 
         'Must contain x value or rx value
         If IsNothing(Me.dgvParamRows.Rows(rowIdx).Cells(4).Value) Then
@@ -156,25 +156,25 @@ Partial Public Class frmMain
             Exit Function
         End If
 
-        tmpOtPos.cFrame = -1
-        ' AddressMode 0 looks the frame up in CoordFrameNames, any other mode in RotFormatNames.
-        ' cFrame is the index in whichever list was searched.
-        If AppState.ProjectSettings(AppState.cProjId).AddressMode = 0 Then
-            For i = 0 To UBound(AppState.ProjectLists(AppState.cProjId).CoordFrameNames)
-                If Me.dgvParamRows.Rows(rowIdx).Cells(4).Value.ToString = AppState.ProjectLists(AppState.cProjId).CoordFrameNames(i) Then
-                    tmpOtPos.cFrame = i
+        tmpOtPos.ModeIndex = -1
+        ' ProtocolMode 0 looks the frame up in BasicModes, any other mode in ExtendedModes.
+        ' ModeIndex is the index in whichever list was searched.
+        If AppState.DeviceInfo(AppState.DeviceType).ProtocolMode = 0 Then
+            For i = 0 To UBound(AppState.DeviceModes(AppState.DeviceType).BasicModes)
+                If Me.dgvParamRows.Rows(rowIdx).Cells(4).Value.ToString = AppState.DeviceModes(AppState.DeviceType).BasicModes(i) Then
+                    tmpOtPos.ModeIndex = i
                     Exit For
                 End If
             Next
         Else
-            For i = 0 To UBound(AppState.ProjectLists(AppState.cProjId).RotFormatNames)
-                If Me.dgvParamRows.Rows(rowIdx).Cells(4).Value.ToString = AppState.ProjectLists(AppState.cProjId).RotFormatNames(i) Then
-                    tmpOtPos.cFrame = i
+            For i = 0 To UBound(AppState.DeviceModes(AppState.DeviceType).ExtendedModes)
+                If Me.dgvParamRows.Rows(rowIdx).Cells(4).Value.ToString = AppState.DeviceModes(AppState.DeviceType).ExtendedModes(i) Then
+                    tmpOtPos.ModeIndex = i
                     Exit For
                 End If
             Next
         End If
-        If tmpOtPos.cFrame < 0 Then
+        If tmpOtPos.ModeIndex < 0 Then
             AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.FrameNotValid())
             ValidateRowToRecord = -5
             Exit Function
@@ -190,24 +190,24 @@ Partial Public Class frmMain
             ValidateRowToRecord = -6
             Exit Function
         End If
-        tmpOtPos.cYValue = Me.dgvParamRows.Rows(rowIdx).Cells(5).Value
+        tmpOtPos.DataValue = Me.dgvParamRows.Rows(rowIdx).Cells(5).Value
 
         'Read and check VarState
         If Me.dgvParamRows.Columns(6).Visible Then
-            ' A state text matching no OT_POS_STATE_NAMES entry, or an empty cell, gives 2. When
-            ' column 7 is visible its number overrides this. With both columns hidden, cVarState keeps
+            ' A state text matching no FormatNames entry, or an empty cell, gives 2. When
+            ' column 7 is visible its number overrides this. With both columns hidden, FormatIndex keeps
             ' the zero of the record reset above.
-            tmpOtPos.cVarState = 2
-            For i = 0 To UBound(AppState.OT_POS_STATE_NAMES)
-                If CStr(Me.dgvParamRows.Rows(rowIdx).Cells(6).Value) = AppState.OT_POS_STATE_NAMES(i) Then
-                    tmpOtPos.cVarState = i
+            tmpOtPos.FormatIndex = 2
+            For i = 0 To UBound(AppState.FormatNames)
+                If CStr(Me.dgvParamRows.Rows(rowIdx).Cells(6).Value) = AppState.FormatNames(i) Then
+                    tmpOtPos.FormatIndex = i
                     Exit For
                 End If
             Next
         End If
 
         If Me.dgvParamRows.Columns(7).Visible Then
-            tmpOtPos.cVarState = CInt(Val(Me.dgvParamRows.Rows(rowIdx).Cells(7).Value))
+            tmpOtPos.FormatIndex = CInt(Val(Me.dgvParamRows.Rows(rowIdx).Cells(7).Value))
         End If
 
         p = tmpOtPos
@@ -233,7 +233,7 @@ Partial Public Class frmMain
             If colIdx = col Then
                 ' Under project 4 the type cell follows the name: 1 when it contains BitMarker,
                 ' otherwise 0.
-                If AppState.cProjId = 4 Then
+                If AppState.DeviceType = 4 Then
                     If InStr(tmpString, UiStrings.BitMarker()) <> 0 Then
                         dgv.Rows(rowIdx).Cells(typeCol).Value = 1
                     Else
@@ -245,7 +245,7 @@ Partial Public Class frmMain
                     dgv.Rows(rowIdx).Cells(valueCol).Value = UiStrings.EmptyText()
                 End If
 
-                If AppState.cProjId = 19 Then
+                If AppState.DeviceType = 19 Then
                     If InStr(tmpString, UiStrings.TextMarkerA()) > 0 Or InStr(tmpString, UiStrings.TextMarkerB()) > 0 Then
                         If dgv.Rows(rowIdx).Cells(valueCol).Value.ToString = UiStrings.EmptyText() Then dgv.Rows(rowIdx).Cells(valueCol).Value = UiStrings.TextTypeValue()
                     ElseIf dgv.Rows(rowIdx).Cells(valueCol).Value.ToString = UiStrings.TextTypeValue() Then
@@ -261,7 +261,7 @@ Partial Public Class frmMain
             If colIdx = valueCol AndAlso InStr(tmpString, UiStrings.AddressMarker()) > 0 AndAlso Not IsNothing(dgv.Rows(rowIdx).Cells(valueCol).Value) Then
                 addrText = dgv.Rows(rowIdx).Cells(valueCol).Value.ToString
                 tmpIdx = -1
-                If AppState.cProjId = 6 Then
+                If AppState.DeviceType = 6 Then
                     dgv.Rows(rowIdx).Cells(valueCol).Value = AppState.ExtractAddressType(addrText, tmpIdx, False)
                 Else
                     dgv.Rows(rowIdx).Cells(valueCol).Value = AppState.ExtractAddressType(addrText, tmpIdx, True)
@@ -271,10 +271,10 @@ Partial Public Class frmMain
                 End If
 
                 If tmpIdx >= 0 Then
-                    If AppState.ProjectSettings(AppState.cProjId).AddressMode = 0 Then
-                        dgv.Rows(rowIdx).Cells(col).Value = AppState.ProjectLists(AppState.cProjId).CoordFrameNames(tmpIdx)
+                    If AppState.DeviceInfo(AppState.DeviceType).ProtocolMode = 0 Then
+                        dgv.Rows(rowIdx).Cells(col).Value = AppState.DeviceModes(AppState.DeviceType).BasicModes(tmpIdx)
                     Else
-                        dgv.Rows(rowIdx).Cells(col).Value = AppState.ProjectLists(AppState.cProjId).RotFormatNames(tmpIdx)
+                        dgv.Rows(rowIdx).Cells(col).Value = AppState.DeviceModes(AppState.DeviceType).ExtendedModes(tmpIdx)
                     End If
                 End If
             End If
@@ -293,8 +293,8 @@ Partial Public Class frmMain
         Dim valueCol As Integer = col + 1
         Dim dataCol As Integer = col + 2
 
-        ' RecordKind 10 always gets FixedTypeName written over whatever type was entered.
-        If rec.RecordKind = 10 Then
+        ' Kind 10 always gets FixedTypeName written over whatever type was entered.
+        If rec.Kind = 10 Then
             dgv.Rows(rowIdx).Cells(col).Value = UiStrings.FixedTypeName()
         End If
 
@@ -321,18 +321,18 @@ Partial Public Class frmMain
             If gridNo = 1 Then
                 ' The area cell is hard-coded as column 1, not taken from col. A gridNo outside 1
                 ' to 4 leaves it alone.
-                dgv.Rows(rowIdx).Cells(1).Value = AppState.GridOneAreaNames(8)
+                dgv.Rows(rowIdx).Cells(1).Value = AppState.RowTypes(8)
             ElseIf gridNo = 2 Then
-                dgv.Rows(rowIdx).Cells(1).Value = AppState.GridTwoAreaNames(9)
+                dgv.Rows(rowIdx).Cells(1).Value = AppState.ItemTypeNames(9)
             ElseIf gridNo = 3 Then
-                dgv.Rows(rowIdx).Cells(1).Value = AppState.GridThreeAreaNames(4)
+                dgv.Rows(rowIdx).Cells(1).Value = AppState.DetailTypeNames(4)
             ElseIf gridNo = 4 Then
-                dgv.Rows(rowIdx).Cells(1).Value = AppState.GridFourAreaNames(12)
+                dgv.Rows(rowIdx).Cells(1).Value = AppState.UrlTypeNames(12)
             End If
         End If
 
         'Address value
-        If Not dgv.Columns(valueCol).Visible And Not AppState.cProjId = 12 Then
+        If Not dgv.Columns(valueCol).Visible And Not AppState.DeviceType = 12 Then
             dgv.Rows(rowIdx).Cells(valueCol).Value = UiStrings.EmptyText()
         End If
         If IsNothing(dgv.Rows(rowIdx).Cells(valueCol).Value) Then
@@ -342,11 +342,11 @@ Partial Public Class frmMain
         tmpString = Replace(tmpString, UiStrings.StripCharA(), UiStrings.ReplaceText())
         tmpString = Replace(tmpString, UiStrings.StripCharB(), UiStrings.ReplaceText())
 
-        If AppState.cProjId = 4 Or AppState.cProjId = 5 Or AppState.cProjId = 7 Or AppState.cProjId = 15 Then
+        If AppState.DeviceType = 4 Or AppState.DeviceType = 5 Or AppState.DeviceType = 7 Or AppState.DeviceType = 15 Then
             If tmpString = UiStrings.EmptyText() Then
                 tmpString = UiStrings.DefaultFlags()
             End If
-        ElseIf AppState.cProjId = 12 Then
+        ElseIf AppState.DeviceType = 12 Then
             ' Under project 12 only type 6 needs an address. Every other type is forced to
             ' DefaultValue.
             If tmpString = UiStrings.EmptyText() And rec.AddrType = 6 Then
@@ -357,7 +357,7 @@ Partial Public Class frmMain
             If rec.AddrType <> 6 Then
                 tmpString = UiStrings.DefaultValue()
             End If
-        ElseIf AppState.cProjId = 18 Then
+        ElseIf AppState.DeviceType = 18 Then
             ' Under project 18 only type 0 keeps its address, and zero or negative values become
             ' MinimumValue.
             If rec.AddrType <> 0 Then
@@ -407,10 +407,10 @@ Partial Public Class frmMain
             Exit Function
         End If
 
-        ' 9 marks no match in OT_POS_STATE_NAMES.
+        ' 9 marks no match in FormatNames.
         rec.StateIndex = 9
-        For i = 0 To UBound(AppState.OT_POS_STATE_NAMES)
-            If Trim(dgv.Rows(rowIdx).Cells(dataCol + 1).Value.ToString) = AppState.OT_POS_STATE_NAMES(i) Then
+        For i = 0 To UBound(AppState.FormatNames)
+            If Trim(dgv.Rows(rowIdx).Cells(dataCol + 1).Value.ToString) = AppState.FormatNames(i) Then
                 rec.StateIndex = CByte(i)
                 Exit For
             End If
@@ -425,23 +425,23 @@ Partial Public Class frmMain
         End If
 
         tmpIdx = 0
-        ' State 0 with a nonzero AccessMode is accepted only for the combinations listed. Any
+        ' State 0 with a nonzero Direction is accepted only for the combinations listed. Any
         ' non-negative tmpIdx means accepted, and the values are only markers. Project 17 shares
         ' 16's rule.
-        If rec.StateIndex = 0 And rec.AccessMode > 0 Then
+        If rec.StateIndex = 0 And rec.Direction > 0 Then
             tmpIdx = -1
             If rec.AddrType = 101 Then tmpIdx = 101
-            If AppState.cProjId = 2 And (rec.AddrType <= 3 Or rec.AddrType = 6) Then tmpIdx = 2
-            If AppState.cProjId = 3 And AppState.ProjectSettings(AppState.cProjId).AddressMode > 0 Then tmpIdx = 3
-            If AppState.cProjId = 4 And rec.AddrType <= 3 Then tmpIdx = 4
-            If AppState.cProjId = 5 And rec.AddrType <= 3 Then tmpIdx = 5
-            If AppState.cProjId = 6 And rec.AddrType = 0 Then tmpIdx = 6
-            If AppState.cProjId = 7 And rec.AddrType <= 3 Then tmpIdx = 7
-            If AppState.cProjId = 12 Then tmpIdx = 12
-            If AppState.cProjId = 14 Then tmpIdx = 14
-            If AppState.cProjId = 16 Then tmpIdx = 16
-            If AppState.cProjId = 17 Then tmpIdx = 16
-            If AppState.cProjId = 18 Then tmpIdx = 18
+            If AppState.DeviceType = 2 And (rec.AddrType <= 3 Or rec.AddrType = 6) Then tmpIdx = 2
+            If AppState.DeviceType = 3 And AppState.DeviceInfo(AppState.DeviceType).ProtocolMode > 0 Then tmpIdx = 3
+            If AppState.DeviceType = 4 And rec.AddrType <= 3 Then tmpIdx = 4
+            If AppState.DeviceType = 5 And rec.AddrType <= 3 Then tmpIdx = 5
+            If AppState.DeviceType = 6 And rec.AddrType = 0 Then tmpIdx = 6
+            If AppState.DeviceType = 7 And rec.AddrType <= 3 Then tmpIdx = 7
+            If AppState.DeviceType = 12 Then tmpIdx = 12
+            If AppState.DeviceType = 14 Then tmpIdx = 14
+            If AppState.DeviceType = 16 Then tmpIdx = 16
+            If AppState.DeviceType = 17 Then tmpIdx = 16
+            If AppState.DeviceType = 18 Then tmpIdx = 18
         End If
         If tmpIdx < 0 Then
             AddInfor(2, rowIdx, UiStrings.LinePrefix() & CStr(rowIdx + 1) & UiStrings.StateNotAllowed())
@@ -450,21 +450,21 @@ Partial Public Class frmMain
         End If
 
         ' Forced after the state check, so a kind-10 row's entered state still had to pass it.
-        If rec.RecordKind = 10 Then
+        If rec.Kind = 10 Then
             rec.StateIndex = 2
         End If
 
         ' Types below 101 are parsed and re-formatted so the cell shows the canonical text.
         ' Project 12 type 6 parses the address column, and all others parse the data column.
         If rec.AddrType < 101 Then
-            If AppState.cProjId = 12 And rec.AddrType = 6 Then
-                AppState.ParseAddressValue(AppState.cProjId, rec.AddrType, Trim(dgv.Rows(rowIdx).Cells(valueCol).Value.ToString), rec.AddrValue, rec.BitIndex, rec.StateIndex)
-                dgv.Rows(rowIdx).Cells(valueCol).Value = AppState.FormatAddressValue(AppState.cProjId, rec.AddrType, rec.AddrValue, rec.BitIndex, rec.StateIndex).Trim
+            If AppState.DeviceType = 12 And rec.AddrType = 6 Then
+                AppState.ParseAddressValue(AppState.DeviceType, rec.AddrType, Trim(dgv.Rows(rowIdx).Cells(valueCol).Value.ToString), rec.AddrValue, rec.BitIndex, rec.StateIndex)
+                dgv.Rows(rowIdx).Cells(valueCol).Value = AppState.FormatAddressValue(AppState.DeviceType, rec.AddrType, rec.AddrValue, rec.BitIndex, rec.StateIndex).Trim
                 rec.DataValue = Replace(dgv.Rows(rowIdx).Cells(dataCol).Value.ToString.Trim, UiStrings.StripCharA(), UiStrings.ReplaceText())
                 dgv.Rows(rowIdx).Cells(dataCol).Value = rec.DataValue.ToString
             Else
-                AppState.ParseAddressValue(AppState.cProjId, rec.AddrType, Trim(dgv.Rows(rowIdx).Cells(dataCol).Value.ToString), rec.DataValue, rec.BitIndex, rec.StateIndex)
-                dgv.Rows(rowIdx).Cells(dataCol).Value = AppState.FormatAddressValue(AppState.cProjId, rec.AddrType, rec.DataValue, rec.BitIndex, rec.StateIndex).Trim
+                AppState.ParseAddressValue(AppState.DeviceType, rec.AddrType, Trim(dgv.Rows(rowIdx).Cells(dataCol).Value.ToString), rec.DataValue, rec.BitIndex, rec.StateIndex)
+                dgv.Rows(rowIdx).Cells(dataCol).Value = AppState.FormatAddressValue(AppState.DeviceType, rec.AddrType, rec.DataValue, rec.BitIndex, rec.StateIndex).Trim
             End If
 
             ' BitIndex is kept only for state 0.
@@ -475,7 +475,7 @@ Partial Public Class frmMain
             ' A trailing bracketed part is split off as the address. With one-character brackets,
             ' 7 characters with the opening bracket at position 5 give character 6 as AddrValue
             ' and the first 4 as DataValue. Empty brackets leave both unchanged.
-            If AppState.cProjId = 2 And AppState.ProjectSettings(AppState.cProjId).AddressMode <> 0 And rec.AddrType = 0 Then
+            If AppState.DeviceType = 2 And AppState.DeviceInfo(AppState.DeviceType).ProtocolMode <> 0 And rec.AddrType = 0 Then
                 tmpIdx = InStr(CStr(rec.DataValue), UiStrings.OpenBracket())
                 If tmpIdx > 0 And Mid(CStr(rec.DataValue), Len(rec.DataValue), 1) = UiStrings.CloseBracket() Then
                     tmpString = Mid(CStr(rec.DataValue), tmpIdx + 1, Len(rec.DataValue) - tmpIdx - 1)
@@ -486,7 +486,7 @@ Partial Public Class frmMain
                 End If
             End If
 
-            If AppState.cProjId = 19 And rec.AddrType = 5 Then
+            If AppState.DeviceType = 19 And rec.AddrType = 5 Then
                 ' The time text is only checked here; the parsed value is not stored.
                 tmpIdx = ValueConverter.ParseTimeText(dgv.Rows(rowIdx).Cells(dataCol).Value.ToString)
                 If tmpIdx < 0 Then

@@ -14,7 +14,7 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' Returns -1 unless the unit type is 1. Otherwise it writes the flag into
-    ''' gCfgChannel(gDeviceType).isAmr and returns it, so every call changes AppState.
+    ''' gCfgChannel(DeviceType).isAmr and returns it, so every call changes AppState.
     ''' </summary>
     Private Function ResolveTypeFlag() As Integer
         Dim result As Integer
@@ -22,32 +22,32 @@ Partial Public Class frmMain
         Dim rowIndex As Integer
         Dim strCheck As String, temp() As String
 
-        If AppState.gUnitType <> 1 Then
+        If AppState.ProtocolVersion <> 1 Then
             result = -1
-        ElseIf AppState.gDeviceType = 16 Or AppState.gDeviceType = 18 Then
-            AppState.gCfgChannel(AppState.gDeviceType).isAmr = 1
-            result = AppState.gCfgChannel(AppState.gDeviceType).isAmr
-        ElseIf AppState.gDeviceType <> 2 And AppState.gDeviceType <> 3 And AppState.gDeviceType <> 17 Then
-            AppState.gCfgChannel(AppState.gDeviceType).isAmr = 0
-            result = AppState.gCfgChannel(AppState.gDeviceType).isAmr
+        ElseIf AppState.DeviceType = 16 Or AppState.DeviceType = 18 Then
+            AppState.gCfgChannel(AppState.DeviceType).isAmr = 1
+            result = AppState.gCfgChannel(AppState.DeviceType).isAmr
+        ElseIf AppState.DeviceType <> 2 And AppState.DeviceType <> 3 And AppState.DeviceType <> 17 Then
+            AppState.gCfgChannel(AppState.DeviceType).isAmr = 0
+            result = AppState.gCfgChannel(AppState.DeviceType).isAmr
         Else
-            If AppState.gDeviceType = 2 Then
+            If AppState.DeviceType = 2 Then
                 n = 14
                 m = 1
                 x = 4
-                AppState.gCfgChannel(AppState.gDeviceType).isAmr = 0
+                AppState.gCfgChannel(AppState.DeviceType).isAmr = 0
             End If
-            If AppState.gDeviceType = 3 Then
+            If AppState.DeviceType = 3 Then
                 n = 14
                 m = 1
                 x = 2
-                AppState.gCfgChannel(AppState.gDeviceType).isAmr = 0
+                AppState.gCfgChannel(AppState.DeviceType).isAmr = 0
             End If
-            If AppState.gDeviceType = 17 Then
+            If AppState.DeviceType = 17 Then
                 n = 13
                 m = 2
                 x = 1
-                AppState.gCfgChannel(AppState.gDeviceType).isAmr = 1
+                AppState.gCfgChannel(AppState.DeviceType).isAmr = 1
             End If
             For i As Integer = 0 To 2 Step 1
                 ' For type 2 with RowsPerSet = 20, rows 14, 34 and 54 are read. The grid must hold
@@ -66,17 +66,17 @@ Partial Public Class frmMain
                         If UBound(temp) >= m AndAlso Val(temp(m)) = x Then
                             ' Type 17 is inverted: it defaults to 1 and a match clears it, while
                             ' types 2 and 3 default to 0 and a match sets it.
-                            If AppState.gDeviceType = 17 Then
-                                AppState.gCfgChannel(AppState.gDeviceType).isAmr = 0
+                            If AppState.DeviceType = 17 Then
+                                AppState.gCfgChannel(AppState.DeviceType).isAmr = 0
                                 Exit For
                             End If
-                            AppState.gCfgChannel(AppState.gDeviceType).isAmr = 1
+                            AppState.gCfgChannel(AppState.DeviceType).isAmr = 1
                             Exit For
                         End If
                     End If
                 End If
             Next
-            result = AppState.gCfgChannel(AppState.gDeviceType).isAmr
+            result = AppState.gCfgChannel(AppState.DeviceType).isAmr
         End If
         Return result
     End Function
@@ -129,7 +129,7 @@ Partial Public Class frmMain
 
                 If InStr(dtgShowInfo.Rows(curRow).Cells(1).Value.ToString, UiStrings.ExtendFlagLabel()) <> 0 Then
                     If (InStr(dtgShowInfo.Rows(curRow).Cells(2).Value.ToString, UiStrings.EnabledLabel()) <> 0) Then
-                        If AppState.gDeviceType <> 0 Then
+                        If AppState.DeviceType <> 0 Then
                             ' A non-zero device type selects the last option of entry 6, and type
                             ' 0 selects the first. The value goes into the row directly above, so
                             ' this row cannot be row 0.
@@ -158,13 +158,13 @@ Partial Public Class frmMain
             l = curRow Mod FormTemplates.RowCount
 
             ' Unit type 2 always forces mode 1, overwriting what the user picked.
-            If AppState.gUnitType = 2 And dtgShowInfo.Rows(curRow).Cells(2).Value <> AppState.gExtendModes(1) Then
-                dtgShowInfo.Rows(curRow).Cells(2).Value = AppState.gExtendModes(1)
+            If AppState.ProtocolVersion = 2 And dtgShowInfo.Rows(curRow).Cells(2).Value <> TextHelper.ExtendModes(1) Then
+                dtgShowInfo.Rows(curRow).Cells(2).Value = TextHelper.ExtendModes(1)
             End If
 
             Dim strs As String
             strs = Trim(dtgShowInfo.Rows(curRow).Cells(2).Value.ToString)
-            If strs = AppState.gExtendModes(0) Then
+            If strs = TextHelper.ExtendModes(0) Then
                 Dim ik As Integer
 
                 ' Rows up to curRow + RowCount - 1 must exist.
@@ -174,7 +174,7 @@ Partial Public Class frmMain
 
                 dtgShowInfo.Rows(curRow).Cells(0).Value = picCollapse.Image
             Else
-                If (strs = AppState.gExtendModes(1)) Then
+                If (strs = TextHelper.ExtendModes(1)) Then
                     Dim ie As Integer
                     Dim ip As Integer
 
@@ -186,11 +186,11 @@ Partial Public Class frmMain
                         ip = (ie Mod FormTemplates.RowCount)
 
                         ' Unit type 2 hides offsets 6, 7 and 9 regardless of the template.
-                        If AppState.gUnitType = 2 And ip = 6 Then
+                        If AppState.ProtocolVersion = 2 And ip = 6 Then
                             dtgShowInfo.Rows(ie).Visible = False
-                        ElseIf AppState.gUnitType = 2 And ip = 7 Then
+                        ElseIf AppState.ProtocolVersion = 2 And ip = 7 Then
                             dtgShowInfo.Rows(ie).Visible = False
-                        ElseIf AppState.gUnitType = 2 And ip = 9 Then
+                        ElseIf AppState.ProtocolVersion = 2 And ip = 9 Then
                             dtgShowInfo.Rows(ie).Visible = False
                         Else
                             dtgShowInfo.Rows(ie).Visible = FormTemplates.Templates(k).Entries(ip).Visible
@@ -201,7 +201,7 @@ Partial Public Class frmMain
                     ' set for it.
                     dtgShowInfo.Rows(curRow + 1).Visible = False
                 Else
-                    If (strs = AppState.gExtendModes(2)) Then
+                    If (strs = TextHelper.ExtendModes(2)) Then
                         Dim il As Integer
                         Dim ia As Integer
 
@@ -210,11 +210,11 @@ Partial Public Class frmMain
                         For il = curRow + 1 To (curRow + FormTemplates.RowCount - 1) Step 1
                             ia = (il Mod FormTemplates.RowCount)
 
-                            If AppState.gUnitType = 2 And ia = 6 Then
+                            If AppState.ProtocolVersion = 2 And ia = 6 Then
                                 dtgShowInfo.Rows(il).Visible = False
-                            ElseIf AppState.gUnitType = 2 And ia = 7 Then
+                            ElseIf AppState.ProtocolVersion = 2 And ia = 7 Then
                                 dtgShowInfo.Rows(il).Visible = False
-                            ElseIf AppState.gUnitType = 2 And ia = 9 Then
+                            ElseIf AppState.ProtocolVersion = 2 And ia = 9 Then
                                 dtgShowInfo.Rows(il).Visible = False
                             Else
                                 dtgShowInfo.Rows(il).Visible = FormTemplates.Templates(k).Entries(ia).Visible
@@ -263,11 +263,11 @@ Partial Public Class frmMain
         curCol = dtgShowInfoAdv.CurrentCell.ColumnIndex
         If (curRow >= 0 And curRow < dtgShowInfoAdv.Rows.Count) Then
             If curCol = 1 Then
-                ' gCfgSelectName and gCfgSelectFlg are parallel arrays bounded by the flag array,
+                ' TypeNames and TypeDescriptions are parallel arrays bounded by the flag array,
                 ' so the name array must be at least as long. No match leaves column 2 unchanged.
-                For i = 0 To UBound(AppState.gCfgSelectFlg)
-                    If dtgShowInfoAdv.Rows(curRow).Cells(1).Value = AppState.gCfgSelectName(i) Then
-                        dtgShowInfoAdv.Rows(curRow).Cells(2).Value = AppState.gCfgSelectFlg(i)
+                For i = 0 To UBound(AppState.TypeDescriptions)
+                    If dtgShowInfoAdv.Rows(curRow).Cells(1).Value = AppState.TypeNames(i) Then
+                        dtgShowInfoAdv.Rows(curRow).Cells(2).Value = AppState.TypeDescriptions(i)
                         Exit For
                     End If
                 Next
@@ -410,32 +410,32 @@ Partial Public Class frmMain
             ' Only rows above curRow are searched, and the first one with the same ID supplies the
             ' settings.
             For i As Integer = 0 To curRow Step 1
-                If i <> curRow And AppState.gMbConfig(i).mId = idValue Then
-                    AppState.gMbConfig(curRow).mId = idValue
-                    AppState.gMbConfig(curRow).mNo = AppState.gMbConfig(i).mNo
-                    AppState.gMbConfig(curRow).mBau = AppState.gMbConfig(i).mBau
-                    AppState.gMbConfig(curRow).mHandle = AppState.gMbConfig(i).mHandle
-                    AppState.gMbConfig(curRow).baudName = AppState.gMbConfig(i).baudName
-                    AppState.gMbConfig(curRow).mUID = AppState.gMbConfig(i).mUID
-                    AppState.gMbConfig(curRow).mPhanBg = AppState.gMbConfig(i).mPhanBg
-                    AppState.gMbConfig(curRow).mPhanMap = AppState.gMbConfig(i).mPhanMap
+                If i <> curRow And AppState.ScanRows(i).Number = idValue Then
+                    AppState.ScanRows(curRow).Number = idValue
+                    AppState.ScanRows(curRow).TypeIndex = AppState.ScanRows(i).TypeIndex
+                    AppState.ScanRows(curRow).NameIndex = AppState.ScanRows(i).NameIndex
+                    AppState.ScanRows(curRow).EntryAddress = AppState.ScanRows(i).EntryAddress
+                    AppState.ScanRows(curRow).EntryType = AppState.ScanRows(i).EntryType
+                    AppState.ScanRows(curRow).DisplayFlag = AppState.ScanRows(i).DisplayFlag
+                    AppState.ScanRows(curRow).SubTypeIndex = AppState.ScanRows(i).SubTypeIndex
+                    AppState.ScanRows(curRow).Channel = AppState.ScanRows(i).Channel
 
-                    ' Zone mode follows only when the source mBau is above 10 or the copied mNo is
+                    ' Zone mode follows only when the source NameIndex is above 10 or the copied TypeIndex is
                     ' 6; otherwise the row keeps its own.
-                    If AppState.gMbConfig(i).mBau > 10 Or AppState.gMbConfig(curRow).mNo = 6 Then
-                        AppState.gMbConfig(curRow).mZoneMod = AppState.gMbConfig(i).mZoneMod
+                    If AppState.ScanRows(i).NameIndex > 10 Or AppState.ScanRows(curRow).TypeIndex = 6 Then
+                        AppState.ScanRows(curRow).ParamIndex = AppState.ScanRows(i).ParamIndex
                     End If
 
-                    ' Baud and double-current values are copied only for mNo 4, 5 and 7.
-                    If AppState.gMbConfig(curRow).mNo = 4 Or AppState.gMbConfig(curRow).mNo = 5 Or AppState.gMbConfig(curRow).mNo = 7 Then
-                        AppState.gMbConfig(curRow).mBaud = AppState.gMbConfig(i).mBaud
-                        AppState.gMbConfig(curRow).mDblCur = AppState.gMbConfig(i).mDblCur
+                    ' Baud and double-current values are copied only for TypeIndex 4, 5 and 7.
+                    If AppState.ScanRows(curRow).TypeIndex = 4 Or AppState.ScanRows(curRow).TypeIndex = 5 Or AppState.ScanRows(curRow).TypeIndex = 7 Then
+                        AppState.ScanRows(curRow).HighValue = AppState.ScanRows(i).HighValue
+                        AppState.ScanRows(curRow).LowValue = AppState.ScanRows(i).LowValue
                     End If
 
                     ' Name and parameter are blanked so the copy does not carry the source row's
                     ' text.
-                    AppState.gMbConfig(curRow).mName = UiStrings.StrNull()
-                    AppState.gMbConfig(curRow).mPara = UiStrings.StrNull()
+                    AppState.ScanRows(curRow).Comment = UiStrings.StrNull()
+                    AppState.ScanRows(curRow).BlockEnd = UiStrings.StrNull()
 
                     PopulateGrid(curRow)
 
@@ -553,14 +553,14 @@ Partial Public Class frmMain
                         ' otherwise option labels are used and the default is 40. Val reads empty
                         ' or text as 0, so only a zero-like column 4 is replaced.
                         If contactChanId < 10 Then
-                            Catalog.CreateDevicePrecise(AppState.gUnitType, radioChanId)
+                            Catalog.CreateDevicePrecise(AppState.ProtocolVersion, radioChanId)
                             cbInput.Items.AddRange(Catalog.gCfgInputsInRange(radioChanId).ToArray())
 
                             If Val(dtgSetAdd.Rows(curRow).Cells(4).Value) = 0 Then
                                 dtgSetAdd.Rows(curRow).Cells(4).Value = 100
                             End If
                         Else
-                            FormTemplates.PopulateOptionLabels(AppState.gUnitType, radioChanId)
+                            FormTemplates.PopulateOptionLabels(AppState.ProtocolVersion, radioChanId)
                             cbInput.Items.AddRange(FormTemplates.OptionLabels(radioChanId).ToArray())
 
                             If Val(dtgSetAdd.Rows(curRow).Cells(4).Value) = 0 Then

@@ -9,7 +9,7 @@ Partial Public Class frmMain
     ''' Checks row i, writes cleaned values back into the grid and returns 0 with Result filled, or
     ''' a negative code for the first failing check. Result is set only on success, and cells
     ''' already rewritten stay rewritten when a later check fails. Rows go in pairs, and even rows
-    ''' get Col0_IsMonster = 1.
+    ''' get OffsetFlag = 1.
     ''' </summary>
     Private Function ValidateRow(ByVal i As Integer, ByRef Result As AppState.RowData) As Integer
         Dim tmpInt As Integer, ID As Integer
@@ -28,10 +28,10 @@ Partial Public Class frmMain
         ' Even rows are numbered by pair, so row 4 shows 3.
         If (i Mod 2) = 0 Then
             CurrentGrid().Rows(i).HeaderCell.Value = Format(i / 2 + 1, UiStrings.RowNumberFormat()) + AppState.GetSortText(UiStrings.EvenRowPrefix(), UiStrings.EvenRowSuffix())
-            Ret.Col0_IsMonster = 1
+            Ret.OffsetFlag = 1
         Else
             CurrentGrid().Rows(i).HeaderCell.Value = AppState.GetSortText(UiStrings.OddRowPrefix(), UiStrings.OddRowSuffix())
-            Ret.Col0_IsMonster = 0
+            Ret.OffsetFlag = 0
         End If
 
         If IsNothing(CurrentGrid().Rows(i).Cells(0).Value) Then
@@ -44,17 +44,17 @@ Partial Public Class frmMain
             AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrIndexRange())
             ValidateRow = -1 : Exit Function
         End If
-        Ret.Col0_NpcIdx = Val(CurrentGrid().Rows(i).Cells(0).Value) Mod 256
+        Ret.Number = Val(CurrentGrid().Rows(i).Cells(0).Value) Mod 256
 
         If IsNothing(CurrentGrid().Rows(i).Cells(1).Value) Then
             AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrKindMissing())
             ValidateRow = -2 : Exit Function
         Else
-            ' The first item with a matching name gives the kind. With no match, Col1_kind_no
+            ' The first item with a matching name gives the kind. With no match, TypeIndex
             ' keeps its initial value.
-            Dim tSum As Integer = AppState.csItems.Count - 1
+            Dim tSum As Integer = AppState.gCfgChannel.Count - 1
             For tmpInt = 0 To tSum
-                If CurrentGrid().Rows(i).Cells(1).Value = AppState.csItems(tmpInt).Name Then Ret.Col1_kind_no = tmpInt : Exit For
+                If CurrentGrid().Rows(i).Cells(1).Value = AppState.gCfgChannel(tmpInt).Name Then Ret.TypeIndex = tmpInt : Exit For
             Next
         End If
 
@@ -62,7 +62,7 @@ Partial Public Class frmMain
             AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrDurationMissing())
             ValidateRow = -6 : Exit Function
         End If
-        Ret.Col2_Duration = AppState.GetDuration(CurrentGrid().Rows(i).Cells(2).Value)
+        Ret.NameIndex = AppState.GetDuration(CurrentGrid().Rows(i).Cells(2).Value)
 
         If IsNothing(CurrentGrid().Rows(i).Cells(3).Value) Then
             ' With csCheckDefault = 0, a missing count is filled with the default instead of
@@ -74,38 +74,38 @@ Partial Public Class frmMain
                 ValidateRow = -4 : Exit Function
             End If
         End If
-        Ret.Col3_Max = Val(CurrentGrid().Rows(i).Cells(3).Value)
+        Ret.SubTypeIndex = Val(CurrentGrid().Rows(i).Cells(3).Value)
 
         If IsNothing(CurrentGrid().Rows(i).Cells(4).Value) Then CurrentGrid().Rows(i).Cells(4).Value = UiStrings.DefaultBlank()
         ' The three alternative separators are replaced case-sensitively, so later splits only
         ' need Separator.
         TmpStr = Replace(CurrentGrid().Rows(i).Cells(4).Value.ToString, UiStrings.AltSeparator1(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
         TmpStr = Replace(TmpStr, UiStrings.AltSeparator2(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
-        Ret.Col4_name = Replace(TmpStr, UiStrings.AltSeparator3(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
+        Ret.Channel = Replace(TmpStr, UiStrings.AltSeparator3(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
 
         ' A name value reading as zero or less, including non-numeric text, defaults to 40 for
-        ' durations above csDurationLimit and to 100 otherwise.
-        If Val(Ret.Col4_name) <= 0 Then
-            If Ret.Col2_Duration > AppState.csDurationLimit Then Ret.Col4_name = 40 Else Ret.Col4_name = 100
+        ' durations above MaxEntryNameIndex and to 100 otherwise.
+        If Val(Ret.Channel) <= 0 Then
+            If Ret.NameIndex > AppState.MaxEntryNameIndex Then Ret.Channel = 40 Else Ret.Channel = 100
         End If
 
         ' Values above 4 are rounded up to the next multiple of 4, so 41 becomes 44. Values 1 to 4
         ' stay as typed.
-        If Val(Ret.Col4_name) > 4 Then
-            tmpFG = Val(Ret.Col4_name) Mod 4
+        If Val(Ret.Channel) > 4 Then
+            tmpFG = Val(Ret.Channel) Mod 4
         Else
             tmpFG = 0
         End If
         If tmpFG > 0 Then
-            Ret.Col4_name += (4 - tmpFG)
+            Ret.Channel += (4 - tmpFG)
         End If
-        CurrentGrid().Rows(i).Cells(4).Value = Ret.Col4_name
+        CurrentGrid().Rows(i).Cells(4).Value = Ret.Channel
 
         If IsNothing(CurrentGrid().Rows(i).Cells(5).Value) Then
             AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrOptionMissing())
             ValidateRow = -7 : Exit Function
         Else
-            If Ret.Col3_Max > 0 Then
+            If Ret.SubTypeIndex > 0 Then
                 TmpStr = AppState.GetSortText(UiStrings.MainOptionPrefix(), UiStrings.MainOptionSuffix())
                 If Not IsNothing(CurrentGrid().Rows(i).Cells(1).Value) Then
                     AIData(0) = CurrentGrid().Rows(i).Cells(1).Value.ToString
@@ -118,46 +118,46 @@ Partial Public Class frmMain
                 ' hold a pair. When false, the link text is decoded by its prefix letter.
                 If (InStr(AIData(0), TmpStr) > 0) Or (InStr(AIData(1), TmpStr) > 0) Then
                     chk = True
-                    ' Col5_kind is the 1-based position of the option in the chosen list, so 0
+                    ' ParamIndex is the 1-based position of the option in the chosen list, so 0
                     ' means no match.
-                    For tmpInt = 0 To AppState.csItemOptions(Ret.Col1_kind_no).PrimaryNames.Count - 1
-                        If CurrentGrid().Rows(i).Cells(5).Value.ToString = AppState.csItemOptions(Ret.Col1_kind_no).PrimaryNames(tmpInt) Then
-                            Ret.Col5_kind = tmpInt + 1
+                    For tmpInt = 0 To AppState.gCfgWrdFunc(Ret.TypeIndex).strWrdFunc.Count - 1
+                        If CurrentGrid().Rows(i).Cells(5).Value.ToString = AppState.gCfgWrdFunc(Ret.TypeIndex).strWrdFunc(tmpInt) Then
+                            Ret.ParamIndex = tmpInt + 1
                             Exit For
                         End If
                     Next
                 Else
                     chk = False
-                    For tmpInt = 0 To AppState.csItemOptions(Ret.Col1_kind_no).SecondaryNames.Count - 1
-                        If CurrentGrid().Rows(i).Cells(5).Value.ToString = AppState.csItemOptions(Ret.Col1_kind_no).SecondaryNames(tmpInt) Then
-                            Ret.Col5_kind = tmpInt + 1
+                    For tmpInt = 0 To AppState.gCfgWrdFunc(Ret.TypeIndex).strWrdNone.Count - 1
+                        If CurrentGrid().Rows(i).Cells(5).Value.ToString = AppState.gCfgWrdFunc(Ret.TypeIndex).strWrdNone(tmpInt) Then
+                            Ret.ParamIndex = tmpInt + 1
                             Exit For
                         End If
                     Next
                 End If
             Else
-                Ret.Col5_kind = 0
+                Ret.ParamIndex = 0
             End If
         End If
 
         ' For kind 12, option 7 and count 2 go together. Option 7 needs count 2, and count 2 needs
         ' option 7 or above. Counts above 2 are not checked here.
-        If (Ret.Col1_kind_no = 12) And (Ret.Col3_Max < 2) And (Ret.Col5_kind = 7) Then
+        If (Ret.TypeIndex = 12) And (Ret.SubTypeIndex < 2) And (Ret.ParamIndex = 7) Then
             AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrGroupMismatch())
             ValidateRow = -8 : Exit Function
-        ElseIf (Ret.Col1_kind_no = 12) And (Ret.Col3_Max = 2) And (Ret.Col5_kind < 7) Then
+        ElseIf (Ret.TypeIndex = 12) And (Ret.SubTypeIndex = 2) And (Ret.ParamIndex < 7) Then
             AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrGroupMismatch())
             ValidateRow = -8 : Exit Function
         End If
 
         ' ID is the kind's position in _visibleColumnIds, or -1 when absent. Kind 17 always
         ' passes.
-        ID = Array.IndexOf(_visibleColumnIds, Ret.Col1_kind_no)
-        If Ret.Col1_kind_no = 17 Then ID = 17
+        ID = Array.IndexOf(_visibleColumnIds, Ret.TypeIndex)
+        If Ret.TypeIndex = 17 Then ID = 17
 
         ' The modifier applies only to a known, visible kind with a positive count. Otherwise the
         ' cell is blanked and the modifier is stored as 0.
-        If Ret.Col1_kind_no > 0 And Ret.Col3_Max > 0 And ID >= 0 Then
+        If Ret.TypeIndex > 0 And Ret.SubTypeIndex > 0 And ID >= 0 Then
             If IsNothing(CurrentGrid().Rows(i).Cells(6).Value) Then CurrentGrid().Rows(i).Cells(6).Value = UiStrings.DefaultBlank()
             TmpStr = CurrentGrid().Rows(i).Cells(6).Value.ToString.Trim
             TmpStr = Replace(TmpStr, UiStrings.AltSeparator1(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
@@ -167,11 +167,11 @@ Partial Public Class frmMain
             If IsNumeric(TmpStr) Then tmpFG = Val(TmpStr)
             ' The cell text is replaced here, but tmpFG still holds the number typed, and the next
             ' check needs it to be positive.
-            If (Ret.Col1_kind_no = 4) And (Ret.Col5_kind = 4) Then
+            If (Ret.TypeIndex = 4) And (Ret.ParamIndex = 4) Then
                 TmpStr = UiStrings.PathValueText()
             End If
-            If ((Ret.Col1_kind_no = 4) Or (Ret.Col1_kind_no = 5) Or (Ret.Col1_kind_no = 7)) And (tmpFG <= 0) Then
-                If Ret.Col5_kind = 4 Then
+            If ((Ret.TypeIndex = 4) Or (Ret.TypeIndex = 5) Or (Ret.TypeIndex = 7)) And (tmpFG <= 0) Then
+                If Ret.ParamIndex = 4 Then
                     AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrModifierMissing())
                     ValidateRow = -8 : Exit Function
                 Else
@@ -181,8 +181,8 @@ Partial Public Class frmMain
 
             ' Kind 12 with count 2 and option 7 keeps the modifier rounded down to a multiple of
             ' 16, e.g. 37 to 32. Other options give 0.
-            If (Ret.Col1_kind_no = 12) And (Ret.Col3_Max = 2) Then
-                If Ret.Col5_kind = 7 Then
+            If (Ret.TypeIndex = 12) And (Ret.SubTypeIndex = 2) Then
+                If Ret.ParamIndex = 7 Then
                     chk = True
                     tmpFG = ValueConverter.ParseUInt(TmpStr)
                     tmpFG = (tmpFG \ 16) * 16
@@ -192,18 +192,18 @@ Partial Public Class frmMain
             ' Text containing a separator is stored as text, and anything else is stored as the
             ' number in tmpFG.
             If InStr(TmpStr, UiStrings.Separator()) > 0 Then
-                Ret.Col6_Modify = TmpStr
-            Else : Ret.Col6_Modify = tmpFG
+                Ret.BlockStart = TmpStr
+            Else : Ret.BlockStart = tmpFG
             End If
             CurrentGrid().Rows(i).Cells(6).Value = TmpStr
         Else
-            Ret.Col6_Modify = 0
+            Ret.BlockStart = 0
             CurrentGrid().Rows(i).Cells(6).Value = UiStrings.DefaultBlank()
         End If
 
         ' The link is required for a known kind with a positive count, and NotDefined counts as
         ' missing.
-        If Ret.Col1_kind_no > 0 And Ret.Col3_Max > 0 Then
+        If Ret.TypeIndex > 0 And Ret.SubTypeIndex > 0 Then
             If IsNothing(CurrentGrid().Rows(i).Cells(7).Value) Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLinkMissing())
                 ValidateRow = -9 : Exit Function
@@ -220,7 +220,7 @@ Partial Public Class frmMain
             ' Decodes a non-numeric link by its first letter, compared in upper case. Where the
             ' result is split by 16, 37 becomes "2", separator, "5", and 32 becomes just "2".
             If Not chk Then
-                If (Ret.Col1_kind_no = 2) And (Not AppState.IsNumberText(TmpStr, True, False)) Then
+                If (Ret.TypeIndex = 2) And (Not AppState.IsNumberText(TmpStr, True, False)) Then
                     ReDim DH(1)
                     DH(0) = UCase(Mid(TmpStr, 1, 1))
                     DH(1) = UiStrings.NotDefined()
@@ -239,7 +239,7 @@ Partial Public Class frmMain
                             TmpStr = Mid(TmpStr, 2, Len(TmpStr) - 1)
                         End If
                     End If
-                ElseIf (Ret.Col1_kind_no = 9) And (Not AppState.IsNumberText(TmpStr, True, False)) Then
+                ElseIf (Ret.TypeIndex = 9) And (Not AppState.IsNumberText(TmpStr, True, False)) Then
                     ReDim DH(1)
                     DH(0) = UCase(Mid(TmpStr, 1, 1))
                     If (DH(0) = UiStrings.PrefixE()) Or (DH(0) = UiStrings.PrefixF()) Then
@@ -247,7 +247,7 @@ Partial Public Class frmMain
                     Else
                         TmpStr = Mid(TmpStr, 2, Len(TmpStr) - 1)
                     End If
-                ElseIf (Ret.Col1_kind_no = 11) And (Not AppState.IsNumberText(TmpStr, True, False)) Then
+                ElseIf (Ret.TypeIndex = 11) And (Not AppState.IsNumberText(TmpStr, True, False)) Then
                     ReDim DH(1)
                     DH(0) = UCase(Mid(TmpStr, 1, 1))
                     If (DH(0) = UiStrings.PrefixG()) Or (DH(0) = UiStrings.PrefixF()) Then
@@ -273,7 +273,7 @@ Partial Public Class frmMain
                     tmpFG = Val(TmpStr)
                 Else
                     tmpInt = 15
-                    If Array.IndexOf(_smallRangeKinds, Ret.Col1_kind_no) >= 0 Then tmpInt = 7
+                    If Array.IndexOf(_smallRangeKinds, Ret.TypeIndex) >= 0 Then tmpInt = 7
                     If (Val(DH(1)) < 0) Or (Val(DH(1)) > tmpInt) Then
                         AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrSubValueRange())
                         ValidateRow = -9 : Exit Function
@@ -286,15 +286,15 @@ Partial Public Class frmMain
             ' Overrides tmpFG from above. The stripped text is parsed and rounded down to a
             ' multiple of 16, e.g. 37 to 32, so the link is stored as that number unless chk is
             ' set.
-            If Ret.Col1_kind_no = 12 And Ret.Col3_Max = 1 And Ret.Col5_kind = 6 Then
+            If Ret.TypeIndex = 12 And Ret.SubTypeIndex = 1 And Ret.ParamIndex = 6 Then
                 TmpStr = Replace(TmpStr, UiStrings.StripText1(), UiStrings.NotDefined(), 1, -1, vbBinaryCompare)
                 TmpStr = Replace(TmpStr, UiStrings.StripText2(), UiStrings.NotDefined(), 1, -1, vbBinaryCompare)
                 tmpFG = ValueConverter.ParseUInt(TmpStr)
                 tmpFG = (tmpFG \ 16) * 16
             End If
             If chk Or (tmpFG < 0) Then
-                Ret.Col7_Link = TmpStr
-            Else : Ret.Col7_Link = tmpFG
+                Ret.BlockEnd = TmpStr
+            Else : Ret.BlockEnd = tmpFG
             End If
         Else
             TmpStr = UiStrings.NotDefined()
@@ -304,7 +304,7 @@ Partial Public Class frmMain
 
         ' Cells 8 and 9 belong to the even row of each pair, so an odd row reads and writes them
         ' on row i - 1, and messages give that row's number.
-        If Ret.Col0_IsMonster > 0 Then tmpFG = i Else tmpFG = i - 1
+        If Ret.OffsetFlag > 0 Then tmpFG = i Else tmpFG = i - 1
 
         If IsNothing(CurrentGrid().Rows(tmpFG).Cells(8).Value) Then
             AddInfor(2, i, UiStrings.ErrStart() & CStr(tmpFG + 1) & UiStrings.ErrValueMissing())
@@ -316,8 +316,8 @@ Partial Public Class frmMain
         End If
         TmpStr = Replace(CurrentGrid().Rows(tmpFG).Cells(8).Value.ToString, UiStrings.AltSeparator1(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
         TmpStr = Replace(TmpStr.Trim, UiStrings.AltSeparator2(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
-        Ret.Col8_Value = Replace(TmpStr, UiStrings.AltSeparator3(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
-        DH = Split(Ret.Col8_Value, UiStrings.Separator())
+        Ret.Offset = Replace(TmpStr, UiStrings.AltSeparator3(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
+        DH = Split(Ret.Offset, UiStrings.Separator())
         If Val(DH(0)) < 0 Then
             AddInfor(2, i, UiStrings.ErrStart() & CStr(tmpFG + 1) & UiStrings.ErrValueInvalid())
             ValidateRow = -10 : Exit Function
@@ -340,7 +340,7 @@ Partial Public Class frmMain
         ' Outside _smallRangeKinds the first part must be even: 7 becomes 6, and 1 becomes 2
         ' rather than 0. Negative values were already rejected.
         tmpInt = Val(DH(0))
-        If ((tmpInt Mod 2) > 0) And (Array.IndexOf(_smallRangeKinds, Ret.Col1_kind_no) < 0) Then
+        If ((tmpInt Mod 2) > 0) And (Array.IndexOf(_smallRangeKinds, Ret.TypeIndex) < 0) Then
             tmpInt -= 1
             If tmpInt <= 0 Then tmpInt = 2
         End If
@@ -358,39 +358,39 @@ Partial Public Class frmMain
 
         ' Only the first two parts are written back, and any further parts are dropped.
         If UBound(DH) >= 1 Then
-            Ret.Col8_Value = DH(0) + UiStrings.Separator() + DH(1)
-        Else : Ret.Col8_Value = DH(0)
+            Ret.Offset = DH(0) + UiStrings.Separator() + DH(1)
+        Else : Ret.Offset = DH(0)
         End If
-        CurrentGrid().Rows(tmpFG).Cells(8).Value = Ret.Col8_Value
+        CurrentGrid().Rows(tmpFG).Cells(8).Value = Ret.Offset
 
         ' For kind 16 with option 2 or lower, the name value is raised to the whole part of the
         ' stored value when that is larger.
-        If (Ret.Col1_kind_no = 16) And (Ret.Col5_kind <= 2) AndAlso Fix(Val(Ret.Col8_Value)) > Ret.Col4_name Then
-            Ret.Col4_name = Fix(Val(Ret.Col8_Value))
-            CurrentGrid().Rows(i).Cells(4).Value = Ret.Col4_name
+        If (Ret.TypeIndex = 16) And (Ret.ParamIndex <= 2) AndAlso Fix(Val(Ret.Offset)) > Ret.Channel Then
+            Ret.Channel = Fix(Val(Ret.Offset))
+            CurrentGrid().Rows(i).Cells(4).Value = Ret.Channel
         End If
 
         ' Like cell 8, the minimum level comes from the even row of the pair. An empty cell is set
         ' to 0.
-        If Ret.Col0_IsMonster > 0 Then
+        If Ret.OffsetFlag > 0 Then
             If IsNothing(CurrentGrid().Rows(i).Cells(9).Value) Then CurrentGrid().Rows(i).Cells(9).Value = 0
             TmpStr = CurrentGrid().Rows(i).Cells(9).Value.ToString
         Else
             If IsNothing(CurrentGrid().Rows(i - 1).Cells(9).Value) Then CurrentGrid().Rows(i - 1).Cells(9).Value = 0
             TmpStr = CurrentGrid().Rows(i - 1).Cells(9).Value.ToString
         End If
-        Ret.Col9_Minlevel = Val(TmpStr.Trim)
+        Ret.OffsetLength = Val(TmpStr.Trim)
 
-        ' The level list and minutes apply only up to csDurationLimit. Longer durations store
+        ' The level list and minutes apply only up to MaxEntryNameIndex. Longer durations store
         ' NotDefined in both cells.
-        If Ret.Col2_Duration <= AppState.csDurationLimit Then
+        If Ret.NameIndex <= AppState.MaxEntryNameIndex Then
             If IsNothing(CurrentGrid().Rows(i).Cells(10).Value) Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelInvalid())
                 ValidateRow = -17 : Exit Function
             End If
             ' GetLevel returns 0 for a valid list, -1 for an invalid list and -2 for a bad
             ' separator. Any other result is let through.
-            tmpFG = AppState.GetLevel(CurrentGrid().Rows(i).Cells(10).Value.ToString, Ret.Col10_Arr)
+            tmpFG = AppState.GetLevel(CurrentGrid().Rows(i).Cells(10).Value.ToString, Ret.EntryAddress)
             If tmpFG <> 0 Then
                 If tmpFG = -1 Then
                     AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelInvalid())
@@ -400,34 +400,34 @@ Partial Public Class frmMain
                     ValidateRow = -17 : Exit Function
                 End If
             End If
-            CurrentGrid().Rows(i).Cells(10).Value = Ret.Col10_Arr
+            CurrentGrid().Rows(i).Cells(10).Value = Ret.EntryAddress
             ' The level list may never equal level 2 or 4 of group 0. The same levels of groups 1
             ' and 2 are refused only while level 0 of that group is above zero.
-            If Ret.Col10_Arr = Catalog.Groups(0).Levels(2).Value.ToString Then
+            If Ret.EntryAddress = Catalog.Groups(0).Levels(2).Value.ToString Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict1())
                 ValidateRow = -17 : Exit Function
             End If
-            If Ret.Col10_Arr = Catalog.Groups(0).Levels(4).Value.ToString Then
+            If Ret.EntryAddress = Catalog.Groups(0).Levels(4).Value.ToString Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict2())
                 ValidateRow = -17 : Exit Function
             End If
-            If (Ret.Col10_Arr = Catalog.Groups(1).Levels(2).Value.ToString) And (Val(Catalog.Groups(1).Levels(0).Value) > 0) Then
+            If (Ret.EntryAddress = Catalog.Groups(1).Levels(2).Value.ToString) And (Val(Catalog.Groups(1).Levels(0).Value) > 0) Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict3())
                 ValidateRow = -17 : Exit Function
             End If
-            If (Ret.Col10_Arr = Catalog.Groups(1).Levels(4).Value.ToString) And (Val(Catalog.Groups(1).Levels(0).Value) > 0) Then
+            If (Ret.EntryAddress = Catalog.Groups(1).Levels(4).Value.ToString) And (Val(Catalog.Groups(1).Levels(0).Value) > 0) Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict4())
                 ValidateRow = -17 : Exit Function
             End If
-            If (Ret.Col10_Arr = Catalog.Groups(2).Levels(2).Value.ToString) And (Val(Catalog.Groups(2).Levels(0).Value) > 0) Then
+            If (Ret.EntryAddress = Catalog.Groups(2).Levels(2).Value.ToString) And (Val(Catalog.Groups(2).Levels(0).Value) > 0) Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict5())
                 ValidateRow = -17 : Exit Function
             End If
-            If (Ret.Col10_Arr = Catalog.Groups(2).Levels(4).Value.ToString) And (Val(Catalog.Groups(2).Levels(0).Value) > 0) Then
+            If (Ret.EntryAddress = Catalog.Groups(2).Levels(4).Value.ToString) And (Val(Catalog.Groups(2).Levels(0).Value) > 0) Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict6())
                 ValidateRow = -17 : Exit Function
             End If
-            CurrentGrid().Rows(i).Cells(10).Value = Ret.Col10_Arr
+            CurrentGrid().Rows(i).Cells(10).Value = Ret.EntryAddress
 
             If IsNothing(CurrentGrid().Rows(i).Cells(11).Value) Then
                 CurrentGrid().Rows(i).Cells(11).Value = UiStrings.DefaultMinutes()
@@ -443,9 +443,9 @@ Partial Public Class frmMain
 
         ' Read back from the cell, so both branches above, including NotDefined, end in the same
         ' stored text.
-        Ret.Col10_Arr = Trim(CurrentGrid().Rows(i).Cells(10).Value.ToString)
+        Ret.EntryAddress = Trim(CurrentGrid().Rows(i).Cells(10).Value.ToString)
 
-        Ret.Col11_FirstTime = Val(CurrentGrid().Rows(i).Cells(11).Value.ToString.Trim)
+        Ret.EntryType = Val(CurrentGrid().Rows(i).Cells(11).Value.ToString.Trim)
 
         If IsNothing(CurrentGrid().Rows(i).Cells(12).Value) Then
             CurrentGrid().Rows(i).Cells(12).Value = UiStrings.DefaultBlank()
@@ -456,7 +456,7 @@ Partial Public Class frmMain
             CurrentGrid().Rows(i).Cells(12).Value = 0
             ValidateRow = -19 : Exit Function
         End If
-        Ret.Col12_JustUse = Val(CurrentGrid().Rows(i).Cells(12).Value)
+        Ret.DisplayFlag = Val(CurrentGrid().Rows(i).Cells(12).Value)
 
         If IsNothing(CurrentGrid().Rows(i).Cells(13).Value) Then
             CurrentGrid().Rows(i).Cells(13).Value = UiStrings.DefaultBlank()
@@ -464,9 +464,9 @@ Partial Public Class frmMain
 
         ' Kinds 4, 5 and 7 reject NotDefined as the left value. Kind 4 with count 1 gets the
         ' message for a missing code.
-        If (Ret.Col1_kind_no = 4 Or Ret.Col1_kind_no = 5 Or Ret.Col1_kind_no = 7) AndAlso _
+        If (Ret.TypeIndex = 4 Or Ret.TypeIndex = 5 Or Ret.TypeIndex = 7) AndAlso _
            (Trim(CStr(CurrentGrid().Rows(i).Cells(13).Value)) = UiStrings.NotDefined()) Then
-            If Not (Ret.Col1_kind_no = 4) Or Not (Ret.Col3_Max = 1) Then
+            If Not (Ret.TypeIndex = 4) Or Not (Ret.SubTypeIndex = 1) Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLeftMissing())
             Else : AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLeftCodeMissing())
             End If
@@ -475,44 +475,44 @@ Partial Public Class frmMain
         ' Kind 4 with count 1 stores a four-digit code. Values below 9999 are scaled by 100, so 12
         ' becomes 1200. That is split into the halves "12" and "00", which are parsed separately
         ' and rejoined as high * 100 + low. Text starting with RawCodePrefix is taken whole.
-        If Not (Ret.Col1_kind_no = 4) Or Not (Ret.Col3_Max = 1) Then
-            Ret.Col13_Left = Val(CurrentGrid().Rows(i).Cells(13).Value)
+        If Not (Ret.TypeIndex = 4) Or Not (Ret.SubTypeIndex = 1) Then
+            Ret.HighValue = Val(CurrentGrid().Rows(i).Cells(13).Value)
         Else
             TmpVal = Val(CurrentGrid().Rows(i).Cells(13).Value)
             If TmpVal < 9999 Then TmpVal *= 100
             TmpStr = Mid(TmpVal.ToString + UiStrings.PadText(), 1, 4)
             If (Mid(TmpStr, 1, 2)) <> UiStrings.RawCodePrefix() Then tmpFG = ValueConverter.ParseUInt(Mid(TmpStr, 1, 2)) * 100 + ValueConverter.ParseUInt(CDbl(Mid(TmpStr, 3, 2))) Else tmpFG = Val(TmpStr)
-            Ret.Col13_Left = tmpFG
+            Ret.HighValue = tmpFG
         End If
-        CurrentGrid().Rows(i).Cells(13).Value = Ret.Col13_Left.ToString
+        CurrentGrid().Rows(i).Cells(13).Value = Ret.HighValue.ToString
 
         If IsNothing(CurrentGrid().Rows(i).Cells(14).Value) Then
             CurrentGrid().Rows(i).Cells(14).Value = UiStrings.DefaultBlank()
         End If
 
         ' The double negation means kind 4, 5 or 7, the same rule as for the left value.
-        If Not (Not (Ret.Col1_kind_no = 4) And Not (Ret.Col1_kind_no = 5) And Not (Ret.Col1_kind_no = 7)) AndAlso _
+        If Not (Not (Ret.TypeIndex = 4) And Not (Ret.TypeIndex = 5) And Not (Ret.TypeIndex = 7)) AndAlso _
            (Trim(CStr(CurrentGrid().Rows(i).Cells(14).Value)) = UiStrings.NotDefined()) Then
-            If Not (Ret.Col1_kind_no = 4) Or Not (Ret.Col3_Max = 1) Then
+            If Not (Ret.TypeIndex = 4) Or Not (Ret.SubTypeIndex = 1) Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrRightMissing())
             Else : AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrRightCodeMissing())
             End If
             ValidateRow = -21 : Exit Function
         End If
-        If Not (Ret.Col1_kind_no = 4) Or Not (Ret.Col3_Max = 1) Then
-            Ret.Col14_Right = Val(CurrentGrid().Rows(i).Cells(14).Value)
+        If Not (Ret.TypeIndex = 4) Or Not (Ret.SubTypeIndex = 1) Then
+            Ret.LowValue = Val(CurrentGrid().Rows(i).Cells(14).Value)
         Else
             TmpVal = Val(CurrentGrid().Rows(i).Cells(14).Value)
             If TmpVal < 9999 Then TmpVal *= 100
             TmpStr = Mid(TmpVal.ToString + UiStrings.PadText(), 1, 4)
             If (Mid(TmpStr, 1, 2)) <> UiStrings.RawCodePrefix() Then tmpFG = ValueConverter.ParseUInt(Mid(TmpStr, 1, 2)) * 100 + ValueConverter.ParseUInt(Mid(TmpStr, 3, 2)) Else tmpFG = Val(TmpStr)
-            Ret.Col14_Right = tmpFG
+            Ret.LowValue = tmpFG
         End If
-        CurrentGrid().Rows(i).Cells(14).Value = Ret.Col14_Right.ToString
+        CurrentGrid().Rows(i).Cells(14).Value = Ret.LowValue.ToString
 
-        Ret.Col15_Note = Trim(CurrentGrid().Rows(i).Cells(15).Value)
-        If Trim(Ret.Col15_Note).Length > 0 Then
-            CurrentGrid().Rows(i).Cells(15).Value = Space(2) + Ret.Col15_Note
+        Ret.Comment = Trim(CurrentGrid().Rows(i).Cells(15).Value)
+        If Trim(Ret.Comment).Length > 0 Then
+            CurrentGrid().Rows(i).Cells(15).Value = Space(2) + Ret.Comment
         End If
 
         Result = Ret

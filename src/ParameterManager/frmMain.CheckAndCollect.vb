@@ -54,7 +54,7 @@ Partial Public Class frmMain
                     ' Each valid row is stored at its grid index; the first failing row stops the
                     ' pass with -5.
                     If ValidateRowToRecord(intIndex, udiUnit) Then Return -5
-                    AppState.DiscreteEntries(intIndex) = udiUnit
+                    AppState.IoInRows(intIndex) = udiUnit
                 Next
 
             End If
@@ -76,10 +76,10 @@ Partial Public Class frmMain
                 AppState.AnalogEntryCount = 0
 
 
-                ' Too many rows are rejected before any row is parsed, so AnalogEntries is not
+                ' Too many rows are rejected before any row is parsed, so PLCAddr is not
                 ' written.
-                If lvUnit1AnalogParameters.Rows.Count > AppState.MaxAnalogCount Then
-                    AddInfor(2, 0, UiStrings.F1_823 & AppState.MaxAnalogCount)
+                If lvUnit1AnalogParameters.Rows.Count > AppState.MaxItem Then
+                    AddInfor(2, 0, UiStrings.F1_823 & AppState.MaxItem)
                     Return -7
                 End If
                 ' Reset before the loop so a value left from an earlier call cannot satisfy the
@@ -92,13 +92,13 @@ Partial Public Class frmMain
                     ' Only this row type receives the caller's e; the other analog types pass 0.
                     If ParseRowValue(intIndex, usiUnit, Nothing, e) Then Return -7
                     AppState.AnalogEntryCount = AppState.AnalogEntryCount + 1
-                    AppState.AnalogEntries(intIndex) = usiUnit
+                    AppState.PLCAddr(intIndex) = usiUnit
 
                 Next
 
 
                 ' Have any mandatory Setpoints been omitted from the data entry fields?
-                If AppState.SetpointSettings.SetpointRequired <= 0 And _checkedRowCount <= 0 And AppState.AnalogEntryCount > 0 Then
+                If AppState.SqlConfig.SetpointRequired <= 0 And _checkedRowCount <= 0 And AppState.AnalogEntryCount > 0 Then
                     AddInfor(2, 0, UiStrings.F1_827)
                     Return -7
                 End If
@@ -107,24 +107,24 @@ Partial Public Class frmMain
                 ' elements when the analog type is 1. A positive first value of a pair needs a
                 ' positive second value.
                 If _detailValues(0) > 0 And _detailValues(1) <= 0 Then
-                    AddInfor(2, 0, UiStrings.F1_825 & _detailValues(0).ToString & UiStrings.F1_828 & AppState.SetpointNames(0) & UiStrings.F1_829)
+                    AddInfor(2, 0, UiStrings.F1_825 & _detailValues(0).ToString & UiStrings.F1_828 & AppState.RowTypes(0) & UiStrings.F1_829)
                     Return -8
                 End If
                 If _detailValues(2) > 0 And _detailValues(3) <= 0 Then
-                    AddInfor(2, 0, UiStrings.F1_825 & _detailValues(2).ToString & UiStrings.F1_830 & AppState.SetpointNames(4) & UiStrings.F1_829)
+                    AddInfor(2, 0, UiStrings.F1_825 & _detailValues(2).ToString & UiStrings.F1_830 & AppState.RowTypes(4) & UiStrings.F1_829)
                     Return -8
                 End If
 
                 ' Dual Setpoint Configuration
-                If AppState.SetpointSettings.DualSetpointA >= 2 Then
+                If AppState.SqlConfig.DualSetpointA >= 2 Then
                     ' Any value of 2 or more becomes 4; 0 and 1 are kept.
-                    AppState.SetpointSettings.DualSetpointA = 4
+                    AppState.SqlConfig.DualSetpointA = 4
                 End If
-                If AppState.SetpointSettings.DualSetpointB >= 2 Then
-                    AppState.SetpointSettings.DualSetpointB = 4
+                If AppState.SqlConfig.DualSetpointB >= 2 Then
+                    AppState.SqlConfig.DualSetpointB = 4
                 End If
 
-                Console.WriteLine(UiStrings.F1_831 & AppState.SetpointSettings.DualSetpointA & UiStrings.F1_832 & AppState.SetpointSettings.DualSetpointB)
+                Console.WriteLine(UiStrings.F1_831 & AppState.SqlConfig.DualSetpointA & UiStrings.F1_832 & AppState.SqlConfig.DualSetpointB)
 
             End If
 
@@ -136,8 +136,8 @@ Partial Public Class frmMain
                 AppState.AnalogEntryCount = 0
 
 
-                If GetMqttGrid.Rows.Count > AppState.MaxAnalogCount Then
-                    AddInfor(2, 0, UiStrings.F1_841 & AppState.MaxAnalogCount)
+                If GetMqttGrid.Rows.Count > AppState.MaxItem Then
+                    AddInfor(2, 0, UiStrings.F1_841 & AppState.MaxItem)
                     Return -7
                 End If
                 _checkedRowCount = 0
@@ -147,13 +147,13 @@ Partial Public Class frmMain
 
                     If ValidateRowInput(intIndex, usiUnit, Nothing, 0) Then Return -7
                     AppState.AnalogEntryCount = AppState.AnalogEntryCount + 1
-                    AppState.AnalogEntries(intIndex) = usiUnit
+                    AppState.PLCAddr(intIndex) = usiUnit
 
                 Next
 
 
                 ' Have any mandatory Heat/Cool Grouping parameters been omitted from the data entry fields?
-                If AppState.GroupingSettings.GroupRequired <= 0 And _checkedRowCount <= 0 And AppState.AnalogEntryCount > 0 Then
+                If AppState.MqttConfig.GroupRequired <= 0 And _checkedRowCount <= 0 And AppState.AnalogEntryCount > 0 Then
                     AddInfor(2, 0, UiStrings.F1_827)
                     Return -7
                 End If
@@ -168,8 +168,8 @@ Partial Public Class frmMain
                 AppState.AnalogEntryCount = 0
 
 
-                If lvUnit1AnalogInputParameters.Rows.Count > AppState.MaxAnalogCount Then
-                    AddInfor(2, 0, UiStrings.F1_854 & AppState.MaxAnalogCount)
+                If lvUnit1AnalogInputParameters.Rows.Count > AppState.MaxItem Then
+                    AddInfor(2, 0, UiStrings.F1_854 & AppState.MaxItem)
                     Return -7
                 End If
                 _checkedRowCount = 0
@@ -179,17 +179,17 @@ Partial Public Class frmMain
 
                     If ValidateDetailRow(intIndex, uaiUnit, Nothing, 0) Then Return -7
                     AppState.AnalogEntryCount = AppState.AnalogEntryCount + 1
-                    AppState.AnalogEntries(intIndex) = uaiUnit
+                    AppState.PLCAddr(intIndex) = uaiUnit
 
                 Next
 
                 ' Have any mandatory Hardware Analog Input parameters been omitted from the data entry fields?
                 intInputCheck = 0
                 ' The mandatory check applies only when InputKind is 1 or 3.
-                If AppState.InputSettings.InputKind = 1 Or AppState.InputSettings.InputKind = 3 Then
+                If AppState.SmbConfig.InputKind = 1 Or AppState.SmbConfig.InputKind = 3 Then
                     intInputCheck = 1
                 End If
-                If AppState.InputSettings.InputRequired <= 0 And _checkedRowCount <= 0 And AppState.AnalogEntryCount > 0 And intInputCheck > 0 Then
+                If AppState.SmbConfig.InputRequired <= 0 And _checkedRowCount <= 0 And AppState.AnalogEntryCount > 0 And intInputCheck > 0 Then
                     AddInfor(2, 0, UiStrings.F1_827)
                     Return -7
                 End If
@@ -205,8 +205,8 @@ Partial Public Class frmMain
                 AppState.AnalogEntryCount = 0
 
 
-                If GetUrlGrid.Rows.Count > AppState.MaxAnalogCount Then
-                    AddInfor(2, 0, UiStrings.F1_855 & AppState.MaxAnalogCount)
+                If GetUrlGrid.Rows.Count > AppState.MaxItem Then
+                    AddInfor(2, 0, UiStrings.F1_855 & AppState.MaxItem)
                     Return -7
                 End If
                 _checkedRowCount = 0
@@ -216,17 +216,17 @@ Partial Public Class frmMain
 
                     If ReadGridRowIntoEntry(intIndex, sa_Unit, Nothing, 0) Then Return -7
                     AppState.AnalogEntryCount = AppState.AnalogEntryCount + 1
-                    AppState.AnalogEntries(intIndex) = sa_Unit
+                    AppState.PLCAddr(intIndex) = sa_Unit
 
                 Next
 
                 ' Have any mandatory Software Analog Input parameters been omitted from the data entry fields?
-                If AppState.SoftwareInputSettings.SoftInputRequired <= 0 And _checkedRowCount <= 0 And AppState.AnalogEntryCount > 0 Then
+                If AppState.UrlConfig.SoftInputRequired <= 0 And _checkedRowCount <= 0 And AppState.AnalogEntryCount > 0 Then
                     AddInfor(2, 0, UiStrings.F1_827)
                     Return -7
                 End If
                 ' The address must lie in 0 to 255.
-                If AppState.SoftwareInputSettings.SoftInputAddress < 0 Or AppState.SoftwareInputSettings.SoftInputAddress > 255 Then
+                If AppState.UrlConfig.SoftInputAddress < 0 Or AppState.UrlConfig.SoftInputAddress > 255 Then
                     AddInfor(2, 0, UiStrings.F1_856)
                     Return -7
                 End If

@@ -48,7 +48,7 @@ Partial Public Class frmMain
                     sbuf = Split(Catalog.Groups(i).Items(j).Value.ToString, UiStrings.clsValueSplit)
                     ' Model 4 with at least six fields writes fields 2 to 5 converted by
                     ' GetHEXFromDEC. Fields after index 5 are not written.
-                    If AppState.ModelIndex = 4 And UBound(sbuf) >= &H5 Then
+                    If AppState.DeviceType = 4 And UBound(sbuf) >= &H5 Then
                         s = s & UiStrings.clsAssignSym & sbuf(0) & UiStrings.clsValueSplit &
                         sbuf(1) & UiStrings.clsValueSplit &
                         ValueConverter.GetHEXFromDEC(sbuf(2)).ToString & UiStrings.clsValueSplit &
@@ -85,8 +85,8 @@ Partial Public Class frmMain
                 j = AppState.Relations(i).Kind
                 s = AppState.KindNames(j) & UiStrings.clsLstSpc & slt(j).ToString & UiStrings.clsRelIndex & (AppState.Relations(i).OptionIndex + 1)
                 outBuf.Add(s)
-                If AppState.Models(AppState.ModelIndex).TextMode = 0 Then
-                    s = AppState.KindNames(j) & UiStrings.clsLstSpc & slt(j).ToString & UiStrings.clsRelOption & AppState.OptionTables(AppState.ModelIndex).Options(AppState.Relations(i).OptionIndex)
+                If AppState.Models(AppState.DeviceType).TextMode = 0 Then
+                    s = AppState.KindNames(j) & UiStrings.clsLstSpc & slt(j).ToString & UiStrings.clsRelOption & AppState.OptionTables(AppState.DeviceType).Options(AppState.Relations(i).OptionIndex)
                 Else
                     s = AppState.KindNames(j) & UiStrings.clsLstSpc & slt(j).ToString & UiStrings.clsRelOption & Trim(AppState.Relations(i).OptionText.ToString)
                 End If
@@ -96,7 +96,7 @@ Partial Public Class frmMain
                 ' A missing value is stored back as the zero string before Trim and ToString are
                 ' called on it.
                 If IsNothing(AppState.Relations(i).Value) Then AppState.Relations(i).Value = UiStrings.clsZero
-                If AppState.ModelIndex <> 19 Then
+                If AppState.DeviceType <> 19 Then
                     s = AppState.KindNames(j) & UiStrings.clsLstSpc & slt(j).ToString & UiStrings.clsRelValue & Trim(AppState.Relations(i).Value.ToString)
                 Else
                     s = AppState.KindNames(j) & UiStrings.clsLstSpc & slt(j).ToString & UiStrings.clsRelValue & ValueConverter.GetHEXFromDEC(Trim(AppState.Relations(i).Value.ToString).ToString)
@@ -177,7 +177,7 @@ Partial Public Class frmMain
             If AppState.SwitchMode > 0 Then
                 For i = 0 To AppState.SequenceCount - 1
                     If isEncrypted Then
-                        If (AppState.ModelIndex = 19 And AppState.Sequences(i).Param4 = 5) Then
+                        If (AppState.DeviceType = 19 And AppState.Sequences(i).Param4 = 5) Then
                             seqVal = ValueConverter.GetHEXStringFromDEC(AppState.Sequences(i).Param6.ToString)
                         Else
                             seqVal = AppState.Sequences(i).Param6
@@ -263,8 +263,8 @@ Partial Public Class frmMain
             If (ValidateRow(i, cT) < 0) Then Exit For
 
             If isEncrypted Then
-                str = CStr(cT.sWB)
-                cT.sWB = str
+                str = CStr(cT.BlockEnd)
+                cT.BlockEnd = str
             End If
             ' sBack = 0 marks the row as not yet paired.
             cT.sBack = 0
@@ -286,7 +286,7 @@ Partial Public Class frmMain
                 ' Each pair starts where the previous pair started plus the whole part of that
                 ' pair's first delay, rounded up to a multiple of 4. For example, a previous start
                 ' of 8 and a delay of 6.7 give 8 + 6 = 14, which rounds up to 16.
-                AppState.ScanRows(i).sUseSeq = AppState.ScanRows(i - 2).sUseSeq + Fix(Val(AppState.ScanRows(i - 2).sDelay))
+                AppState.ScanRows(i).sUseSeq = AppState.ScanRows(i - 2).sUseSeq + Fix(Val(AppState.ScanRows(i - 2).Channel))
                 Dim d = AppState.ScanRows(i).sUseSeq Mod 4
                 If d <> 0 Then AppState.ScanRows(i).sUseSeq += (4 - d)
                 AppState.ScanRows(i + 1).sUseSeq = AppState.ScanRows(i).sUseSeq
@@ -294,9 +294,9 @@ Partial Public Class frmMain
             AppState.ScanRows(i).sBack = 1
             AppState.ScanRows(i + 1).sBack = 1
         Next
-        ' This pass gives buffer numbers starting from 1. Rows with the same slabel share a number
-        ' when slabel is 10 or more, or when sOFF, sExtend and sHold all match. For example, two
-        ' label-12 rows with different sOFF still share one number. sBack = 2 marks a row as
+        ' This pass gives buffer numbers starting from 1. Rows with the same TypeIndex share a number
+        ' when TypeIndex is 10 or more, or when Number, EntryAddress and EntryType all match. For example, two
+        ' label-12 rows with different Number still share one number. sBack = 2 marks a row as
         ' grouped, and the inner loop also marks row i itself.
         For i = 0 To nums - 1
             If AppState.ScanRows(i).sBack = 2 Then Continue For
@@ -304,11 +304,11 @@ Partial Public Class frmMain
             AppState.ScanRows(i).sbuf_n = buf_n
             For LA = 0 To nums - 1
                 If AppState.ScanRows(LA).sBack = 2 Then Continue For
-                If (AppState.ScanRows(LA).slabel <> AppState.ScanRows(i).slabel) Then Continue For
-                If (AppState.ScanRows(i).slabel >= 10 OrElse
-                    (AppState.ScanRows(LA).sOFF = AppState.ScanRows(i).sOFF AndAlso
-                    AppState.ScanRows(LA).sExtend = AppState.ScanRows(i).sExtend AndAlso
-                    AppState.ScanRows(LA).sHold = AppState.ScanRows(i).sHold)) Then
+                If (AppState.ScanRows(LA).TypeIndex <> AppState.ScanRows(i).TypeIndex) Then Continue For
+                If (AppState.ScanRows(i).TypeIndex >= 10 OrElse
+                    (AppState.ScanRows(LA).Number = AppState.ScanRows(i).Number AndAlso
+                    AppState.ScanRows(LA).EntryAddress = AppState.ScanRows(i).EntryAddress AndAlso
+                    AppState.ScanRows(LA).EntryType = AppState.ScanRows(i).EntryType)) Then
                     AppState.ScanRows(LA).sbuf_n = AppState.ScanRows(i).sbuf_n
                     AppState.ScanRows(LA).sBack = 2
                 End If
@@ -441,7 +441,7 @@ Partial Public Class frmMain
         ' Slot 0 holds the header and slots 1 to lines.Count hold the lines, so the array has
         ' lines.Count + 1 entries. For example, 3 lines give slots 0 to 3.
         Dim copyList(lines.Count) As String
-        copyList(0) = UiStrings.clsVer & AppState.FileType & UiStrings.clsValueSplit & AppState.ModelIndex & UiStrings.clsHeader & CStGDC_pack_name.Text & UiStrings.clsHeader &
+        copyList(0) = UiStrings.clsVer & AppState.FileType & UiStrings.clsValueSplit & AppState.DeviceType & UiStrings.clsHeader & CStGDC_pack_name.Text & UiStrings.clsHeader &
             AppState.DeviceId & UiStrings.clsHeader & AppState.GateName & UiStrings.clsVer1 & Mid(My.Application.Info.Version.ToString(), 1, 3)
         '写数据
         Dim Expfile As New StreamWriter(AppState.FilePath, False, Encoding.UTF8)
@@ -453,10 +453,10 @@ Partial Public Class frmMain
             Expfile.WriteLine(copyList(i))
             Expfile.Flush()
         Next
-        ' Scan lines follow the body and stop at the first row whose sOFF is zero or less. Slot 0
+        ' Scan lines follow the body and stop at the first row whose Number is zero or less. Slot 0
         ' is reused as scratch because the header has already been written.
         For i As Integer = 0 To AppState.ScanRows.Count() - 1
-            If AppState.ScanRows(i).sOFF <= 0 Then Exit For
+            If AppState.ScanRows(i).Number <= 0 Then Exit For
             copyList(0) = GetScanLine(i)
             Expfile.WriteLine(copyList(0))
             Expfile.Flush()

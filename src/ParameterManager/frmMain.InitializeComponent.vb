@@ -489,9 +489,9 @@ Partial Public Class frmMain
         Next
         ' Lists of the upload grids' combo columns, for rows added by hand (the Fill functions give
         ' their rows their own cells); LoadDeviceData fills the item columns for the device type.
-        GridComboColumn3.Items.AddRange(Core.AppState.maddress) : GridComboColumn6.Items.AddRange(Core.AppState.modestr)
-        Column13.Items.AddRange(Core.AppState.smbmodestr) : paramComboColumn.Items.AddRange(Core.AppState.urlmodestr)
-        Column23.Items.AddRange(Core.AppState.Datatype)
+        GridComboColumn3.Items.AddRange(Core.AppState.RowTypes) : GridComboColumn6.Items.AddRange(Core.AppState.ItemTypeNames)
+        Column13.Items.AddRange(Core.AppState.DetailTypeNames) : paramComboColumn.Items.AddRange(Core.AppState.UrlTypeNames)
+        Column23.Items.AddRange(Core.AppState.OptionNames)
         For Each c As DataGridViewComboBoxColumn In New DataGridViewComboBoxColumn() {GridComboColumn16, GridComboColumn17, ComboColumn9, eventComboColumn, modeComboColumn}
             c.Items.AddRange(Core.AppState.FormatNames)
         Next

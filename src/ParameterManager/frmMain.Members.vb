@@ -28,7 +28,7 @@ Partial Public Class frmMain
     End Property
     Private ReadOnly Property mGV As Integer
         Get
-            Return AppState.cProjId
+            Return AppState.DeviceType
         End Get
     End Property
 
@@ -36,7 +36,7 @@ Partial Public Class frmMain
     ''' <summary>Header and tooltip of the address column for a device type, by its address mode.</summary>
     Private Function appC(ByVal type As Integer) As AddressColumn
         Return New AddressColumn With {.HeadingCol = UiStrings.AddressHeading(), .ToolTip = UiStrings.AddressTip(),
-            .HeadingDis = UiStrings.AddressHeadingAlt(), .Tip = UiStrings.AddressTipAlt(), .visible = AppState.ProjectSettings(type).AddressMode}
+            .HeadingDis = UiStrings.AddressHeadingAlt(), .Tip = UiStrings.AddressTipAlt(), .visible = AppState.DeviceInfo(type).ProtocolMode}
     End Function
     Private Function appL(ByVal type As Integer) As AddressColumn
         Return appC(type)
@@ -66,12 +66,12 @@ Partial Public Class frmMain
 
     ''' <summary>Makes the saved selection the current device type.</summary>
     Private Sub SelectEntry(ByVal entry As Integer)
-        AppState.cProjId = entry
+        AppState.DeviceType = entry
     End Sub
 
     ''' <summary>Fills the grids and controls from the catalog and templates built for (group, device).</summary>
     Private Sub LoadDeviceData(ByVal group As Integer, ByVal device As Integer, ByVal allGrids As Boolean)
-        ReDim _comboCells(Catalog.Bparametro.Sum(Function(s) s.Entries.Count()) + FormTemplates.Templates.Sum(Function(s) s.Entries.Count()))
+        ReDim _comboCells(Catalog.Groups.Sum(Function(s) s.Entries.Count()) + FormTemplates.Templates.Sum(Function(s) s.Entries.Count()))
         LoadParameterGrids()
         If Not allGrids Then Exit Sub
         For Each c As DataGridViewComboBoxColumn In New DataGridViewComboBoxColumn() {GridComboColumn4, GridComboColumn7, ComboColumn5, valueComboColumn}
@@ -131,7 +131,7 @@ Partial Public Class frmMain
             ' A channel pair as PopulateGrid shows it: a numbered main row, then a sub row whose
             ' offset cells belong to the main row.
             Dim n As Integer = grid.Rows.Count - 2
-            AppState.PresetRows(n).OffsetFlag = 1
+            AppState.ScanRows(n).OffsetFlag = 1
             grid.Rows(n).HeaderCell.Value = Format(n / 2 + 1, UiStrings.IntegerFormat()) & AppState.Localize(UiStrings.RowLabelText(), UiStrings.RowLabelAltText())
             grid.Rows(n + 1).HeaderCell.Value = AppState.Localize(UiStrings.HeaderLabelText(), UiStrings.HeaderLabelAltText())
             grid.Rows(n + 1).Cells(8).ReadOnly = True : grid.Rows(n + 1).Cells(9).ReadOnly = True
@@ -159,17 +159,17 @@ Partial Public Class frmMain
     ''' <summary>Scan row i as one export line: its fields joined by clsValueSplit, the note last.</summary>
     Private Function GetScanLine(ByVal i As Integer) As String
         With AppState.ScanRows(i)
-            Return String.Join(UiStrings.clsValueSplit, New Object() {.Col0_IsMonster, .Col0_NpcIdx, .Col1_kind_no, .Col2_Duration,
-                .Col3_Max, .Col4_name, .Col5_kind, .Col6_Modify, .Col7_Link, .Col8_Value, .Col9_Minlevel, .Col10_Arr,
-                .Col11_FirstTime, .Col12_JustUse, .Col13_Left, .Col14_Right, .sUseSeq, .sbuf_n, .Col15_Note})
+            Return String.Join(UiStrings.clsValueSplit, New Object() {.OffsetFlag, .Number, .TypeIndex, .NameIndex,
+                .SubTypeIndex, .Channel, .ParamIndex, .BlockStart, .BlockEnd, .Offset, .OffsetLength, .EntryAddress,
+                .EntryType, .DisplayFlag, .HighValue, .LowValue, .sUseSeq, .sbuf_n, .Comment})
         End With
     End Function
 
-    ''' <summary>Reads a line written by GetScanLine into the channel row PresetRows(index), which PopulateGrid shows. Returns 0, or -1 for a line with too few fields.</summary>
+    ''' <summary>Reads a line written by GetScanLine into the channel row ScanRows(index), which PopulateGrid shows. Returns 0, or -1 for a line with too few fields.</summary>
     Private Function GetScanData(ByVal index As Integer, ByVal line As String) As Integer
         Dim f() As String = Split(line, UiStrings.clsValueSplit, 19)
-        If UBound(f) < 18 Or index > UBound(AppState.PresetRows) Then Return -1
-        With AppState.PresetRows(index)
+        If UBound(f) < 18 Or index > UBound(AppState.ScanRows) Then Return -1
+        With AppState.ScanRows(index)
             .OffsetFlag = Val(f(0)) : .Number = Val(f(1)) : .TypeIndex = Val(f(2)) : .NameIndex = Val(f(3)) : .SubTypeIndex = Val(f(4))
             .Channel = Val(f(5)) : .ParamIndex = Val(f(6)) : .BlockStart = f(7) : .BlockEnd = f(8) : .Offset = f(9)
             .OffsetLength = Val(f(10)) : .EntryAddress = f(11) : .EntryType = Val(f(12)) : .DisplayFlag = Val(f(13))
@@ -187,7 +187,7 @@ Partial Public Class frmMain
             If .ShowDialog() <> DialogResult.OK Then Exit Sub
             AppState.SourcePath = .FileName
         End With
-        Array.Clear(AppState.PresetRows, 0, AppState.PresetRows.Length)
+        Array.Clear(AppState.ScanRows, 0, AppState.ScanRows.Length)
         ParseParameterLines(New List(Of String)(IO.File.ReadAllLines(AppState.SourcePath)))
         LoadDeviceData(AppState.CurrentGroup, AppState.CurrentDevice, True)
     End Sub

@@ -50,27 +50,27 @@ Namespace ParameterManager
             ' index, so ItemTypeNames(2) gives TypeCode 0 and ItemTypeNames(0) gives TypeCode 4. A
             ' name is matched only after trimming, and any other name is rejected.
             If st0 = AppState.ItemTypeNames(2) Then
-                tb.DataKind = 0 : tb.TypeCode = 0
+                tb.Direction = 0 : tb.Kind = 0
             ElseIf st0 = AppState.ItemTypeNames(7) Then
-                tb.DataKind = 1 : tb.TypeCode = 1
+                tb.Direction = 1 : tb.Kind = 1
             ElseIf st0 = AppState.ItemTypeNames(5) Then
-                tb.DataKind = 1 : tb.TypeCode = 2
+                tb.Direction = 1 : tb.Kind = 2
             ElseIf st0 = AppState.ItemTypeNames(0) Then
-                tb.DataKind = 0 : tb.TypeCode = 4
+                tb.Direction = 0 : tb.Kind = 4
             ElseIf st0 = AppState.ItemTypeNames(4) Then
-                tb.DataKind = 1 : tb.TypeCode = 6
+                tb.Direction = 1 : tb.Kind = 6
             ElseIf st0 = AppState.ItemTypeNames(8) Then
-                tb.DataKind = 0 : tb.TypeCode = 8
+                tb.Direction = 0 : tb.Kind = 8
             ElseIf st0 = AppState.ItemTypeNames(9) Then
-                tb.DataKind = 1 : tb.TypeCode = 9
+                tb.Direction = 1 : tb.Kind = 9
             ElseIf st0 = AppState.ItemTypeNames(10) Then
-                tb.DataKind = 0 : tb.TypeCode = 10
+                tb.Direction = 0 : tb.Kind = 10
             ElseIf st0 = AppState.ItemTypeNames(3) Then
-                tb.DataKind = 0 : tb.TypeCode = 11
+                tb.Direction = 0 : tb.Kind = 11
             ElseIf st0 = AppState.ItemTypeNames(1) Then
-                tb.DataKind = 1 : tb.TypeCode = 12
+                tb.Direction = 1 : tb.Kind = 12
             ElseIf st0 = AppState.ItemTypeNames(6) Then
-                tb.DataKind = 1 : tb.TypeCode = 13
+                tb.Direction = 1 : tb.Kind = 13
             Else
                 AddInfor(2, ir, UiStrings.RowErrorPrefix() + CStr(ir + 1) + UiStrings.InvalidTypeSuffix())
                 Return -1
@@ -87,11 +87,11 @@ Namespace ParameterManager
             End If
             ' The name is trimmed and written back before the 64-character limit is checked, so
             ' surrounding spaces do not count toward the limit.
-            tb.PrimaryValue = Trim(tab.Rows(ir).Cells(2).Value)
+            tb.Src_Addr = Trim(tab.Rows(ir).Cells(2).Value)
             '--- kiem tra xem co dau cach hay khong
-            tab.Rows(ir).Cells(2).Value = tb.PrimaryValue
+            tab.Rows(ir).Cells(2).Value = tb.Src_Addr
 
-            If Len(tb.PrimaryValue.ToString) > 64 Then
+            If Len(tb.Src_Addr.ToString) > 64 Then
                 AddInfor(2, ir, UiStrings.RowErrorPrefix() + CStr(ir + 1) + UiStrings.NameTooLongSuffix())
                 Return -12
             End If
@@ -112,9 +112,9 @@ Namespace ParameterManager
                 AddInfor(2, ir, UiStrings.RowErrorPrefix() + CStr(ir + 1) + UiStrings.InvalidAddressSuffix())
                 Return -5
             End If
-            tb.SecondaryValue = Trim(tab.Rows(ir).Cells(3).Value)
-            tab.Rows(ir).Cells(3).Value = tb.SecondaryValue
-            If Len(tb.SecondaryValue.ToString) > 64 Then
+            tb.Name = Trim(tab.Rows(ir).Cells(3).Value)
+            tab.Rows(ir).Cells(3).Value = tb.Name
+            If Len(tb.Name.ToString) > 64 Then
                 AddInfor(2, ir, UiStrings.RowErrorPrefix() + CStr(ir + 1) + UiStrings.AddressTooLongSuffix())
                 Return -12
             End If
@@ -122,10 +122,10 @@ Namespace ParameterManager
             ret = ValidateAndParseRow(tab, 2, ir, 4, bAddNew, tb)
             If ret < 0 Then Return ret
 
-            If tb.DataType = 6 Then
+            If tb.AddrType = 6 Then
                 ' A combo selection must exist whenever a DataType 6 row is checked, because
                 ' CUShort rejects a SelectedIndex of -1.
-                tb.StringMode = CUShort(GetMqttStrModeComboBox().SelectedIndex)
+                tb.StrMode = CUShort(GetMqttStrModeComboBox().SelectedIndex)
             End If
 
             If IsNothing(tab.Rows(ir).Cells(8).Value) = True Then
@@ -134,7 +134,7 @@ Namespace ParameterManager
             End If
 
             '--- Kiem tra chuoi dac tinh
-            tb.PropertyCode = AppState.ConvertProperty(tab.Rows(ir).Cells(8).Value.ToString)
+            tb.Enable = AppState.ConvertProperty(tab.Rows(ir).Cells(8).Value.ToString)
 
             If IsNothing(tab.Rows(ir).Cells(9).Value) = True Then
                 tab.Rows(ir).Cells(9).Value = UiStrings.EmptyText()
@@ -150,27 +150,27 @@ Namespace ParameterManager
             ' Val reads the leading number and gives 0 for text, and the index wraps at 256. For
             ' example "300" gives index 44 and address 2092, and an empty cell gives index 0 and
             ' address 2048.
-            tb.ObjectIndex = CUInt((Val(tab.Rows(ir).Cells(9).Value) Mod 256 + 256) Mod 256)
-            tb.ObjectAddress = tb.ObjectIndex + 2048
+            tb.LocalAddr = CUInt((Val(tab.Rows(ir).Cells(9).Value) Mod 256 + 256) Mod 256)
+            tb.Addr = tb.LocalAddr + 2048
 
             If CBool(tab.Rows(ir).Cells(10).Value) Then
-                tb.EnabledFlag = 1
+                tb.Enabled = 1
             Else
-                tb.EnabledFlag = 0
+                tb.Enabled = 0
             End If
-            If tb.TypeCode = 10 Then
-                tb.EnabledFlag = 1
+            If tb.Kind = 10 Then
+                tb.Enabled = 1
             End If
             ' The normalized 1 or 0 is written back, so the checkbox shows a forced enable.
-            tab.Rows(ir).Cells(10).Value = tb.EnabledFlag
-            If tb.EnabledFlag <> 0 Then
+            tab.Rows(ir).Cells(10).Value = tb.Enabled
+            If tb.Enabled <> 0 Then
                 _checkedRowCount += 1
             End If
 
             If IsNothing(tab.Rows(ir).Cells(11).Value) = True Then
                 tab.Rows(ir).Cells(11).Value = UiStrings.EmptyText()
             End If
-            If tb.TypeCode = 10 And Trim(CStr(tab.Rows(ir).Cells(11).Value)) = UiStrings.EmptyText() Then
+            If tb.Kind = 10 And Trim(CStr(tab.Rows(ir).Cells(11).Value)) = UiStrings.EmptyText() Then
                 AddInfor(2, ir, UiStrings.RowErrorPrefix() + CStr(ir + 1) + UiStrings.MissingExpressionSuffix())
                 Return -11
             End If
@@ -205,9 +205,9 @@ Namespace ParameterManager
             If IsNothing(tab.Rows(ik).Cells(i - 2).Value) Then Exit Sub
             Dim st As String = tab.Rows(ik).Cells(i - 2).Value.ToString
 
-            ' The dialog is modal and appears only in AppMode 12 when either marker occurs in that
+            ' The dialog is modal and appears only in DeviceType 12 when either marker occurs in that
             ' text.
-            If AppState.AppMode = 12 And _
+            If AppState.DeviceType = 12 And _
                 ((InStr(st, UiStrings.AssistantMarker1()) > 0) Or (InStr(st, UiStrings.AssistantMarker2()) > 0)) Then
                 My.Forms.AssistantForm().ShowDialog()
             End If
@@ -275,26 +275,26 @@ Namespace ParameterManager
                     ' ModeCode and the text-box defaults are set before the list checks run. On a
                     ' -17 return they stay changed, while ListText and the later fields keep their
                     ' old values.
-                    AppState.Config.ModeCode = 2
+                    AppState.SmbConfig.ModeCode = 2
                     '--- Default
                     If Trim(GetDefaultValueBox().Text) = UiStrings.EmptyText() Then GetDefaultValueBox().Text = UiStrings.DefaultValueText1()
                     If Trim(GetUnitTextBox().Text) = UiStrings.EmptyText() Then GetUnitTextBox().Text = UiStrings.DefaultUnitText()
                 Case 1
-                    AppState.Config.ModeCode = 5
+                    AppState.SmbConfig.ModeCode = 5
                     '--- Default
                     If Trim(GetDefaultValueBox().Text) = UiStrings.EmptyText() Then GetDefaultValueBox().Text = UiStrings.DefaultValueText2()
                     GetUnitTextBox().Text = UiStrings.FixedUnitText()
                 Case 2
-                    AppState.Config.ModeCode = 7
+                    AppState.SmbConfig.ModeCode = 7
                     '--- Default
                     If Trim(GetDefaultValueBox().Text) = UiStrings.EmptyText() Then GetDefaultValueBox().Text = UiStrings.DefaultValueText3()
                     GetUnitTextBox().Text = UiStrings.FixedUnitText()
                 Case 3
-                    AppState.Config.ModeCode = 8
+                    AppState.SmbConfig.ModeCode = 8
                     GetDefaultValueBox().Text = UiStrings.EmptyText()
                     GetUnitTextBox().Text = UiStrings.FixedUnitText()
                 Case 4
-                    AppState.Config.ModeCode = 9
+                    AppState.SmbConfig.ModeCode = 9
                     GetDefaultValueBox().Text = UiStrings.EmptyText()
                     GetUnitTextBox().Text = UiStrings.FixedUnitText()
             End Select
@@ -358,27 +358,27 @@ Namespace ParameterManager
                 st = UiStrings.EmptyText()
             End If
 
-            AppState.Config.ListText = st
+            AppState.SmbConfig.ListText = st
             GetListTextBox().Text = st
             ' An empty or non-numeric box gives 0 through Val.
-            AppState.Config.DefaultValue = CUInt(Val(GetDefaultValueBox().Text))
-            AppState.Config.UnitText = Trim(GetUnitTextBox().Text)
-            AppState.Config.Period = CInt(Val(GetSmbPeriodBox().Text))
-            AppState.Config.SendExWord = 0
+            AppState.SmbConfig.DefaultValue = CUInt(Val(GetDefaultValueBox().Text))
+            AppState.SmbConfig.UnitText = Trim(GetUnitTextBox().Text)
+            AppState.SmbConfig.Period = CInt(Val(GetSmbPeriodBox().Text))
+            AppState.SmbConfig.SendExWord = 0
             If GetSendExWordCheckBox().Checked Then
-                AppState.Config.SendExWord = 1
+                AppState.SmbConfig.SendExWord = 1
             End If
-            AppState.Config.SendExByte = 0
+            AppState.SmbConfig.SendExByte = 0
             If GetSendExByteCheckBox().Checked Then
-                AppState.Config.SendExByte = 1
+                AppState.SmbConfig.SendExByte = 1
             End If
-            AppState.Config.ReadExWord = 0
+            AppState.SmbConfig.ReadExWord = 0
             If GetReadExWordCheckBox().Checked Then
-                AppState.Config.ReadExWord = 1
+                AppState.SmbConfig.ReadExWord = 1
             End If
-            AppState.Config.ReadExByte = 0
+            AppState.SmbConfig.ReadExByte = 0
             If GetReadExByteCheckBox().Checked Then
-                AppState.Config.ReadExByte = 1
+                AppState.SmbConfig.ReadExByte = 1
             End If
 
             ' The display refresh runs only after every Config field has been written.
@@ -427,23 +427,23 @@ Namespace ParameterManager
             Dim st0 As String = Trim(tab.Rows(ir).Cells(1).Value.ToString)
 
             If st0 = AppState.DetailTypeNames(0) Then
-                tb.DataKind = 0
-                tb.TypeCode = 0
+                tb.Direction = 0
+                tb.Kind = 0
             ElseIf st0 = AppState.DetailTypeNames(1) Then
-                tb.DataKind = 1
-                tb.TypeCode = 1
+                tb.Direction = 1
+                tb.Kind = 1
             ElseIf st0 = AppState.DetailTypeNames(2) Then
-                tb.DataKind = 1
-                tb.TypeCode = 6
+                tb.Direction = 1
+                tb.Kind = 6
             ElseIf st0 = AppState.DetailTypeNames(3) Then
-                tb.DataKind = 0
-                tb.TypeCode = 8
+                tb.Direction = 0
+                tb.Kind = 8
             ElseIf st0 = AppState.DetailTypeNames(4) Then
-                tb.DataKind = 1
-                tb.TypeCode = 9
+                tb.Direction = 1
+                tb.Kind = 9
             ElseIf st0 = AppState.DetailTypeNames(5) Then
-                tb.DataKind = 0
-                tb.TypeCode = 10
+                tb.Direction = 0
+                tb.Kind = 10
             Else
                 AddInfor(2, ir, UiStrings.RowErrorPrefix() + CStr(ir + 1) + UiStrings.InvalidTypeSuffix())
                 Return -1
@@ -454,7 +454,7 @@ Namespace ParameterManager
 
             ' Outside mode index 4, rows of TypeCode 0 or 1 must have an option selected in column
             ' 6.
-            If Not (GetSmbModeComboBox().SelectedIndex = 4) And (tb.TypeCode = 0 Or tb.TypeCode = 1) _
+            If Not (GetSmbModeComboBox().SelectedIndex = 4) And (tb.Kind = 0 Or tb.Kind = 1) _
                 AndAlso IsNothing(tab.Rows(ir).Cells(6).Value) Then
                 AddInfor(2, ir, UiStrings.RowErrorPrefix() + CStr(ir + 1) + UiStrings.MissingOptionSuffix())
                 Return -4
@@ -463,18 +463,18 @@ Namespace ParameterManager
             ' In mode index 4 the primary value is empty. The detail cell falls back to the
             ' default text, and only the third alternative separator is replaced.
             If GetSmbModeComboBox().SelectedIndex = 4 Then
-                tb.PrimaryValue = UiStrings.EmptyText()
+                tb.Src_Addr = UiStrings.EmptyText()
                 If IsNothing(tab.Rows(ir).Cells(7).Value) Then
                     tab.Rows(ir).Cells(7).Value = UiStrings.DefaultDetailText()
                 End If
-                tb.SecondaryValue = Replace(tab.Rows(ir).Cells(7).Value.ToString, UiStrings.AltSeparator3(), UiStrings.ListSeparator())
-                tab.Rows(ir).Cells(7).Value = tb.SecondaryValue
+                tb.Name = Replace(tab.Rows(ir).Cells(7).Value.ToString, UiStrings.AltSeparator3(), UiStrings.ListSeparator())
+                tab.Rows(ir).Cells(7).Value = tb.Name
             Else
-                ' PrimaryValue takes the position of the first option name that matches the
+                ' Src_Addr takes the position of the first option name that matches the
                 ' trimmed cell text.
                 For i1 = 0 To UBound(AppState.OptionNames, 1)
                     If Trim(CStr(tab.Rows(ir).Cells(6).Value)) = AppState.OptionNames(i1) Then
-                        tb.PrimaryValue = i1
+                        tb.Src_Addr = i1
                         Exit For
                     End If
                 Next
@@ -489,15 +489,15 @@ Namespace ParameterManager
                 End If
                 tab.Rows(ir).Cells(7).Value = Replace(tab.Rows(ir).Cells(7).Value.ToString, UiStrings.AltSeparator2(), UiStrings.ListSeparator())
                 tab.Rows(ir).Cells(7).Value = Replace(tab.Rows(ir).Cells(7).Value.ToString, UiStrings.AltSeparator1(), UiStrings.ListSeparator())
-                tb.SecondaryValue = Replace(tab.Rows(ir).Cells(7).Value.ToString, UiStrings.AltSeparator3(), UiStrings.ListSeparator())
+                tb.Name = Replace(tab.Rows(ir).Cells(7).Value.ToString, UiStrings.AltSeparator3(), UiStrings.ListSeparator())
             End If
 
             ' Both values are limited to 64 characters after separator replacement.
-            If Len(tb.PrimaryValue) > 64 Then
+            If Len(tb.Src_Addr) > 64 Then
                 AddInfor(2, ir, UiStrings.RowErrorPrefix() + CStr(ir + 1) + UiStrings.AddressTooLongSuffix())
                 Return -3
             End If
-            If Len(tb.SecondaryValue.ToString) > 64 Then
+            If Len(tb.Name.ToString) > 64 Then
                 AddInfor(2, ir, UiStrings.RowErrorPrefix() + CStr(ir + 1) + UiStrings.DetailTooLongSuffix())
                 Return -3
             End If
@@ -508,7 +508,7 @@ Namespace ParameterManager
             End If
 
             '--- Kiem tra chuoi dac tinh
-            tb.PropertyCode = AppState.ConvertProperty(tab.Rows(ir).Cells(8).Value.ToString)
+            tb.Enable = AppState.ConvertProperty(tab.Rows(ir).Cells(8).Value.ToString)
 
             If IsNothing(tab.Rows(ir).Cells(9).Value) = True Then
                 tab.Rows(ir).Cells(9).Value = UiStrings.EmptyText()
@@ -518,26 +518,26 @@ Namespace ParameterManager
             If UBound(ks, 1) >= 0 Then
                 tab.Rows(ir).Cells(9).Value = ks(UBound(ks, 1))
             End If
-            tb.ObjectIndex = CUInt((Val(tab.Rows(ir).Cells(9).Value) Mod 256 + 256) Mod 256)
-            tb.ObjectAddress = tb.ObjectIndex + 2048
+            tb.LocalAddr = CUInt((Val(tab.Rows(ir).Cells(9).Value) Mod 256 + 256) Mod 256)
+            tb.Addr = tb.LocalAddr + 2048
 
             If CBool(tab.Rows(ir).Cells(10).Value) Then
-                tb.EnabledFlag = 1
+                tb.Enabled = 1
             Else
-                tb.EnabledFlag = 0
+                tb.Enabled = 0
             End If
-            If tb.TypeCode = 10 Then
-                tb.EnabledFlag = 1
+            If tb.Kind = 10 Then
+                tb.Enabled = 1
             End If
-            tab.Rows(ir).Cells(10).Value = tb.EnabledFlag
-            If tb.EnabledFlag <> 0 Then
+            tab.Rows(ir).Cells(10).Value = tb.Enabled
+            If tb.Enabled <> 0 Then
                 _checkedRowCount += 1
             End If
 
             If IsNothing(tab.Rows(ir).Cells(11).Value) = True Then
                 tab.Rows(ir).Cells(11).Value = UiStrings.EmptyText()
             End If
-            If tb.TypeCode = 10 And Trim(CStr(tab.Rows(ir).Cells(11).Value)) = UiStrings.EmptyText() Then
+            If tb.Kind = 10 And Trim(CStr(tab.Rows(ir).Cells(11).Value)) = UiStrings.EmptyText() Then
                 AddInfor(2, ir, UiStrings.RowErrorPrefix() + CStr(ir + 1) + UiStrings.MissingExpressionSuffix())
                 Return -11
             End If
@@ -570,7 +570,7 @@ Namespace ParameterManager
             If IsNothing(tab.Rows(ik).Cells(k - 2).Value) Then Exit Sub
 
             Dim sDveAL As String = tab.Rows(ik).Cells(k - 2).Value.ToString
-            If AppState.AppMode = 12 And _
+            If AppState.DeviceType = 12 And _
                (InStr(sDveAL, UiStrings.AssistantMarker1()) > 0 Or InStr(sDveAL, UiStrings.AssistantMarker2()) > 0) Then
                 My.Forms.AssistantForm().ShowDialog()
             End If

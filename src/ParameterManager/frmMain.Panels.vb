@@ -62,10 +62,10 @@ Partial Public Class frmMain
                     ' ones 1 to 6.
                     address = code \ 10
                     code = code Mod 10
-                    If .Category <> 101 And code > 0 And code <= 6 Then
+                    If .AddrType <> 101 And code > 0 And code <= 6 Then
                         result &= SubAddressPrefix() & Format(code, DigitFormat()) & ClosingSuffix()
                     End If
-                    If .Category <> 101 And address > 0 And address <= 3 Then
+                    If .AddrType <> 101 And address > 0 And address <= 3 Then
                         result &= GroupPrefix() & Format(address, DigitFormat()) & ClosingSuffix()
                     End If
                 End If
@@ -99,7 +99,7 @@ Partial Public Class frmMain
 
         ' The power tag is added only when no other tag was produced. Level 3 gives 10 ^ 3 = 1000.
         ' Kind 7 passes this test, and Kind 0 and 6 do not.
-        If DeviceModel = 19 And result = EmptyText() And record.Level > 0 And record.Kind > 0 And record.Kind <> 6 Then
+        If DeviceType = 19 And result = EmptyText() And record.Level > 0 And record.Kind > 0 And record.Kind <> 6 Then
             token = PowerPrefix() & (10 ^ record.Level).ToString & HostSuffix()
             result &= token
             record.Text = Replace(CStr(record.Text), token, EmptyText())
@@ -120,17 +120,17 @@ Partial Public Class frmMain
         Dim numberValue As Integer = 0
         Dim typeNames As List(Of String)
         typeNames = New List(Of String)
-        ' Empty display names are skipped, so the combo list can be shorter than TypeDefinitions
+        ' Empty display names are skipped, so the combo list can be shorter than gCfgChannel
         ' and positions differ. Cell 1 is therefore set by name, not by position.
-        For index = 0 To UBound(TypeDefinitions)
-            If TypeDefinitions(index).DisplayName <> EmptyText() Then typeNames.Add(TypeDefinitions(index).DisplayName)
+        For index = 0 To UBound(gCfgChannel)
+            If gCfgChannel(index).Name <> EmptyText() Then typeNames.Add(gCfgChannel(index).Name)
         Next
 
         ' A negative startIndex rebuilds the grid from scratch. Otherwise only startIndex and the
         ' row after it are rewritten, reusing existing grid rows.
         If startIndex < 0 Then
             firstRow = 0
-            lastRow = PresetRows.Count - 1
+            lastRow = ScanRows.Count - 1
             DetailsGrid.Rows.Clear()
         Else
             firstRow = startIndex
@@ -140,7 +140,7 @@ Partial Public Class frmMain
         For index = firstRow To lastRow
             ' Rows are written in order up to the first preset with Number <= 0. Nothing after it
             ' is touched, so a full rebuild ends the grid there.
-            If PresetRows(index).Number <= 0 Then Exit For
+            If ScanRows(index).Number <= 0 Then Exit For
             ' Only one row is added per pass, so for a partial refresh startIndex must be no
             ' greater than the current row count.
             If index >= DetailsGrid.Rows.Count Then DetailsGrid.Rows.Add(1)
@@ -148,11 +148,11 @@ Partial Public Class frmMain
             DetailsGrid.Rows(index).DefaultCellStyle.BackColor = Color.White
 
             'Header
-            If PresetRows(index).OffsetFlag > 0 Then DetailsGrid.Rows(index).HeaderCell.Value = Format(index \ 2 + 1, IntegerFormat()) & Localize(RowLabelText(), RowLabelAltText()) Else DetailsGrid.Rows(index).HeaderCell.Value = Localize(HeaderLabelText(), HeaderLabelAltText())
+            If ScanRows(index).OffsetFlag > 0 Then DetailsGrid.Rows(index).HeaderCell.Value = Format(index \ 2 + 1, IntegerFormat()) & Localize(RowLabelText(), RowLabelAltText()) Else DetailsGrid.Rows(index).HeaderCell.Value = Localize(HeaderLabelText(), HeaderLabelAltText())
             DetailsGrid.Rows(index).HeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleRight
 
             'Cells 0
-            DetailsGrid.Rows(index).Cells(0).Value = PresetRows(index).Number.ToString
+            DetailsGrid.Rows(index).Cells(0).Value = ScanRows(index).Number.ToString
 
             'Cells 1
             Dim typeCell As New DataGridViewComboBoxCell
@@ -162,12 +162,12 @@ Partial Public Class frmMain
                 .Style.Alignment = DataGridViewContentAlignment.MiddleLeft
                 .Items.AddRange(typeNames.ToArray)
 
-                .Value = TypeDefinitions(PresetRows(index).TypeIndex).DisplayName
+                .Value = gCfgChannel(ScanRows(index).TypeIndex).Name
             End With
             DetailsGrid.Rows(index).Cells(1) = typeCell
 
             'Cells 2 'name
-            If PresetRows(index).NameIndex <= 0 Then PresetRows(index).NameIndex = 1
+            If ScanRows(index).NameIndex <= 0 Then ScanRows(index).NameIndex = 1
             Dim nameCell As New DataGridViewComboBoxCell
             With nameCell
                 .FlatStyle = FlatStyle.Popup
@@ -175,7 +175,7 @@ Partial Public Class frmMain
                 .Style.Alignment = DataGridViewContentAlignment.MiddleLeft
                 .Items.AddRange(NameOptions)
 
-                .Value = Localize(PresetRows(index).NameIndex)
+                .Value = Localize(ScanRows(index).NameIndex)
             End With
             DetailsGrid.Rows(index).Cells(2) = nameCell
 
@@ -188,30 +188,30 @@ Partial Public Class frmMain
 
                 .Items.Clear()
                 ' The same NameIndex test decides below whether cells 10 and 11 are filled.
-                If PresetRows(index).NameIndex <= MaxEntryNameIndex Then
+                If ScanRows(index).NameIndex <= MaxEntryNameIndex Then
                     ' The label list for this type must be built here before the next line reads
                     ' it.
-                    Call PopulateTypeLabels(ProtocolVersion, PresetRows(index).TypeIndex)
-                    .Items.AddRange(TypeLabels(PresetRows(index).TypeIndex).ToArray)
+                    Call PopulateTypeLabels(ProtocolVersion, ScanRows(index).TypeIndex)
+                    .Items.AddRange(TypeLabels(ScanRows(index).TypeIndex).ToArray)
 
                     ' When SubTypeIndex is past the end of the list, the cell is left without a
                     ' value.
-                    If Val(PresetRows(index).SubTypeIndex) < TypeLabels(PresetRows(index).TypeIndex).Count Then
-                        .Value = .Items(PresetRows(index).SubTypeIndex)
+                    If Val(ScanRows(index).SubTypeIndex) < TypeLabels(ScanRows(index).TypeIndex).Count Then
+                        .Value = .Items(ScanRows(index).SubTypeIndex)
                     End If
                 Else
-                    Call PopulateOptionLabels(ProtocolVersion, PresetRows(index).TypeIndex)
-                    .Items.AddRange(OptionLabels(PresetRows(index).TypeIndex).ToArray)
+                    Call PopulateOptionLabels(ProtocolVersion, ScanRows(index).TypeIndex)
+                    .Items.AddRange(OptionLabels(ScanRows(index).TypeIndex).ToArray)
 
-                    If Val(PresetRows(index).SubTypeIndex) < OptionLabels(PresetRows(index).TypeIndex).Count Then
-                        .Value = .Items(PresetRows(index).SubTypeIndex)
+                    If Val(ScanRows(index).SubTypeIndex) < OptionLabels(ScanRows(index).TypeIndex).Count Then
+                        .Value = .Items(ScanRows(index).SubTypeIndex)
                     End If
                 End If
             End With
             DetailsGrid.Rows(index).Cells(3) = subTypeCell
 
             'Cells 4 'c/d/s
-            DetailsGrid.Rows(index).Cells(4).Value = PresetRows(index).Channel.ToString
+            DetailsGrid.Rows(index).Cells(4).Value = ScanRows(index).Channel.ToString
 
             'Cells 5 'paramter
             Dim paramCell As New DataGridViewComboBoxCell
@@ -220,25 +220,25 @@ Partial Public Class frmMain
                 .Style.ForeColor = Color.Navy
 
                 .Items.Clear()
-                If PresetRows(index).SubTypeIndex > 0 Then
+                If ScanRows(index).SubTypeIndex > 0 Then
                     keyword = Localize(ExtendedKeyText(), ExtendedKeyAltText())
                     ' These read cells 1 and 3 as assigned earlier in this pass, so this block
                     ' must stay after them.
                     If Not IsNothing(DetailsGrid.Rows(index).Cells(1).Value) Then cellTexts(0) = DetailsGrid.Rows(index).Cells(1).Value.ToString
                     If Not IsNothing(DetailsGrid.Rows(index).Cells(3).Value) Then cellTexts(1) = DetailsGrid.Rows(index).Cells(3).Value.ToString Else cellTexts(1) = EmptyText()
                     If InStr(cellTexts(0), keyword) > 0 Or InStr(cellTexts(1), keyword) > 0 Then
-                        .Items.AddRange(ParameterOptions(PresetRows(index).TypeIndex).ExtendedOptions)
+                        .Items.AddRange(gCfgWrdFunc(ScanRows(index).TypeIndex).strWrdFunc)
                         ' ParamIndex is 1-based. A value of 0 or one past the list selects the
                         ' first item.
-                        If PresetRows(index).ParamIndex <= ParameterOptions(PresetRows(index).TypeIndex).ExtendedOptions.Count And PresetRows(index).ParamIndex > 0 Then
-                            .Value = .Items(PresetRows(index).ParamIndex - 1)
+                        If ScanRows(index).ParamIndex <= gCfgWrdFunc(ScanRows(index).TypeIndex).strWrdFunc.Count And ScanRows(index).ParamIndex > 0 Then
+                            .Value = .Items(ScanRows(index).ParamIndex - 1)
                         Else
                             .Value = .Items(0)
                         End If
                     Else
-                        .Items.AddRange(ParameterOptions(PresetRows(index).TypeIndex).Options)
-                        If PresetRows(index).ParamIndex <= ParameterOptions(PresetRows(index).TypeIndex).Options.Count And PresetRows(index).ParamIndex > 0 Then
-                            .Value = .Items(PresetRows(index).ParamIndex - 1)
+                        .Items.AddRange(gCfgWrdFunc(ScanRows(index).TypeIndex).strWrdNone)
+                        If ScanRows(index).ParamIndex <= gCfgWrdFunc(ScanRows(index).TypeIndex).strWrdNone.Count And ScanRows(index).ParamIndex > 0 Then
+                            .Value = .Items(ScanRows(index).ParamIndex - 1)
                         Else
                             .Value = .Items(0)
                         End If
@@ -252,20 +252,20 @@ Partial Public Class frmMain
             DetailsGrid.Rows(index).Cells(5) = paramCell
 
             'Cells 6 and 7 'Block
-            If PresetRows(index).TypeIndex > 0 Then
+            If ScanRows(index).TypeIndex > 0 Then
                 ' BlockStart is reformatted with IdFormat only for type 12, subtype 2, parameter
                 ' 7. The block end below uses subtype 1, parameter 6 instead.
-                If PresetRows(index).TypeIndex = 12 And PresetRows(index).SubTypeIndex = 2 And PresetRows(index).ParamIndex = 7 Then
-                    numberValue = Val(PresetRows(index).BlockStart)
+                If ScanRows(index).TypeIndex = 12 And ScanRows(index).SubTypeIndex = 2 And ScanRows(index).ParamIndex = 7 Then
+                    numberValue = Val(ScanRows(index).BlockStart)
                     DetailsGrid.Rows(index).Cells(6).Value = numberValue.ToString(IdFormat())
                 Else
-                    DetailsGrid.Rows(index).Cells(6).Value = PresetRows(index).BlockStart
+                    DetailsGrid.Rows(index).Cells(6).Value = ScanRows(index).BlockStart
                 End If
-                If PresetRows(index).TypeIndex = 12 And PresetRows(index).SubTypeIndex = 1 And PresetRows(index).ParamIndex = 6 Then
-                    numberValue = Val(PresetRows(index).BlockEnd)
+                If ScanRows(index).TypeIndex = 12 And ScanRows(index).SubTypeIndex = 1 And ScanRows(index).ParamIndex = 6 Then
+                    numberValue = Val(ScanRows(index).BlockEnd)
                     DetailsGrid.Rows(index).Cells(7).Value = numberValue.ToString(IdFormat())
                 Else
-                    DetailsGrid.Rows(index).Cells(7).Value = PresetRows(index).BlockEnd
+                    DetailsGrid.Rows(index).Cells(7).Value = ScanRows(index).BlockEnd
                 End If
             Else
                 DetailsGrid.Rows(index).Cells(6).Value = EmptyText()
@@ -273,11 +273,11 @@ Partial Public Class frmMain
             End If
 
             'Cells 8 and 9 'offset
-            If PresetRows(index).OffsetFlag > 0 Then
+            If ScanRows(index).OffsetFlag > 0 Then
                 DetailsGrid.Rows(index).Cells(8).ReadOnly = False
                 DetailsGrid.Rows(index).Cells(9).ReadOnly = False
-                DetailsGrid.Rows(index).Cells(8).Value = PresetRows(index).Offset
-                DetailsGrid.Rows(index).Cells(9).Value = PresetRows(index).OffsetLength.ToString
+                DetailsGrid.Rows(index).Cells(8).Value = ScanRows(index).Offset
+                DetailsGrid.Rows(index).Cells(9).Value = ScanRows(index).OffsetLength.ToString
             Else
                 DetailsGrid.Rows(index).Cells(8).ReadOnly = True
                 DetailsGrid.Rows(index).Cells(9).ReadOnly = True
@@ -286,29 +286,29 @@ Partial Public Class frmMain
             End If
 
             'Cells 10 and 11 'enter address and type
-            If PresetRows(index).NameIndex <= MaxEntryNameIndex Then
-                DetailsGrid.Rows(index).Cells(10).Value = PresetRows(index).EntryAddress
-                DetailsGrid.Rows(index).Cells(11).Value = PresetRows(index).EntryType.ToString
+            If ScanRows(index).NameIndex <= MaxEntryNameIndex Then
+                DetailsGrid.Rows(index).Cells(10).Value = ScanRows(index).EntryAddress
+                DetailsGrid.Rows(index).Cells(11).Value = ScanRows(index).EntryType.ToString
             Else
                 DetailsGrid.Rows(index).Cells(10).Value = EmptyText()
                 DetailsGrid.Rows(index).Cells(11).Value = EmptyText()
             End If
 
             'Cells 12 'disp
-            DetailsGrid.Rows(index).Cells(12).Value = PresetRows(index).DisplayFlag.ToString
+            DetailsGrid.Rows(index).Cells(12).Value = ScanRows(index).DisplayFlag.ToString
 
             'Cells 13 and 14 'Value High Low
-            If PresetRows(index).TypeIndex <> 4 Or PresetRows(index).SubTypeIndex <> 1 Then
-                DetailsGrid.Rows(index).Cells(13).Value = PresetRows(index).HighValue.ToString
-                DetailsGrid.Rows(index).Cells(14).Value = PresetRows(index).LowValue.ToString
+            If ScanRows(index).TypeIndex <> 4 Or ScanRows(index).SubTypeIndex <> 1 Then
+                DetailsGrid.Rows(index).Cells(13).Value = ScanRows(index).HighValue.ToString
+                DetailsGrid.Rows(index).Cells(14).Value = ScanRows(index).LowValue.ToString
             Else
-                DetailsGrid.Rows(index).Cells(13).Value = (PresetRows(index).HighValue \ 100).ToString(TwoDigitFormat()) & (PresetRows(index).HighValue Mod 100).ToString(TwoDigitFormat())
-                DetailsGrid.Rows(index).Cells(14).Value = (PresetRows(index).LowValue \ 100).ToString(TwoDigitFormat()) & (PresetRows(index).LowValue Mod 100).ToString(TwoDigitFormat())
+                DetailsGrid.Rows(index).Cells(13).Value = (ScanRows(index).HighValue \ 100).ToString(TwoDigitFormat()) & (ScanRows(index).HighValue Mod 100).ToString(TwoDigitFormat())
+                DetailsGrid.Rows(index).Cells(14).Value = (ScanRows(index).LowValue \ 100).ToString(TwoDigitFormat()) & (ScanRows(index).LowValue Mod 100).ToString(TwoDigitFormat())
             End If
 
             'Cells 15 'comment
-            If IsNothing(PresetRows(index).Comment) Then PresetRows(index).Comment = EmptyText()
-            DetailsGrid.Rows(index).Cells(15).Value = Space(2) & PresetRows(index).Comment.ToString
+            If IsNothing(ScanRows(index).Comment) Then ScanRows(index).Comment = EmptyText()
+            DetailsGrid.Rows(index).Cells(15).Value = Space(2) & ScanRows(index).Comment.ToString
             DetailsGrid.Rows(index).Cells(15).Style.Alignment = DataGridViewContentAlignment.MiddleLeft
         Next
 
@@ -579,10 +579,10 @@ Partial Public Class frmMain
         ' needs at least 20 rows. An empty value is stored first so ToString has something to act
         ' on.
         If IsNothing(EditGrid.Rows(2).Cells(2).Value) Then EditGrid.Rows(2).Cells(2).Value = EmptyText()
-        PrimaryNameText = Trim(EditGrid.Rows(2).Cells(2).Value.ToString)
+        ModelRow2Value = Trim(EditGrid.Rows(2).Cells(2).Value.ToString)
 
         If IsNothing(EditGrid.Rows(19).Cells(2).Value) Then EditGrid.Rows(19).Cells(2).Value = EmptyText()
-        SecondaryNameText = Trim(EditGrid.Rows(19).Cells(2).Value.ToString)
+        ModelRow19Value = Trim(EditGrid.Rows(19).Cells(2).Value.ToString)
 
         rowIndex = EditGrid.CurrentRow.Index
         columnIndex = EditGrid.CurrentCell.ColumnIndex

@@ -59,9 +59,9 @@ Partial Public Class frmMain
                     If InStr(GetParameterGrid().Rows(m).Cells(1).Value.ToString, UiStrings.ComputerNameKey(), CompareMethod.Binary) > 0 Then
                         If IsNothing(GetParameterGrid().Rows(m).Cells(2).Value) Then GetParameterGrid().Rows(m).Cells(2).Value = UiStrings.DefaultText()
 
-                        ' Except for UseType 18, only the text after the last separator is kept as
+                        ' Except for DeviceType 18, only the text after the last separator is kept as
                         ' the computer name.
-                        If AppState.UseType <> 18 Then
+                        If AppState.DeviceType <> 18 Then
                             sTmp = Split(GetParameterGrid().Rows(m).Cells(2).Value.ToString, UiStrings.Separator())
                             If UBound(sTmp) >= 0 Then GetParameterGrid().Rows(m).Cells(2).Value = sTmp(UBound(sTmp))
 
@@ -112,9 +112,9 @@ Partial Public Class frmMain
 
                         If InStr(sIP, UiStrings.HostNameKey()) > 0 Then
                             ' Host-name warnings apply only when the value is 1, the alarm grid is
-                            ' empty and UseType is neither 0 nor 6.
-                            If Val(Catalog.Groups(GroupIndex).Param(n).uData) = 1 And GetAlarmGrid().Rows.Count < 1 And AppState.UseType <> 6 _
-                                        And AppState.UseType <> 0 Then
+                            ' empty and DeviceType is neither 0 nor 6.
+                            If Val(Catalog.Groups(GroupIndex).Param(n).uData) = 1 And GetAlarmGrid().Rows.Count < 1 And AppState.DeviceType <> 6 _
+                                        And AppState.DeviceType <> 0 Then
                                 If sIP = UiStrings.PcNameParam() Then AddInfor(1, m * Catalog.RowCount + n, UiStrings.PcNameWarn())
                                 If sIP = UiStrings.DeviceNameParam() Then AddInfor(1, m * Catalog.RowCount + n, UiStrings.DeviceNameWarn())
                             End If
@@ -205,9 +205,9 @@ Partial Public Class frmMain
                     End If
 
                     If AppState.ServerOs <> 2 Then
-                        If Catalog.Groups(m).Param(n).Sel_Name = UiStrings.EthernetName() And AppState.UseType = 4 Then
+                        If Catalog.Groups(m).Param(n).Sel_Name = UiStrings.EthernetName() And AppState.DeviceType = 4 Then
                             sTmp = Split(Catalog.Groups(m).Param(n).uData.ToString, UiStrings.SubSeparator())
-                            ' For UseType 4 outside ServerOs 2, an Ethernet value whose second
+                            ' For DeviceType 4 outside ServerOs 2, an Ethernet value whose second
                             ' field is 1 needs at least six fields.
                             If UBound(sTmp) >= 1 AndAlso Val(sTmp(1)) = 1 And UBound(sTmp) < 5 Then
                                 AddInfor(2, m * Catalog.RowCount + Index, Catalog.Groups(m).Name + UiStrings.EthernetWarnPrefix() + Catalog.Groups(m).Param(n).Name + UiStrings.EthernetWarnMac())

@@ -54,43 +54,43 @@ Partial Public Class frmMain
                         ' The key is lower-cased and trimmed before comparison. Numeric headers
                         ' use Val, so non-numeric text gives 0 and "12abc" gives 12.
                         If LCase(ARR(0).Trim) = UiStrings.HeaderKey1() Then
-                            AppState.HeaderValue1 = Val(ARR(1))
+                            AppState.TotalTime = Val(ARR(1))
                             SKY = RW + 1
                         ElseIf LCase(ARR(0).Trim) = UiStrings.HeaderKey2() Then
-                            AppState.HeaderValue2 = Trim(ARR(1))
+                            AppState.PacketLength = Trim(ARR(1))
                             SKY = RW + 1
                         ElseIf LCase(ARR(0).Trim) = UiStrings.HeaderKey3() Then
-                            AppState.HeaderValue3 = Val(ARR(1))
+                            AppState.SeqCount = Val(ARR(1))
                             SKY = RW + 1
                         ElseIf LCase(ARR(0).Trim) = UiStrings.HeaderKey4() Then
-                            AppState.HeaderValue4 = Trim(ARR(1))
+                            AppState.StepCount = Trim(ARR(1))
                             SKY = RW + 1
                         ElseIf LCase(ARR(0).Trim) = UiStrings.HeaderKey5() Then
-                            AppState.HeaderValue5 = Trim(ARR(1))
+                            AppState.PreSeqCount = Trim(ARR(1))
                             SKY = RW + 1
                         ElseIf LCase(ARR(0).Trim) = UiStrings.HeaderKey6() Then
-                            AppState.HeaderValue6 = Val(ARR(1))
+                            AppState.LedGroupCount = Val(ARR(1))
                             SKY = RW + 1
                         ElseIf LCase(ARR(0).Trim) = UiStrings.HeaderKey7() Then
-                            AppState.HeaderValue7 = Val(ARR(1))
+                            AppState.LedStateLength = Val(ARR(1))
                             SKY = RW + 1
                         ElseIf LCase(ARR(0).Trim) = UiStrings.HeaderKey8() Then
-                            AppState.HeaderValue8 = Trim(ARR(1))
+                            AppState.SequenceLength = Trim(ARR(1))
                             SKY = RW + 1
                         ElseIf LCase(ARR(0).Trim) = UiStrings.HeaderKey9() Then
-                            AppState.HeaderValue9 = Val(ARR(1))
+                            AppState.PwmValueMode = Val(ARR(1))
                             SKY = RW + 1
                         ElseIf LCase(ARR(0).Trim) = UiStrings.HeaderKey10() Then
-                            AppState.HeaderValue10 = Val(ARR(1))
+                            AppState.LedCount = Val(ARR(1))
                             SKY = RW + 1
                         ElseIf LCase(ARR(0).Trim) = UiStrings.HeaderKey11() Then
-                            AppState.HeaderValue11 = Val(ARR(1))
+                            AppState.RelayCount = Val(ARR(1))
                             SKY = RW + 1
                         ElseIf LCase(ARR(0).Trim) = UiStrings.HeaderKey12() Then
-                            AppState.HeaderValue12 = Val(ARR(1))
+                            AppState.PwmChannelCount = Val(ARR(1))
                             SKY = RW + 1
                         ElseIf LCase(ARR(0).Trim) = UiStrings.HeaderKey13() Then
-                            AppState.HeaderValue13 = Val(ARR(1))
+                            AppState.SwitchMode = Val(ARR(1))
                             SKY = RW + 1
                         Else
                             ' A key of the form prefix.name.sub gives the item name "name.sub".
@@ -263,10 +263,10 @@ Partial Public Class frmMain
         ' from before this call stays unchanged.
         If SKY < 0 Then Return 0
 
-        AppState.BlockCount = 0
+        AppState.SequenceCount = 0
         ' The previous block list is cleared and the count restarted, so list records from an
         ' earlier load do not remain.
-        Array.Clear(AppState.Blocks, 0, AppState.MaxBlockIndex + 1)
+        Array.Clear(AppState.Sequences, 0, AppState.MaxBlockIndex + 1)
 
         ' Block records are taken only from the line after the last header key. Any earlier lines
         ' are not scanned for them.
@@ -278,86 +278,86 @@ Partial Public Class frmMain
                 ' position.
                 If UCase(RN(0).Trim) = UiStrings.BlockKeyA() Then
                     ' Each field is set only if the record has it. A short record leaves the rest
-                    ' of BlockA to D with whatever values they held before, since those are not
+                    ' of RowSet1 to D with whatever values they held before, since those are not
                     ' cleared here.
-                    If UBound(RN) >= 1 Then AppState.BlockA.Field1 = Trim(RN(1))
-                    If UBound(RN) >= 2 Then AppState.BlockA.Field2 = Val(RN(2))
-                    If UBound(RN) >= 3 Then AppState.BlockA.Field3 = Trim(RN(3))
-                    If UBound(RN) >= 4 Then AppState.BlockA.Field4 = Trim(RN(4))
-                    If UBound(RN) >= 5 Then AppState.BlockA.Field5 = Trim(RN(5))
-                    If UBound(RN) >= 6 Then AppState.BlockA.Field6 = Trim(RN(6))
-                    If UBound(RN) >= 7 Then AppState.BlockA.Field7 = Val(RN(7))
-                    If UBound(RN) >= 8 Then AppState.BlockA.Field8 = Val(RN(8))
-                    If UBound(RN) >= 9 Then AppState.BlockA.Field9 = Val(RN(9))
-                    If UBound(RN) >= 10 Then AppState.BlockA.Field10 = Val(RN(10))
-                    If UBound(RN) >= 11 Then AppState.BlockA.Field11 = Trim(RN(11))
-                    If UBound(RN) >= 12 Then AppState.BlockA.Field12 = Val(RN(12))
-                    If UBound(RN) >= 13 Then AppState.BlockA.Field13 = Trim(RN(13))
-                    If UBound(RN) >= 14 Then AppState.BlockA.Field14 = Trim(RN(14))
-                    If UBound(RN) >= 15 Then AppState.BlockA.Field15 = Val(RN(15))
-                    If UBound(RN) >= 16 Then AppState.BlockA.Field16 = Val(RN(16))
+                    If UBound(RN) >= 1 Then AppState.RowSet1.Field1 = Trim(RN(1))
+                    If UBound(RN) >= 2 Then AppState.RowSet1.Field2 = Val(RN(2))
+                    If UBound(RN) >= 3 Then AppState.RowSet1.Field3 = Trim(RN(3))
+                    If UBound(RN) >= 4 Then AppState.RowSet1.Field4 = Trim(RN(4))
+                    If UBound(RN) >= 5 Then AppState.RowSet1.Field5 = Trim(RN(5))
+                    If UBound(RN) >= 6 Then AppState.RowSet1.Field6 = Trim(RN(6))
+                    If UBound(RN) >= 7 Then AppState.RowSet1.Field7 = Val(RN(7))
+                    If UBound(RN) >= 8 Then AppState.RowSet1.Field8 = Val(RN(8))
+                    If UBound(RN) >= 9 Then AppState.RowSet1.Field9 = Val(RN(9))
+                    If UBound(RN) >= 10 Then AppState.RowSet1.Field10 = Val(RN(10))
+                    If UBound(RN) >= 11 Then AppState.RowSet1.Field11 = Trim(RN(11))
+                    If UBound(RN) >= 12 Then AppState.RowSet1.Field12 = Val(RN(12))
+                    If UBound(RN) >= 13 Then AppState.RowSet1.Field13 = Trim(RN(13))
+                    If UBound(RN) >= 14 Then AppState.RowSet1.Field14 = Trim(RN(14))
+                    If UBound(RN) >= 15 Then AppState.RowSet1.Field15 = Val(RN(15))
+                    If UBound(RN) >= 16 Then AppState.RowSet1.Field16 = Val(RN(16))
                 ElseIf UCase(RN(0).Trim) = UiStrings.BlockKeyB() Then
-                    If UBound(RN) >= 1 Then AppState.BlockB.Field1 = Trim(RN(1))
-                    If UBound(RN) >= 2 Then AppState.BlockB.Field2 = Val(RN(2))
-                    If UBound(RN) >= 3 Then AppState.BlockB.Field3 = Trim(RN(3))
-                    If UBound(RN) >= 4 Then AppState.BlockB.Field4 = Trim(RN(4))
-                    If UBound(RN) >= 5 Then AppState.BlockB.Field5 = Val(RN(5))
-                    If UBound(RN) >= 6 Then AppState.BlockB.Field6 = Val(RN(6))
-                    If UBound(RN) >= 7 Then AppState.BlockB.Field7 = Trim(RN(7))
-                    If UBound(RN) >= 8 Then AppState.BlockB.Field8 = Val(RN(8))
-                    If UBound(RN) >= 9 Then AppState.BlockB.Field9 = Val(RN(9))
-                    If UBound(RN) >= 10 Then AppState.BlockB.Field10 = Trim(RN(10))
-                    If UBound(RN) >= 11 Then AppState.BlockB.Field11 = Trim(RN(11))
-                    If UBound(RN) >= 12 Then AppState.BlockB.Field12 = Val(RN(12))
-                    If UBound(RN) >= 13 Then AppState.BlockB.Field13 = Trim(RN(13))
+                    If UBound(RN) >= 1 Then AppState.RowSet2.Field1 = Trim(RN(1))
+                    If UBound(RN) >= 2 Then AppState.RowSet2.Field2 = Val(RN(2))
+                    If UBound(RN) >= 3 Then AppState.RowSet2.Field3 = Trim(RN(3))
+                    If UBound(RN) >= 4 Then AppState.RowSet2.Field4 = Trim(RN(4))
+                    If UBound(RN) >= 5 Then AppState.RowSet2.Field5 = Val(RN(5))
+                    If UBound(RN) >= 6 Then AppState.RowSet2.Field6 = Val(RN(6))
+                    If UBound(RN) >= 7 Then AppState.RowSet2.Field7 = Trim(RN(7))
+                    If UBound(RN) >= 8 Then AppState.RowSet2.Field8 = Val(RN(8))
+                    If UBound(RN) >= 9 Then AppState.RowSet2.Field9 = Val(RN(9))
+                    If UBound(RN) >= 10 Then AppState.RowSet2.Field10 = Trim(RN(10))
+                    If UBound(RN) >= 11 Then AppState.RowSet2.Field11 = Trim(RN(11))
+                    If UBound(RN) >= 12 Then AppState.RowSet2.Field12 = Val(RN(12))
+                    If UBound(RN) >= 13 Then AppState.RowSet2.Field13 = Trim(RN(13))
                 ElseIf UCase(RN(0).Trim) = UiStrings.BlockKeyC() Then
-                    If UBound(RN) >= 1 Then AppState.BlockC.Field1 = Trim(RN(1))
-                    If UBound(RN) >= 2 Then AppState.BlockC.Field2 = Val(RN(2))
-                    If UBound(RN) >= 3 Then AppState.BlockC.Field3 = Val(RN(3))
-                    If UBound(RN) >= 4 Then AppState.BlockC.Field4 = Val(RN(4))
-                    If UBound(RN) >= 5 Then AppState.BlockC.Field5 = Val(RN(5))
-                    If UBound(RN) >= 6 Then AppState.BlockC.Field6 = Val(RN(6))
-                    If UBound(RN) >= 7 Then AppState.BlockC.Field7 = Val(RN(7))
-                    If UBound(RN) >= 8 Then AppState.BlockC.Field8 = Val(RN(8))
-                    If UBound(RN) >= 9 Then AppState.BlockC.Field9 = Val(RN(9))
+                    If UBound(RN) >= 1 Then AppState.RowSet3.Field1 = Trim(RN(1))
+                    If UBound(RN) >= 2 Then AppState.RowSet3.Field2 = Val(RN(2))
+                    If UBound(RN) >= 3 Then AppState.RowSet3.Field3 = Val(RN(3))
+                    If UBound(RN) >= 4 Then AppState.RowSet3.Field4 = Val(RN(4))
+                    If UBound(RN) >= 5 Then AppState.RowSet3.Field5 = Val(RN(5))
+                    If UBound(RN) >= 6 Then AppState.RowSet3.Field6 = Val(RN(6))
+                    If UBound(RN) >= 7 Then AppState.RowSet3.Field7 = Val(RN(7))
+                    If UBound(RN) >= 8 Then AppState.RowSet3.Field8 = Val(RN(8))
+                    If UBound(RN) >= 9 Then AppState.RowSet3.Field9 = Val(RN(9))
                 ElseIf UCase(RN(0).Trim) = UiStrings.BlockKeyD() Then
-                    If UBound(RN) >= 1 Then AppState.BlockD.Field1 = Trim(RN(1))
-                    If UBound(RN) >= 2 Then AppState.BlockD.Field2 = Val(RN(2))
-                    If UBound(RN) >= 3 Then AppState.BlockD.Field3 = Val(RN(3))
-                    If UBound(RN) >= 4 Then AppState.BlockD.Field4 = Val(RN(4))
-                    If UBound(RN) >= 5 Then AppState.BlockD.Field5 = Trim(RN(5))
-                    If UBound(RN) >= 6 Then AppState.BlockD.Field6 = Trim(RN(6))
-                    If UBound(RN) >= 7 Then AppState.BlockD.Field7 = Val(RN(7))
-                    If UBound(RN) >= 8 Then AppState.BlockD.Field8 = Val(RN(8))
-                    If UBound(RN) >= 9 Then AppState.BlockD.Field9 = Trim(RN(9))
-                    If UBound(RN) >= 10 Then AppState.BlockD.Field10 = Trim(RN(10))
-                    If UBound(RN) >= 11 Then AppState.BlockD.Field11 = Val(RN(11))
+                    If UBound(RN) >= 1 Then AppState.RowSet4.Field1 = Trim(RN(1))
+                    If UBound(RN) >= 2 Then AppState.RowSet4.Field2 = Val(RN(2))
+                    If UBound(RN) >= 3 Then AppState.RowSet4.Field3 = Val(RN(3))
+                    If UBound(RN) >= 4 Then AppState.RowSet4.Field4 = Val(RN(4))
+                    If UBound(RN) >= 5 Then AppState.RowSet4.Field5 = Trim(RN(5))
+                    If UBound(RN) >= 6 Then AppState.RowSet4.Field6 = Trim(RN(6))
+                    If UBound(RN) >= 7 Then AppState.RowSet4.Field7 = Val(RN(7))
+                    If UBound(RN) >= 8 Then AppState.RowSet4.Field8 = Val(RN(8))
+                    If UBound(RN) >= 9 Then AppState.RowSet4.Field9 = Trim(RN(9))
+                    If UBound(RN) >= 10 Then AppState.RowSet4.Field10 = Trim(RN(10))
+                    If UBound(RN) >= 11 Then AppState.RowSet4.Field11 = Val(RN(11))
                 ElseIf UCase(RN(0).Trim) = UiStrings.BlockListKey() Then
                     ' At most MaxBlockIndex + 1 list records are kept. Later ones are read but
                     ' ignored.
-                    If AppState.BlockCount <= AppState.MaxBlockIndex Then
-                        If UBound(RN) >= 1 Then AppState.Blocks(AppState.BlockCount).Field1 = Val(RN(1))
-                        If UBound(RN) >= 2 Then AppState.Blocks(AppState.BlockCount).Field2 = Val(RN(2))
-                        If UBound(RN) >= 3 Then AppState.Blocks(AppState.BlockCount).Field3 = Trim(RN(3))
-                        If UBound(RN) >= 4 Then AppState.Blocks(AppState.BlockCount).Field4 = Val(RN(4))
-                        If UBound(RN) >= 5 Then AppState.Blocks(AppState.BlockCount).Field5 = Val(RN(5))
-                        If UBound(RN) >= 6 Then AppState.Blocks(AppState.BlockCount).Field6 = Trim(RN(6))
-                        If UBound(RN) >= 7 Then AppState.Blocks(AppState.BlockCount).Field7 = Trim(RN(7))
-                        If UBound(RN) >= 8 Then AppState.Blocks(AppState.BlockCount).Field8 = Val(RN(8))
-                        If UBound(RN) >= 9 Then AppState.Blocks(AppState.BlockCount).Field9 = Val(RN(9))
-                        If UBound(RN) >= 10 Then AppState.Blocks(AppState.BlockCount).Field10 = Val(RN(10))
-                        If UBound(RN) >= 11 Then AppState.Blocks(AppState.BlockCount).Field11 = Val(RN(11))
-                        If UBound(RN) >= 12 Then AppState.Blocks(AppState.BlockCount).Field12 = Val(RN(12))
-                        If UBound(RN) >= 13 Then AppState.Blocks(AppState.BlockCount).Field13 = Trim(RN(13))
-                        If UBound(RN) >= 14 Then AppState.Blocks(AppState.BlockCount).Field14 = Trim(RN(14))
+                    If AppState.SequenceCount <= AppState.MaxBlockIndex Then
+                        If UBound(RN) >= 1 Then AppState.Sequences(AppState.SequenceCount).Field1 = Val(RN(1))
+                        If UBound(RN) >= 2 Then AppState.Sequences(AppState.SequenceCount).Field2 = Val(RN(2))
+                        If UBound(RN) >= 3 Then AppState.Sequences(AppState.SequenceCount).Field3 = Trim(RN(3))
+                        If UBound(RN) >= 4 Then AppState.Sequences(AppState.SequenceCount).Field4 = Val(RN(4))
+                        If UBound(RN) >= 5 Then AppState.Sequences(AppState.SequenceCount).Field5 = Val(RN(5))
+                        If UBound(RN) >= 6 Then AppState.Sequences(AppState.SequenceCount).Field6 = Trim(RN(6))
+                        If UBound(RN) >= 7 Then AppState.Sequences(AppState.SequenceCount).Field7 = Trim(RN(7))
+                        If UBound(RN) >= 8 Then AppState.Sequences(AppState.SequenceCount).Field8 = Val(RN(8))
+                        If UBound(RN) >= 9 Then AppState.Sequences(AppState.SequenceCount).Field9 = Val(RN(9))
+                        If UBound(RN) >= 10 Then AppState.Sequences(AppState.SequenceCount).Field10 = Val(RN(10))
+                        If UBound(RN) >= 11 Then AppState.Sequences(AppState.SequenceCount).Field11 = Val(RN(11))
+                        If UBound(RN) >= 12 Then AppState.Sequences(AppState.SequenceCount).Field12 = Val(RN(12))
+                        If UBound(RN) >= 13 Then AppState.Sequences(AppState.SequenceCount).Field13 = Trim(RN(13))
+                        If UBound(RN) >= 14 Then AppState.Sequences(AppState.SequenceCount).Field14 = Trim(RN(14))
 
                         ' The conversion uses this record's own Field5 and Field7 after all its
                         ' fields are assigned. A missing field keeps the value left by the clear
                         ' above.
-                        If AppState.FileVariant = 19 And AppState.TestValue(AppState.Blocks(AppState.BlockCount).Field7) = True And AppState.Blocks(AppState.BlockCount).Field5 = 5 Then
-                            AppState.Blocks(AppState.BlockCount).Field7 = ValueConverter.CodeToText(Val(AppState.Blocks(AppState.BlockCount).Field7))
+                        If AppState.DeviceType = 19 And AppState.TestValue(AppState.Sequences(AppState.SequenceCount).Field7) = True And AppState.Sequences(AppState.SequenceCount).Field5 = 5 Then
+                            AppState.Sequences(AppState.SequenceCount).Field7 = ValueConverter.CodeToText(Val(AppState.Sequences(AppState.SequenceCount).Field7))
                         End If
-                        AppState.BlockCount += 1
+                        AppState.SequenceCount += 1
                     End If
                 End If
             End If

@@ -41,24 +41,24 @@ Partial Public Class frmMain
         End While
 
         dtgparmodel.Rows.Clear()
-        For kk = 0 To (Catalog.Bparametro.Count - 1)
+        For kk = 0 To (Catalog.Groups.Count - 1)
             ' With model version 2 only groups 0 to 2 are loaded.
-            If AppState.ModelVersion = 2 And kk > 2 Then Exit For
+            If AppState.ProtocolVersion = 2 And kk > 2 Then Exit For
             ' The state resets to on for each group. Entries after the state entry inherit its
             ' value; entries before it use 1.
             dlt = 1
 
-            For ci = 0 To UBound(Catalog.Bparametro(kk).Entries)
+            For ci = 0 To UBound(Catalog.Groups(kk).Entries)
 
                 dtgparmodel.Rows.Add(1)     ' Add the row and sets the height
                 dtgparmodel.Rows(ColCont).Height = 26
 
                 ' INSERT THE PARAMETER NAME
-                dtgparmodel.Rows(ColCont).Cells(1).Value = Catalog.Bparametro(kk).Prefix & UiStrings.NameSeparator() & Catalog.Bparametro(kk).Entries(ci).Name
+                dtgparmodel.Rows(ColCont).Cells(1).Value = Catalog.Groups(kk).Prefix & UiStrings.NameSeparator() & Catalog.Groups(kk).Entries(ci).Name
 
                 ' INSERT THE PARAMETER STATE
-                If LCase(Catalog.Bparametro(kk).Entries(ci).Kind).Trim = UiStrings.StateKind() Then
-                    dlt = Val(Catalog.Bparametro(kk).Entries(ci).Value)
+                If LCase(Catalog.Groups(kk).Entries(ci).Kind).Trim = UiStrings.StateKind() Then
+                    dlt = Val(Catalog.Groups(kk).Entries(ci).Value)
                     ' Group 0 never shows the off icon, whatever its state.
                     If (dlt = 0 Or dlt = 3) And kk > 0 Then
                         dtgparmodel.Rows(ColCont).Cells(0).Value = picStateOff.Image
@@ -75,15 +75,15 @@ Partial Public Class frmMain
                         dtgparmodel.Rows(ColCont).Visible = False
                     End If
                     If (dlt = 3) And (ci = 2) Then
-                        dtgparmodel.Rows(ColCont).Cells(1).Value = Catalog.Bparametro(kk).Prefix & UiStrings.NameSeparator() & Catalog.Bparametro(kk).Entries(ci).Name & UiStrings.HiddenSuffix()
+                        dtgparmodel.Rows(ColCont).Cells(1).Value = Catalog.Groups(kk).Prefix & UiStrings.NameSeparator() & Catalog.Groups(kk).Entries(ci).Name & UiStrings.HiddenSuffix()
                     End If
                 Else
                     ' Rules apply in order: version 2 shows entry 8, then hides entries 13 and 14,
                     ' then state 2 overrides, then the entry's own flag.
-                    If (AppState.ModelVersion = 2) And ci = 8 Then
+                    If (AppState.ProtocolVersion = 2) And ci = 8 Then
                         dtgparmodel.Rows(ColCont).Visible = True
                     Else
-                        If (AppState.ModelVersion = 2) And ci >= 13 And ci <= 14 Then
+                        If (AppState.ProtocolVersion = 2) And ci >= 13 And ci <= 14 Then
                             dtgparmodel.Rows(ColCont).Visible = False
                         Else
                             ' State 2 forces entries 1, 15 and 16 visible. Entry 4 is shown only
@@ -91,30 +91,30 @@ Partial Public Class frmMain
                             If dlt = 2 And (ci = 15 Or ci = 16 Or ci = 1 Or ci = 4) Then    ' version 2.0.B, 2.0.C
                                 dtgparmodel.Rows(ColCont).Visible = True
                                 If ci = 4 Then
-                                    dtgparmodel.Rows(ColCont).Visible = (Catalog.Bparametro(kk).Entries(1).Value = 0)
+                                    dtgparmodel.Rows(ColCont).Visible = (Catalog.Groups(kk).Entries(1).Value = 0)
                                 End If
                             Else
-                                dtgparmodel.Rows(ColCont).Visible = Catalog.Bparametro(kk).Entries(ci).Visible
+                                dtgparmodel.Rows(ColCont).Visible = Catalog.Groups(kk).Entries(ci).Visible
                             End If
                         End If
                     End If
                 End If
 
-                If IsNothing(Catalog.Bparametro(kk).Entries(ci).Options) Then       ' IF IS A FIXED VALUE
+                If IsNothing(Catalog.Groups(kk).Entries(ci).Options) Then       ' IF IS A FIXED VALUE
                     dtgparmodel.Rows(ColCont).Cells(2).Style.ForeColor = Color.Navy
 
                     ' Hex display applies only to device type 4 with at least six fields. Fields 2
                     ' to 5 become hex unless field 2 or field 4 is 16, e.g. 255 shows as FF.
-                    If Catalog.Bparametro(kk).Entries(ci).Kind = UiStrings.HexKind() And AppState.DeviceType = 4 Then
-                        btxt = Split(Catalog.Bparametro(kk).Entries(ci).Value.ToString, UiStrings.ValueSeparator()) ' version 2.0.C
+                    If Catalog.Groups(kk).Entries(ci).Kind = UiStrings.HexKind() And AppState.DeviceType = 4 Then
+                        btxt = Split(Catalog.Groups(kk).Entries(ci).Value.ToString, UiStrings.ValueSeparator()) ' version 2.0.C
                         If UBound(btxt) >= 5 Then
                             If Val(btxt(2)) <> 16 And Val(btxt(4)) <> 16 Then
                                 dtgparmodel.Rows(ColCont).Cells(2).Value = btxt(0) & UiStrings.ValueSeparator() & btxt(1) & UiStrings.ValueSeparator() & Hex(btxt(2)) & UiStrings.ValueSeparator() & Hex(btxt(3)) & UiStrings.ValueSeparator() & Hex(btxt(4)) & UiStrings.ValueSeparator() & Hex(btxt(5))
                             Else : dtgparmodel.Rows(ColCont).Cells(2).Value = btxt(0) & UiStrings.ValueSeparator() & btxt(1) & UiStrings.ValueSeparator() & btxt(2) & UiStrings.ValueSeparator() & btxt(3) & UiStrings.ValueSeparator() & btxt(4) & UiStrings.ValueSeparator() & btxt(5)
                             End If
-                        Else : dtgparmodel.Rows(ColCont).Cells(2).Value = Catalog.Bparametro(kk).Entries(ci).Value
+                        Else : dtgparmodel.Rows(ColCont).Cells(2).Value = Catalog.Groups(kk).Entries(ci).Value
                         End If
-                    Else : dtgparmodel.Rows(ColCont).Cells(2).Value = Catalog.Bparametro(kk).Entries(ci).Value
+                    Else : dtgparmodel.Rows(ColCont).Cells(2).Value = Catalog.Groups(kk).Entries(ci).Value
                     End If
 
                 Else
@@ -122,21 +122,21 @@ Partial Public Class frmMain
                     ' after the parameter combos.
                     _comboCells(ccol).FlatStyle = FlatStyle.Popup
                     _comboCells(ccol).Style.ForeColor = Color.Navy
-                    _comboCells(ccol).Items.AddRange(Catalog.Bparametro(kk).Entries(ci).Options)
+                    _comboCells(ccol).Items.AddRange(Catalog.Groups(kk).Entries(ci).Options)
                     ' The stored value is an index into the options; a value past the end selects
                     ' the first option. Options must hold at least one item.
-                    If Val(Catalog.Bparametro(kk).Entries(ci).Value) < _comboCells(ccol).Items.Count Then
-                        _comboCells(ccol).Value = _comboCells(ccol).Items(Val(Catalog.Bparametro(kk).Entries(ci).Value))
+                    If Val(Catalog.Groups(kk).Entries(ci).Value) < _comboCells(ccol).Items.Count Then
+                        _comboCells(ccol).Value = _comboCells(ccol).Items(Val(Catalog.Groups(kk).Entries(ci).Value))
                     Else : _comboCells(ccol).Value = _comboCells(ccol).Items(0)
                     End If
 
                     ' Offset kinds map stored values 11 to 19 onto value minus 11 plus
                     ' IndexOffset, e.g. 13 with offset 2 selects item 4. Other values are used as
                     ' given. An index past the list keeps the earlier selection.
-                    If InStr(Catalog.Bparametro(kk).Entries(ci).Kind, UiStrings.OffsetKind()) Then        ' version V 2.0.9.2
-                        If Val(Catalog.Bparametro(kk).Entries(ci).Value) > 10 And Val(Catalog.Bparametro(kk).Entries(ci).Value) < 20 Then
-                            idx = Val(Catalog.Bparametro(kk).Entries(ci).Value) - 11 + AppState.IndexOffset
-                        Else : idx = Val(Catalog.Bparametro(kk).Entries(ci).Value)
+                    If InStr(Catalog.Groups(kk).Entries(ci).Kind, UiStrings.OffsetKind()) Then        ' version V 2.0.9.2
+                        If Val(Catalog.Groups(kk).Entries(ci).Value) > 10 And Val(Catalog.Groups(kk).Entries(ci).Value) < 20 Then
+                            idx = Val(Catalog.Groups(kk).Entries(ci).Value) - 11 + AppState.IndexOffset
+                        Else : idx = Val(Catalog.Groups(kk).Entries(ci).Value)
                         End If
                         If idx < _comboCells(ccol).Items.Count Then
                             _comboCells(ccol).Value = _comboCells(ccol).Items(idx)
@@ -198,13 +198,13 @@ Partial Public Class frmMain
                     If (ci > 0) Then dtgpartamodel.Rows(ColCont).Visible = False
                 Else
                     ' Version 2 hides entries 6 to 9 regardless of their own flag.
-                    If (AppState.ModelVersion = 2) And ci = 6 Then
+                    If (AppState.ProtocolVersion = 2) And ci = 6 Then
                         dtgpartamodel.Rows(ColCont).Visible = False
-                    ElseIf (AppState.ModelVersion = 2) And ci = 7 Then
+                    ElseIf (AppState.ProtocolVersion = 2) And ci = 7 Then
                         dtgpartamodel.Rows(ColCont).Visible = False
-                    ElseIf (AppState.ModelVersion = 2) And ci = 8 Then
+                    ElseIf (AppState.ProtocolVersion = 2) And ci = 8 Then
                         dtgpartamodel.Rows(ColCont).Visible = False
-                    ElseIf (AppState.ModelVersion = 2) And ci = 9 Then
+                    ElseIf (AppState.ProtocolVersion = 2) And ci = 9 Then
                         dtgpartamodel.Rows(ColCont).Visible = False
                     Else
                         dtgpartamodel.Rows(ColCont).Visible = FormTemplates.Templates(kk).Entries(ci).Visible
@@ -274,11 +274,11 @@ Partial Public Class frmMain
         ' Device type 6 leaves the grid empty.
         If AppState.DeviceType <> 6 Then
 
-            For LKK = 0 To AppState.IndexedParams.Count - 1
+            For LKK = 0 To AppState.IoInRows.Count - 1
 
                 ' Stops at the first parameter with no address or an address of 0 or less, or when
                 ' the mode list for the protocol mode is missing. Later parameters are not shown.
-                If (IsNothing(AppState.IndexedParams(LKK).Address)) OrElse (Val(AppState.IndexedParams(LKK).Address) <= 0) OrElse (IsNothing(AppState.DeviceModes(AppState.DeviceType).BasicModes) And AppState.DeviceInfo(AppState.DeviceType).ProtocolMode = 0) OrElse (IsNothing(AppState.DeviceModes(AppState.DeviceType).ExtendedModes) And AppState.DeviceInfo(AppState.DeviceType).ProtocolMode = 1) Then Exit For
+                If (IsNothing(AppState.IoInRows(LKK).Address)) OrElse (Val(AppState.IoInRows(LKK).Address) <= 0) OrElse (IsNothing(AppState.DeviceModes(AppState.DeviceType).BasicModes) And AppState.DeviceInfo(AppState.DeviceType).ProtocolMode = 0) OrElse (IsNothing(AppState.DeviceModes(AppState.DeviceType).ExtendedModes) And AppState.DeviceInfo(AppState.DeviceType).ProtocolMode = 1) Then Exit For
 
                 ' Adds a row only when the index is not yet covered.
                 If LKK >= dtgsvparam.Rows.Count Then dtgsvparam.Rows.Add(1)
@@ -293,11 +293,11 @@ Partial Public Class frmMain
                     .Items.Clear()
                     .Items.AddRange(AppState.TypeNames)
                     ' TypeIndex must be valid for both TypeNames and TypeDescriptions.
-                    .Value = AppState.TypeNames(AppState.IndexedParams(LKK).TypeIndex)
+                    .Value = AppState.TypeNames(AppState.IoInRows(LKK).TypeIndex)
                 End With
                 dtgsvparam.Rows(LKK).Cells(1) = cmb
-                dtgsvparam.Rows(LKK).Cells(2).Value = AppState.TypeDescriptions(AppState.IndexedParams(LKK).TypeIndex)
-                dtgsvparam.Rows(LKK).Cells(3).Value = AppState.IndexedParams(LKK).Address.ToString
+                dtgsvparam.Rows(LKK).Cells(2).Value = AppState.TypeDescriptions(AppState.IoInRows(LKK).TypeIndex)
+                dtgsvparam.Rows(LKK).Cells(3).Value = AppState.IoInRows(LKK).Address.ToString
 
                 Dim cmb1 As New DataGridViewComboBoxCell
                 cmb1.FlatStyle = FlatStyle.Popup
@@ -309,38 +309,38 @@ Partial Public Class frmMain
                     cmb1.Items.AddRange(AppState.DeviceModes(AppState.DeviceType).BasicModes)
                     ' An out-of-range mode is reset to 0 in the stored parameter, not just in the
                     ' display.
-                    If AppState.IndexedParams(LKK).ModeIndex >= AppState.DeviceModes(AppState.DeviceType).BasicModes.Length Then AppState.IndexedParams(LKK).ModeIndex = 0
+                    If AppState.IoInRows(LKK).ModeIndex >= AppState.DeviceModes(AppState.DeviceType).BasicModes.Length Then AppState.IoInRows(LKK).ModeIndex = 0
                 Else
                     cmb1.Items.AddRange(AppState.DeviceModes(AppState.DeviceType).ExtendedModes)
-                    If AppState.IndexedParams(LKK).ModeIndex >= AppState.DeviceModes(AppState.DeviceType).ExtendedModes.Length Then AppState.IndexedParams(LKK).ModeIndex = 0
+                    If AppState.IoInRows(LKK).ModeIndex >= AppState.DeviceModes(AppState.DeviceType).ExtendedModes.Length Then AppState.IoInRows(LKK).ModeIndex = 0
                 End If
-                cmb1.Value = cmb1.Items(AppState.IndexedParams(LKK).ModeIndex)
+                cmb1.Value = cmb1.Items(AppState.IoInRows(LKK).ModeIndex)
                 dtgsvparam.Rows(LKK).Cells(4) = cmb1
 
                 ' A zero value under this mode is written back as 1 to the stored parameter.
-                If Val(AppState.IndexedParams(LKK).DataValue) = 0 And Trim(dtgsvparam.Rows(LKK).Cells(4).Value) = UiStrings.DefaultOneMode() Then AppState.IndexedParams(LKK).DataValue = 1
+                If Val(AppState.IoInRows(LKK).DataValue) = 0 And Trim(dtgsvparam.Rows(LKK).Cells(4).Value) = UiStrings.DefaultOneMode() Then AppState.IoInRows(LKK).DataValue = 1
 
                 If AppState.DeviceType = 19 Then
                     ' Val returns a Double; the conversion rounds fractions to a whole number.
-                    lstd = Val(AppState.IndexedParams(LKK).DataValue)
+                    lstd = Val(AppState.IoInRows(LKK).DataValue)
                     dtgsvparam.Rows(LKK).Cells(5).Value = lstd.ToString(UiStrings.ValueFormat())
-                Else : dtgsvparam.Rows(LKK).Cells(5).Value = AppState.IndexedParams(LKK).DataValue.ToString
+                Else : dtgsvparam.Rows(LKK).Cells(5).Value = AppState.IoInRows(LKK).DataValue.ToString
                 End If
                 dtgsvparam.Columns(6).Visible = (AppState.DeviceInfo(AppState.DeviceType).ProtocolMode = 1)
 
                 If dtgsvparam.Columns(6).Visible Then
                     ' An invalid format index falls back to the format of parameter 2 when that one
                     ' is valid; otherwise the cell stays empty.
-                    If (AppState.IndexedParams(LKK).FormatIndex >= 0) And (AppState.IndexedParams(LKK).FormatIndex <= UBound(AppState.FormatNames)) Then
-                        dtgsvparam.Rows(LKK).Cells(6).Value = AppState.FormatNames(AppState.IndexedParams(LKK).FormatIndex)
-                    ElseIf (AppState.IndexedParams(2).FormatIndex >= 0) And (AppState.IndexedParams(2).FormatIndex <= UBound(AppState.FormatNames)) Then
-                        dtgsvparam.Rows(LKK).Cells(6).Value = AppState.FormatNames(AppState.IndexedParams(2).FormatIndex)
+                    If (AppState.IoInRows(LKK).FormatIndex >= 0) And (AppState.IoInRows(LKK).FormatIndex <= UBound(AppState.FormatNames)) Then
+                        dtgsvparam.Rows(LKK).Cells(6).Value = AppState.FormatNames(AppState.IoInRows(LKK).FormatIndex)
+                    ElseIf (AppState.IoInRows(2).FormatIndex >= 0) And (AppState.IoInRows(2).FormatIndex <= UBound(AppState.FormatNames)) Then
+                        dtgsvparam.Rows(LKK).Cells(6).Value = AppState.FormatNames(AppState.IoInRows(2).FormatIndex)
                     End If
                 End If
 
                 dtgsvparam.Columns(7).Visible = (AppState.DeviceType = 18)
                 ' Device type 18 shows the raw format number as well.
-                If dtgsvparam.Columns(7).Visible Then dtgsvparam.Rows(LKK).Cells(7).Value = AppState.IndexedParams(LKK).FormatIndex
+                If dtgsvparam.Columns(7).Visible Then dtgsvparam.Rows(LKK).Cells(7).Value = AppState.IoInRows(LKK).FormatIndex
 
             Next
         End If
@@ -366,27 +366,27 @@ Partial Public Class frmMain
         tmp = PopulateComboItems(CelCarr)
 
         ' Its result is what this function returns.
-        Dim res As Integer = SetComboCellValue(AppState.ParamRecords(row).AddrType, CelCarr)
+        Dim res As Integer = SetComboCellValue(AppState.PLCAddr(row).AddrType, CelCarr)
         dtgr.Rows(row).Cells(col) = CelCarr
 
         ' Codes below 101 show an address and a described value. Codes from 101 up show address 0.
-        If AppState.ParamRecords(row).AddrType < 101 Then
-            If AppState.DeviceType = 12 And AppState.ParamRecords(row).AddrType = 6 Then
+        If AppState.PLCAddr(row).AddrType < 101 Then
+            If AppState.DeviceType = 12 And AppState.PLCAddr(row).AddrType = 6 Then
                 ' For device 12 code 6 the address is described and the raw value goes in the
                 ' value column.
-                dtxt = AppState.DescribeValue(AppState.DeviceType, AppState.ParamRecords(row).AddrType, AppState.ParamRecords(row).AddrValue, AppState.ParamRecords(row).BitIndex, AppState.ParamRecords(row).StateIndex)
+                dtxt = AppState.DescribeValue(AppState.DeviceType, AppState.PLCAddr(row).AddrType, AppState.PLCAddr(row).AddrValue, AppState.PLCAddr(row).BitIndex, AppState.PLCAddr(row).StateIndex)
                 dtgr.Rows(row).Cells(cmb2).Value = dtxt
-                dtgr.Rows(row).Cells(cmb3).Value = AppState.ParamRecords(row).DataValue
+                dtgr.Rows(row).Cells(cmb3).Value = AppState.PLCAddr(row).DataValue
             Else
-                If IsNothing(AppState.ParamRecords(row).AddrValue) Then
+                If IsNothing(AppState.PLCAddr(row).AddrValue) Then
                     ' A missing address is stored back as 0.
-                    AppState.ParamRecords(row).AddrValue = 0
+                    AppState.PLCAddr(row).AddrValue = 0
                 End If
-                dtgr.Rows(row).Cells(cmb2).Value = AppState.ParamRecords(row).AddrValue.ToString
-                dtxt = AppState.DescribeValue(AppState.DeviceType, AppState.ParamRecords(row).AddrType, AppState.ParamRecords(row).DataValue, AppState.ParamRecords(row).BitIndex, AppState.ParamRecords(row).StateIndex)
+                dtgr.Rows(row).Cells(cmb2).Value = AppState.PLCAddr(row).AddrValue.ToString
+                dtxt = AppState.DescribeValue(AppState.DeviceType, AppState.PLCAddr(row).AddrType, AppState.PLCAddr(row).DataValue, AppState.PLCAddr(row).BitIndex, AppState.PLCAddr(row).StateIndex)
                 ' Device 2, code 0, with a non-zero protocol shows the value followed by the
                 ' address in brackets.
-                If AppState.DeviceType = 2 And AppState.DeviceInfo(AppState.DeviceType).ProtocolMode <> 0 And AppState.ParamRecords(row).AddrType = 0 And Len(AppState.ParamRecords(row).AddrValue.ToString) > 0 Then dtxt = AppState.ParamRecords(row).DataValue & UiStrings.OpenBracket() & AppState.ParamRecords(row).AddrValue & UiStrings.CloseBracket()
+                If AppState.DeviceType = 2 And AppState.DeviceInfo(AppState.DeviceType).ProtocolMode <> 0 And AppState.PLCAddr(row).AddrType = 0 And Len(AppState.PLCAddr(row).AddrValue.ToString) > 0 Then dtxt = AppState.PLCAddr(row).DataValue & UiStrings.OpenBracket() & AppState.PLCAddr(row).AddrValue & UiStrings.CloseBracket()
                 dtgr.Rows(row).Cells(cmb3).Value = dtxt
             End If
         Else
@@ -394,23 +394,23 @@ Partial Public Class frmMain
             tmp = 1
             ' Code 101 outside group 3 shows 0 below 64000, e.g. 500 shows 0 and 64000 shows as
             ' is.
-            If AppState.ParamRecords(row).AddrType = 101 And idx <> 3 And Val(AppState.ParamRecords(row).DataValue) < 64000 Then tmp = 0 ' version 1.3.2.c
+            If AppState.PLCAddr(row).AddrType = 101 And idx <> 3 And Val(AppState.PLCAddr(row).DataValue) < 64000 Then tmp = 0 ' version 1.3.2.c
             ' In group 3, code 101 shows 0 for protocols 1, 3 and 9.
-            If AppState.ParamRecords(row).AddrType = 101 And idx = 3 And (AppState.DeviceConfig.Protocol = 1 Or AppState.DeviceConfig.Protocol = 3 Or AppState.DeviceConfig.Protocol = 9) Then tmp = -1 ' version 1.3.2.c
+            If AppState.PLCAddr(row).AddrType = 101 And idx = 3 And (AppState.DeviceConfig.Protocol = 1 Or AppState.DeviceConfig.Protocol = 3 Or AppState.DeviceConfig.Protocol = 9) Then tmp = -1 ' version 1.3.2.c
             ' Codes 103, 104 and 106 always show 0.
-            If AppState.ParamRecords(row).AddrType = 103 Or AppState.ParamRecords(row).AddrType = 104 Or AppState.ParamRecords(row).AddrType = 106 Then tmp = -2
+            If AppState.PLCAddr(row).AddrType = 103 Or AppState.PLCAddr(row).AddrType = 104 Or AppState.PLCAddr(row).AddrType = 106 Then tmp = -2
             If tmp <= 0 Then
                 dtgr.Rows(row).Cells(cmb3).Value = 0
-            Else : dtgr.Rows(row).Cells(cmb3).Value = AppState.ParamRecords(row).DataValue
+            Else : dtgr.Rows(row).Cells(cmb3).Value = AppState.PLCAddr(row).DataValue
             End If
 
-            If AppState.ParamRecords(row).AddrType = 103 Or AppState.ParamRecords(row).AddrType = 104 Or AppState.ParamRecords(row).AddrType = 106 Then
+            If AppState.PLCAddr(row).AddrType = 103 Or AppState.PLCAddr(row).AddrType = 104 Or AppState.PLCAddr(row).AddrType = 106 Then
                 ' These codes also take their label from the label table of group 1 to 4. Any
                 ' other group keeps the label.
-                If idx = 1 Then dtgr.Rows(row).Cells(1).Value = AppState.GroupLabels1(8)
-                If idx = 2 Then dtgr.Rows(row).Cells(1).Value = AppState.GroupLabels2(9)
-                If idx = 3 Then dtgr.Rows(row).Cells(1).Value = AppState.GroupLabels3(4)
-                If idx = 4 Then dtgr.Rows(row).Cells(1).Value = AppState.GroupLabels4(12)
+                If idx = 1 Then dtgr.Rows(row).Cells(1).Value = AppState.RowTypes(8)
+                If idx = 2 Then dtgr.Rows(row).Cells(1).Value = AppState.ItemTypeNames(9)
+                If idx = 3 Then dtgr.Rows(row).Cells(1).Value = AppState.DetailTypeNames(4)
+                If idx = 4 Then dtgr.Rows(row).Cells(1).Value = AppState.UrlTypeNames(12)
             End If
         End If
 
@@ -419,8 +419,8 @@ Partial Public Class frmMain
         If AppState.DeviceType = 19 Then dtgr.Columns(cmb3).SortMode = DataGridViewColumnSortMode.NotSortable
 
         ' An invalid format shows FormatNames(1).
-        If (AppState.ParamRecords(row).StateIndex >= 0) And (AppState.ParamRecords(row).StateIndex <= UBound(AppState.FormatNames)) Then
-            dtgr.Rows(row).Cells(cmb4).Value = AppState.FormatNames(AppState.ParamRecords(row).StateIndex)
+        If (AppState.PLCAddr(row).StateIndex >= 0) And (AppState.PLCAddr(row).StateIndex <= UBound(AppState.FormatNames)) Then
+            dtgr.Rows(row).Cells(cmb4).Value = AppState.FormatNames(AppState.PLCAddr(row).StateIndex)
         Else : dtgr.Rows(row).Cells(cmb4).Value = AppState.FormatNames(1)
         End If
         Return res

@@ -9,13 +9,13 @@ Partial Public Class frmMain
     Private Function PopulateComboItems(ByRef cell As DataGridViewComboBoxCell) As Integer
         ' The extra option is listed only in this mode and for this device choice, and it comes
         ' ahead of the output names.
-        If Core.AppState.AppMode = 1 And Core.AppState.DevChoice = 19 Then cell.Items.Add(Resources.UiStrings.ExtraOptionText())
+        If Core.AppState.DeviceType = 1 And Core.AppState.DeviceType = 19 Then cell.Items.Add(Resources.UiStrings.ExtraOptionText())
         ' LibType 0 selects OutputNames, any other value AltOutputNames. The same choice is made
         ' in SetComboCellValue and FindComboIndex, and the three must agree for codes to map back.
-        If Core.AppState.DeviceInfos(Core.AppState.DevChoice).LibType = 0 Then
-            cell.Items.AddRange(Core.AppState.DeviceLibs(Core.AppState.DevChoice).OutputNames)
+        If Core.AppState.DeviceInfo(Core.AppState.DeviceType).LibType = 0 Then
+            cell.Items.AddRange(Core.AppState.DeviceLibs(Core.AppState.DeviceType).OutputNames)
         Else
-            cell.Items.AddRange(Core.AppState.DeviceLibs(Core.AppState.DevChoice).AltOutputNames)
+            cell.Items.AddRange(Core.AppState.DeviceLibs(Core.AppState.DeviceType).AltOutputNames)
         End If
         cell.Items.AddRange(Core.AppState.CommandNames)
         Return cell.Items.Count
@@ -27,18 +27,18 @@ Partial Public Class frmMain
     ''' when the cell was reset.
     ''' </summary>
     Private Function SetComboCellValue(ByRef index As Integer, ByRef cell As DataGridViewComboBoxCell) As Integer
-        If Core.AppState.AppMode = 1 And Core.AppState.DevChoice = 19 And index = 106 Then
+        If Core.AppState.DeviceType = 1 And Core.AppState.DeviceType = 19 And index = 106 Then
             cell.Value = Resources.UiStrings.ExtraOptionText()
             Return 0
         End If
-        If Core.AppState.DeviceInfos(Core.AppState.DevChoice).LibType = 0 Then
-            If index >= 0 And index < Core.AppState.DeviceLibs(Core.AppState.DevChoice).OutputNames.Count Then
-                cell.Value = Core.AppState.DeviceLibs(Core.AppState.DevChoice).OutputNames(index)
+        If Core.AppState.DeviceInfo(Core.AppState.DeviceType).LibType = 0 Then
+            If index >= 0 And index < Core.AppState.DeviceLibs(Core.AppState.DeviceType).OutputNames.Count Then
+                cell.Value = Core.AppState.DeviceLibs(Core.AppState.DeviceType).OutputNames(index)
                 Return 0
             End If
         Else
-            If index >= 0 And index < Core.AppState.DeviceLibs(Core.AppState.DevChoice).AltOutputNames.Count Then
-                cell.Value = Core.AppState.DeviceLibs(Core.AppState.DevChoice).AltOutputNames(index)
+            If index >= 0 And index < Core.AppState.DeviceLibs(Core.AppState.DeviceType).AltOutputNames.Count Then
+                cell.Value = Core.AppState.DeviceLibs(Core.AppState.DeviceType).AltOutputNames(index)
                 Return 0
             End If
         End If
@@ -62,13 +62,13 @@ Partial Public Class frmMain
     ''' </summary>
     Private Function FindComboIndex(ByVal text As String) As Integer
         Dim index As Integer = -1
-        If Core.AppState.AppMode = 1 And Core.AppState.DevChoice = 19 And text = Resources.UiStrings.ExtraOptionText() Then
+        If Core.AppState.DeviceType = 1 And Core.AppState.DeviceType = 19 And text = Resources.UiStrings.ExtraOptionText() Then
             Return 106
         End If
-        If Core.AppState.DeviceInfos(Core.AppState.DevChoice).LibType = 0 Then
-            index = Array.IndexOf(Core.AppState.DeviceLibs(Core.AppState.DevChoice).OutputNames, text)
+        If Core.AppState.DeviceInfo(Core.AppState.DeviceType).LibType = 0 Then
+            index = Array.IndexOf(Core.AppState.DeviceLibs(Core.AppState.DeviceType).OutputNames, text)
         Else
-            index = Array.IndexOf(Core.AppState.DeviceLibs(Core.AppState.DevChoice).AltOutputNames, text)
+            index = Array.IndexOf(Core.AppState.DeviceLibs(Core.AppState.DeviceType).AltOutputNames, text)
         End If
         ' Commands are searched only when the text is not an output name, so a name present in
         ' both lists resolves to the output index.
@@ -113,12 +113,12 @@ Partial Public Class frmMain
             IoInGrid.Rows.RemoveAt(rowIndex)
             ' Shift the stored records down by one so that record i still belongs to grid row i.
             ' Example: 5 rows, row 1 deleted, grid now has 4 rows; the loop copies 2 to 1, 3 to 2
-            ' and 4 to 3, and slot 4 gets IdxSrc 0.
+            ' and 4 to 3, and slot 4 gets Address 0.
             If rowIndex <= IoInGrid.Rows.Count Then
                 For i As Integer = rowIndex To IoInGrid.Rows.Count - 1
                     Core.AppState.IoInRows(i) = Core.AppState.IoInRows(i + 1)
                 Next
-                Core.AppState.IoInRows(IoInGrid.Rows.Count).IdxSrc = 0
+                Core.AppState.IoInRows(IoInGrid.Rows.Count).Address = 0
                 Call FillIndexedRows()
             End If
             ' Save and Add are enabled together, and only after a row was removed.
@@ -254,7 +254,7 @@ Partial Public Class frmMain
             Dim rowData As Core.AppState.RowData = Nothing
             For rowIndex = 0 To UserOutputGrid.Rows.Count - 1
                 If ValidateRow(rowIndex, rowData) < 0 Then Exit Sub
-                Core.AppState.UserRows(rowIndex) = rowData
+                Core.AppState.ScanRows(rowIndex) = rowData
             Next
             SaveButton.Enabled = True
             get_AddMenuItem.Enabled = True
@@ -268,9 +268,9 @@ Partial Public Class frmMain
             Dim sqlRecord As Core.AppState.GridRecord = Nothing
             For rowIndex = 0 To SqlGrid.Rows.Count - 1
                 If ParseRowValue(rowIndex, sqlRecord, Nothing, 0) < 0 Then Exit Sub
-                ' All four upload grids write into the same UploadRecords array, starting at index
+                ' All four upload grids write into the same PLCAddr array, starting at index
                 ' 0.
-                Core.AppState.UploadRecords(rowIndex) = sqlRecord
+                Core.AppState.PLCAddr(rowIndex) = sqlRecord
             Next
             Call SqlGrid.ClearSelection()
             SaveButton.Enabled = True
@@ -284,7 +284,7 @@ Partial Public Class frmMain
             Dim mqttRecord As Core.AppState.GridRecord = Nothing
             For rowIndex = 0 To GetMqttGrid.Rows.Count - 1
                 If ValidateRowInput(rowIndex, mqttRecord, Nothing, 0) < 0 Then Exit Sub
-                Core.AppState.UploadRecords(rowIndex) = mqttRecord
+                Core.AppState.PLCAddr(rowIndex) = mqttRecord
             Next
             Call GetMqttGrid.ClearSelection()
             SaveButton.Enabled = True
@@ -297,7 +297,7 @@ Partial Public Class frmMain
             Dim customRecord As Core.AppState.GridRecord = Nothing
             For rowIndex = 0 To CustomGrid.Rows.Count - 1
                 If ValidateDetailRow(rowIndex, customRecord, Nothing, 0) < 0 Then Exit Sub
-                Core.AppState.UploadRecords(rowIndex) = customRecord
+                Core.AppState.PLCAddr(rowIndex) = customRecord
             Next
             Call CustomGrid.ClearSelection()
             SaveButton.Enabled = True
@@ -310,7 +310,7 @@ Partial Public Class frmMain
             Dim urlRecord As Core.AppState.GridRecord = Nothing
             For rowIndex = 0 To GetUrlGrid.Rows.Count - 1
                 If ReadGridRowIntoEntry(rowIndex, urlRecord, Nothing, 0) < 0 Then Exit Sub
-                Core.AppState.UploadRecords(rowIndex) = urlRecord
+                Core.AppState.PLCAddr(rowIndex) = urlRecord
             Next
             Call GetUrlGrid.ClearSelection()
             SaveButton.Enabled = True
@@ -415,29 +415,29 @@ Partial Public Class frmMain
             If UserOutputGrid.RowCount <= 0 Then Exit Sub
             If MsgBox(Resources.UiStrings.ClearAllMessage(), MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Question, Resources.UiStrings.ConfirmTitle()) <> MsgBoxResult.Yes Then Exit Sub
             UserOutputGrid.Rows.Clear()
-            Call Array.Clear(Core.AppState.UserRows, 0, Core.AppState.UserRows.Length) : SaveButton.Enabled = True : get_AddMenuItem.Enabled = True
+            Call Array.Clear(Core.AppState.ScanRows, 0, Core.AppState.ScanRows.Length) : SaveButton.Enabled = True : get_AddMenuItem.Enabled = True
         End If
         If UploadPanel.Visible And SqlPanel.Visible Then
             If SqlGrid.RowCount <= 0 Then Exit Sub
             If MsgBox(Resources.UiStrings.ClearAllMessage(), MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Question, Resources.UiStrings.ConfirmTitle()) <> MsgBoxResult.Yes Then Exit Sub
-            ' UploadRecords is shared by all upload grids, so clearing any one of them empties the
+            ' PLCAddr is shared by all upload grids, so clearing any one of them empties the
             ' stored records for all of them.
-            SqlGrid.Rows.Clear() : Call Array.Clear(Core.AppState.UploadRecords, 0, Core.AppState.UploadRecords.Length) : SaveButton.Enabled = True : get_AddMenuItem.Enabled = True
+            SqlGrid.Rows.Clear() : Call Array.Clear(Core.AppState.PLCAddr, 0, Core.AppState.PLCAddr.Length) : SaveButton.Enabled = True : get_AddMenuItem.Enabled = True
         End If
         If UploadPanel.Visible And MqttPanel.Visible Then
             If GetMqttGrid.RowCount <= 0 Then Exit Sub
             If MsgBox(Resources.UiStrings.ClearAllMessage(), MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Question, Resources.UiStrings.ConfirmTitle()) <> MsgBoxResult.Yes Then Exit Sub
-            GetMqttGrid.Rows.Clear() : Call Array.Clear(Core.AppState.UploadRecords, 0, Core.AppState.UploadRecords.Length) : SaveButton.Enabled = True : get_AddMenuItem.Enabled = True
+            GetMqttGrid.Rows.Clear() : Call Array.Clear(Core.AppState.PLCAddr, 0, Core.AppState.PLCAddr.Length) : SaveButton.Enabled = True : get_AddMenuItem.Enabled = True
         End If
         If UploadPanel.Visible And CustomPanel.Visible Then
             If CustomGrid.RowCount <= 0 Then Exit Sub
             If MsgBox(Resources.UiStrings.ClearAllMessage(), MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Question, Resources.UiStrings.ConfirmTitle()) <> MsgBoxResult.Yes Then Exit Sub
-            CustomGrid.Rows.Clear() : Call Array.Clear(Core.AppState.UploadRecords, 0, Core.AppState.UploadRecords.Length) : SaveButton.Enabled = True : get_AddMenuItem.Enabled = True
+            CustomGrid.Rows.Clear() : Call Array.Clear(Core.AppState.PLCAddr, 0, Core.AppState.PLCAddr.Length) : SaveButton.Enabled = True : get_AddMenuItem.Enabled = True
         End If
         If UploadPanel.Visible And GetUrlPanel.Visible Then
             If GetUrlGrid.RowCount <= 0 Then Exit Sub
             ' On this single-line If, everything after Then runs only when Yes is chosen.
-            If MsgBox(Resources.UiStrings.ClearAllMessage(), MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Question, Resources.UiStrings.ConfirmTitle()) = MsgBoxResult.Yes Then GetUrlGrid.Rows.Clear() : Call Array.Clear(Core.AppState.UploadRecords, 0, Core.AppState.UploadRecords.Length) : SaveButton.Enabled = True : get_AddMenuItem.Enabled = True
+            If MsgBox(Resources.UiStrings.ClearAllMessage(), MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Question, Resources.UiStrings.ConfirmTitle()) = MsgBoxResult.Yes Then GetUrlGrid.Rows.Clear() : Call Array.Clear(Core.AppState.PLCAddr, 0, Core.AppState.PLCAddr.Length) : SaveButton.Enabled = True : get_AddMenuItem.Enabled = True
         End If
     End Sub
 

@@ -49,37 +49,37 @@ Partial Public Class frmMain
 
             ' A null catalog value is replaced with empty text, written back into the catalog, so
             ' ToString below cannot fail.
-            If IsNothing(Catalog.Entries(0).Details(2).Value) Then Catalog.Entries(0).Details(2).Value = UiStrings.EmptyText()
-            If server = Catalog.Entries(0).Details(2).Value.ToString() Then
+            If IsNothing(Catalog.Groups(0).Details(2).Value) Then Catalog.Groups(0).Details(2).Value = UiStrings.EmptyText()
+            If server = Catalog.Groups(0).Details(2).Value.ToString() Then
                 AddInfor(2, 0, UiStrings.MsgServerConflict1())
                 Return -17
             End If
-            If IsNothing(Catalog.Entries(0).Details(4).Value) Then Catalog.Entries(0).Details(4).Value = UiStrings.EmptyText()
-            If server = Catalog.Entries(0).Details(4).Value.ToString() Then
+            If IsNothing(Catalog.Groups(0).Details(4).Value) Then Catalog.Groups(0).Details(4).Value = UiStrings.EmptyText()
+            If server = Catalog.Groups(0).Details(4).Value.ToString() Then
                 AddInfor(2, 0, UiStrings.MsgServerConflict2())
                 Return -17
             End If
 
-            If IsNothing(Catalog.Entries(1).Details(2).Value) Then Catalog.Entries(1).Details(2).Value = UiStrings.EmptyText()
+            If IsNothing(Catalog.Groups(1).Details(2).Value) Then Catalog.Groups(1).Details(2).Value = UiStrings.EmptyText()
             ' Entries 1 and 2 only count as a conflict when their Details(0) is above 0; entry 0
             ' is always checked.
-            If server = Catalog.Entries(1).Details(2).Value.ToString() And Val(Catalog.Entries(1).Details(0).Value) > 0 Then
+            If server = Catalog.Groups(1).Details(2).Value.ToString() And Val(Catalog.Groups(1).Details(0).Value) > 0 Then
                 AddInfor(2, 0, UiStrings.MsgServerConflict3())
                 Return -17
             End If
-            If IsNothing(Catalog.Entries(1).Details(4).Value) Then Catalog.Entries(1).Details(4).Value = UiStrings.EmptyText()
-            If server = Catalog.Entries(1).Details(4).Value.ToString() And Val(Catalog.Entries(1).Details(0).Value) > 0 Then
+            If IsNothing(Catalog.Groups(1).Details(4).Value) Then Catalog.Groups(1).Details(4).Value = UiStrings.EmptyText()
+            If server = Catalog.Groups(1).Details(4).Value.ToString() And Val(Catalog.Groups(1).Details(0).Value) > 0 Then
                 AddInfor(2, 0, UiStrings.MsgServerConflict4())
                 Return -17
             End If
 
-            If IsNothing(Catalog.Entries(2).Details(2).Value) Then Catalog.Entries(2).Details(2).Value = UiStrings.EmptyText()
-            If server = Catalog.Entries(2).Details(2).Value.ToString() And Val(Catalog.Entries(2).Details(0).Value) > 0 Then
+            If IsNothing(Catalog.Groups(2).Details(2).Value) Then Catalog.Groups(2).Details(2).Value = UiStrings.EmptyText()
+            If server = Catalog.Groups(2).Details(2).Value.ToString() And Val(Catalog.Groups(2).Details(0).Value) > 0 Then
                 AddInfor(2, 0, UiStrings.MsgServerConflict5())
                 Return -17
             End If
-            If IsNothing(Catalog.Entries(2).Details(4).Value) Then Catalog.Entries(2).Details(4).Value = UiStrings.EmptyText()
-            If server = Catalog.Entries(2).Details(4).Value.ToString() And Val(Catalog.Entries(2).Details(0).Value) > 0 Then
+            If IsNothing(Catalog.Groups(2).Details(4).Value) Then Catalog.Groups(2).Details(4).Value = UiStrings.EmptyText()
+            If server = Catalog.Groups(2).Details(4).Value.ToString() And Val(Catalog.Groups(2).Details(0).Value) > 0 Then
                 AddInfor(2, 0, UiStrings.MsgServerConflict6())
                 Return -17
             End If
@@ -243,7 +243,7 @@ Partial Public Class frmMain
         If ret < 0 Then Return ret
         If SqlStrModeComboBox.SelectedIndex < 0 Then SqlStrModeComboBox.SelectedIndex = 0
         ' The string mode is stored only for value format 6.
-        If rec.ValueFormat = 6 Then
+        If rec.AddrType = 6 Then
             rec.StrMode = CUShort(SqlStrModeComboBox.SelectedIndex)
         End If
 
@@ -268,7 +268,7 @@ Partial Public Class frmMain
 
         'column name---------------------------------------------------------------------------------------
         If IsNothing(dgv.Rows(rowIndex).Cells(7).Value) Then dgv.Rows(rowIndex).Cells(7).Value = UiStrings.EmptyText()
-        rec.ColumnName = Trim(dgv.Rows(rowIndex).Cells(7).Value.ToString())
+        rec.Name = Trim(dgv.Rows(rowIndex).Cells(7).Value.ToString())
         ' A column name is required when auto column is off or the row has direction 1; otherwise
         ' the trimmed cell text is kept as it is, even if empty.
         If Not SqlAutoColumnCheckBox.Checked Or rec.Direction = 1 Then
@@ -284,10 +284,10 @@ Partial Public Class frmMain
                 AddInfor(2, rowIndex, UiStrings.MsgRowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgInvalidColumnName())
                 Return -5
             End If
-            rec.ColumnName = cellText
+            rec.Name = cellText
         End If
 
-        If Len(rec.ColumnName.ToString()) > 64 Then
+        If Len(rec.Name.ToString()) > 64 Then
             AddInfor(2, rowIndex, UiStrings.MsgRowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgColumnNameTooLong())
             Return -12
         End If
@@ -311,19 +311,19 @@ Partial Public Class frmMain
         ' col 11. Wider grids take the address from col 9, the index from col 10, enabled from col
         ' 11 and the parameter from col 12. ret is reused as that column index.
         If dgv.Rows(rowIndex).Cells.Count < 13 Then
-            rec.Index = CUInt((Val(dgv.Rows(rowIndex).Cells(9).Value) Mod 256 + 256) Mod 256)
+            rec.LocalAddr = CUInt((Val(dgv.Rows(rowIndex).Cells(9).Value) Mod 256 + 256) Mod 256)
             ' Address is the index wrapped to 0..255 plus 2048, so it always lies in 2048..2303;
             ' e.g. "300" gives index 44 and address 2092.
-            rec.Address = CInt(rec.Index + 2048)
+            rec.Addr = CInt(rec.LocalAddr + 2048)
             ret = 10
         Else
-            rec.Address = CInt(Val(dgv.Rows(rowIndex).Cells(9).Value) Mod 256 + 2048)
+            rec.Addr = CInt(Val(dgv.Rows(rowIndex).Cells(9).Value) Mod 256 + 2048)
             ' And binds tighter than Or, so this reads (device number 101..199) Or CompactMode =
             ' 1; in either case the index comes from col 9 like the address.
             If deviceNumber > 100 And deviceNumber < 200 Or AppState.CompactMode = 1 Then
-                rec.Index = CUInt((Val(dgv.Rows(rowIndex).Cells(9).Value) Mod 256 + 256) Mod 256)
+                rec.LocalAddr = CUInt((Val(dgv.Rows(rowIndex).Cells(9).Value) Mod 256 + 256) Mod 256)
             Else
-                rec.Index = CUInt((Val(dgv.Rows(rowIndex).Cells(10).Value) Mod 256 + 256) Mod 256)
+                rec.LocalAddr = CUInt((Val(dgv.Rows(rowIndex).Cells(10).Value) Mod 256 + 256) Mod 256)
             End If
             ret = 11
         End If

@@ -22,9 +22,9 @@ Partial Public Class frmMain
         ' grid is left empty.
         If AppState.ModbusType <> 1 Then Return 0
 
-        For I = 0 To AppState.ItemNumber - 1
+        For I = 0 To AppState.AnalogEntryCount - 1
 
-            ' ItemNumber may exceed MaxItem. The message reports the first item past the limit as
+            ' AnalogEntryCount may exceed MaxItem. The message reports the first item past the limit as
             ' I + 1, and no later items are loaded.
             If I >= AppState.MaxItem Then
                 AddInfor(1, 0, UiStrings.Msg_StructOver & CStr(I + 1))
@@ -46,11 +46,11 @@ Partial Public Class frmMain
                 .FlatStyle = FlatStyle.Popup
                 .Style.ForeColor = Color.Navy
                 .Items.Clear()
-                .Items.AddRange(AppState.maddress)
-                ' ModbusMode values do not follow the order of the maddress list, so each mode is
+                .Items.AddRange(AppState.RowTypes)
+                ' Kind values do not follow the order of the RowTypes list, so each mode is
                 ' mapped to its list position. Modes 0 and 4, and any unknown mode, all show the
                 ' first entry.
-                Select Case AppState.PLCAddr(I).ModbusMode
+                Select Case AppState.PLCAddr(I).Kind
                     Case 0
                         .Value = .Items(0)
                     Case 1
@@ -82,9 +82,9 @@ Partial Public Class frmMain
             tmp_int = FillParameterRow(SQL_grd, 1, I, 2)
 
             'criNum selectindex to ComboNum
-            If AppState.PLCAddr(I).Interflag = 6 And SqlStrModeComboBox.Tag < 0 Then
-                ' Only the low byte of Src_Addr2 picks the index, e.g. &H0203 gives 3.
-                SqlStrModeComboBox.SelectedIndex = AppState.PLCAddr(I).Src_Addr2 Mod &H100
+            If AppState.PLCAddr(I).AddrType = 6 And SqlStrModeComboBox.Tag < 0 Then
+                ' Only the low byte of StrMode picks the index, e.g. &H0203 gives 3.
+                SqlStrModeComboBox.SelectedIndex = AppState.PLCAddr(I).StrMode Mod &H100
                 SqlStrModeComboBox.Tag = SqlStrModeComboBox.SelectedIndex
             End If
 
@@ -110,7 +110,7 @@ Partial Public Class frmMain
                 SQL_grd.Rows(I).Cells(9).Value = AppState.PLCAddr(I).Addr - &H800
                 SQL_grd.Rows(I).Cells(10).Value = AppState.PLCAddr(I).LocalAddr
             End If
-            SQL_grd.Rows(I).Cells(11).Value = AppState.PLCAddr(I).Length
+            SQL_grd.Rows(I).Cells(11).Value = AppState.PLCAddr(I).Enabled
             SQL_grd.Rows(I).Cells(12).Value = FormatRecordText(AppState.PLCAddr(I), SqlStrModeComboBox.Tag)
 
         Next
@@ -122,35 +122,35 @@ Partial Public Class frmMain
 
     Private Function LoadPrimaryDetails() As Integer
         ' UCase makes the match case-insensitive, so Msg_Auto has to be upper case to match.
-        Select Case UCase(AppState.MqttPlcset.BrokerIp)
+        Select Case UCase(AppState.MqttConfig.BrokerIp)
             Case UiStrings.Msg_Auto
                 MqttBrokerComboBox.Text = AppState.StatusTostr(UiStrings.Msg_AutoKey, UiStrings.Msg_AutoText)
             Case Else
-                MqttBrokerComboBox.Text = Replace(AppState.MqttPlcset.BrokerIp, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
+                MqttBrokerComboBox.Text = Replace(AppState.MqttConfig.BrokerIp, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
         End Select
 
-        MqttPortBox.Text = AppState.MqttPlcset.BrokerPort.ToString
-        MQTT_txt_sub.Text = Replace(AppState.MqttPlcset.SubTopic, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
-        MqttUserNameBox.Text = Replace(AppState.MqttPlcset.UserName, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
-        MqttPasswordBox.Text = Replace(AppState.MqttPlcset.Password, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
+        MqttPortBox.Text = AppState.MqttConfig.BrokerPort.ToString
+        MQTT_txt_sub.Text = Replace(AppState.MqttConfig.SubTopic, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
+        MqttUserNameBox.Text = Replace(AppState.MqttConfig.UserName, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
+        MqttPasswordBox.Text = Replace(AppState.MqttConfig.Password, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
         ' Qos outside 0 to 2 leaves the first entry selected.
         MqttQosComboBox.SelectedIndex = 0
-        Select Case AppState.MqttPlcset.Qos
+        Select Case AppState.MqttConfig.Qos
             Case 0 To 2
-                MqttQosComboBox.SelectedIndex = AppState.MqttPlcset.Qos
+                MqttQosComboBox.SelectedIndex = AppState.MqttConfig.Qos
         End Select
         MqttRetainComboBox.SelectedIndex = 0
         ' Any nonzero Retain shows as the second entry.
-        If AppState.MqttPlcset.Retain <> 0 Then MqttRetainComboBox.SelectedIndex = 1
-        MQTT_txt_timeout.Text = CStr(AppState.MqttPlcset.Sndcmdtimeout)
-        MqttPingBrokerCheckBox.Checked = AppState.MqttPlcset.PingBroker > 0
+        If AppState.MqttConfig.Retain <> 0 Then MqttRetainComboBox.SelectedIndex = 1
+        MQTT_txt_timeout.Text = CStr(AppState.MqttConfig.Sndcmdtimeout)
+        MqttPingBrokerCheckBox.Checked = AppState.MqttConfig.PingBroker > 0
         MqttClearSessionComboBox.SelectedIndex = 0
-        Select Case AppState.MqttPlcset.ClearSession
+        Select Case AppState.MqttConfig.ClearSession
             Case 0 To 1
-                MqttClearSessionComboBox.SelectedIndex = AppState.MqttPlcset.ClearSession
+                MqttClearSessionComboBox.SelectedIndex = AppState.MqttConfig.ClearSession
         End Select
 
-        ' A Tag of -1 lets the first Interflag 6 row in FillMqttGrid choose the string mode.
+        ' A Tag of -1 lets the first AddrType 6 row in FillMqttGrid choose the string mode.
         MqttStrModeComboBox.SelectedIndex = 0
         MqttStrModeComboBox.Tag = -1
         FillMqttGrid()
@@ -171,7 +171,7 @@ Partial Public Class frmMain
         MqttGrid.Rows.Clear()
         If AppState.ModbusType <> 1 Then Return 0
 
-        For I = 0 To AppState.ItemNumber - 1
+        For I = 0 To AppState.AnalogEntryCount - 1
 
             If I >= AppState.MaxItem Then
                 AddInfor(1, 0, UiStrings.Msg_StructOver & CStr(I + 1))
@@ -193,10 +193,10 @@ Partial Public Class frmMain
                 .FlatStyle = FlatStyle.Popup
                 .Style.ForeColor = Color.Navy
                 .Items.Clear()
-                .Items.AddRange(AppState.modestr)
+                .Items.AddRange(AppState.ItemTypeNames)
                 ' Modes 3, 5 and 7 are not listed here and fall to the first entry, like unknown
                 ' modes.
-                Select Case AppState.PLCAddr(I).ModbusMode
+                Select Case AppState.PLCAddr(I).Kind
                     Case 0
                         .Value = .Items(2)
                     Case 1
@@ -237,8 +237,8 @@ Partial Public Class frmMain
             tmp_int = FillParameterRow(MqttGrid, 2, I, 4)
 
             'criNum selectindex to ComboNum
-            If AppState.PLCAddr(I).Interflag = 6 And MqttStrModeComboBox.Tag < 0 Then
-                MqttStrModeComboBox.SelectedIndex = AppState.PLCAddr(I).Src_Addr2 Mod &H100
+            If AppState.PLCAddr(I).AddrType = 6 And MqttStrModeComboBox.Tag < 0 Then
+                MqttStrModeComboBox.SelectedIndex = AppState.PLCAddr(I).StrMode Mod &H100
                 MqttStrModeComboBox.Tag = MqttStrModeComboBox.SelectedIndex
             End If
 
@@ -258,7 +258,7 @@ Partial Public Class frmMain
             Else
                 MqttGrid.Rows(I).Cells(9).Value = AppState.PLCAddr(I).Addr - &H800
             End If
-            MqttGrid.Rows(I).Cells(10).Value = AppState.PLCAddr(I).Length
+            MqttGrid.Rows(I).Cells(10).Value = AppState.PLCAddr(I).Enabled
             MqttGrid.Rows(I).Cells(11).Value = FormatRecordText(AppState.PLCAddr(I), MqttStrModeComboBox.Tag)
 
         Next
@@ -270,21 +270,21 @@ Partial Public Class frmMain
 
     'SMB
     Private Function LoadGeneralDetails() As Integer
-        txt_UrlType.Text = AppState.SmbPlcset.Name
-        txt_UrlHostname.Text = AppState.SmbPlcset.Host.ToString
-        txt_Urldomain.Text = AppState.SmbPlcset.Domain
-        SmbPeriodBox.Text = AppState.SmbPlcset.Period.ToString
+        txt_UrlType.Text = AppState.SmbConfig.Name
+        txt_UrlHostname.Text = AppState.SmbConfig.Host.ToString
+        txt_Urldomain.Text = AppState.SmbConfig.Domain
+        SmbPeriodBox.Text = AppState.SmbConfig.Period.ToString
         ' Only a stored value of exactly 1 checks these boxes. Any other value leaves them
         ' unchecked.
-        SendExWordCheckBox.Checked = AppState.SmbPlcset.SendExWord = 1
-        SendExByteCheckBox.Checked = AppState.SmbPlcset.SendExByte = 1
-        ReadExWordCheckBox.Checked = AppState.SmbPlcset.ReadExWord = 1
-        ReadExByteCheckBox.Checked = AppState.SmbPlcset.ReadExByte = 1
+        SendExWordCheckBox.Checked = AppState.SmbConfig.SendExWord = 1
+        SendExByteCheckBox.Checked = AppState.SmbConfig.SendExByte = 1
+        ReadExWordCheckBox.Checked = AppState.SmbConfig.ReadExWord = 1
+        ReadExByteCheckBox.Checked = AppState.SmbConfig.ReadExByte = 1
 
         Try
             ' Modes other than 2, 5, 7, 8 and 9 leave the selection as it was. Setting an index
             ' the box does not have throws, which is caught and only written to the console.
-            Select Case AppState.SmbPlcset.Mode
+            Select Case AppState.SmbConfig.Mode
                 Case 2
                     SmbModeComboBox.SelectedIndex = 0
                 Case 5
@@ -315,7 +315,7 @@ Partial Public Class frmMain
         SMB_grd.Rows.Clear()
         If AppState.ModbusType <> 1 Then Return 0
 
-        For I = 0 To AppState.ItemNumber - 1
+        For I = 0 To AppState.AnalogEntryCount - 1
 
             If I >= AppState.MaxItem Then
                 AddInfor(1, 0, UiStrings.Msg_StructOver & CStr(I + 1))
@@ -338,10 +338,10 @@ Partial Public Class frmMain
                 .Style.ForeColor = Color.Navy
 
                 .Items.Clear()
-                .Items.AddRange(AppState.smbmodestr)
+                .Items.AddRange(AppState.DetailTypeNames)
                 ' Modes 1 to 5 and 7 other than 1 are not listed and show the first entry, like
                 ' mode 0.
-                Select Case AppState.PLCAddr(I).ModbusMode
+                Select Case AppState.PLCAddr(I).Kind
                     Case 0
                         .Value = .Items(0)
                     Case 1
@@ -368,10 +368,10 @@ Partial Public Class frmMain
                 .Style.ForeColor = Color.Navy
                 .Items.Clear()
                 ' Src_Addr holds the data-type index as text. Val reads its leading number, so
-                ' non-numeric text gives index 0. An index outside Datatype fails, and On Error
+                ' non-numeric text gives index 0. An index outside OptionNames fails, and On Error
                 ' Resume Next leaves this cell's value unset.
-                .Items.AddRange(AppState.Datatype)
-                .Value = AppState.Datatype(Val(AppState.PLCAddr(I).Src_Addr))
+                .Items.AddRange(AppState.OptionNames)
+                .Value = AppState.OptionNames(Val(AppState.PLCAddr(I).Src_Addr))
             End With
             SMB_grd.Rows(I).Cells(6) = DatatypeCmb
 
@@ -392,7 +392,7 @@ Partial Public Class frmMain
             Else
                 SMB_grd.Rows(I).Cells(9).Value = AppState.PLCAddr(I).Addr - &H800
             End If
-            SMB_grd.Rows(I).Cells(10).Value = AppState.PLCAddr(I).Length
+            SMB_grd.Rows(I).Cells(10).Value = AppState.PLCAddr(I).Enabled
             ' This grid always formats with a fixed data-acquisition text instead of a string-mode
             ' box Tag.
             SMB_grd.Rows(I).Cells(11).Value = FormatRecordText(AppState.PLCAddr(I), UiStrings.Msg_SAE_DataAcq)
@@ -435,30 +435,30 @@ Partial Public Class frmMain
     End Sub
 
     Private Function LoadUrlDetails() As Integer
-        Select Case UCase(AppState.UrlPlcset.Address)
+        Select Case UCase(AppState.UrlConfig.Address)
             Case UiStrings.Msg_Auto
                 UrlAddrNameComboBox.Text = AppState.StatusTostr(UiStrings.Msg_AutoKey, UiStrings.Msg_AutoText)
             Case Else
-                UrlAddrNameComboBox.Text = AppState.UrlPlcset.Address
+                UrlAddrNameComboBox.Text = AppState.UrlConfig.Address
         End Select
-        RecvTimeBox.Text = AppState.UrlPlcset.RecvTime.ToString
+        RecvTimeBox.Text = AppState.UrlConfig.RecvTime.ToString
         ' Values outside the range each box offers leave its current selection unchanged. The same
         ' applies to PostPut and Ssl below.
-        If AppState.UrlPlcset.DataMode >= 0 And AppState.UrlPlcset.DataMode <= 2 Then
-            UrlDataModeCombo.SelectedIndex = AppState.UrlPlcset.DataMode
+        If AppState.UrlConfig.DataMode >= 0 And AppState.UrlConfig.DataMode <= 2 Then
+            UrlDataModeCombo.SelectedIndex = AppState.UrlConfig.DataMode
         End If
 
-        If AppState.UrlPlcset.PostPut >= 0 And AppState.UrlPlcset.PostPut <= 1 Then
-            UrlPostPutComboBox.SelectedIndex = AppState.UrlPlcset.PostPut
+        If AppState.UrlConfig.PostPut >= 0 And AppState.UrlConfig.PostPut <= 1 Then
+            UrlPostPutComboBox.SelectedIndex = AppState.UrlConfig.PostPut
         End If
 
-        If AppState.UrlPlcset.Ssl >= 0 And AppState.UrlPlcset.Ssl <= 2 Then
-            UrlSslComboBox.SelectedIndex = AppState.UrlPlcset.Ssl
+        If AppState.UrlConfig.Ssl >= 0 And AppState.UrlConfig.Ssl <= 2 Then
+            UrlSslComboBox.SelectedIndex = AppState.UrlConfig.Ssl
         End If
-        UrlPeriodPortBox.Text = CStr(AppState.UrlPlcset.Period)
-        UrlSerialLineBox.Text = CStr(AppState.UrlPlcset.SerialLine)
+        UrlPeriodPortBox.Text = CStr(AppState.UrlConfig.Period)
+        UrlSerialLineBox.Text = CStr(AppState.UrlConfig.SerialLine)
         UrlStrModeComboBox.SelectedIndex = 0
-        ' A Tag of -1 lets the first Interflag 6 row in FillUrlGrid choose the string mode.
+        ' A Tag of -1 lets the first AddrType 6 row in FillUrlGrid choose the string mode.
         UrlStrModeComboBox.Tag = -1
         FillUrlGrid()
         Return 0
@@ -473,7 +473,7 @@ Partial Public Class frmMain
         UrlGrid.Rows.Clear()
         If AppState.ModbusType <> 1 Then Return 0
 
-        For I = 0 To AppState.ItemNumber - 1
+        For I = 0 To AppState.AnalogEntryCount - 1
 
             If I >= AppState.MaxItem Then
                 AddInfor(1, 0, UiStrings.Msg_StructOver & CStr(I + 1))
@@ -495,10 +495,10 @@ Partial Public Class frmMain
                 .FlatStyle = FlatStyle.Popup
                 .Style.ForeColor = Color.Navy
                 .Items.Clear()
-                .Items.AddRange(AppState.urlmodestr)
+                .Items.AddRange(AppState.UrlTypeNames)
                 ' In this list the entry for mode 0 is at position 4. Unknown modes map to the
                 ' same entry.
-                Select Case AppState.PLCAddr(I).ModbusMode
+                Select Case AppState.PLCAddr(I).Kind
                     Case 0
                         .Value = .Items(4)
                     Case 1
@@ -537,8 +537,8 @@ Partial Public Class frmMain
             tmp_int = FillParameterRow(UrlGrid, 4, I, 3)
 
             'criNum selectindex to ComboNum
-            If AppState.PLCAddr(I).Interflag = 6 And UrlStrModeComboBox.Tag < 0 Then
-                UrlStrModeComboBox.SelectedIndex = AppState.PLCAddr(I).Src_Addr2 Mod &H100
+            If AppState.PLCAddr(I).AddrType = 6 And UrlStrModeComboBox.Tag < 0 Then
+                UrlStrModeComboBox.SelectedIndex = AppState.PLCAddr(I).StrMode Mod &H100
                 UrlStrModeComboBox.Tag = UrlStrModeComboBox.SelectedIndex
             End If
 
@@ -561,7 +561,7 @@ Partial Public Class frmMain
                 UrlGrid.Rows(I).Cells(8).Value = AppState.PLCAddr(I).Addr - &H800
                 UrlGrid.Rows(I).Cells(9).Value = AppState.PLCAddr(I).LocalAddr
             End If
-            UrlGrid.Rows(I).Cells(10).Value = AppState.PLCAddr(I).Length
+            UrlGrid.Rows(I).Cells(10).Value = AppState.PLCAddr(I).Enabled
             UrlGrid.Rows(I).Cells(11).Value = FormatRecordText(AppState.PLCAddr(I), UrlStrModeComboBox.Tag)
 
         Next

@@ -150,7 +150,7 @@ Partial Public Class frmMain
             ' This reads the CAN ID stored by the previous call, because the new value is only
             ' written further down. An empty name is therefore allowed only while the stored ID is
             ' 0.
-            If AppState.tAutoItem.PM_Head_ItemCanID = 0 Then
+            If AppState.UrlConfig.PM_Head_ItemCanID = 0 Then
 
                 GetUrlAddrNameComboBox().SelectedIndex = 0
 
@@ -169,7 +169,7 @@ Partial Public Class frmMain
         GetUrlAddrNameComboBox().Text = calLocId
         ' The length limit also follows the previously stored ID: 128 characters when it is 0,
         ' otherwise 64.
-        If AppState.tAutoItem.PM_Head_ItemCanID = 0 Then
+        If AppState.UrlConfig.PM_Head_ItemCanID = 0 Then
 
             If Len(calLocId) > 128 Then
                 AddInfor(2, 0, UiStrings.NameTooLong128Message)
@@ -187,7 +187,7 @@ Partial Public Class frmMain
         If InStr(calLocId, UiStrings.ReservedNameKey) > 0 Then
             calLocId = UiStrings.DefaultItemName
         End If
-        AppState.tAutoItem.PM_Head_ItemName = calLocId
+        AppState.UrlConfig.PM_Head_ItemName = calLocId
 
         If Trim(GetRecvTimeBox().Text) = UiStrings.EmptyText Then
             ' An empty box falls back to 100. The fields below default to 10 and 241 in the same
@@ -196,24 +196,24 @@ Partial Public Class frmMain
         End If
 
         ' Val stops at the first non-numeric character, so "12ab" stores 12 and "abc" stores 0.
-        AppState.tAutoItem.PM_Head_ItemLength = Val(GetRecvTimeBox().Text)
+        AppState.UrlConfig.PM_Head_ItemLength = Val(GetRecvTimeBox().Text)
 
         'version
         If GetUrlPostPutComboBox().SelectedIndex < 0 Then
             GetUrlPostPutComboBox().SelectedIndex = 0
         End If
-        AppState.tAutoItem.PM_Head_ItemVer = GetUrlPostPutComboBox().SelectedIndex
+        AppState.UrlConfig.PM_Head_ItemVer = GetUrlPostPutComboBox().SelectedIndex
         'Mode
         If GetUrlSslComboBox().SelectedIndex < 0 Then
             GetUrlSslComboBox().SelectedIndex = 0
         End If
-        AppState.tAutoItem.PM_Head_ItemMode = GetUrlSslComboBox().SelectedIndex
+        AppState.UrlConfig.PM_Head_ItemMode = GetUrlSslComboBox().SelectedIndex
 
         'Max
         If Trim(GetUrlPeriodPortBox().Text) = UiStrings.EmptyText Then
             GetUrlPeriodPortBox().Text = 10
         End If
-        AppState.tAutoItem.PM_Head_ItemMax = Val(GetUrlPeriodPortBox().Text)
+        AppState.UrlConfig.PM_Head_ItemMax = Val(GetUrlPeriodPortBox().Text)
 
 
         If Trim(GetUrlSerialLineBox().Text) = UiStrings.EmptyText Then
@@ -221,12 +221,12 @@ Partial Public Class frmMain
             GetUrlSerialLineBox().Text = 241
 
         End If
-        AppState.tAutoItem.PM_Head_ItemCanID = Val(GetUrlSerialLineBox().Text)
+        AppState.UrlConfig.PM_Head_ItemCanID = Val(GetUrlSerialLineBox().Text)
 
         If GetUrlDataModeCombo().SelectedIndex < 0 Then
             GetUrlDataModeCombo().SelectedIndex = 0
         End If
-        AppState.tAutoItem.PM_Head_ItemLinkType = GetUrlDataModeCombo().SelectedIndex
+        AppState.UrlConfig.PM_Head_ItemLinkType = GetUrlDataModeCombo().SelectedIndex
 
 
         ' The string mode is defaulted here but not stored in the header. ReadGridRowIntoEntry
@@ -276,61 +276,61 @@ Partial Public Class frmMain
             str = Trim(tDG11.Rows(rNum).Cells(1).Value.ToString)
             ' Each type string maps to a fixed ValueType and GBDisType pair. Any other text
             ' rejects the row.
-            If str = AppState.Ty(4) Then
-                item.PM_Para_ValueType = 0
-                item.PM_Para_GBDisType = 0
+            If str = AppState.UrlTypeNames(4) Then
+                item.Direction = 0
+                item.Kind = 0
 
-            ElseIf str = AppState.Ty(10) Then
-                item.PM_Para_ValueType = 1
-                item.PM_Para_GBDisType = 1
+            ElseIf str = AppState.UrlTypeNames(10) Then
+                item.Direction = 1
+                item.Kind = 1
 
-            ElseIf str = AppState.Ty(8) Then
-                item.PM_Para_ValueType = 1
-                item.PM_Para_GBDisType = 2
+            ElseIf str = AppState.UrlTypeNames(8) Then
+                item.Direction = 1
+                item.Kind = 2
 
-            ElseIf str = AppState.Ty(2) Then
-                item.PM_Para_ValueType = 0
-                item.PM_Para_GBDisType = 4
+            ElseIf str = AppState.UrlTypeNames(2) Then
+                item.Direction = 0
+                item.Kind = 4
 
-            ElseIf str = AppState.Ty(7) Then
-                item.PM_Para_ValueType = 1
-                item.PM_Para_GBDisType = 6
+            ElseIf str = AppState.UrlTypeNames(7) Then
+                item.Direction = 1
+                item.Kind = 6
 
-            ElseIf str = AppState.Ty(1) Then
-                item.PM_Para_ValueType = 0
-                item.PM_Para_GBDisType = 3
+            ElseIf str = AppState.UrlTypeNames(1) Then
+                item.Direction = 0
+                item.Kind = 3
 
-            ElseIf str = AppState.Ty(5) Then
-                item.PM_Para_ValueType = 0
-                item.PM_Para_GBDisType = 5
+            ElseIf str = AppState.UrlTypeNames(5) Then
+                item.Direction = 0
+                item.Kind = 5
 
-            ElseIf str = AppState.Ty(0) Then
-                item.PM_Para_ValueType = 1
-                item.PM_Para_GBDisType = 7
+            ElseIf str = AppState.UrlTypeNames(0) Then
+                item.Direction = 1
+                item.Kind = 7
 
-            ElseIf str = AppState.Ty(11) Then
-                item.PM_Para_ValueType = 0
-                item.PM_Para_GBDisType = 8
+            ElseIf str = AppState.UrlTypeNames(11) Then
+                item.Direction = 0
+                item.Kind = 8
 
-            ElseIf str = AppState.Ty(12) Then
-                item.PM_Para_ValueType = 1
-                item.PM_Para_GBDisType = 9
+            ElseIf str = AppState.UrlTypeNames(12) Then
+                item.Direction = 1
+                item.Kind = 9
 
-            ElseIf str = AppState.Ty(13) Then
-                item.PM_Para_ValueType = 0
-                item.PM_Para_GBDisType = 10
+            ElseIf str = AppState.UrlTypeNames(13) Then
+                item.Direction = 0
+                item.Kind = 10
 
-            ElseIf str = AppState.Ty(6) Then
-                item.PM_Para_ValueType = 0
-                item.PM_Para_GBDisType = 11
+            ElseIf str = AppState.UrlTypeNames(6) Then
+                item.Direction = 0
+                item.Kind = 11
 
-            ElseIf str = AppState.Ty(3) Then
-                item.PM_Para_ValueType = 1
-                item.PM_Para_GBDisType = 12
+            ElseIf str = AppState.UrlTypeNames(3) Then
+                item.Direction = 1
+                item.Kind = 12
 
-            ElseIf str = AppState.Ty(9) Then
-                item.PM_Para_ValueType = 1
-                item.PM_Para_GBDisType = 13
+            ElseIf str = AppState.UrlTypeNames(9) Then
+                item.Direction = 1
+                item.Kind = 13
             Else
                 AddInfor(2, rNum, UiStrings.RowPrefix & (rNum + 1).ToString & UiStrings.TypeInvalidMessage)
                 Return -1
@@ -355,10 +355,10 @@ Partial Public Class frmMain
                 Return -5
             End If
             ' The trimmed name is written back so the grid matches the stored record.
-            item.PM_Para_PName = Trim(tDG11.Rows(rNum).Cells(2).Value)
-            tDG11.Rows(rNum).Cells(2).Value = item.PM_Para_PName
+            item.Name = Trim(tDG11.Rows(rNum).Cells(2).Value)
+            tDG11.Rows(rNum).Cells(2).Value = item.Name
 
-            If Len(item.PM_Para_PName.ToString) > 64 Then
+            If Len(item.Name.ToString) > 64 Then
                 AddInfor(2, rNum, UiStrings.RowPrefix & (rNum + 1).ToString & UiStrings.NameTooLongMessage)
                 Return -3
             End If
@@ -374,8 +374,8 @@ Partial Public Class frmMain
         End If
 
         'set ItemHexid
-        If item.PM_Para_ItemType = 6 And GetUrlStrModeComboBox().SelectedIndex >= 0 Then
-            item.PM_Para_ItemHexId = GetUrlStrModeComboBox().SelectedIndex
+        If item.AddrType = 6 And GetUrlStrModeComboBox().SelectedIndex >= 0 Then
+            item.StrMode = GetUrlStrModeComboBox().SelectedIndex
         End If
 
         'get ULTId
@@ -383,7 +383,7 @@ Partial Public Class frmMain
             AddInfor(2, rNum, UiStrings.RowPrefix & (rNum + 1).ToString & UiStrings.LengthTypeMissingMessage)
             Return -4
         Else
-            item.PM_Para_ULTId = AppState.T0332_ULTString(tDG11.Rows(rNum).Cells(7).Value.ToString)
+            item.Enable = AppState.T0332_ULTString(tDG11.Rows(rNum).Cells(7).Value.ToString)
         End If
 
         'get bit start and len
@@ -403,19 +403,19 @@ Partial Public Class frmMain
         If tDG11.Rows(rNum).Cells.Count < 12 Then
             ' Example: "300" gives 300 Mod 256 = 44 and a start of 2092. Non-numeric text gives 0
             ' and a start of 2048.
-            item.PM_Para_ItemBit = Val(tDG11.Rows(rNum).Cells(8).Value) Mod 256
-            item.PM_Para_ItemStartBit16 = item.PM_Para_ItemBit + 2048
+            item.LocalAddr = Val(tDG11.Rows(rNum).Cells(8).Value) Mod 256
+            item.Addr = item.LocalAddr + 2048
 
             cellNo = 9
         Else
-            item.PM_Para_ItemStartBit16 = Val(tDG11.Rows(rNum).Cells(8).Value) Mod 256 + 2048
+            item.Addr = Val(tDG11.Rows(rNum).Cells(8).Value) Mod 256 + 2048
 
             ' For SerIn between 101 and 199, cell 8 supplies both the start and the length.
             If SerIn > 100 And SerIn < 200 Then
-                item.PM_Para_ItemBit = Val(tDG11.Rows(rNum).Cells(8).Value) Mod 256
+                item.LocalAddr = Val(tDG11.Rows(rNum).Cells(8).Value) Mod 256
 
             Else
-                item.PM_Para_ItemBit = Val(tDG11.Rows(rNum).Cells(9).Value) Mod 256
+                item.LocalAddr = Val(tDG11.Rows(rNum).Cells(9).Value) Mod 256
             End If
             cellNo = 10
 
@@ -424,18 +424,18 @@ Partial Public Class frmMain
 
         'get Mult
         If CBool(tDG11.Rows(rNum).Cells(cellNo).Value) Then
-            item.PM_Para_ItemMult = 1
+            item.Enabled = 1
         Else
-            item.PM_Para_ItemMult = 0
+            item.Enabled = 0
         End If
         ' Display type 10 always sets the flag, whatever the cell holds.
-        If item.PM_Para_GBDisType = 10 Then
-            item.PM_Para_ItemMult = 1
+        If item.Kind = 10 Then
+            item.Enabled = 1
         End If
 
-        tDG11.Rows(rNum).Cells(cellNo).Value = item.PM_Para_ItemMult
+        tDG11.Rows(rNum).Cells(cellNo).Value = item.Enabled
 
-        If item.PM_Para_ItemMult <> 0 Then
+        If item.Enabled <> 0 Then
             ' The count rises before the default value is checked, so a row that fails below still
             ' adds one. It is not reset in this method.
             _checkedRowCount += 1
@@ -450,7 +450,7 @@ Partial Public Class frmMain
 
         ' Only display type 10 requires a default value. Other types pass an empty value on to
         ' ParseParameter.
-        If item.PM_Para_GBDisType = 10 And Trim(tDG11.Rows(rNum).Cells(cellNo).Value) = UiStrings.EmptyText Then
+        If item.Kind = 10 And Trim(tDG11.Rows(rNum).Cells(cellNo).Value) = UiStrings.EmptyText Then
             AddInfor(2, rNum, UiStrings.RowPrefix & (rNum + 1).ToString & UiStrings.DefaultValueMissingMessage)
             Return -11
         Else
@@ -489,7 +489,7 @@ Partial Public Class frmMain
 
 
         str = tmpDG1.Rows(Rows).Cells(Cols - 2).Value.ToString
-        If AppState.T0004_DisType = 12 And (InStr(str, UiStrings.ReferKeyA) > 0 Or InStr(str, UiStrings.ReferKeyB) > 0) Then
+        If AppState.DeviceType = 12 And (InStr(str, UiStrings.ReferKeyA) > 0 Or InStr(str, UiStrings.ReferKeyB) > 0) Then
 
             My.Forms.cDRefer_World.ShowDialog()
 
