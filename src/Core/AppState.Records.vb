@@ -486,10 +486,7 @@ Partial Module AppState
         End Property
     End Class
 
-    ''' <summary>
-    ''' SQL upload settings. The load code reads the same values through AppSettings
-    ''' (SqlSettingsView) and the check code through SqlConfig.
-    ''' </summary>
+    ''' <summary>SQL upload settings.</summary>
     Public Class SqlSettings
         Public Server As String = ""
         Public Port As Integer = 3306
@@ -511,84 +508,9 @@ Partial Module AppState
         Public Port2 As Integer
         ''' <summary>Above 0, rows may be saved without any enabled row.</summary>
         Public SetpointRequired As Integer
-
-        Public Property DualSetpointA As Integer
-            Get
-                Return GroupALevel : End Get
-            Set(v As Integer)
-                GroupALevel = v : End Set
-        End Property
-        Public Property DualSetpointB As Integer
-            Get
-                Return GroupBLevel : End Get
-            Set(v As Integer)
-                GroupBLevel = v : End Set
-        End Property
     End Class
 
-    ''' <summary>The names the settings load uses for SqlSettings.</summary>
-    Public Class SqlSettingsView
-        Private ReadOnly _s As SqlSettings
-        Public Sub New(ByVal s As SqlSettings)
-            _s = s
-        End Sub
-        Public ReadOnly Property OccupationText As String
-            Get
-                Return _s.Server : End Get
-        End Property
-        Public ReadOnly Property OccupationEst As Integer
-            Get
-                Return _s.Port : End Get
-        End Property
-        Public ReadOnly Property OccupationStd As String
-            Get
-                Return _s.Database : End Get
-        End Property
-        Public ReadOnly Property OccupationBeep As String
-            Get
-                Return _s.User : End Get
-        End Property
-        Public ReadOnly Property OccupationAssist As String
-            Get
-                Return _s.Password : End Get
-        End Property
-        Public ReadOnly Property CounterLight As Integer
-            Get
-                Return _s.AutoColumn : End Get
-        End Property
-        Public Property DbType As Integer
-            Get
-                Return _s.DbType : End Get
-            Set(v As Integer)
-                _s.DbType = v : End Set
-        End Property
-        Public ReadOnly Property Period As Integer
-            Get
-                Return _s.Period : End Get
-        End Property
-        Public ReadOnly Property Flags As Integer
-            Get
-                Return _s.Options : End Get
-        End Property
-        Public ReadOnly Property Server As String
-            Get
-                Return _s.Server2 : End Get
-        End Property
-        Public ReadOnly Property User As String
-            Get
-                Return _s.User2 : End Get
-        End Property
-        Public ReadOnly Property Key As String
-            Get
-                Return _s.Key2 : End Get
-        End Property
-        Public ReadOnly Property Port As Integer
-            Get
-                Return _s.Port2 : End Get
-        End Property
-    End Class
-
-    ''' <summary>MQTT upload settings (also MqttConfig and MqttConfig).</summary>
+    ''' <summary>MQTT upload settings.</summary>
     Public Class MqttSettings
         Public Broker As String = ""
         Public Port As Integer = 1883
@@ -602,34 +524,9 @@ Partial Module AppState
         Public ClearSession As Integer
         ''' <summary>Above 0, rows may be saved without any enabled row.</summary>
         Public GroupRequired As Integer
-
-        Public Property BrokerIp As String
-            Get
-                Return Broker : End Get
-            Set(v As String)
-                Broker = v : End Set
-        End Property
-        Public Property BrokerPort As Integer
-            Get
-                Return Port : End Get
-            Set(v As Integer)
-                Port = v : End Set
-        End Property
-        Public Property Sndcmdtimeout As Integer
-            Get
-                Return KeepAlive : End Get
-            Set(v As Integer)
-                KeepAlive = v : End Set
-        End Property
-        Public Property SubTopic As String
-            Get
-                Return ClientId : End Get
-            Set(v As String)
-                ClientId = v : End Set
-        End Property
     End Class
 
-    ''' <summary>SMB/custom upload settings (also SmbConfig and SmbConfig).</summary>
+    ''' <summary>SMB/custom upload settings.</summary>
     Public Class SmbSettings
         ''' <summary>2, 5, 7, 8 or 9, the five entries of the mode combo in that order.</summary>
         Public ModeCode As Integer = 2
@@ -644,105 +541,24 @@ Partial Module AppState
         ''' <summary>The enabled-row check applies only for kinds 1 and 3.</summary>
         Public InputKind As Integer
         Public InputRequired As Integer
-
-        Public Property Mode As Integer
-            Get
-                Return ModeCode : End Get
-            Set(v As Integer)
-                ModeCode = v : End Set
-        End Property
-        Public Property Name As String
-            Get
-                Return ListText : End Get
-            Set(v As String)
-                ListText = v : End Set
-        End Property
-        Public Property Host As Integer
-            Get
-                Return DefaultValue : End Get
-            Set(v As Integer)
-                DefaultValue = v : End Set
-        End Property
-        Public Property Domain As String
-            Get
-                Return UnitText : End Get
-            Set(v As String)
-                UnitText = v : End Set
-        End Property
     End Class
 
-    ''' <summary>URL/HTTP upload settings (also UrlConfig and UrlConfig).</summary>
+    ''' <summary>URL/HTTP upload settings.</summary>
     Public Class UrlSettings
-        Public PM_Head_ItemName As String = ""
-        Public PM_Head_ItemLength As Integer = 100
-        Public PM_Head_ItemVer As Integer
-        Public PM_Head_ItemMode As Integer
-        Public PM_Head_ItemMax As Integer = 10
+        Public Address As String = ""
+        Public RecvTime As Integer = 100
+        Public PostPut As Integer
+        Public Ssl As Integer
+        Public Period As Integer = 10
         ''' <summary>Serial line; 0 lets the address name stay empty and allows 128 characters.</summary>
-        Public PM_Head_ItemCanID As Integer
-        Public PM_Head_ItemLinkType As Integer
+        Public SerialLine As Integer
+        Public DataMode As Integer
         Public SoftInputRequired As Integer
-
-        Public Property Address As String
-            Get
-                Return PM_Head_ItemName : End Get
-            Set(v As String)
-                PM_Head_ItemName = v : End Set
-        End Property
-        Public Property RecvTime As Integer
-            Get
-                Return PM_Head_ItemLength : End Get
-            Set(v As Integer)
-                PM_Head_ItemLength = v : End Set
-        End Property
-        Public Property PostPut As Integer
-            Get
-                Return PM_Head_ItemVer : End Get
-            Set(v As Integer)
-                PM_Head_ItemVer = v : End Set
-        End Property
-        Public Property Ssl As Integer
-            Get
-                Return PM_Head_ItemMode : End Get
-            Set(v As Integer)
-                PM_Head_ItemMode = v : End Set
-        End Property
-        Public Property Period As Integer
-            Get
-                Return PM_Head_ItemMax : End Get
-            Set(v As Integer)
-                PM_Head_ItemMax = v : End Set
-        End Property
-        Public Property SerialLine As Integer
-            Get
-                Return PM_Head_ItemCanID : End Get
-            Set(v As Integer)
-                PM_Head_ItemCanID = v : End Set
-        End Property
-        Public Property SoftInputAddress As Integer
-            Get
-                Return PM_Head_ItemCanID : End Get
-            Set(v As Integer)
-                PM_Head_ItemCanID = v : End Set
-        End Property
-        Public Property DataMode As Integer
-            Get
-                Return PM_Head_ItemLinkType : End Get
-            Set(v As Integer)
-                PM_Head_ItemLinkType = v : End Set
-        End Property
     End Class
 
     ''' <summary>The configured device's protocol (model type).</summary>
     Public Class DeviceSetup
         Public Protocol As Integer
-
-        Public Property ModelType As Integer
-            Get
-                Return Protocol : End Get
-            Set(v As Integer)
-                Protocol = v : End Set
-        End Property
     End Class
 
 End Module

@@ -35,8 +35,8 @@ Partial Module AppState
 
     Public DefaultFolder As String = ""
     Public LastFilePath As String = ""
-    Public T0001_IniDir As String = ""
-    Public T0004_Dir As String = ""
+    Public StartDirectory As String = ""
+    Public UploadFilePath As String = ""
     Public PRGR_Path As String = ""
     Public PRJ_Path As String = ""
 
@@ -101,11 +101,6 @@ Partial Module AppState
     Public MqttConfig As New MqttSettings
     Public SmbConfig As New SmbSettings
     Public UrlConfig As New UrlSettings
-
-    Public ReadOnly Property AppSettings As SqlSettingsView
-        Get
-            Return New SqlSettingsView(SqlConfig) : End Get
-    End Property
 
     ''' <summary>Capacity of the data-point array.</summary>
     Public MaxItem As Integer = 256
@@ -348,15 +343,6 @@ Partial Module AppState
 
 #Region "Text pickers"
     ''' <summary>Picks the first text for the default language, the second otherwise.</summary>
-    Public Function StatusTostr(ByVal first As String, ByVal second As String) As String
-        Return TextHelper.ays(first, second)
-    End Function
-    Public Function GetSortText(ByVal first As String, ByVal second As String) As String
-        Return TextHelper.ays(first, second)
-    End Function
-    Public Function ResolveLabel(ByVal first As String, ByVal second As String) As String
-        Return TextHelper.ays(first, second)
-    End Function
     Public Function Localize(ByVal first As String, ByVal second As String) As String
         Return TextHelper.ays(first, second)
     End Function
@@ -378,12 +364,6 @@ Partial Module AppState
     Public Function ParseDataType(ByVal text As String) As Integer
         Return Math.Max(0, Array.IndexOf(statusstr, Trim(text)))
     End Function
-    Public Function ConvertProperty(ByVal text As String) As Integer
-        Return ParseDataType(text)
-    End Function
-    Public Function T0332_ULTString(ByVal text As String) As Integer
-        Return ParseDataType(text)
-    End Function
 
     ''' <summary>
     ''' True when text is a whole number. allowDot also accepts one dot between digits, as in a
@@ -402,9 +382,6 @@ Partial Module AppState
             End If
         Next
         Return digits > 0 And Not text.EndsWith(".")
-    End Function
-    Public Function IsNumberText(ByVal text As String, Optional ByVal allowDot As Boolean = False, Optional ByVal allowSign As Boolean = False) As Boolean
-        Return IsNumericValue(text, allowDot, allowSign)
     End Function
 
     ''' <summary>True when the value is a numeric code (a block field holding a code, not its text).</summary>
@@ -435,9 +412,6 @@ Partial Module AppState
         If state = 0 AndAlso IsNumericValue(CStr(value), False, True) Then Return CStr(value) & "." & subValue
         Return CStr(value)
     End Function
-    Public Function DescribeValue(ByVal deviceType As Integer, ByVal addrType As Integer, ByVal value As Object, ByVal subValue As Integer, ByVal state As Integer) As String
-        Return FormatAddressValue(deviceType, addrType, value, subValue, state)
-    End Function
 
     ''' <summary>
     ''' Splits a Modbus reference such as "40001" into its area (0 coil, 1 discrete input,
@@ -453,9 +427,6 @@ Partial Module AppState
         If zeroBased And address > 0 Then address -= 1
         index = area
         Return address.ToString
-    End Function
-    Public Function ResolveLabel(ByVal text As String, ByRef index As Integer, ByVal zeroBased As Boolean) As String
-        Return ExtractAddressType(text, index, zeroBased)
     End Function
 
     ''' <summary>Byte size of a data type named in FormatNames; 0 for a string or an unknown name.</summary>
@@ -497,15 +468,12 @@ Partial Module AppState
     End Function
 
     ''' <summary>The index of an interface name in NameOptions, or -1.</summary>
-    Public Function IsRadioCameraButton(ByVal text As String) As Integer
+    Public Function InterfaceIndex(ByVal text As String) As Integer
         Return Array.IndexOf(NameOptions, Trim(text))
-    End Function
-    Public Function GetDuration(ByVal text As Object) As Integer
-        Return IsRadioCameraButton(CStr(text))
     End Function
 
     ''' <summary>True for a set value, that is neither empty nor the not-defined text.</summary>
-    Public Function IsValueMeterMainSub(ByVal text As String) As Boolean
+    Public Function IsSetValue(ByVal text As String) As Boolean
         Return Trim(text) <> "" AndAlso Trim(text) <> Resources.UiStrings.NotDefined()
     End Function
 
@@ -513,7 +481,7 @@ Partial Module AppState
     ''' The host number of a host tag in the text (HostPrefix, number, HostSuffix), or 0 when the
     ''' text has none.
     ''' </summary>
-    Public Function ayt(ByVal text As String) As Integer
+    Public Function HostNumber(ByVal text As String) As Integer
         Dim p As Integer = InStr(text, Resources.UiStrings.HostPrefix())
         If p = 0 Then Return 0
         p += Len(Resources.UiStrings.HostPrefix())
@@ -541,28 +509,16 @@ Partial Module AppState
         Next
         Return True
     End Function
-    Public Function T0177_CknBasId(ByVal text As String) As Boolean
-        Return IsValidIdentifier(text)
-    End Function
 
     ''' <summary>True when the text is written as a numeric address (digits and dots only).</summary>
     Public Function IsServerList(ByVal text As String) As Boolean
         If Not text.Any(Function(c) Char.IsDigit(c)) Then Return False
         Return text.All(Function(c) Char.IsDigit(c) Or c = "."c)
     End Function
-    Public Function IsValidList(ByVal text As String) As Boolean
-        Return IsServerList(text)
-    End Function
 
     ''' <summary>The file name part of a path.</summary>
     Public Function GetFileName(ByVal path As String) As String
         Return IO.Path.GetFileName(path)
-    End Function
-    Public Function GetNameByPath(ByVal path As String) As String
-        Return GetFileName(path)
-    End Function
-    Public Function T0169_GetFileInfo(ByVal path As String) As String
-        Return GetFileName(path)
     End Function
 #End Region
 

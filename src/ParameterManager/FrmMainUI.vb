@@ -21,24 +21,24 @@ Partial Public Class frmMain
 
         If eventArgs.ColumnIndex = 0 Then
             index = eventArgs.RowIndex
-            If index >= 0 And index < Me.dgvRobotPositions.Rows.Count Then
-                If Not (Trim(dgvRobotPositions.Rows(index).Cells(2).Value.ToString) = Catalog.GroupStates(0)) Then
+            If index >= 0 And index < Me.dtgparmodel.Rows.Count Then
+                If Not (Trim(dtgparmodel.Rows(index).Cells(2).Value.ToString) = Catalog.GroupStates(0)) Then
 
                     ' Object.Equals on Image instances compares references, so only a cell holding
                     ' the very image from imgTreeMinus or imgTreeRight is recognised. A cell
                     ' showing any other image is left as it is.
-                    If Object.Equals(dgvRobotPositions.Rows(index).Cells(0).Value, Me.imgTreeMinus.Image) Then
-                        dgvRobotPositions.Rows(index).Cells(0).Value = Me.imgTreeRight.Image
+                    If Object.Equals(dtgparmodel.Rows(index).Cells(0).Value, Me.imgTreeMinus.Image) Then
+                        dtgparmodel.Rows(index).Cells(0).Value = Me.imgTreeRight.Image
 
                         ' Collapsing hides the OT_POSITION_NO_PARAMS - 1 rows after the header.
                         ' For example, with 8 and the header at row 16, rows 17 to 23 are hidden.
                         For i = (index + 1) To (index + Catalog.OT_POSITION_NO_PARAMS - 1)
-                            dgvRobotPositions.Rows(i).Visible = False
+                            dtgparmodel.Rows(i).Visible = False
                         Next
                     Else
-                        If Object.Equals(dgvRobotPositions.Rows(index).Cells(0).Value, Me.imgTreeRight.Image) Then
+                        If Object.Equals(dtgparmodel.Rows(index).Cells(0).Value, Me.imgTreeRight.Image) Then
 
-                            dgvRobotPositions.Rows(index).Cells(0).Value = Me.imgTreeMinus.Image
+                            dtgparmodel.Rows(index).Cells(0).Value = Me.imgTreeMinus.Image
 
                             ' Expanding is handed to RefreshRowGroup rather than showing every row
                             ' of the group.
@@ -62,19 +62,19 @@ Partial Public Class frmMain
 
         If eventArgs.ColumnIndex = 0 Then
             index = eventArgs.RowIndex
-            If index >= 0 And index < Me.dgvMotionProgPositions.Rows.Count Then
-                If Not (Trim(dgvMotionProgPositions.Rows(index).Cells(2).Value.ToString) = TextHelper.ExtendModes(0)) Then
+            If index >= 0 And index < Me.dtgpartamodel.Rows.Count Then
+                If Not (Trim(dtgpartamodel.Rows(index).Cells(2).Value.ToString) = TextHelper.ExtendModes(0)) Then
 
-                    If Object.Equals(dgvMotionProgPositions.Rows(index).Cells(0).Value, Me.imgTreeMinus.Image) Then
-                        dgvMotionProgPositions.Rows(index).Cells(0).Value = Me.imgTreeRight.Image
+                    If Object.Equals(dtgpartamodel.Rows(index).Cells(0).Value, Me.imgTreeMinus.Image) Then
+                        dtgpartamodel.Rows(index).Cells(0).Value = Me.imgTreeRight.Image
 
                         For i = (index + 1) To (index + FormTemplates.RowCount - 1)
-                            dgvMotionProgPositions.Rows(i).Visible = False
+                            dtgpartamodel.Rows(i).Visible = False
                         Next
                     Else
-                        If Object.Equals(dgvMotionProgPositions.Rows(index).Cells(0).Value, Me.imgTreeRight.Image) Then
+                        If Object.Equals(dtgpartamodel.Rows(index).Cells(0).Value, Me.imgTreeRight.Image) Then
 
-                            dgvMotionProgPositions.Rows(index).Cells(0).Value = Me.imgTreeMinus.Image
+                            dtgpartamodel.Rows(index).Cells(0).Value = Me.imgTreeMinus.Image
 
                             ApplyRowVisibility(index)
                         End If
@@ -390,7 +390,7 @@ Partial Public Class frmMain
         If rec.AddrType = 101 And Not gridNo = 3 And Val(dgv.Rows(rowIdx).Cells(dataCol).Value) < 64000 Then
             tmpIdx = 0
         End If
-        If rec.AddrType = 101 And gridNo = 3 And (AppState.DeviceConfig.ModelType = 1 Or AppState.DeviceConfig.ModelType = 3 Or AppState.DeviceConfig.ModelType = 9) Then
+        If rec.AddrType = 101 And gridNo = 3 And (AppState.DeviceConfig.Protocol = 1 Or AppState.DeviceConfig.Protocol = 3 Or AppState.DeviceConfig.Protocol = 9) Then
             tmpIdx = -1
         End If
         If rec.AddrType = 103 Or rec.AddrType = 104 Or rec.AddrType = 106 Then

@@ -235,12 +235,12 @@ Partial Public Class frmMain
         Dim curRow As Integer
         Dim curCol As Integer
 
-        curRow = dtgShowInfoAdv.CurrentRow.Index
-        curCol = dtgShowInfoAdv.CurrentCell.ColumnIndex
+        curRow = dtgsvparam.CurrentRow.Index
+        curCol = dtgsvparam.CurrentCell.ColumnIndex
         dtgShowAction.ClearSelection()
 
-        If (curRow >= 0 And curRow < dtgShowInfoAdv.Rows.Count) Then
-            dtgShowInfoAdv.Rows(curRow).Cells(curCol).Style.BackColor = Color.White
+        If (curRow >= 0 And curRow < dtgsvparam.Rows.Count) Then
+            dtgsvparam.Rows(curRow).Cells(curCol).Style.BackColor = Color.White
         End If
     End Sub
 
@@ -259,15 +259,15 @@ Partial Public Class frmMain
         Dim curCol As Integer
         Dim i As Integer
 
-        curRow = dtgShowInfoAdv.CurrentRow.Index
-        curCol = dtgShowInfoAdv.CurrentCell.ColumnIndex
-        If (curRow >= 0 And curRow < dtgShowInfoAdv.Rows.Count) Then
+        curRow = dtgsvparam.CurrentRow.Index
+        curCol = dtgsvparam.CurrentCell.ColumnIndex
+        If (curRow >= 0 And curRow < dtgsvparam.Rows.Count) Then
             If curCol = 1 Then
                 ' TypeNames and TypeDescriptions are parallel arrays bounded by the flag array,
                 ' so the name array must be at least as long. No match leaves column 2 unchanged.
                 For i = 0 To UBound(AppState.TypeDescriptions)
-                    If dtgShowInfoAdv.Rows(curRow).Cells(1).Value = AppState.TypeNames(i) Then
-                        dtgShowInfoAdv.Rows(curRow).Cells(2).Value = AppState.TypeDescriptions(i)
+                    If dtgsvparam.Rows(curRow).Cells(1).Value = AppState.TypeNames(i) Then
+                        dtgsvparam.Rows(curRow).Cells(2).Value = AppState.TypeDescriptions(i)
                         Exit For
                     End If
                 Next
@@ -499,9 +499,9 @@ Partial Public Class frmMain
                     ' Empty cells become StrNull so the ToString calls below cannot hit Nothing.
                     If IsNothing(dtgSetAdd.Rows(curRow).Cells(curCol).Value) Then dtgSetAdd.Rows(curRow).Cells(curCol).Value = UiStrings.StrNull()
 
-                    ' A conflict prompts only when IsValueMeterMainSub accepts the new value;
+                    ' A conflict prompts only when IsSetValue accepts the new value;
                     ' other values may differ across rows without notice.
-                    If (conflictRow >= 0 And AppState.IsValueMeterMainSub(Trim(dtgSetAdd.Rows(curRow).Cells(curCol).Value.ToString)) = True) Then
+                    If (conflictRow >= 0 And AppState.IsSetValue(Trim(dtgSetAdd.Rows(curRow).Cells(curCol).Value.ToString)) = True) Then
                         If AppState.gViewInforNotice = 0 Then
                             strTileNotic = UiStrings.ConflictNoticeStart() + dtgSetAdd.Rows(curRow).Cells(0).Value.ToString + UiStrings.ConflictNoticeColumn() + Replace(dtgSetAdd.Columns(curCol).HeaderCell.Value.ToString, UiStrings.HeaderSuffix(), UiStrings.StrNull()) + UiStrings.ConflictNoticeValue() + dtgSetAdd.Rows(curRow).Cells(curCol).Value.ToString + UiStrings.ConflictNoticeEnd()
                             strShowValueAdd = UiStrings.ConflictNoticeTitle()
@@ -535,7 +535,7 @@ Partial Public Class frmMain
                     End If
 
                     If (Not IsNothing(dtgSetAdd.Rows(curRow).Cells(2).Value)) Then
-                        contactChanId = AppState.IsRadioCameraButton(dtgSetAdd.Rows(curRow).Cells(2).Value.ToString)
+                        contactChanId = AppState.InterfaceIndex(dtgSetAdd.Rows(curRow).Cells(2).Value.ToString)
                     End If
 
                     ' Column 3's list is rebuilt when column 1 or 2 changes or column 3 is empty.
@@ -644,7 +644,7 @@ Partial Public Class frmMain
                                 dtgSetAdd.Rows(curRow).Cells(11).Value = 4998
 
                             Case 3
-                                strTileNotic = AppState.ResolveLabel(UiStrings.KeySettingFirst(), UiStrings.KeySettingSecond())
+                                strTileNotic = AppState.Localize(UiStrings.KeySettingFirst(), UiStrings.KeySettingSecond())
 
                                 If InStr(strShowValueAdd, strTileNotic) <= 0 Then
                                     dtgSetAdd.Rows(curRow).Cells(11).Value = 9600
@@ -678,7 +678,7 @@ Partial Public Class frmMain
                             ' 12 to 0 even over a user value, while the other variant only fills
                             ' an empty column 12 with 1.
                             Case 12
-                                strTileNotic = AppState.ResolveLabel(UiStrings.DataInputLabel(), UiStrings.DataOutputLabel())
+                                strTileNotic = AppState.Localize(UiStrings.DataInputLabel(), UiStrings.DataOutputLabel())
 
                                 If InStr(strShowValueAdd, strTileNotic) <= 0 Then
                                     dtgSetAdd.Rows(curRow).Cells(11).Value = 502
@@ -710,7 +710,7 @@ Partial Public Class frmMain
                         Dim numCheck As Integer = -1
 
                         strShowValueAdd = dtgSetAdd.CurrentCell.Value.ToString
-                        dtgSetAdd.Rows(curRow).Cells(curCol).Value = AppState.ResolveLabel(strShowValueAdd, numCheck, False)
+                        dtgSetAdd.Rows(curRow).Cells(curCol).Value = AppState.ExtractAddressType(strShowValueAdd, numCheck, False)
 
                         If (numCheck >= 0) Then
                             dtgSetAdd.Rows(curRow).Cells(5).Value = AppState.gCfgWrdFunc(radioChanId).strWrdNone(numCheck)

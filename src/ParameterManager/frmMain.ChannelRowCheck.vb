@@ -27,10 +27,10 @@ Partial Public Class frmMain
         CurrentGrid().Rows(i).DefaultCellStyle.BackColor = Color.White
         ' Even rows are numbered by pair, so row 4 shows 3.
         If (i Mod 2) = 0 Then
-            CurrentGrid().Rows(i).HeaderCell.Value = Format(i / 2 + 1, UiStrings.RowNumberFormat()) + AppState.GetSortText(UiStrings.EvenRowPrefix(), UiStrings.EvenRowSuffix())
+            CurrentGrid().Rows(i).HeaderCell.Value = Format(i / 2 + 1, UiStrings.RowNumberFormat()) + AppState.Localize(UiStrings.EvenRowPrefix(), UiStrings.EvenRowSuffix())
             Ret.OffsetFlag = 1
         Else
-            CurrentGrid().Rows(i).HeaderCell.Value = AppState.GetSortText(UiStrings.OddRowPrefix(), UiStrings.OddRowSuffix())
+            CurrentGrid().Rows(i).HeaderCell.Value = AppState.Localize(UiStrings.OddRowPrefix(), UiStrings.OddRowSuffix())
             Ret.OffsetFlag = 0
         End If
 
@@ -62,7 +62,7 @@ Partial Public Class frmMain
             AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrDurationMissing())
             ValidateRow = -6 : Exit Function
         End If
-        Ret.NameIndex = AppState.GetDuration(CurrentGrid().Rows(i).Cells(2).Value)
+        Ret.NameIndex = AppState.InterfaceIndex(CurrentGrid().Rows(i).Cells(2).Value)
 
         If IsNothing(CurrentGrid().Rows(i).Cells(3).Value) Then
             ' With csCheckDefault = 0, a missing count is filled with the default instead of
@@ -106,7 +106,7 @@ Partial Public Class frmMain
             ValidateRow = -7 : Exit Function
         Else
             If Ret.SubTypeIndex > 0 Then
-                TmpStr = AppState.GetSortText(UiStrings.MainOptionPrefix(), UiStrings.MainOptionSuffix())
+                TmpStr = AppState.Localize(UiStrings.MainOptionPrefix(), UiStrings.MainOptionSuffix())
                 If Not IsNothing(CurrentGrid().Rows(i).Cells(1).Value) Then
                     AIData(0) = CurrentGrid().Rows(i).Cells(1).Value.ToString
                 End If
@@ -220,7 +220,7 @@ Partial Public Class frmMain
             ' Decodes a non-numeric link by its first letter, compared in upper case. Where the
             ' result is split by 16, 37 becomes "2", separator, "5", and 32 becomes just "2".
             If Not chk Then
-                If (Ret.TypeIndex = 2) And (Not AppState.IsNumberText(TmpStr, True, False)) Then
+                If (Ret.TypeIndex = 2) And (Not AppState.IsNumericValue(TmpStr, True, False)) Then
                     ReDim DH(1)
                     DH(0) = UCase(Mid(TmpStr, 1, 1))
                     DH(1) = UiStrings.NotDefined()
@@ -239,7 +239,7 @@ Partial Public Class frmMain
                             TmpStr = Mid(TmpStr, 2, Len(TmpStr) - 1)
                         End If
                     End If
-                ElseIf (Ret.TypeIndex = 9) And (Not AppState.IsNumberText(TmpStr, True, False)) Then
+                ElseIf (Ret.TypeIndex = 9) And (Not AppState.IsNumericValue(TmpStr, True, False)) Then
                     ReDim DH(1)
                     DH(0) = UCase(Mid(TmpStr, 1, 1))
                     If (DH(0) = UiStrings.PrefixE()) Or (DH(0) = UiStrings.PrefixF()) Then
@@ -247,7 +247,7 @@ Partial Public Class frmMain
                     Else
                         TmpStr = Mid(TmpStr, 2, Len(TmpStr) - 1)
                     End If
-                ElseIf (Ret.TypeIndex = 11) And (Not AppState.IsNumberText(TmpStr, True, False)) Then
+                ElseIf (Ret.TypeIndex = 11) And (Not AppState.IsNumericValue(TmpStr, True, False)) Then
                     ReDim DH(1)
                     DH(0) = UCase(Mid(TmpStr, 1, 1))
                     If (DH(0) = UiStrings.PrefixG()) Or (DH(0) = UiStrings.PrefixF()) Then

@@ -33,7 +33,7 @@ Partial Public Class frmMain
 
 
         ' Validate the Master parameters.
-        lvMasterParameters.Rows.Clear()
+        InfoGrid.Rows.Clear()
         ' The Master grid is cleared first; a True result from either grid check aborts
         ' validation.
         If ValidateParameterGrid() Then Return -3
@@ -45,11 +45,11 @@ Partial Public Class frmMain
         If AppState.UnitCount = 1 Then
 
             ' Unit 1: validate the Discrete parameters.
-            If lvUnit1DigitalParameters.Rows.Count >= 1 Then
+            If dtgsvparam.Rows.Count >= 1 Then
 
                 Dim udiUnit As AppState.ParamRow
 
-                intRowCount = lvUnit1DigitalParameters.Rows.Count - 1
+                intRowCount = dtgsvparam.Rows.Count - 1
                 For intIndex = 0 To intRowCount
                     ' Each valid row is stored at its grid index; the first failing row stops the
                     ' pass with -5.
@@ -78,14 +78,14 @@ Partial Public Class frmMain
 
                 ' Too many rows are rejected before any row is parsed, so PLCAddr is not
                 ' written.
-                If lvUnit1AnalogParameters.Rows.Count > AppState.MaxItem Then
+                If SqlGrid.Rows.Count > AppState.MaxItem Then
                     AddInfor(2, 0, UiStrings.F1_823 & AppState.MaxItem)
                     Return -7
                 End If
                 ' Reset before the loop so a value left from an earlier call cannot satisfy the
                 ' mandatory check below.
                 _checkedRowCount = 0
-                intRowCount = lvUnit1AnalogParameters.Rows.Count - 1
+                intRowCount = SqlGrid.Rows.Count - 1
 
                 For intIndex = 0 To intRowCount
 
@@ -116,15 +116,15 @@ Partial Public Class frmMain
                 End If
 
                 ' Dual Setpoint Configuration
-                If AppState.SqlConfig.DualSetpointA >= 2 Then
+                If AppState.SqlConfig.GroupALevel >= 2 Then
                     ' Any value of 2 or more becomes 4; 0 and 1 are kept.
-                    AppState.SqlConfig.DualSetpointA = 4
+                    AppState.SqlConfig.GroupALevel = 4
                 End If
-                If AppState.SqlConfig.DualSetpointB >= 2 Then
-                    AppState.SqlConfig.DualSetpointB = 4
+                If AppState.SqlConfig.GroupBLevel >= 2 Then
+                    AppState.SqlConfig.GroupBLevel = 4
                 End If
 
-                Console.WriteLine(UiStrings.F1_831 & AppState.SqlConfig.DualSetpointA & UiStrings.F1_832 & AppState.SqlConfig.DualSetpointB)
+                Console.WriteLine(UiStrings.F1_831 & AppState.SqlConfig.GroupALevel & UiStrings.F1_832 & AppState.SqlConfig.GroupBLevel)
 
             End If
 
@@ -168,12 +168,12 @@ Partial Public Class frmMain
                 AppState.AnalogEntryCount = 0
 
 
-                If lvUnit1AnalogInputParameters.Rows.Count > AppState.MaxItem Then
+                If CustomGrid.Rows.Count > AppState.MaxItem Then
                     AddInfor(2, 0, UiStrings.F1_854 & AppState.MaxItem)
                     Return -7
                 End If
                 _checkedRowCount = 0
-                intRowCount = lvUnit1AnalogInputParameters.Rows.Count - 1
+                intRowCount = CustomGrid.Rows.Count - 1
 
                 For intIndex = 0 To intRowCount
 
@@ -226,7 +226,7 @@ Partial Public Class frmMain
                     Return -7
                 End If
                 ' The address must lie in 0 to 255.
-                If AppState.UrlConfig.SoftInputAddress < 0 Or AppState.UrlConfig.SoftInputAddress > 255 Then
+                If AppState.UrlConfig.SerialLine < 0 Or AppState.UrlConfig.SerialLine > 255 Then
                     AddInfor(2, 0, UiStrings.F1_856)
                     Return -7
                 End If
@@ -247,7 +247,7 @@ Partial Public Class frmMain
             AppState.AnalogCount = 0
             AppState.AnalogPointTotal = 0
 
-            For intIndex = 0 To lvUnitParameters.Rows.Count - 1
+            For intIndex = 0 To dtgSetAdd.Rows.Count - 1
 
                 ' Validate the Address range of the Unit Type.
                 If intIndex >= AppState.MaxUnitRows Then AddInfor(2, 0, UiStrings.F1_859) : Exit For
@@ -259,7 +259,7 @@ Partial Public Class frmMain
                 ' through Val and Fix, so non-numeric text adds 0 and 7.9 adds 7.
                 If intIndex Mod 2 = 0 Then
                     AppState.AnalogCount = AppState.AnalogCount + 1           'Odd index represent Analog parameters
-                    AppState.AnalogPointTotal = AppState.AnalogPointTotal + Fix(Val(lvUnitParameters.Rows(intIndex).Cells(8).Value))           'The Max
+                    AppState.AnalogPointTotal = AppState.AnalogPointTotal + Fix(Val(dtgSetAdd.Rows(intIndex).Cells(8).Value))           'The Max
                 End If
 
             Next

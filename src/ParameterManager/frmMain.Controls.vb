@@ -233,9 +233,6 @@ Partial Public Class frmMain
     Private Function EditGrid() As DataGridView
         Return dtgparmodel
     End Function
-    Private Function dgvRobotPositions() As DataGridView
-        Return dtgparmodel
-    End Function
     Private Function dtgDeviceInfo() As DataGridView
         Return dtgparmodel
     End Function
@@ -244,9 +241,6 @@ Partial Public Class frmMain
         Return dtgpartamodel
     End Function
     Private Function dtgShowInfo() As DataGridView
-        Return dtgpartamodel
-    End Function
-    Private Function dgvMotionProgPositions() As DataGridView
         Return dtgpartamodel
     End Function
     Private Function ReportGrid() As DataGridView
@@ -259,13 +253,7 @@ Partial Public Class frmMain
     Private Function dtgShowAction() As DataGridView
         Return InfoGrid
     End Function
-    Private Function ToolStripDataGridView1() As DataGridView
-        Return InfoGrid
-    End Function
     Private Function ResultGrid() As DataGridView
-        Return InfoGrid
-    End Function
-    Private Function lvMasterParameters() As DataGridView
         Return InfoGrid
     End Function
     Private Function TagRows() As DataGridView
@@ -287,12 +275,6 @@ Partial Public Class frmMain
     Private Function CurrentGrid() As DataGridView
         Return dtgSetAdd
     End Function
-    Private Function lvUnitParameters() As DataGridView
-        Return dtgSetAdd
-    End Function
-    Private Function GetStGDC_gds_Step() As DataGridView
-        Return dtgSetAdd
-    End Function
     Private Function GetSlGrid() As DataGridView
         Return dtgSetAdd
     End Function
@@ -300,9 +282,6 @@ Partial Public Class frmMain
         Return DetailsPanel
     End Function
     ' Relation list of FileType 1 exports: the advanced list (the IO grid).
-    Private Function GetStGDC_gds_rel() As DataGridView
-        Return dtgShowInfoAdv
-    End Function
     ' IO grid (ParamRow records).
     Private Function IoInGrid() As DataGridView
         Return dtgsvparam
@@ -310,16 +289,10 @@ Partial Public Class frmMain
     Private Function dgvParamRows() As DataGridView
         Return dtgsvparam
     End Function
-    Private Function lvUnit1DigitalParameters() As DataGridView
-        Return dtgsvparam
-    End Function
     Private Function SummaryGrid() As DataGridView
         Return dtgsvparam
     End Function
     ' The advanced list of frmMain.ChannelGrid: its type column (1) sets the description column (2).
-    Private Function dtgShowInfoAdv() As DataGridView
-        Return dtgsvparam
-    End Function
     Private Function SummaryPanel() As Panel
         Return IoInPanel
     End Function
@@ -333,21 +306,6 @@ Partial Public Class frmMain
     Private Function GetActiveDirGrid() As DataGridView
         Return SqlGrid
     End Function
-    Private Function GetSdGrid() As DataGridView
-        Return SqlGrid
-    End Function
-    Private Function lvUnit1AnalogParameters() As DataGridView
-        Return SqlGrid
-    End Function
-    Private Function RegIPRows() As DataGridView
-        Return SqlGrid
-    End Function
-    Private Function dgRegIP() As Panel
-        Return SqlPanel
-    End Function
-    Private Function dgSysParam() As Panel
-        Return MqttPanel
-    End Function
     Private Function SMB_grd() As DataGridView
         Return CustomGrid
     End Function
@@ -360,38 +318,8 @@ Partial Public Class frmMain
     Private Sub SetDetailGrid(ByVal grid As DataGridView)
         CustomGrid = grid
     End Sub
-    Private Function GetSfGrid() As DataGridView
-        Return CustomGrid
-    End Function
-    Private Function lvUnit1AnalogInputParameters() As DataGridView
-        Return CustomGrid
-    End Function
-    Private Function ThemVarRows() As DataGridView
-        Return CustomGrid
-    End Function
     Private Function DeviceGrid() As DataGridView
         Return CustomGrid
-    End Function
-    Private Function dgThemVar() As Panel
-        Return CustomPanel
-    End Function
-    Private Function Txt_config_ocupacao() As TextBox
-        Return SqlServerBox
-    End Function
-    Private Function Txt_config_est_ocupacao() As TextBox
-        Return SqlPortBox
-    End Function
-    Private Function Txt_config_std_ocupacao() As TextBox
-        Return SqlDatabaseBox
-    End Function
-    Private Function Txt_config_beep_ocupacao() As TextBox
-        Return SqlUserBox
-    End Function
-    Private Function Txt_config_assist_ocupacao() As TextBox
-        Return SqlPasswordBox
-    End Function
-    Private Function Chk_config_luz_contador() As CheckBox
-        Return SqlAutoColumnCheckBox
     End Function
     Private Function MQTT_txt_sub() As TextBox
         Return mqttClientIdBox
@@ -400,9 +328,6 @@ Partial Public Class frmMain
         Return MqttKeepAliveBox
     End Function
     ' The pack name is typed into the tool strip box that Save and Export require enabled.
-    Private Function CStGDC_pack_name() As System.Windows.Forms.ToolStripTextBox
-        Return ToolStripTextBox
-    End Function
     ' Navigation is blocked while the main split container is disabled.
     Private Function NavigationPanel() As SplitContainer
         Return mainSplit

@@ -81,7 +81,7 @@ Partial Public Class frmMain
             ' The count comes from the grid, but the data is read from Relations, so Relations
             ' needs at least as many entries as the grid has rows. Each relation writes four
             ' lines: the 1-based option index, the option, the parameter and the value.
-            For i = 0 To GetStGDC_gds_rel.Rows.Count - 1
+            For i = 0 To dtgsvparam.Rows.Count - 1
                 j = AppState.Relations(i).Kind
                 s = AppState.KindNames(j) & UiStrings.clsLstSpc & slt(j).ToString & UiStrings.clsRelIndex & (AppState.Relations(i).OptionIndex + 1)
                 outBuf.Add(s)
@@ -257,7 +257,7 @@ Partial Public Class frmMain
 
         ' Clearing the array keeps entries from an earlier export from being written again.
         Array.Clear(AppState.ScanRows, 0, AppState.ScanRows.Count)
-        For i = 0 To GetStGDC_gds_Step.Rows.Count() - 1
+        For i = 0 To dtgSetAdd.Rows.Count() - 1
             ' Filling stops at the first row ValidateRow rejects. nums counts only the rows stored
             ' before it.
             If (ValidateRow(i, cT) < 0) Then Exit For
@@ -277,7 +277,7 @@ Partial Public Class frmMain
         ' Rows are taken in pairs (i, i + 1), and both rows of a pair share one sUseSeq. The bound
         ' is the grid row count, not nums, so ScanRows must hold index i + 1 for every even i
         ' below that count.
-        For i = 0 To GetStGDC_gds_Step.Rows.Count - 1 Step 2
+        For i = 0 To dtgSetAdd.Rows.Count - 1 Step 2
             If AppState.ScanRows(i).sBack = 1 Then Continue For
             If i = 0 Then
                 AppState.ScanRows(i).sUseSeq = 0
@@ -329,15 +329,15 @@ Partial Public Class frmMain
         Dim Flag As Integer
         Dim rowVal As Integer
         Dim otherVal As Integer
-        If GetStGDC_gds_Step.Rows.Count() <= 0 Then Return 0
+        If dtgSetAdd.Rows.Count() <= 0 Then Return 0
 
-        For LoopFlag = 0 To GetStGDC_gds_Step.Rows.Count() - 1
-            rowVal = CInt(Val(GetStGDC_gds_Step.Rows(LoopFlag).Cells(0).Value))
-            For Flag = 0 To GetStGDC_gds_Step.Rows.Count() - 1
+        For LoopFlag = 0 To dtgSetAdd.Rows.Count() - 1
+            rowVal = CInt(Val(dtgSetAdd.Rows(LoopFlag).Cells(0).Value))
+            For Flag = 0 To dtgSetAdd.Rows.Count() - 1
                 If (Flag = LoopFlag) Then Continue For
-                otherVal = CInt(Val(GetStGDC_gds_Step.Rows(Flag).Cells(0).Value))
-                If ((InStr(GetStGDC_gds_Step.Rows(Flag).Cells(2).Value.ToString, UiStrings.clsAppend, CompareMethod.Binary) > 0) And
-                    (GetStGDC_gds_Step.Rows(Flag).Cells(2).Value = GetStGDC_gds_Step.Rows(LoopFlag).Cells(2).Value) And
+                otherVal = CInt(Val(dtgSetAdd.Rows(Flag).Cells(0).Value))
+                If ((InStr(dtgSetAdd.Rows(Flag).Cells(2).Value.ToString, UiStrings.clsAppend, CompareMethod.Binary) > 0) And
+                    (dtgSetAdd.Rows(Flag).Cells(2).Value = dtgSetAdd.Rows(LoopFlag).Cells(2).Value) And
                     (otherVal <> rowVal)) Then
                     i = LoopFlag
                     LoopFlag2 = Flag
@@ -345,7 +345,7 @@ Partial Public Class frmMain
                     otherValue = otherVal
                     '无论如何，i的值恒比LoopFlag2的值小
                     Return -1
-                ElseIf ((otherVal = rowVal) And (GetStGDC_gds_Step.Rows(Flag).Cells(1).Value <> GetStGDC_gds_Step.Rows(LoopFlag).Cells(1).Value)) Then
+                ElseIf ((otherVal = rowVal) And (dtgSetAdd.Rows(Flag).Cells(1).Value <> dtgSetAdd.Rows(LoopFlag).Cells(1).Value)) Then
                     i = LoopFlag
                     LoopFlag2 = Flag
                     rowValue = rowVal
@@ -369,7 +369,7 @@ Partial Public Class frmMain
 
         Dim BufLst As New List(Of String) '导出的文本
 
-        With ToolStripDataGridView1
+        With InfoGrid
             ' Clearing the message grid first means it shows only messages from this run.
             .Rows.Clear()
         End With
@@ -396,7 +396,7 @@ Partial Public Class frmMain
 
         Dim BufLst As New List(Of String) '导出的文本
 
-        With ToolStripDataGridView1
+        With InfoGrid
             .Rows.Clear()
         End With
 
@@ -421,7 +421,7 @@ Partial Public Class frmMain
             With SaveFileDialog
                 .Title = UiStrings.clsBrowse1_Content
                 .Filter = UiStrings.clsBrowse1_Filter
-                .FileName = UiStrings.clsBrowse1_FileName + CStGDC_pack_name.Text
+                .FileName = UiStrings.clsBrowse1_FileName + ToolStripTextBox.Text
                 ' 修改初始目录
                 If (AppState.FilePath = UiStrings.clsEmpty) Then AppState.FilePath = Application.StartupPath()
                 .InitialDirectory = AppState.FilePath
@@ -441,7 +441,7 @@ Partial Public Class frmMain
         ' Slot 0 holds the header and slots 1 to lines.Count hold the lines, so the array has
         ' lines.Count + 1 entries. For example, 3 lines give slots 0 to 3.
         Dim copyList(lines.Count) As String
-        copyList(0) = UiStrings.clsVer & AppState.FileType & UiStrings.clsValueSplit & AppState.DeviceType & UiStrings.clsHeader & CStGDC_pack_name.Text & UiStrings.clsHeader &
+        copyList(0) = UiStrings.clsVer & AppState.FileType & UiStrings.clsValueSplit & AppState.DeviceType & UiStrings.clsHeader & ToolStripTextBox.Text & UiStrings.clsHeader &
             AppState.DeviceId & UiStrings.clsHeader & AppState.GateName & UiStrings.clsVer1 & Mid(My.Application.Info.Version.ToString(), 1, 3)
         '写数据
         Dim Expfile As New StreamWriter(AppState.FilePath, False, Encoding.UTF8)
@@ -463,7 +463,7 @@ Partial Public Class frmMain
         Next
         Expfile.Close()
         Expfile.Dispose()
-        AddInfor(0, 0, UiStrings.clsExpFinl + AppState.GetNameByPath(AppState.FilePath))
+        AddInfor(0, 0, UiStrings.clsExpFinl + AppState.GetFileName(AppState.FilePath))
         Return 0
     End Function
 

@@ -134,7 +134,7 @@ Namespace ParameterManager
             End If
 
             '--- Kiem tra chuoi dac tinh
-            tb.Enable = AppState.ConvertProperty(tab.Rows(ir).Cells(8).Value.ToString)
+            tb.Enable = AppState.ParseDataType(tab.Rows(ir).Cells(8).Value.ToString)
 
             If IsNothing(tab.Rows(ir).Cells(9).Value) = True Then
                 tab.Rows(ir).Cells(9).Value = UiStrings.EmptyText()
@@ -314,9 +314,9 @@ Namespace ParameterManager
                 GetListTextBox().Text = st
 
                 Dim iu() As String = Split(st, UiStrings.ListSeparator(), -1, CompareMethod.Binary)
-                ' The shape and conflict checks run only when IsValidList accepts st. Otherwise st
+                ' The shape and conflict checks run only when IsServerList accepts st. Otherwise st
                 ' is stored as it is.
-                If AppState.IsValidList(st) Then
+                If AppState.IsServerList(st) Then
                     If InStr(st, UiStrings.ListSeparator(), CompareMethod.Binary) <= 0 Or _
                         Len(st) < 7 Then
                         AddInfor(2, 0, UiStrings.InvalidListMessage())
@@ -508,7 +508,7 @@ Namespace ParameterManager
             End If
 
             '--- Kiem tra chuoi dac tinh
-            tb.Enable = AppState.ConvertProperty(tab.Rows(ir).Cells(8).Value.ToString)
+            tb.Enable = AppState.ParseDataType(tab.Rows(ir).Cells(8).Value.ToString)
 
             If IsNothing(tab.Rows(ir).Cells(9).Value) = True Then
                 tab.Rows(ir).Cells(9).Value = UiStrings.EmptyText()

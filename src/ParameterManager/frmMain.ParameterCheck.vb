@@ -439,7 +439,7 @@ Exit_Func:
         ReloadAllGrids(Nothing, Nothing)
         _validationFailures = 0
         GetSystemGrid().ClearSelection() : GetParameterGrid().ClearSelection() : GetTemplateGrid().ClearSelection() : GetAlarmGrid().ClearSelection()
-        GetSdGrid().ClearSelection() : GetSfGrid().ClearSelection() : GetMqttGrid().ClearSelection() : GetSlGrid().ClearSelection() : GetUrlGrid().ClearSelection()
+        SqlGrid.ClearSelection() : CustomGrid.ClearSelection() : GetMqttGrid().ClearSelection() : GetSlGrid().ClearSelection() : GetUrlGrid().ClearSelection()
         If ValidateAndCollect(0) = 0 Then
             If _validationFailures = 0 Then
                 ' Exactly one final message is shown. The identify and print-port warnings still

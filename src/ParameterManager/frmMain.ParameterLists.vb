@@ -374,7 +374,7 @@ Partial Public Class frmMain
             If AppState.DeviceType = 12 And AppState.PLCAddr(row).AddrType = 6 Then
                 ' For device 12 code 6 the address is described and the raw value goes in the
                 ' value column.
-                dtxt = AppState.DescribeValue(AppState.DeviceType, AppState.PLCAddr(row).AddrType, AppState.PLCAddr(row).AddrValue, AppState.PLCAddr(row).BitIndex, AppState.PLCAddr(row).StateIndex)
+                dtxt = AppState.FormatAddressValue(AppState.DeviceType, AppState.PLCAddr(row).AddrType, AppState.PLCAddr(row).AddrValue, AppState.PLCAddr(row).BitIndex, AppState.PLCAddr(row).StateIndex)
                 dtgr.Rows(row).Cells(cmb2).Value = dtxt
                 dtgr.Rows(row).Cells(cmb3).Value = AppState.PLCAddr(row).DataValue
             Else
@@ -383,7 +383,7 @@ Partial Public Class frmMain
                     AppState.PLCAddr(row).AddrValue = 0
                 End If
                 dtgr.Rows(row).Cells(cmb2).Value = AppState.PLCAddr(row).AddrValue.ToString
-                dtxt = AppState.DescribeValue(AppState.DeviceType, AppState.PLCAddr(row).AddrType, AppState.PLCAddr(row).DataValue, AppState.PLCAddr(row).BitIndex, AppState.PLCAddr(row).StateIndex)
+                dtxt = AppState.FormatAddressValue(AppState.DeviceType, AppState.PLCAddr(row).AddrType, AppState.PLCAddr(row).DataValue, AppState.PLCAddr(row).BitIndex, AppState.PLCAddr(row).StateIndex)
                 ' Device 2, code 0, with a non-zero protocol shows the value followed by the
                 ' address in brackets.
                 If AppState.DeviceType = 2 And AppState.DeviceInfo(AppState.DeviceType).ProtocolMode <> 0 And AppState.PLCAddr(row).AddrType = 0 And Len(AppState.PLCAddr(row).AddrValue.ToString) > 0 Then dtxt = AppState.PLCAddr(row).DataValue & UiStrings.OpenBracket() & AppState.PLCAddr(row).AddrValue & UiStrings.CloseBracket()
@@ -429,23 +429,23 @@ Partial Public Class frmMain
 
     Private Function LoadSettingsToControls() As Integer
 
-        Txt_config_ocupacao.Text = AppState.AppSettings.OccupationText
-        Txt_config_est_ocupacao.Text = AppState.AppSettings.OccupationEst.ToString
-        Txt_config_std_ocupacao.Text = AppState.AppSettings.OccupationStd
-        Txt_config_beep_ocupacao.Text = AppState.AppSettings.OccupationBeep
-        Txt_config_assist_ocupacao.Text = AppState.AppSettings.OccupationAssist
-        Chk_config_luz_contador.Checked = AppState.AppSettings.CounterLight <> 0
+        SqlServerBox.Text = AppState.SqlConfig.Server
+        SqlPortBox.Text = AppState.SqlConfig.Port.ToString
+        SqlDatabaseBox.Text = AppState.SqlConfig.Database
+        SqlUserBox.Text = AppState.SqlConfig.User
+        SqlPasswordBox.Text = AppState.SqlConfig.Password
+        SqlAutoColumnCheckBox.Checked = AppState.SqlConfig.AutoColumn <> 0
         ' Out-of-range types are reset in the stored settings before use. SelectedIndex throws for
         ' an index outside the items, so the combo needs four entries.
-        If (AppState.AppSettings.DbType < 0 Or AppState.AppSettings.DbType > 3) Then AppState.AppSettings.DbType = 0 ' VERSION 2.0.2.1
-        SqlDbTypeComboBox.SelectedIndex = AppState.AppSettings.DbType
-        MysqlPeriodBox.Text = AppState.AppSettings.Period.ToString
-        ' Only bit 0 of Flags drives this box.
-        SqlAutoByKeyCheckBox.Checked = (AppState.AppSettings.Flags And 1) > 0
-        SqlServer2Box.Text = AppState.AppSettings.Server
-        SqlUser2Box.Text = AppState.AppSettings.User
-        SqlKey2Box.Text = AppState.AppSettings.Key
-        SqlPort2Box.Text = AppState.AppSettings.Port.ToString
+        If (AppState.SqlConfig.DbType < 0 Or AppState.SqlConfig.DbType > 3) Then AppState.SqlConfig.DbType = 0 ' VERSION 2.0.2.1
+        SqlDbTypeComboBox.SelectedIndex = AppState.SqlConfig.DbType
+        MysqlPeriodBox.Text = AppState.SqlConfig.Period.ToString
+        ' Only bit 0 of Options drives this box.
+        SqlAutoByKeyCheckBox.Checked = (AppState.SqlConfig.Options And 1) > 0
+        SqlServer2Box.Text = AppState.SqlConfig.Server2
+        SqlUser2Box.Text = AppState.SqlConfig.User2
+        SqlKey2Box.Text = AppState.SqlConfig.Key2
+        SqlPort2Box.Text = AppState.SqlConfig.Port2.ToString
 
         '**********************************************************************
         ' sql

@@ -100,7 +100,7 @@ Namespace ParameterManager
                 End If
                 ' The remaining text fills the high byte, capped at 255. If it is not positive,
                 ' the low byte of LocalLinkCode is used. For example, 3 + 40 + 12 * 256 gives 3115.
-                GunCmdText = AppState.ayt(record.Text)
+                GunCmdText = AppState.HostNumber(record.Text)
                 If GunCmdText > 255 Then GunCmdText = 255
                 If GunCmdText > 0 Then
                     record.Code += GunCmdText * 256
@@ -120,7 +120,7 @@ Namespace ParameterManager
                         record.Text = UiStrings.big()
                     End If
                 End If
-                GunCmdText = AppState.ayt(record.Text)
+                GunCmdText = AppState.HostNumber(record.Text)
                 ' The high byte is clamped to 1..64, so an empty or unparsable remainder becomes
                 ' 1.
                 If GunCmdText < 1 Then GunCmdText = 1

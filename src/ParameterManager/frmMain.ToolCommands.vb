@@ -195,17 +195,17 @@ nexti:
       Dim tmp1 As String = UiStrings.S001
 
       'Check Connection
-      If dgRegIP.Visible Then
-         If RegIPRows.SelectedRows.Count >= 1 Then
-            row = RegIPRows.SelectedRows.Item(0).Index
-            c = RegIPRows.CurrentCell.ColumnIndex
+      If SqlPanel.Visible Then
+         If SqlGrid.SelectedRows.Count >= 1 Then
+            row = SqlGrid.SelectedRows.Item(0).Index
+            c = SqlGrid.CurrentCell.ColumnIndex
             ' A read starts only when the current cell is in column 0, the column holding the
             ' register number.
             If (row >= 0) And _
-               (row < RegIPRows.RowCount) _
+               (row < SqlGrid.RowCount) _
                And (c = 0) Then
-               ip = CInt(Val(RegIPRows.Rows(row).Cells(c).Value))
-               AppState.LinkTagSize(RegIPRows.Rows(row).Cells(5).Value)
+               ip = CInt(Val(SqlGrid.Rows(row).Cells(c).Value))
+               AppState.LinkTagSize(SqlGrid.Rows(row).Cells(5).Value)
                ' With no mode chosen, index 0 is used.
                If ((GetSqlStrModeComboBox.SelectedIndex < 0)) Then GetSqlStrModeComboBox.SelectedIndex = 0
                If (ip > 0) Then
@@ -223,9 +223,9 @@ nexti:
                   If (result <> 0) Then
                      AddInfor(2, 0, UiStrings.S169 & Format(ip, UiStrings.S054) & UiStrings.S148 & result.ToString)
                   Else
-                     tmp1 = UiStrings.S169 & Format(ip, UiStrings.S054) & UiStrings.S055 & RegIPRows.Rows(row).Cells(7).Value & UiStrings.S170 & s
+                     tmp1 = UiStrings.S169 & Format(ip, UiStrings.S054) & UiStrings.S055 & SqlGrid.Rows(row).Cells(7).Value & UiStrings.S170 & s
                      ' For double-word types the log also gives the length of the returned text.
-                     If (Trim(CStr(RegIPRows.Rows(row).Cells(5).Value)) = UiStrings.genType_Double_Word) Then tmp1 = tmp1 + UiStrings.S171 & CStr(Len(s)) + UiStrings.S176
+                     If (Trim(CStr(SqlGrid.Rows(row).Cells(5).Value)) = UiStrings.genType_Double_Word) Then tmp1 = tmp1 + UiStrings.S171 & CStr(Len(s)) + UiStrings.S176
                      AddInfor(0, 0, tmp1)
                   End If
                   ClsLink()
@@ -242,7 +242,7 @@ nexti:
       Dim c As Integer = -1
       Dim ip As Integer = -1
       Dim tmp1 As String = UiStrings.S001
-      If dgSysParam.Visible Then
+      If MqttPanel.Visible Then
          If GetMqttGrid.SelectedRows.Count >= 1 Then
             row = GetMqttGrid.SelectedRows.Item(0).Index
             If (row >= 0) And (row < GetMqttGrid.RowCount) Then
@@ -285,16 +285,16 @@ nexti:
       Dim size As Integer = 0
       Dim tmp As String = UiStrings.S001
       Dim ch As Integer = 0
-      If dgThemVar.Visible Then
-         If ThemVarRows.SelectedRows.Count >= 1 Then
-            row = ThemVarRows.SelectedRows.Item(0).Index
-            If (row >= 0) And (row < ThemVarRows.RowCount) Then
-               c = ThemVarRows.CurrentCell.ColumnIndex
+      If CustomPanel.Visible Then
+         If CustomGrid.SelectedRows.Count >= 1 Then
+            row = CustomGrid.SelectedRows.Item(0).Index
+            If (row >= 0) And (row < CustomGrid.RowCount) Then
+               c = CustomGrid.CurrentCell.ColumnIndex
                If (c = 0) Then
-                  ip = CInt(Val(ThemVarRows.Rows(row).Cells(c).Value))
+                  ip = CInt(Val(CustomGrid.Rows(row).Cells(c).Value))
                   ' Mode index 4 forces size 0 without calling LinkTagSize.
                   If (GetSmbModeComboBox.SelectedIndex <> 4) Then
-                     size = AppState.LinkTagSize(ThemVarRows.Rows(row).Cells(5).Value)
+                     size = AppState.LinkTagSize(CustomGrid.Rows(row).Cells(5).Value)
                   Else
                      size = 0
                   End If
@@ -309,8 +309,8 @@ nexti:
                      If (size > 8) Then size = 0
                      ' ch becomes 1 only when column 5 contains S103 and column 2 or 6 contains
                      ' S104. Otherwise the read uses 0.
-                     If InStr(CStr(ThemVarRows.Rows(row).Cells(5).Value), UiStrings.S103) > 0 Then
-                        If (InStr(CStr(ThemVarRows.Rows(row).Cells(2).Value), UiStrings.S104) > 0) Or (InStr(CStr(ThemVarRows.Rows(row).Cells(6).Value), UiStrings.S104) > 0) Then
+                     If InStr(CStr(CustomGrid.Rows(row).Cells(5).Value), UiStrings.S103) > 0 Then
+                        If (InStr(CStr(CustomGrid.Rows(row).Cells(2).Value), UiStrings.S104) > 0) Or (InStr(CStr(CustomGrid.Rows(row).Cells(6).Value), UiStrings.S104) > 0) Then
                            ch = 1
                         End If
                      End If
@@ -322,7 +322,7 @@ nexti:
                            tmp = UiStrings.S169 & Format(ip, UiStrings.S054) + UiStrings.S063 & s & UiStrings.S171 & size.ToString & UiStrings.S062
                         Else
                            tmp = UiStrings.S169 & Format(ip, UiStrings.S054) + UiStrings.S063 & s
-                           If (Trim(CStr(ThemVarRows.Rows(row).Cells(5).Value)) = UiStrings.genType_Double_Word) Then tmp = tmp + UiStrings.S171 & CStr(Len(s)) + UiStrings.S176
+                           If (Trim(CStr(CustomGrid.Rows(row).Cells(5).Value)) = UiStrings.genType_Double_Word) Then tmp = tmp + UiStrings.S171 & CStr(Len(s)) + UiStrings.S176
                         End If
                         AddInfor(0, 0, tmp)
                      End If
@@ -382,32 +382,32 @@ nexti:
       Dim DstRow As Integer = 0
       Dim srcData As New List(Of Object)
       Dim dstData As New List(Of Object)
-      If dgRegIP.Visible Then
+      If SqlPanel.Visible Then
          ' Each Return inside a grid block leaves the whole handler, so later grid blocks are not
          ' reached.
-         If RegIPRows.RowCount <= 1 Then Return
-         If (RegIPRows.SelectedRows.Count < 1) Then
+         If SqlGrid.RowCount <= 1 Then Return
+         If (SqlGrid.SelectedRows.Count < 1) Then
             MsgBox(UiStrings.S102, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S005)
             Return
          End If
-         DstRow = RegIPRows.SelectedRows.Item(0).Index
+         DstRow = SqlGrid.SelectedRows.Item(0).Index
          ' Row 0 is already at the top and cannot move up.
          If (DstRow = 0) Then Return
-         For i As Integer = 0 To RegIPRows.ColumnCount - 1
-            dstData.Add(RegIPRows.Rows(DstRow - 1).Cells(i).Value)
-            srcData.Add(RegIPRows.Rows(DstRow).Cells(i).Value)
+         For i As Integer = 0 To SqlGrid.ColumnCount - 1
+            dstData.Add(SqlGrid.Rows(DstRow - 1).Cells(i).Value)
+            srcData.Add(SqlGrid.Rows(DstRow).Cells(i).Value)
          Next
-         RegIPRows.Rows(DstRow - 1).SetValues(srcData.ToArray())
-         RegIPRows.Rows(DstRow).SetValues(dstData.ToArray())
+         SqlGrid.Rows(DstRow - 1).SetValues(srcData.ToArray())
+         SqlGrid.Rows(DstRow).SetValues(dstData.ToArray())
          ' SetValues swapped every column, including column 0. Writing the old column 0 values
          ' back keeps that column tied to the position, so only the rest of the row moves. Rows
          ' numbered 3 and 4 swap their contents but still read 3 then 4.
-         RegIPRows.Rows(DstRow - 1).Cells(0).Value = dstData(0)
-         RegIPRows.Rows(DstRow).Cells(0).Value = srcData(0)
+         SqlGrid.Rows(DstRow - 1).Cells(0).Value = dstData(0)
+         SqlGrid.Rows(DstRow).Cells(0).Value = srcData(0)
          ' The selection follows the moved row to its new position.
-         RegIPRows.Rows(DstRow - 1).Selected = True
+         SqlGrid.Rows(DstRow - 1).Selected = True
       End If
-      If dgSysParam.Visible Then
+      If MqttPanel.Visible Then
          If GetMqttGrid.RowCount <= 1 Then Return
          If (GetMqttGrid.SelectedRows.Count < 1) Then
             MsgBox(UiStrings.S102, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S005)
@@ -425,23 +425,23 @@ nexti:
          GetMqttGrid.Rows(DstRow).Cells(0).Value = srcData(0)
          GetMqttGrid.Rows(DstRow - 1).Selected = True
       End If
-      If dgThemVar.Visible Then
-         If ThemVarRows.RowCount <= 1 Then Return
-         If (ThemVarRows.SelectedRows.Count < 1) Then
+      If CustomPanel.Visible Then
+         If CustomGrid.RowCount <= 1 Then Return
+         If (CustomGrid.SelectedRows.Count < 1) Then
             MsgBox(UiStrings.S102, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S005)
             Return
          End If
-         DstRow = ThemVarRows.SelectedRows.Item(0).Index
+         DstRow = CustomGrid.SelectedRows.Item(0).Index
          If (DstRow = 0) Then Return
-         For i As Integer = 0 To ThemVarRows.ColumnCount - 1
-            dstData.Add(ThemVarRows.Rows(DstRow - 1).Cells(i).Value)
-            srcData.Add(ThemVarRows.Rows(DstRow).Cells(i).Value)
+         For i As Integer = 0 To CustomGrid.ColumnCount - 1
+            dstData.Add(CustomGrid.Rows(DstRow - 1).Cells(i).Value)
+            srcData.Add(CustomGrid.Rows(DstRow).Cells(i).Value)
          Next
-         ThemVarRows.Rows(DstRow - 1).SetValues(srcData.ToArray())
-         ThemVarRows.Rows(DstRow).SetValues(dstData.ToArray())
-         ThemVarRows.Rows(DstRow - 1).Cells(0).Value = dstData(0)
-         ThemVarRows.Rows(DstRow).Cells(0).Value = srcData(0)
-         ThemVarRows.Rows(DstRow - 1).Selected = True
+         CustomGrid.Rows(DstRow - 1).SetValues(srcData.ToArray())
+         CustomGrid.Rows(DstRow).SetValues(dstData.ToArray())
+         CustomGrid.Rows(DstRow - 1).Cells(0).Value = dstData(0)
+         CustomGrid.Rows(DstRow).Cells(0).Value = srcData(0)
+         CustomGrid.Rows(DstRow - 1).Selected = True
       End If
       If GetUrlPanel.Visible Then
          If GetUrlGrid.RowCount <= 1 Then Return

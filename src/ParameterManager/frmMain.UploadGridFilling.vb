@@ -122,15 +122,15 @@ Partial Public Class frmMain
 
     Private Function LoadPrimaryDetails() As Integer
         ' UCase makes the match case-insensitive, so Msg_Auto has to be upper case to match.
-        Select Case UCase(AppState.MqttConfig.BrokerIp)
+        Select Case UCase(AppState.MqttConfig.Broker)
             Case UiStrings.Msg_Auto
-                MqttBrokerComboBox.Text = AppState.StatusTostr(UiStrings.Msg_AutoKey, UiStrings.Msg_AutoText)
+                MqttBrokerComboBox.Text = AppState.Localize(UiStrings.Msg_AutoKey, UiStrings.Msg_AutoText)
             Case Else
-                MqttBrokerComboBox.Text = Replace(AppState.MqttConfig.BrokerIp, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
+                MqttBrokerComboBox.Text = Replace(AppState.MqttConfig.Broker, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
         End Select
 
-        MqttPortBox.Text = AppState.MqttConfig.BrokerPort.ToString
-        MQTT_txt_sub.Text = Replace(AppState.MqttConfig.SubTopic, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
+        MqttPortBox.Text = AppState.MqttConfig.Port.ToString
+        MQTT_txt_sub.Text = Replace(AppState.MqttConfig.ClientId, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
         MqttUserNameBox.Text = Replace(AppState.MqttConfig.UserName, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
         MqttPasswordBox.Text = Replace(AppState.MqttConfig.Password, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
         ' Qos outside 0 to 2 leaves the first entry selected.
@@ -142,7 +142,7 @@ Partial Public Class frmMain
         MqttRetainComboBox.SelectedIndex = 0
         ' Any nonzero Retain shows as the second entry.
         If AppState.MqttConfig.Retain <> 0 Then MqttRetainComboBox.SelectedIndex = 1
-        MQTT_txt_timeout.Text = CStr(AppState.MqttConfig.Sndcmdtimeout)
+        MQTT_txt_timeout.Text = CStr(AppState.MqttConfig.KeepAlive)
         MqttPingBrokerCheckBox.Checked = AppState.MqttConfig.PingBroker > 0
         MqttClearSessionComboBox.SelectedIndex = 0
         Select Case AppState.MqttConfig.ClearSession
@@ -270,9 +270,9 @@ Partial Public Class frmMain
 
     'SMB
     Private Function LoadGeneralDetails() As Integer
-        txt_UrlType.Text = AppState.SmbConfig.Name
-        txt_UrlHostname.Text = AppState.SmbConfig.Host.ToString
-        txt_Urldomain.Text = AppState.SmbConfig.Domain
+        txt_UrlType.Text = AppState.SmbConfig.ListText
+        txt_UrlHostname.Text = AppState.SmbConfig.DefaultValue.ToString
+        txt_Urldomain.Text = AppState.SmbConfig.UnitText
         SmbPeriodBox.Text = AppState.SmbConfig.Period.ToString
         ' Only a stored value of exactly 1 checks these boxes. Any other value leaves them
         ' unchecked.
@@ -284,7 +284,7 @@ Partial Public Class frmMain
         Try
             ' Modes other than 2, 5, 7, 8 and 9 leave the selection as it was. Setting an index
             ' the box does not have throws, which is caught and only written to the console.
-            Select Case AppState.SmbConfig.Mode
+            Select Case AppState.SmbConfig.ModeCode
                 Case 2
                     SmbModeComboBox.SelectedIndex = 0
                 Case 5
@@ -415,8 +415,8 @@ Partial Public Class frmMain
                 SendExWordCheckBox.Enabled = False
                 ReadExByteCheckBox.Enabled = False
                 ReadExWordCheckBox.Enabled = False
-                SMB_grd.Columns(7).HeaderText = AppState.StatusTostr(UiStrings.Msg_SmbAltHeaderKey, UiStrings.Msg_SmbAltHeader)
-                SMB_grd.Columns(7).ToolTipText = AppState.StatusTostr(UiStrings.Msg_SmbAltTipKey, UiStrings.Msg_SmbAltTip)
+                SMB_grd.Columns(7).HeaderText = AppState.Localize(UiStrings.Msg_SmbAltHeaderKey, UiStrings.Msg_SmbAltHeader)
+                SMB_grd.Columns(7).ToolTipText = AppState.Localize(UiStrings.Msg_SmbAltTipKey, UiStrings.Msg_SmbAltTip)
 
             Case Else
                 SMB_grd.Columns(6).Visible = True
@@ -424,8 +424,8 @@ Partial Public Class frmMain
                 SendExWordCheckBox.Enabled = True
                 ReadExByteCheckBox.Enabled = True
                 ReadExWordCheckBox.Enabled = True
-                SMB_grd.Columns(7).HeaderText = AppState.StatusTostr(UiStrings.Msg_SmbNameHeaderKey, UiStrings.Msg_SmbNameHeader)
-                SMB_grd.Columns(7).ToolTipText = AppState.StatusTostr(UiStrings.Msg_SmbNameTipKey, UiStrings.Msg_SmbNameTip)
+                SMB_grd.Columns(7).HeaderText = AppState.Localize(UiStrings.Msg_SmbNameHeaderKey, UiStrings.Msg_SmbNameHeader)
+                SMB_grd.Columns(7).ToolTipText = AppState.Localize(UiStrings.Msg_SmbNameTipKey, UiStrings.Msg_SmbNameTip)
 
         End Select
         ' The panel is enabled only for indexes 0 to 2, i.e. Modes 2, 5 and 7. With no selection
@@ -437,7 +437,7 @@ Partial Public Class frmMain
     Private Function LoadUrlDetails() As Integer
         Select Case UCase(AppState.UrlConfig.Address)
             Case UiStrings.Msg_Auto
-                UrlAddrNameComboBox.Text = AppState.StatusTostr(UiStrings.Msg_AutoKey, UiStrings.Msg_AutoText)
+                UrlAddrNameComboBox.Text = AppState.Localize(UiStrings.Msg_AutoKey, UiStrings.Msg_AutoText)
             Case Else
                 UrlAddrNameComboBox.Text = AppState.UrlConfig.Address
         End Select

@@ -17,13 +17,13 @@ Partial Public Class frmMain
         dxser.Title = UiStrings.OpenFileTitle
         dxser.Filter = UiStrings.ImportFileFilter
 
-        If AppState.T0001_IniDir = UiStrings.EmptyText Then
-            AppState.T0001_IniDir = UiStrings.DefaultDirectory
+        If AppState.StartDirectory = UiStrings.EmptyText Then
+            AppState.StartDirectory = UiStrings.DefaultDirectory
         End If
-        If AppState.T0004_Dir <> UiStrings.EmptyText Then
-            dxser.InitialDirectory = AppState.T0004_Dir
+        If AppState.UploadFilePath <> UiStrings.EmptyText Then
+            dxser.InitialDirectory = AppState.UploadFilePath
         Else
-            dxser.InitialDirectory = AppState.T0001_IniDir
+            dxser.InitialDirectory = AppState.StartDirectory
         End If
 
         dxser = Nothing
@@ -31,16 +31,16 @@ Partial Public Class frmMain
         If GetOpenFileDialog().ShowDialog() = DialogResult.OK Then
 
             ' The full file name is kept and becomes the initial directory for the next browse.
-            AppState.T0004_Dir = GetOpenFileDialog().FileName
+            AppState.UploadFilePath = GetOpenFileDialog().FileName
 
-            Dim fi As FileInfo = New FileInfo(AppState.T0004_Dir)
+            Dim fi As FileInfo = New FileInfo(AppState.UploadFilePath)
 
             ' Integer division floors the size to whole KiB, so files up to 1,049,599 bytes pass
             ' and 1,049,600 bytes or more are rejected.
             If fi.Length \ 1024 > 1024 Then
-                AddInfor(2, 0, UiStrings.FileTooLargeMessage & AppState.T0004_Dir)
+                AddInfor(2, 0, UiStrings.FileTooLargeMessage & AppState.UploadFilePath)
             Else
-                fullPath = AppState.T0169_GetFileInfo(AppState.T0004_Dir)
+                fullPath = AppState.GetFileName(AppState.UploadFilePath)
                 Dim lwchar As String = LCase(fullPath)
 
                 If InStr(lwchar, UiStrings.FileKeyA) > 0 Then
@@ -57,7 +57,7 @@ Partial Public Class frmMain
                 ' fails.
                 GetImportGrid().Rows.Clear()
 
-                Dim rtn As String = FileFtpToBox(AppState.T0004_Dir, locName, UiStrings.EmptyText, False)
+                Dim rtn As String = FileFtpToBox(AppState.UploadFilePath, locName, UiStrings.EmptyText, False)
                 If rtn = UiStrings.SuccessResult Then
                     AddInfor(0, 0, UiStrings.ImportMessagePrefix & fullPath & UiStrings.ImportSucceededSuffix)
                 Else
@@ -87,27 +87,27 @@ Partial Public Class frmMain
         dxser.Title = UiStrings.OpenFileTitle
         dxser.Filter = UiStrings.AltImportFileFilter
 
-        If AppState.T0001_IniDir = UiStrings.EmptyText Then
-            AppState.T0001_IniDir = UiStrings.DefaultDirectory
+        If AppState.StartDirectory = UiStrings.EmptyText Then
+            AppState.StartDirectory = UiStrings.DefaultDirectory
         End If
-        If AppState.T0004_Dir <> UiStrings.EmptyText Then
-            dxser.InitialDirectory = AppState.T0004_Dir
+        If AppState.UploadFilePath <> UiStrings.EmptyText Then
+            dxser.InitialDirectory = AppState.UploadFilePath
         Else
-            dxser.InitialDirectory = AppState.T0001_IniDir
+            dxser.InitialDirectory = AppState.StartDirectory
         End If
 
         dxser = Nothing
 
         If GetOpenFileDialog().ShowDialog() = DialogResult.OK Then
 
-            AppState.T0004_Dir = GetOpenFileDialog().FileName
+            AppState.UploadFilePath = GetOpenFileDialog().FileName
 
-            Dim fi As FileInfo = New FileInfo(AppState.T0004_Dir)
+            Dim fi As FileInfo = New FileInfo(AppState.UploadFilePath)
 
             If fi.Length \ 1024 > 1024 Then
-                AddInfor(2, 0, UiStrings.FileTooLargeMessage & AppState.T0004_Dir)
+                AddInfor(2, 0, UiStrings.FileTooLargeMessage & AppState.UploadFilePath)
             Else
-                fullPath = AppState.T0169_GetFileInfo(AppState.T0004_Dir)
+                fullPath = AppState.GetFileName(AppState.UploadFilePath)
                 Dim lwchar As String = LCase(fullPath)
 
                 If InStr(lwchar, UiStrings.FileKeyA) > 0 Then
@@ -120,7 +120,7 @@ Partial Public Class frmMain
 
                 GetImportGrid().Rows.Clear()
 
-                Dim rtn As String = FileFtpToBox(AppState.T0004_Dir, locName, UiStrings.EmptyText, False)
+                Dim rtn As String = FileFtpToBox(AppState.UploadFilePath, locName, UiStrings.EmptyText, False)
                 If rtn = UiStrings.SuccessResult Then
                     AddInfor(0, 0, UiStrings.AltImportMessagePrefix & fullPath & UiStrings.ImportSucceededSuffix)
                 Else
@@ -150,7 +150,7 @@ Partial Public Class frmMain
             ' This reads the CAN ID stored by the previous call, because the new value is only
             ' written further down. An empty name is therefore allowed only while the stored ID is
             ' 0.
-            If AppState.UrlConfig.PM_Head_ItemCanID = 0 Then
+            If AppState.UrlConfig.SerialLine = 0 Then
 
                 GetUrlAddrNameComboBox().SelectedIndex = 0
 
@@ -169,7 +169,7 @@ Partial Public Class frmMain
         GetUrlAddrNameComboBox().Text = calLocId
         ' The length limit also follows the previously stored ID: 128 characters when it is 0,
         ' otherwise 64.
-        If AppState.UrlConfig.PM_Head_ItemCanID = 0 Then
+        If AppState.UrlConfig.SerialLine = 0 Then
 
             If Len(calLocId) > 128 Then
                 AddInfor(2, 0, UiStrings.NameTooLong128Message)
@@ -187,7 +187,7 @@ Partial Public Class frmMain
         If InStr(calLocId, UiStrings.ReservedNameKey) > 0 Then
             calLocId = UiStrings.DefaultItemName
         End If
-        AppState.UrlConfig.PM_Head_ItemName = calLocId
+        AppState.UrlConfig.Address = calLocId
 
         If Trim(GetRecvTimeBox().Text) = UiStrings.EmptyText Then
             ' An empty box falls back to 100. The fields below default to 10 and 241 in the same
@@ -196,24 +196,24 @@ Partial Public Class frmMain
         End If
 
         ' Val stops at the first non-numeric character, so "12ab" stores 12 and "abc" stores 0.
-        AppState.UrlConfig.PM_Head_ItemLength = Val(GetRecvTimeBox().Text)
+        AppState.UrlConfig.RecvTime = Val(GetRecvTimeBox().Text)
 
         'version
         If GetUrlPostPutComboBox().SelectedIndex < 0 Then
             GetUrlPostPutComboBox().SelectedIndex = 0
         End If
-        AppState.UrlConfig.PM_Head_ItemVer = GetUrlPostPutComboBox().SelectedIndex
+        AppState.UrlConfig.PostPut = GetUrlPostPutComboBox().SelectedIndex
         'Mode
         If GetUrlSslComboBox().SelectedIndex < 0 Then
             GetUrlSslComboBox().SelectedIndex = 0
         End If
-        AppState.UrlConfig.PM_Head_ItemMode = GetUrlSslComboBox().SelectedIndex
+        AppState.UrlConfig.Ssl = GetUrlSslComboBox().SelectedIndex
 
         'Max
         If Trim(GetUrlPeriodPortBox().Text) = UiStrings.EmptyText Then
             GetUrlPeriodPortBox().Text = 10
         End If
-        AppState.UrlConfig.PM_Head_ItemMax = Val(GetUrlPeriodPortBox().Text)
+        AppState.UrlConfig.Period = Val(GetUrlPeriodPortBox().Text)
 
 
         If Trim(GetUrlSerialLineBox().Text) = UiStrings.EmptyText Then
@@ -221,12 +221,12 @@ Partial Public Class frmMain
             GetUrlSerialLineBox().Text = 241
 
         End If
-        AppState.UrlConfig.PM_Head_ItemCanID = Val(GetUrlSerialLineBox().Text)
+        AppState.UrlConfig.SerialLine = Val(GetUrlSerialLineBox().Text)
 
         If GetUrlDataModeCombo().SelectedIndex < 0 Then
             GetUrlDataModeCombo().SelectedIndex = 0
         End If
-        AppState.UrlConfig.PM_Head_ItemLinkType = GetUrlDataModeCombo().SelectedIndex
+        AppState.UrlConfig.DataMode = GetUrlDataModeCombo().SelectedIndex
 
 
         ' The string mode is defaulted here but not stored in the header. ReadGridRowIntoEntry
@@ -350,7 +350,7 @@ Partial Public Class frmMain
                 tDG11.Rows(rNum).Cells(2).Value = UiStrings.DefaultParamNamePrefix & (rNum + 1).ToString
             End If
 
-            If Not AppState.T0177_CknBasId(Trim(tDG11.Rows(rNum).Cells(2).Value.ToString)) Then
+            If Not AppState.IsValidIdentifier(Trim(tDG11.Rows(rNum).Cells(2).Value.ToString)) Then
                 AddInfor(2, rNum, UiStrings.RowPrefix & (rNum + 1).ToString & UiStrings.NameInvalidMessage)
                 Return -5
             End If
@@ -383,7 +383,7 @@ Partial Public Class frmMain
             AddInfor(2, rNum, UiStrings.RowPrefix & (rNum + 1).ToString & UiStrings.LengthTypeMissingMessage)
             Return -4
         Else
-            item.Enable = AppState.T0332_ULTString(tDG11.Rows(rNum).Cells(7).Value.ToString)
+            item.Enable = AppState.ParseDataType(tDG11.Rows(rNum).Cells(7).Value.ToString)
         End If
 
         'get bit start and len
