@@ -34,7 +34,7 @@ Public Class Issue11Tests
         Issue5Ui.FreshStart(f)
         Issue5Ui.Ready()
         Dim path = Issue5Ui.NewFile("comport.txt")
-        Assert.Equal(11, Catalog.Groups(0).Items(19).Value)
+        Assert.Equal(11, Catalog.Groups(0).Entries(19).Value)
         Assert.Equal("COM1", f.dtgparmodel.Rows(19).Cells(2).Value)
         Issue5Ui.WithFile(path, Sub() f.ExportCsvMenuItem.PerformClick())
         Assert.Contains("net1.comport=11", IO.File.ReadAllLines(path))

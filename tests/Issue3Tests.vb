@@ -108,7 +108,7 @@ Public Class Issue3Tests
         Assert.Equal("ext1.extension", t.Rows(0).Cells(1).Value)
         Assert.Equal(TextHelper.ExtendModes(1), t.Rows(0).Cells(2).Value)
         Assert.False(t.Rows(1).Visible)
-        Assert.Equal(FormTemplates.Templates(0).Items(3).Value, t.Rows(3).Cells(2).Value)
+        Assert.Equal(FormTemplates.Templates(0).Entries(3).Value, t.Rows(3).Cells(2).Value)
         Assert.Equal(3, g.Rows(0).Cells.Count)
     End Sub
 
@@ -219,12 +219,12 @@ Public Class Issue3Tests
         Assert.True(t.Rows(2).Visible)
         Assert.False(t.Rows(1).Visible)
         ' Editing the input shows its hint.
-        Edit(t, 6, 2, FormTemplates.Templates(0).Items(6).Options(1))
+        Edit(t, 6, 2, FormTemplates.Templates(0).Entries(6).Options(1))
         Assert.Equal(AppState.gInfoViewPart, f.InfoGrid.Rows(0).Cells(2).Value)
         ' Extended mode enabled: the input row above takes the first option (device type 0).
         Edit(t, 7, 2, Resources.UiStrings.EnabledLabel)
         Click(t, 7, 2)
-        Assert.Equal(FormTemplates.Templates(0).Items(6).Options(0), t.Rows(6).Cells(2).Value)
+        Assert.Equal(FormTemplates.Templates(0).Entries(6).Options(0), t.Rows(6).Cells(2).Value)
         Assert.Equal(Resources.UiStrings.ExtendInfoBasic, f.InfoGrid.Rows(f.InfoGrid.Rows.Count - 1).Cells(2).Value)
         ' The second section's state: Off collapses it when the edit ends, On shows it again.
         Dim n = FormTemplates.RowCount

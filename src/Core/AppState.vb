@@ -86,14 +86,6 @@ Partial Module AppState
             Return GroupCount : End Get
     End Property
     ''' <summary>Template count plus 10, as FormTemplates sizes its sections.</summary>
-    Public ReadOnly Property TemplateCount As Integer
-        Get
-            Return TextHelper.avb : End Get
-    End Property
-    Public ReadOnly Property TemplateLimit As Integer
-        Get
-            Return TemplateCount : End Get
-    End Property
 #End Region
 
 #Region "Upload targets and data points"
@@ -343,9 +335,6 @@ Partial Module AppState
 
 #Region "Text pickers"
     ''' <summary>Picks the first text for the default language, the second otherwise.</summary>
-    Public Function Localize(ByVal first As String, ByVal second As String) As String
-        Return TextHelper.ays(first, second)
-    End Function
     ''' <summary>The interface name for an index in NameOptions, or empty text.</summary>
     Public Function Localize(ByVal index As Integer) As String
         If index < 0 Or index > UBound(NameOptions) Then Return ""

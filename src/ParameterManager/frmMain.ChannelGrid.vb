@@ -644,7 +644,7 @@ Partial Public Class frmMain
                                 dtgSetAdd.Rows(curRow).Cells(11).Value = 4998
 
                             Case 3
-                                strTileNotic = AppState.Localize(UiStrings.KeySettingFirst(), UiStrings.KeySettingSecond())
+                                strTileNotic = TextHelper.Localize(UiStrings.KeySettingFirst(), UiStrings.KeySettingSecond())
 
                                 If InStr(strShowValueAdd, strTileNotic) <= 0 Then
                                     dtgSetAdd.Rows(curRow).Cells(11).Value = 9600
@@ -678,7 +678,7 @@ Partial Public Class frmMain
                             ' 12 to 0 even over a user value, while the other variant only fills
                             ' an empty column 12 with 1.
                             Case 12
-                                strTileNotic = AppState.Localize(UiStrings.DataInputLabel(), UiStrings.DataOutputLabel())
+                                strTileNotic = TextHelper.Localize(UiStrings.DataInputLabel(), UiStrings.DataOutputLabel())
 
                                 If InStr(strShowValueAdd, strTileNotic) <= 0 Then
                                     dtgSetAdd.Rows(curRow).Cells(11).Value = 502

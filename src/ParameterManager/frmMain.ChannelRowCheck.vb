@@ -27,10 +27,10 @@ Partial Public Class frmMain
         CurrentGrid().Rows(i).DefaultCellStyle.BackColor = Color.White
         ' Even rows are numbered by pair, so row 4 shows 3.
         If (i Mod 2) = 0 Then
-            CurrentGrid().Rows(i).HeaderCell.Value = Format(i / 2 + 1, UiStrings.RowNumberFormat()) + AppState.Localize(UiStrings.EvenRowPrefix(), UiStrings.EvenRowSuffix())
+            CurrentGrid().Rows(i).HeaderCell.Value = Format(i / 2 + 1, UiStrings.RowNumberFormat()) + TextHelper.Localize(UiStrings.EvenRowPrefix(), UiStrings.EvenRowSuffix())
             Ret.OffsetFlag = 1
         Else
-            CurrentGrid().Rows(i).HeaderCell.Value = AppState.Localize(UiStrings.OddRowPrefix(), UiStrings.OddRowSuffix())
+            CurrentGrid().Rows(i).HeaderCell.Value = TextHelper.Localize(UiStrings.OddRowPrefix(), UiStrings.OddRowSuffix())
             Ret.OffsetFlag = 0
         End If
 
@@ -106,7 +106,7 @@ Partial Public Class frmMain
             ValidateRow = -7 : Exit Function
         Else
             If Ret.SubTypeIndex > 0 Then
-                TmpStr = AppState.Localize(UiStrings.MainOptionPrefix(), UiStrings.MainOptionSuffix())
+                TmpStr = TextHelper.Localize(UiStrings.MainOptionPrefix(), UiStrings.MainOptionSuffix())
                 If Not IsNothing(CurrentGrid().Rows(i).Cells(1).Value) Then
                     AIData(0) = CurrentGrid().Rows(i).Cells(1).Value.ToString
                 End If
@@ -403,27 +403,27 @@ Partial Public Class frmMain
             CurrentGrid().Rows(i).Cells(10).Value = Ret.EntryAddress
             ' The level list may never equal level 2 or 4 of group 0. The same levels of groups 1
             ' and 2 are refused only while level 0 of that group is above zero.
-            If Ret.EntryAddress = Catalog.Groups(0).Levels(2).Value.ToString Then
+            If Ret.EntryAddress = Catalog.Groups(0).Entries(2).Value.ToString Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict1())
                 ValidateRow = -17 : Exit Function
             End If
-            If Ret.EntryAddress = Catalog.Groups(0).Levels(4).Value.ToString Then
+            If Ret.EntryAddress = Catalog.Groups(0).Entries(4).Value.ToString Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict2())
                 ValidateRow = -17 : Exit Function
             End If
-            If (Ret.EntryAddress = Catalog.Groups(1).Levels(2).Value.ToString) And (Val(Catalog.Groups(1).Levels(0).Value) > 0) Then
+            If (Ret.EntryAddress = Catalog.Groups(1).Entries(2).Value.ToString) And (Val(Catalog.Groups(1).Entries(0).Value) > 0) Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict3())
                 ValidateRow = -17 : Exit Function
             End If
-            If (Ret.EntryAddress = Catalog.Groups(1).Levels(4).Value.ToString) And (Val(Catalog.Groups(1).Levels(0).Value) > 0) Then
+            If (Ret.EntryAddress = Catalog.Groups(1).Entries(4).Value.ToString) And (Val(Catalog.Groups(1).Entries(0).Value) > 0) Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict4())
                 ValidateRow = -17 : Exit Function
             End If
-            If (Ret.EntryAddress = Catalog.Groups(2).Levels(2).Value.ToString) And (Val(Catalog.Groups(2).Levels(0).Value) > 0) Then
+            If (Ret.EntryAddress = Catalog.Groups(2).Entries(2).Value.ToString) And (Val(Catalog.Groups(2).Entries(0).Value) > 0) Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict5())
                 ValidateRow = -17 : Exit Function
             End If
-            If (Ret.EntryAddress = Catalog.Groups(2).Levels(4).Value.ToString) And (Val(Catalog.Groups(2).Levels(0).Value) > 0) Then
+            If (Ret.EntryAddress = Catalog.Groups(2).Entries(4).Value.ToString) And (Val(Catalog.Groups(2).Entries(0).Value) > 0) Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict6())
                 ValidateRow = -17 : Exit Function
             End If

@@ -20,32 +20,32 @@ Partial Public Class frmMain
         Dim outBuf As New List(Of String)
         outBuf.Clear()
         For i = 0 To UBound(Catalog.Groups)
-            For j = 0 To UBound(Catalog.Groups(i).Items)
+            For j = 0 To UBound(Catalog.Groups(i).Entries)
                 ' Groups 0 to 2 drop items 5 to 12, and group 3 keeps only items 5 to 12. Later
                 ' groups keep every item.
                 If (i < 3) And (j >= &H5) And (j <= &HC) Then Continue For
                 If (i = 3) And ((j < &H5) Or (j > &HC)) Then Continue For
-                If (i = 0) And InStr(Catalog.Groups(i).Items(j).Name, UiStrings.clsRecoilMode_Name, CompareMethod.Binary) <> 0 Then Continue For
+                If (i = 0) And InStr(Catalog.Groups(i).Entries(j).Name, UiStrings.clsRecoilMode_Name, CompareMethod.Binary) <> 0 Then Continue For
 
                 If (Catalog.Groups(i).Name <> UiStrings.clsNamer1_Name) Then
-                    s = Catalog.Groups(i).Name & UiStrings.clsLstSpc & Catalog.Groups(i).Items(j).Name
+                    s = Catalog.Groups(i).Name & UiStrings.clsLstSpc & Catalog.Groups(i).Entries(j).Name
                 Else
-                    s = UiStrings.clsNamer1_Prefix & Catalog.Groups(i).Items(j).Name
+                    s = UiStrings.clsNamer1_Prefix & Catalog.Groups(i).Entries(j).Name
                 End If
 
                 ' An offset value at or above OffsetBase is written as 11 plus its distance from
                 ' the base. For example, with a base of 100, a value of 103 is written as 14. Val
                 ' turns non-numeric text into 0.
-                If (InStr(Catalog.Groups(i).Items(j).Name, UiStrings.clsHighSpOffset_Name, CompareMethod.Binary) <> 0 And Val(Catalog.Groups(i).Items(j).Value) >= AppState.OffsetBase) Then
-                    s = s & UiStrings.clsAssignSym & (&HB + Val(Catalog.Groups(i).Items(j).Value) - AppState.OffsetBase).ToString
+                If (InStr(Catalog.Groups(i).Entries(j).Name, UiStrings.clsHighSpOffset_Name, CompareMethod.Binary) <> 0 And Val(Catalog.Groups(i).Entries(j).Value) >= AppState.OffsetBase) Then
+                    s = s & UiStrings.clsAssignSym & (&HB + Val(Catalog.Groups(i).Entries(j).Value) - AppState.OffsetBase).ToString
                 ElseIf s = UiStrings.clsNamer2_Name Then
                     s = s & UiStrings.clsNamer2_Prefix
                 ElseIf (Catalog.Groups(i).Name <> UiStrings.clsNamer3_Name) Then
                     ' A missing value is stored back into the catalog as the empty string so that
                     ' ToString and Split do not fail.
-                    If IsNothing(Catalog.Groups(i).Items(j).Value) Then Catalog.Groups(i).Items(j).Value = UiStrings.clsEmpty
+                    If IsNothing(Catalog.Groups(i).Entries(j).Value) Then Catalog.Groups(i).Entries(j).Value = UiStrings.clsEmpty
 
-                    sbuf = Split(Catalog.Groups(i).Items(j).Value.ToString, UiStrings.clsValueSplit)
+                    sbuf = Split(Catalog.Groups(i).Entries(j).Value.ToString, UiStrings.clsValueSplit)
                     ' Model 4 with at least six fields writes fields 2 to 5 converted by
                     ' GetHEXFromDEC. Fields after index 5 are not written.
                     If AppState.DeviceType = 4 And UBound(sbuf) >= &H5 Then
@@ -56,22 +56,22 @@ Partial Public Class frmMain
                         ValueConverter.GetHEXFromDEC(sbuf(4)).ToString & UiStrings.clsValueSplit &
                         ValueConverter.GetHEXFromDEC(sbuf(5)).ToString
                     Else
-                        s = s & UiStrings.clsAssignSym & Catalog.Groups(i).Items(j).Value
+                        s = s & UiStrings.clsAssignSym & Catalog.Groups(i).Entries(j).Value
                     End If
                 Else
-                    s = s & UiStrings.clsAssignSym & Catalog.Groups(i).Items(j).Value
+                    s = s & UiStrings.clsAssignSym & Catalog.Groups(i).Entries(j).Value
                 End If
                 outBuf.Add(s)
             Next
         Next
 
         For i = 0 To UBound(FormTemplates.Templates)
-            For j = 0 To UBound(FormTemplates.Templates(i).Items)
-                s = FormTemplates.Templates(i).Name & UiStrings.clsLstSpc & FormTemplates.Templates(i).Items(j).Name
-                If (InStr(FormTemplates.Templates(i).Items(j).Name, UiStrings.clsHighSpOffset_Name, CompareMethod.Binary) <> 0 And Val(FormTemplates.Templates(i).Items(j).Value) >= AppState.OffsetBase) Then
-                    s = s & UiStrings.clsAssignSym & (&HB + Val(FormTemplates.Templates(i).Items(j).Value) - AppState.OffsetBase).ToString
+            For j = 0 To UBound(FormTemplates.Templates(i).Entries)
+                s = FormTemplates.Templates(i).Name & UiStrings.clsLstSpc & FormTemplates.Templates(i).Entries(j).Name
+                If (InStr(FormTemplates.Templates(i).Entries(j).Name, UiStrings.clsHighSpOffset_Name, CompareMethod.Binary) <> 0 And Val(FormTemplates.Templates(i).Entries(j).Value) >= AppState.OffsetBase) Then
+                    s = s & UiStrings.clsAssignSym & (&HB + Val(FormTemplates.Templates(i).Entries(j).Value) - AppState.OffsetBase).ToString
                 Else
-                    s = s & UiStrings.clsAssignSym & FormTemplates.Templates(i).Items(j).Value.ToString
+                    s = s & UiStrings.clsAssignSym & FormTemplates.Templates(i).Entries(j).Value.ToString
                 End If
                 outBuf.Add(s)
             Next
@@ -109,11 +109,11 @@ Partial Public Class frmMain
         Else
             ' Item 8 of groups 0 to 2 was skipped by the 5..12 filter above, so it is appended
             ' here for non-type-1 files. Each of these groups needs at least 9 items.
-            s = Catalog.Groups(0).Name & UiStrings.clsLstSpc & Catalog.Groups(0).Items(8).Name & UiStrings.clsAssignSym & Catalog.Groups(0).Items(8).Value.ToString
+            s = Catalog.Groups(0).Name & UiStrings.clsLstSpc & Catalog.Groups(0).Entries(8).Name & UiStrings.clsAssignSym & Catalog.Groups(0).Entries(8).Value.ToString
             outBuf.Add(s)
-            s = Catalog.Groups(1).Name & UiStrings.clsLstSpc & Catalog.Groups(1).Items(8).Name & UiStrings.clsAssignSym & Catalog.Groups(1).Items(8).Value.ToString
+            s = Catalog.Groups(1).Name & UiStrings.clsLstSpc & Catalog.Groups(1).Entries(8).Name & UiStrings.clsAssignSym & Catalog.Groups(1).Entries(8).Value.ToString
             outBuf.Add(s)
-            s = Catalog.Groups(2).Name & UiStrings.clsLstSpc & Catalog.Groups(2).Items(8).Name & UiStrings.clsAssignSym & Catalog.Groups(2).Items(8).Value.ToString
+            s = Catalog.Groups(2).Name & UiStrings.clsLstSpc & Catalog.Groups(2).Entries(8).Name & UiStrings.clsAssignSym & Catalog.Groups(2).Entries(8).Value.ToString
             outBuf.Add(s)
 
             ' The loop walks backward because RemoveAt shifts later entries down. Going from the

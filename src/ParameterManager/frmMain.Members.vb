@@ -132,8 +132,8 @@ Partial Public Class frmMain
             ' offset cells belong to the main row.
             Dim n As Integer = grid.Rows.Count - 2
             AppState.ScanRows(n).OffsetFlag = 1
-            grid.Rows(n).HeaderCell.Value = Format(n / 2 + 1, UiStrings.IntegerFormat()) & AppState.Localize(UiStrings.RowLabelText(), UiStrings.RowLabelAltText())
-            grid.Rows(n + 1).HeaderCell.Value = AppState.Localize(UiStrings.HeaderLabelText(), UiStrings.HeaderLabelAltText())
+            grid.Rows(n).HeaderCell.Value = Format(n / 2 + 1, UiStrings.IntegerFormat()) & TextHelper.Localize(UiStrings.RowLabelText(), UiStrings.RowLabelAltText())
+            grid.Rows(n + 1).HeaderCell.Value = TextHelper.Localize(UiStrings.HeaderLabelText(), UiStrings.HeaderLabelAltText())
             grid.Rows(n + 1).Cells(8).ReadOnly = True : grid.Rows(n + 1).Cells(9).ReadOnly = True
         End If
         SaveButton.Enabled = True
@@ -144,9 +144,9 @@ Partial Public Class frmMain
     Private Sub GetNetDisp(ByRef ips() As String, ByRef names() As String)
         ReDim ips(2) : ReDim names(2)
         For m As Integer = 0 To 2
-            For Each p In Catalog.Groups(m).Param
-                If p.Sel_Name = UiStrings.ScanParamIp() Then ips(m) = CStr(p.uData)
-                If p.Sel_Name = UiStrings.EthernetName() Then names(m) = Split(CStr(p.uData), UiStrings.SubSeparator())(0)
+            For Each p In Catalog.Groups(m).Entries
+                If p.Kind = UiStrings.ScanParamIp() Then ips(m) = CStr(p.Value)
+                If p.Kind = UiStrings.EthernetName() Then names(m) = Split(CStr(p.Value), UiStrings.SubSeparator())(0)
             Next
         Next
     End Sub

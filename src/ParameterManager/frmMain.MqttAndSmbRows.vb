@@ -329,27 +329,27 @@ Namespace ParameterManager
                     ' The list must not equal the Catalog entries at items 2 and 4. For group 0
                     ' this always applies, but for groups 1 and 2 it applies only when that
                     ' group's item 0 reads as a number above 0.
-                    If st = Catalog.Groups(0).Items(2).Value.ToString Then
+                    If st = Catalog.Groups(0).Entries(2).Value.ToString Then
                         AddInfor(2, 0, UiStrings.ListConflictMessage1())
                         Return -17
                     End If
-                    If st = Catalog.Groups(0).Items(4).Value.ToString Then
+                    If st = Catalog.Groups(0).Entries(4).Value.ToString Then
                         AddInfor(2, 0, UiStrings.ListConflictMessage2())
                         Return -17
                     End If
-                    If st = Catalog.Groups(1).Items(2).Value.ToString And Val(Catalog.Groups(1).Items(0).Value) > 0 Then
+                    If st = Catalog.Groups(1).Entries(2).Value.ToString And Val(Catalog.Groups(1).Entries(0).Value) > 0 Then
                         AddInfor(2, 0, UiStrings.ListConflictMessage3())
                         Return -17
                     End If
-                    If st = Catalog.Groups(1).Items(4).Value.ToString And Val(Catalog.Groups(1).Items(0).Value) > 0 Then
+                    If st = Catalog.Groups(1).Entries(4).Value.ToString And Val(Catalog.Groups(1).Entries(0).Value) > 0 Then
                         AddInfor(2, 0, UiStrings.ListConflictMessage4())
                         Return -17
                     End If
-                    If st = Catalog.Groups(2).Items(2).Value.ToString And Val(Catalog.Groups(2).Items(0).Value) > 0 Then
+                    If st = Catalog.Groups(2).Entries(2).Value.ToString And Val(Catalog.Groups(2).Entries(0).Value) > 0 Then
                         AddInfor(2, 0, UiStrings.ListConflictMessage5())
                         Return -17
                     End If
-                    If st = Catalog.Groups(2).Items(4).Value.ToString And Val(Catalog.Groups(2).Items(0).Value) > 0 Then
+                    If st = Catalog.Groups(2).Entries(4).Value.ToString And Val(Catalog.Groups(2).Entries(0).Value) > 0 Then
                         AddInfor(2, 0, UiStrings.ListConflictMessage6())
                         Return -17
                     End If

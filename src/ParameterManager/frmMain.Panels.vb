@@ -148,7 +148,7 @@ Partial Public Class frmMain
             DetailsGrid.Rows(index).DefaultCellStyle.BackColor = Color.White
 
             'Header
-            If ScanRows(index).OffsetFlag > 0 Then DetailsGrid.Rows(index).HeaderCell.Value = Format(index \ 2 + 1, IntegerFormat()) & Localize(RowLabelText(), RowLabelAltText()) Else DetailsGrid.Rows(index).HeaderCell.Value = Localize(HeaderLabelText(), HeaderLabelAltText())
+            If ScanRows(index).OffsetFlag > 0 Then DetailsGrid.Rows(index).HeaderCell.Value = Format(index \ 2 + 1, IntegerFormat()) & Core.TextHelper.Localize(RowLabelText(), RowLabelAltText()) Else DetailsGrid.Rows(index).HeaderCell.Value = Core.TextHelper.Localize(HeaderLabelText(), HeaderLabelAltText())
             DetailsGrid.Rows(index).HeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleRight
 
             'Cells 0
@@ -221,7 +221,7 @@ Partial Public Class frmMain
 
                 .Items.Clear()
                 If ScanRows(index).SubTypeIndex > 0 Then
-                    keyword = Localize(ExtendedKeyText(), ExtendedKeyAltText())
+                    keyword = Core.TextHelper.Localize(ExtendedKeyText(), ExtendedKeyAltText())
                     ' These read cells 1 and 3 as assigned earlier in this pass, so this block
                     ' must stay after them.
                     If Not IsNothing(DetailsGrid.Rows(index).Cells(1).Value) Then cellTexts(0) = DetailsGrid.Rows(index).Cells(1).Value.ToString
@@ -608,7 +608,7 @@ Partial Public Class frmMain
         ' The offsets below assume rowIndex is the first row of its group, so row rowIndex + k
         ' maps to item k of Groups(groupIndex).
         Dim groupIndex As Integer = rowIndex \ GroupSize
-        Dim showAll As String = Localize(ShowAllText(), ShowAllAltText())
+        Dim showAll As String = Core.TextHelper.Localize(ShowAllText(), ShowAllAltText())
         Dim selection As String = Trim(EditGrid.Rows(rowIndex).Cells(2).Value.ToString)
 
         ' The states are tested in order and the first match wins.
@@ -620,7 +620,7 @@ Partial Public Class frmMain
         ElseIf selection = GroupStates(1) Then
             EditGrid.Rows(rowIndex).Cells(0).Value = ExpandedIcon.Image
             For row = rowIndex + 1 To rowIndex + GroupSize - 1
-                EditGrid.Rows(row).Visible = Groups(groupIndex).Items(row Mod GroupSize).Visible
+                EditGrid.Rows(row).Visible = Groups(groupIndex).Entries(row Mod GroupSize).Visible
             Next
             ' These forced states come after the loop so they override the per-item visibility.
             EditGrid.Rows(rowIndex + 15).Visible = False
@@ -636,7 +636,7 @@ Partial Public Class frmMain
             ' The loop starts at +2 because row +1 is forced visible afterwards, along with rows
             ' +15 and +16.
             For row = rowIndex + 2 To rowIndex + GroupSize - 1
-                EditGrid.Rows(row).Visible = Groups(groupIndex).Items(row Mod GroupSize).Visible
+                EditGrid.Rows(row).Visible = Groups(groupIndex).Entries(row Mod GroupSize).Visible
             Next
             EditGrid.Rows(rowIndex + 1).Visible = True
             EditGrid.Rows(rowIndex + 15).Visible = True
@@ -674,13 +674,13 @@ Partial Public Class frmMain
             Next
             EditGrid.Rows(rowIndex + 1).Visible = False
             EditGrid.Rows(rowIndex + 2).Visible = True
-            EditGrid.Rows(rowIndex + 2).Cells(1).Value = Groups(groupIndex).Title + TitleSeparator() + Groups(groupIndex).Items(2).Caption + TitleSuffix()
+            EditGrid.Rows(rowIndex + 2).Cells(1).Value = Groups(groupIndex).Title + TitleSeparator() + Groups(groupIndex).Entries(2).Name + TitleSuffix()
             EditGrid.Rows(rowIndex).Cells(0).Value = CollapsedIcon.Image
         ElseIf selection = showAll Then
             ' This restores per-item visibility without the row 15/16 and protocol overrides
             ' applied in the other expanded states.
             For row = rowIndex + 1 To rowIndex + GroupSize - 1
-                EditGrid.Rows(row).Visible = Groups(groupIndex).Items(row Mod GroupSize).Visible
+                EditGrid.Rows(row).Visible = Groups(groupIndex).Entries(row Mod GroupSize).Visible
             Next
             EditGrid.Rows(rowIndex).Cells(0).Value = ExpandedIcon.Image
         End If

@@ -50,7 +50,7 @@ Partial Public Class frmMain
 
                 If sIP = UiStrings.ParamAlias() Then sIP = UiStrings.ParamAliasTarget()
 
-                For n = 0 To UBound(Catalog.Groups(GroupIndex).Param)
+                For n = 0 To UBound(Catalog.Groups(GroupIndex).Entries)
                     ' Alternate separators are normalised before any splitting below, so the value
                     ' parsing sees only the standard separators.
                     GetParameterGrid().Rows(m).Cells(2).Value = Replace(GetParameterGrid().Rows(m).Cells(2).Value, UiStrings.AltSeparator(), UiStrings.Separator(), 1, -1, CompareMethod.Binary)
@@ -68,22 +68,22 @@ Partial Public Class frmMain
                         End If
                     End If
 
-                    If sIP = Catalog.Groups(GroupIndex).Param(n).Name Then
+                    If sIP = Catalog.Groups(GroupIndex).Entries(n).Name Then
 
                         ' A parameter without a choice list stores the raw cell text. With a list
-                        ' it stores the index of the matching entry, and if nothing matches, uData
+                        ' it stores the index of the matching entry, and if nothing matches, Value
                         ' keeps its previous value.
-                        If IsNothing(Catalog.Groups(GroupIndex).Param(n).cData) Then 'cData
+                        If IsNothing(Catalog.Groups(GroupIndex).Entries(n).Options) Then 'Options
 
                             If InStr(sIP, UiStrings.ChannelKey(), CompareMethod.Binary) > 0 Then
                                 ' Channel values below 50 are raised to 50.
                                 If Val(GetParameterGrid().Rows(m).Cells(2).Value) < 50 Then GetParameterGrid().Rows(m).Cells(2).Value = 50
                             End If
-                            Catalog.Groups(GroupIndex).Param(n).uData = GetParameterGrid().Rows(m).Cells(2).Value
+                            Catalog.Groups(GroupIndex).Entries(n).Value = GetParameterGrid().Rows(m).Cells(2).Value
                         Else
-                            For Index = 0 To UBound(Catalog.Groups(GroupIndex).Param(n).cData)
-                                If Trim(GetParameterGrid().Rows(m).Cells(2).Value) = Catalog.Groups(GroupIndex).Param(n).cData(Index) Then
-                                    Catalog.Groups(GroupIndex).Param(n).uData = Index : Exit For
+                            For Index = 0 To UBound(Catalog.Groups(GroupIndex).Entries(n).Options)
+                                If Trim(GetParameterGrid().Rows(m).Cells(2).Value) = Catalog.Groups(GroupIndex).Entries(n).Options(Index) Then
+                                    Catalog.Groups(GroupIndex).Entries(n).Value = Index : Exit For
                                 End If
                             Next
                         End If
@@ -91,8 +91,8 @@ Partial Public Class frmMain
                         If sIP = UiStrings.PrinterPortName() Then
                             ' A missing or non-positive printer port defaults to 102. A valid port
                             ' is 1 to 65535 and not 7001.
-                            If Val(Catalog.Groups(GroupIndex).Param(n).uData) <= 0 Then Catalog.Groups(GroupIndex).Param(n).uData = 102
-                            PrintIP(0) = Val(Catalog.Groups(GroupIndex).Param(n).uData)
+                            If Val(Catalog.Groups(GroupIndex).Entries(n).Value) <= 0 Then Catalog.Groups(GroupIndex).Entries(n).Value = 102
+                            PrintIP(0) = Val(Catalog.Groups(GroupIndex).Entries(n).Value)
                             If PrintIP(0) <= 0 Or PrintIP(0) > 65535 Or PrintIP(0) = 7001 Then
                                 AddInfor(2, m * Catalog.RowCount + n, UiStrings.PrinterPortError())
                                 iRtn = -1
@@ -102,8 +102,8 @@ Partial Public Class frmMain
                         If sIP = UiStrings.ScanPortName() Then
                             ' A missing or non-positive scan port defaults to 502, with the same
                             ' range and 7001 exclusion as the printer port.
-                            If Val(Catalog.Groups(GroupIndex).Param(n).uData) <= 0 Then Catalog.Groups(GroupIndex).Param(n).uData = 502
-                            PrintIP(1) = Val(Catalog.Groups(GroupIndex).Param(n).uData)
+                            If Val(Catalog.Groups(GroupIndex).Entries(n).Value) <= 0 Then Catalog.Groups(GroupIndex).Entries(n).Value = 502
+                            PrintIP(1) = Val(Catalog.Groups(GroupIndex).Entries(n).Value)
                             If PrintIP(1) <= 0 Or PrintIP(1) > 65535 Or PrintIP(1) = 7001 Then
                                 AddInfor(2, m * Catalog.RowCount + n, UiStrings.ScanPortError())
                                 iRtn = -1
@@ -113,7 +113,7 @@ Partial Public Class frmMain
                         If InStr(sIP, UiStrings.HostNameKey()) > 0 Then
                             ' Host-name warnings apply only when the value is 1, the alarm grid is
                             ' empty and DeviceType is neither 0 nor 6.
-                            If Val(Catalog.Groups(GroupIndex).Param(n).uData) = 1 And GetAlarmGrid().Rows.Count < 1 And AppState.DeviceType <> 6 _
+                            If Val(Catalog.Groups(GroupIndex).Entries(n).Value) = 1 And GetAlarmGrid().Rows.Count < 1 And AppState.DeviceType <> 6 _
                                         And AppState.DeviceType <> 0 Then
                                 If sIP = UiStrings.PcNameParam() Then AddInfor(1, m * Catalog.RowCount + n, UiStrings.PcNameWarn())
                                 If sIP = UiStrings.DeviceNameParam() Then AddInfor(1, m * Catalog.RowCount + n, UiStrings.DeviceNameWarn())
@@ -126,15 +126,15 @@ Partial Public Class frmMain
                         ' is 3 or more.
                         If InStr(sIP, UiStrings.CsvDateKey()) > 0 Then
 
-                            If Val(Catalog.Groups(GroupIndex).Param(n - 1).uData) = 1 And GetSmbModeComboBox().SelectedIndex = 3 And GetErrLogCheckBox().Checked = False Then
-                                Catalog.Groups(GroupIndex).Param(n).uData = 0
+                            If Val(Catalog.Groups(GroupIndex).Entries(n - 1).Value) = 1 And GetSmbModeComboBox().SelectedIndex = 3 And GetErrLogCheckBox().Checked = False Then
+                                Catalog.Groups(GroupIndex).Entries(n).Value = 0
                                 Exit For
-                            ElseIf Val(Catalog.Groups(GroupIndex).Param(n - 1).uData) >= 3 Then
-                                Catalog.Groups(GroupIndex).Param(n).uData = 0
+                            ElseIf Val(Catalog.Groups(GroupIndex).Entries(n - 1).Value) >= 3 Then
+                                Catalog.Groups(GroupIndex).Entries(n).Value = 0
                                 Exit For
                             End If
 
-                            If Catalog.Groups(GroupIndex).Param(n).uData = 0 Then
+                            If Catalog.Groups(GroupIndex).Entries(n).Value = 0 Then
                                 If sIP = UiStrings.CustomerIdParam() Then AddInfor(1, m * Catalog.RowCount + n, UiStrings.CustomerIdWarn())
                                 If sIP = UiStrings.GroupIdParam() Then AddInfor(1, m * Catalog.RowCount + n, UiStrings.GroupIdWarn())
                             End If
@@ -166,27 +166,27 @@ Partial Public Class frmMain
         For m = 0 To UBound(Catalog.Groups)
             ' Groups after the first are skipped when Param(0) is 0, meaning nothing is selected.
             ' Group 0 is always checked.
-            If m > 0 And Val(Catalog.Groups(m).Param(0).uData) = 0 Then Continue For '0->아무것도 선택 X
+            If m > 0 And Val(Catalog.Groups(m).Entries(0).Value) = 0 Then Continue For '0->아무것도 선택 X
             If m <= 2 Then
                 For n = 0 To Catalog.RowCount - 1
-                    If IsNothing(Catalog.Groups(m).Param(n).uData) Then Catalog.Groups(m).Param(n).uData = UiStrings.DefaultText()
+                    If IsNothing(Catalog.Groups(m).Entries(n).Value) Then Catalog.Groups(m).Entries(n).Value = UiStrings.DefaultText()
 
-                    If Catalog.Groups(m).Param(n).Sel_Name = UiStrings.ScanParamIp() Or
-                       Catalog.Groups(m).Param(n).Sel_Name = UiStrings.ScanParamHost() Or _
-                       Catalog.Groups(m).Param(n).Sel_Name = UiStrings.ScanParamDns() Then
+                    If Catalog.Groups(m).Entries(n).Kind = UiStrings.ScanParamIp() Or
+                       Catalog.Groups(m).Entries(n).Kind = UiStrings.ScanParamHost() Or _
+                       Catalog.Groups(m).Entries(n).Kind = UiStrings.ScanParamDns() Then
 
-                        sTmp = Split(Catalog.Groups(m).Param(n).uData, UiStrings.Separator())
+                        sTmp = Split(Catalog.Groups(m).Entries(n).Value, UiStrings.Separator())
 
                         ' IP, host and DNS values must split into exactly four parts, each from 0
                         ' to 255.
                         If m < 3 And UBound(sTmp) <> 3 Then
-                            AddInfor(2, m * Catalog.RowCount + n, Catalog.Groups(m).Name + UiStrings.EthernetWarnPrefix() + Catalog.Groups(m).Param(n).Name + UiStrings.EthernetWarnFormat())
+                            AddInfor(2, m * Catalog.RowCount + n, Catalog.Groups(m).Name + UiStrings.EthernetWarnPrefix() + Catalog.Groups(m).Entries(n).Name + UiStrings.EthernetWarnFormat())
                             iRtn = -1 : Exit For
                         End If
 
                         For Index = 0 To UBound(sTmp)
                             If Val(sTmp(Index)) < 0 Or Val(sTmp(Index)) > 255 Then
-                                AddInfor(2, m * Catalog.RowCount + n, Catalog.Groups(m).Name + UiStrings.EthernetWarnPrefix() + Catalog.Groups(m).Param(n).Name + UiStrings.EthernetWarnRange())
+                                AddInfor(2, m * Catalog.RowCount + n, Catalog.Groups(m).Name + UiStrings.EthernetWarnPrefix() + Catalog.Groups(m).Entries(n).Name + UiStrings.EthernetWarnRange())
                                 iRtn = -1 : Exit For
                             End If
                         Next
@@ -194,7 +194,7 @@ Partial Public Class frmMain
                         If iRtn < 0 Then Exit For
 
                         If m < 3 Then
-                            If Catalog.Groups(m).Param(n).Sel_Name = UiStrings.ScanParamIp() Then
+                            If Catalog.Groups(m).Entries(n).Kind = UiStrings.ScanParamIp() Then
                                 ' Only the first three parts are kept, so the checks below flag
                                 ' two groups on the same three-part prefix even when the last part
                                 ' differs.
@@ -205,12 +205,12 @@ Partial Public Class frmMain
                     End If
 
                     If AppState.ServerOs <> 2 Then
-                        If Catalog.Groups(m).Param(n).Sel_Name = UiStrings.EthernetName() And AppState.DeviceType = 4 Then
-                            sTmp = Split(Catalog.Groups(m).Param(n).uData.ToString, UiStrings.SubSeparator())
+                        If Catalog.Groups(m).Entries(n).Kind = UiStrings.EthernetName() And AppState.DeviceType = 4 Then
+                            sTmp = Split(Catalog.Groups(m).Entries(n).Value.ToString, UiStrings.SubSeparator())
                             ' For DeviceType 4 outside ServerOs 2, an Ethernet value whose second
                             ' field is 1 needs at least six fields.
                             If UBound(sTmp) >= 1 AndAlso Val(sTmp(1)) = 1 And UBound(sTmp) < 5 Then
-                                AddInfor(2, m * Catalog.RowCount + Index, Catalog.Groups(m).Name + UiStrings.EthernetWarnPrefix() + Catalog.Groups(m).Param(n).Name + UiStrings.EthernetWarnMac())
+                                AddInfor(2, m * Catalog.RowCount + Index, Catalog.Groups(m).Name + UiStrings.EthernetWarnPrefix() + Catalog.Groups(m).Entries(n).Name + UiStrings.EthernetWarnMac())
                                 iRtn = -1 : Exit For
                             End If
                         End If
@@ -224,7 +224,7 @@ Partial Public Class frmMain
 
         ' Duplicates are errors, except on ServerOs 2 where they are only warnings. Group 0 is
         ' always compared, and groups 1 and 2 only when they are enabled.
-        If WarnIP(0) = WarnIP(1) And Val(Catalog.Groups(1).Param(0).uData) > 0 Then
+        If WarnIP(0) = WarnIP(1) And Val(Catalog.Groups(1).Entries(0).Value) > 0 Then
             If AppState.ServerOs = 2 Then
                 AddInfor(1, 0, Catalog.Groups(0).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(1).Name & UiStrings.DuplicateIpWarn())
             Else
@@ -232,7 +232,7 @@ Partial Public Class frmMain
                 iRtn = -1
             End If
         End If
-        If WarnIP(0) = WarnIP(2) And Val(Catalog.Groups(2).Param(0).uData) > 0 Then
+        If WarnIP(0) = WarnIP(2) And Val(Catalog.Groups(2).Entries(0).Value) > 0 Then
             If AppState.ServerOs = 2 Then
                 AddInfor(1, 0, Catalog.Groups(0).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(2).Name & UiStrings.DuplicateIpWarn())
             Else
@@ -241,7 +241,7 @@ Partial Public Class frmMain
             End If
         End If
         ' Groups 1 and 2 sharing the default IP are not treated as duplicates.
-        If WarnIP(1) = WarnIP(2) And Val(Catalog.Groups(1).Param(0).uData) > 0 And Val(Catalog.Groups(2).Param(0).uData) > 0 And
+        If WarnIP(1) = WarnIP(2) And Val(Catalog.Groups(1).Entries(0).Value) > 0 And Val(Catalog.Groups(2).Entries(0).Value) > 0 And
            WarnIP(1) <> UiStrings.DefaultIp() Then
             If AppState.ServerOs = 2 Then
                 AddInfor(1, 0, Catalog.Groups(1).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(2).Name & UiStrings.DuplicateIpWarn())
@@ -258,15 +258,15 @@ Partial Public Class frmMain
             Dim Device_name() As String = Nothing
 
             GetNetDisp(Device_IP, Device_name)
-            If Device_name(0) = Device_name(1) And Val(Catalog.Groups(1).Param(0).uData) > 0 Then
+            If Device_name(0) = Device_name(1) And Val(Catalog.Groups(1).Entries(0).Value) > 0 Then
                 AddInfor(2, 0, Catalog.Groups(0).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(1).Name & UiStrings.DuplicateHostError())
                 iRtn = -1
             End If
-            If Device_name(0) = Device_name(2) And Val(Catalog.Groups(2).Param(0).uData) > 0 Then
+            If Device_name(0) = Device_name(2) And Val(Catalog.Groups(2).Entries(0).Value) > 0 Then
                 AddInfor(2, 0, Catalog.Groups(0).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(2).Name & UiStrings.DuplicateHostError())
                 iRtn = -1
             End If
-            If Device_name(1) = Device_name(2) And Val(Catalog.Groups(1).Param(0).uData) > 0 And Val(Catalog.Groups(2).Param(0).uData) > 0 And
+            If Device_name(1) = Device_name(2) And Val(Catalog.Groups(1).Entries(0).Value) > 0 And Val(Catalog.Groups(2).Entries(0).Value) > 0 And
                 WarnIP(1) <> UiStrings.DefaultIp() Then
                 AddInfor(2, 0, Catalog.Groups(1).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(2).Name & UiStrings.DuplicateHostError())
                 iRtn = -1
@@ -281,20 +281,20 @@ Partial Public Class frmMain
             sIP = Mid(AppState.RepIdentifer, Len(AppState.RepIdentifer) - 1, 2)
 
             ' The warning is raised only when group 1's first parameter is not 1.
-            If Val(Catalog.Groups(1).Param(0).uData) <> 1 And (sIP = UiStrings.LinuxNoHostName() Or sIP = UiStrings.MacNoHostName()) Then
+            If Val(Catalog.Groups(1).Entries(0).Value) <> 1 And (sIP = UiStrings.LinuxNoHostName() Or sIP = UiStrings.MacNoHostName()) Then
                 AddInfor(1, 0, UiStrings.RepIdWarn())
             End If
         End If
 
         ' Group 3 parameters 6 and 10 may not both be 3, and the next check stops them both being
         ' 4.
-        If Val(Catalog.Groups(3).Param(6).uData) = 3 And
-           Val(Catalog.Groups(3).Param(6).uData) = Val(Catalog.Groups(3).Param(10).uData) Then
+        If Val(Catalog.Groups(3).Entries(6).Value) = 3 And
+           Val(Catalog.Groups(3).Entries(6).Value) = Val(Catalog.Groups(3).Entries(10).Value) Then
             AddInfor(2, 0, UiStrings.DeviceModeError()) : iRtn = -1
         End If
 
-        If Val(Catalog.Groups(3).Param(6).uData) = 4 And
-           Val(Catalog.Groups(3).Param(6).uData) = Val(Catalog.Groups(3).Param(10).uData) Then
+        If Val(Catalog.Groups(3).Entries(6).Value) = 4 And
+           Val(Catalog.Groups(3).Entries(6).Value) = Val(Catalog.Groups(3).Entries(10).Value) Then
             AddInfor(2, 0, UiStrings.DeviceNoneError()) : iRtn = -1
         End If
 
@@ -323,28 +323,28 @@ Exit_Func:
             GroupIndex = -1
             sTmp = Split(GetTemplateGrid().Rows(m).Cells(1).Value, UiStrings.Separator())
             'sTmp(0) -> Templates에서 검색
-            For n = 0 To AppState.TemplateLimit - 11
+            For n = 0 To TextHelper.TemplateLimit - 11
                 If sTmp(0).Trim = FormTemplates.Templates(n).Name Then GroupIndex = n 'Index Save
             Next
             If GroupIndex >= 0 Then
                 'sTmp(1) -> 파라메타 이름 temp(2) -> 값 분리
                 If UBound(sTmp) = 2 Then sCode = sTmp(1).Trim & UiStrings.Separator() & sTmp(2).Trim Else sCode = sTmp(1).Trim
 
-                For k = 0 To UBound(FormTemplates.Templates(GroupIndex).Param)
-                    If sCode = FormTemplates.Templates(GroupIndex).Param(k).Name Then
-                        If IsNothing(FormTemplates.Templates(GroupIndex).Param(k).cData) Then
-                            FormTemplates.Templates(GroupIndex).Param(k).uData = GetTemplateGrid().Rows(m).Cells(2).Value
+                For k = 0 To UBound(FormTemplates.Templates(GroupIndex).Entries)
+                    If sCode = FormTemplates.Templates(GroupIndex).Entries(k).Name Then
+                        If IsNothing(FormTemplates.Templates(GroupIndex).Entries(k).Options) Then
+                            FormTemplates.Templates(GroupIndex).Entries(k).Value = GetTemplateGrid().Rows(m).Cells(2).Value
                             Exit For
                         End If
 
                         ' Every matching entry is applied, so the last match wins. AlarmIpUse
                         ' stores the entry text instead of its index.
-                        For Index = 0 To UBound(FormTemplates.Templates(GroupIndex).Param(k).cData)
-                            If Trim(GetTemplateGrid().Rows(m).Cells(2).Value) = FormTemplates.Templates(GroupIndex).Param(k).cData(Index) Then
+                        For Index = 0 To UBound(FormTemplates.Templates(GroupIndex).Entries(k).Options)
+                            If Trim(GetTemplateGrid().Rows(m).Cells(2).Value) = FormTemplates.Templates(GroupIndex).Entries(k).Options(Index) Then
 
-                                FormTemplates.Templates(GroupIndex).Param(k).uData = Index
-                                If FormTemplates.Templates(GroupIndex).Param(k).Sel_Name = UiStrings.AlarmIpUse() Then
-                                    FormTemplates.Templates(GroupIndex).Param(k).uData = FormTemplates.Templates(GroupIndex).Param(k).cData(Index)
+                                FormTemplates.Templates(GroupIndex).Entries(k).Value = Index
+                                If FormTemplates.Templates(GroupIndex).Entries(k).Kind = UiStrings.AlarmIpUse() Then
+                                    FormTemplates.Templates(GroupIndex).Entries(k).Value = FormTemplates.Templates(GroupIndex).Entries(k).Options(Index)
                                 End If
                             End If
                         Next
@@ -358,38 +358,38 @@ Exit_Func:
         ' Param(0) is a three-way choice folded into two flags. 0 gives (0,0), 1 gives (1,0) and 2
         ' gives (1,1).
         For m = 0 To UBound(FormTemplates.Templates)
-            If Val(FormTemplates.Templates(m).Param(0).uData) = 0 Then
-                FormTemplates.Templates(m).Param(0).uData = 0
-                FormTemplates.Templates(m).Param(1).uData = 0
+            If Val(FormTemplates.Templates(m).Entries(0).Value) = 0 Then
+                FormTemplates.Templates(m).Entries(0).Value = 0
+                FormTemplates.Templates(m).Entries(1).Value = 0
             Else
 
-                If Val(FormTemplates.Templates(m).Param(0).uData) = 1 Then
-                    FormTemplates.Templates(m).Param(0).uData = 1
-                    FormTemplates.Templates(m).Param(1).uData = 0
+                If Val(FormTemplates.Templates(m).Entries(0).Value) = 1 Then
+                    FormTemplates.Templates(m).Entries(0).Value = 1
+                    FormTemplates.Templates(m).Entries(1).Value = 0
                 End If
 
-                If Val(FormTemplates.Templates(m).Param(0).uData) = 2 Then
-                    FormTemplates.Templates(m).Param(0).uData = 1
-                    FormTemplates.Templates(m).Param(1).uData = 1
+                If Val(FormTemplates.Templates(m).Entries(0).Value) = 2 Then
+                    FormTemplates.Templates(m).Entries(0).Value = 1
+                    FormTemplates.Templates(m).Entries(1).Value = 1
                 End If
 
                 For n = 0 To FormTemplates.RowCount - 1
                     ' IP use values below 50 are raised to 50.
-                    If FormTemplates.Templates(m).Param(n).Sel_Name = UiStrings.IpUse() Then
-                        If Val(FormTemplates.Templates(m).Param(n).uData) < 50 Then
-                            FormTemplates.Templates(m).Param(n).uData = 50
+                    If FormTemplates.Templates(m).Entries(n).Kind = UiStrings.IpUse() Then
+                        If Val(FormTemplates.Templates(m).Entries(n).Value) < 50 Then
+                            FormTemplates.Templates(m).Entries(n).Value = 50
                         End If
                     End If
 
                     If AppState.ServerOs <> 2 Then
-                        If FormTemplates.Templates(m).Param(n).Sel_Name = UiStrings.IpGetInfo() And Val(FormTemplates.Templates(m).Param(n).uData) = 1 Then
+                        If FormTemplates.Templates(m).Entries(n).Kind = UiStrings.IpGetInfo() And Val(FormTemplates.Templates(m).Entries(n).Value) = 1 Then
                             ' MailSet holds one flag each for templates 0 and 1.
                             MailSet(m) = True
 
                             ' When both sender fields, five and six rows on, are 0, an info-level
                             ' note is added rather than a warning.
-                            If Val(FormTemplates.Templates(m).Param(n + 5).uData) = 0 And
-                               Val(FormTemplates.Templates(m).Param(n + 6).uData) = 0 Then
+                            If Val(FormTemplates.Templates(m).Entries(n + 5).Value) = 0 And
+                               Val(FormTemplates.Templates(m).Entries(n + 6).Value) = 0 Then
 
                                 If m = 0 Then AddInfor(0, m * FormTemplates.RowCount + Index, FormTemplates.Templates(m).Name + UiStrings.SenderMailWarn())
                                 If m = 1 Then AddInfor(0, m * FormTemplates.RowCount + Index, FormTemplates.Templates(m).Name + UiStrings.SenderMailWarn2())
@@ -400,9 +400,9 @@ Exit_Func:
 
                         ' On ServerOs 1 a template may not use mode m + 4, so template 0 rejects 4
                         ' and template 1 rejects 5.
-                        If FormTemplates.Templates(m).Param(n).Sel_Name = UiStrings.ModeParam() AndAlso AppState.ServerOs = 1 AndAlso
-                           Val(FormTemplates.Templates(m).Param(n).uData) = m + 4 Then
-                            AddInfor(2, m * FormTemplates.RowCount + Index, FormTemplates.Templates(m).Name + UiStrings.ModeWarnPrefix() + FormTemplates.Templates(m).Param(n).Name + UiStrings.ModeWarnSuffix())
+                        If FormTemplates.Templates(m).Entries(n).Kind = UiStrings.ModeParam() AndAlso AppState.ServerOs = 1 AndAlso
+                           Val(FormTemplates.Templates(m).Entries(n).Value) = m + 4 Then
+                            AddInfor(2, m * FormTemplates.RowCount + Index, FormTemplates.Templates(m).Name + UiStrings.ModeWarnPrefix() + FormTemplates.Templates(m).Entries(n).Name + UiStrings.ModeWarnSuffix())
                             iRtn = -1
                         End If
 

@@ -107,17 +107,17 @@ Partial Public Class frmMain
                                 Next
                                 If Not TI = 0 Then
                                     ' save it in the catalog entry
-                                    For CL = 0 To UBound(Catalog.Groups(TI - 1).Items)
+                                    For CL = 0 To UBound(Catalog.Groups(TI - 1).Entries)
                                         ' The item name is compared with the lower-cased key, so
                                         ' only the first item with that name gets the value.
-                                        If Catalog.Groups(TI - 1).Items(CL).Name = LCase(GN).Trim Then
-                                            Catalog.Groups(TI - 1).Items(CL).Value = ARR(1).Trim
+                                        If Catalog.Groups(TI - 1).Entries(CL).Name = LCase(GN).Trim Then
+                                            Catalog.Groups(TI - 1).Entries(CL).Value = ARR(1).Trim
                                             ' Offset items above CatalogCount are shifted down.
                                             ' With CatalogCount 8, a value of 15 is stored as 15 -
                                             ' 11 + 8 = 12. Values at or below CatalogCount are
                                             ' kept as read.
-                                            If InStr(Catalog.Groups(TI - 1).Items(CL).Name, UiStrings.OffsetMarker()) <> 0 And Val(ARR(1)) > AppState.CatalogCount Then
-                                                Catalog.Groups(TI - 1).Items(CL).Value = Val(ARR(1)) - 11 + AppState.CatalogCount
+                                            If InStr(Catalog.Groups(TI - 1).Entries(CL).Name, UiStrings.OffsetMarker()) <> 0 And Val(ARR(1)) > AppState.CatalogCount Then
+                                                Catalog.Groups(TI - 1).Entries(CL).Value = Val(ARR(1)) - 11 + AppState.CatalogCount
                                             End If
                                             Exit For
                                         End If
@@ -126,7 +126,7 @@ Partial Public Class frmMain
                                     TI = 0
                                     ' Only templates 1 to TemplateCount - 10 can be named here. If
                                     ' TemplateCount is 10 or less, no template matches.
-                                    For ID = 1 To AppState.TemplateCount - 10
+                                    For ID = 1 To TextHelper.TemplateLimit - 10
                                         If LCase(RN(0)).Trim = UiStrings.TemplatePrefix() & ID Then
                                             TI = ID
                                             Exit For
@@ -134,12 +134,12 @@ Partial Public Class frmMain
                                     Next
                                     If Not TI = 0 Then
                                         ' save it in the template entry
-                                        For CL = 0 To UBound(FormTemplates.Templates(TI - 1).Items)
-                                            If FormTemplates.Templates(TI - 1).Items(CL).Name = LCase(GN).Trim Then
-                                                FormTemplates.Templates(TI - 1).Items(CL).Value = ARR(1).Trim
-                                                If InStr(FormTemplates.Templates(TI - 1).Items(CL).Name, UiStrings.TemplateMarker()) <> 0 Then FormTemplates.Templates(TI - 1).Items(CL).Value = ARR(1).Trim
-                                                If InStr(FormTemplates.Templates(TI - 1).Items(CL).Name, UiStrings.OffsetMarker()) <> 0 And Val(ARR(1)) > AppState.CatalogCount Then
-                                                    FormTemplates.Templates(TI - 1).Items(CL).Value = Val(ARR(1)) - 11 + AppState.CatalogCount
+                                        For CL = 0 To UBound(FormTemplates.Templates(TI - 1).Entries)
+                                            If FormTemplates.Templates(TI - 1).Entries(CL).Name = LCase(GN).Trim Then
+                                                FormTemplates.Templates(TI - 1).Entries(CL).Value = ARR(1).Trim
+                                                If InStr(FormTemplates.Templates(TI - 1).Entries(CL).Name, UiStrings.TemplateMarker()) <> 0 Then FormTemplates.Templates(TI - 1).Entries(CL).Value = ARR(1).Trim
+                                                If InStr(FormTemplates.Templates(TI - 1).Entries(CL).Name, UiStrings.OffsetMarker()) <> 0 And Val(ARR(1)) > AppState.CatalogCount Then
+                                                    FormTemplates.Templates(TI - 1).Entries(CL).Value = Val(ARR(1)) - 11 + AppState.CatalogCount
                                                 End If
                                                 Exit For
                                             End If
@@ -249,14 +249,14 @@ Partial Public Class frmMain
         ' This runs after every line is read, so items 5 to 12 of group 3 always end up equal to
         ' group 0. Any file values for them in group 3 are overwritten.
         For VN = 5 To 12
-            Catalog.Groups(3).Items(VN).Value = Catalog.Groups(0).Items(VN).Value
+            Catalog.Groups(3).Entries(VN).Value = Catalog.Groups(0).Entries(VN).Value
         Next
 
         ' Check for zero or one settings which can not apply at the same time
-        For VN = 0 To AppState.TemplateCount - 11
-            If Val(FormTemplates.Templates(VN).Items(0).Value) = 0 And Val(FormTemplates.Templates(VN).Items(1).Value) = 0 Then FormTemplates.Templates(VN).Items(0).Value = 0
-            If Val(FormTemplates.Templates(VN).Items(0).Value) = 1 And Val(FormTemplates.Templates(VN).Items(1).Value) = 0 Then FormTemplates.Templates(VN).Items(0).Value = 1
-            If Val(FormTemplates.Templates(VN).Items(0).Value) = 1 And Val(FormTemplates.Templates(VN).Items(1).Value) = 1 Then FormTemplates.Templates(VN).Items(0).Value = 2
+        For VN = 0 To TextHelper.TemplateLimit - 11
+            If Val(FormTemplates.Templates(VN).Entries(0).Value) = 0 And Val(FormTemplates.Templates(VN).Entries(1).Value) = 0 Then FormTemplates.Templates(VN).Entries(0).Value = 0
+            If Val(FormTemplates.Templates(VN).Entries(0).Value) = 1 And Val(FormTemplates.Templates(VN).Entries(1).Value) = 0 Then FormTemplates.Templates(VN).Entries(0).Value = 1
+            If Val(FormTemplates.Templates(VN).Entries(0).Value) = 1 And Val(FormTemplates.Templates(VN).Entries(1).Value) = 1 Then FormTemplates.Templates(VN).Entries(0).Value = 2
         Next
 
         ' Block records are read only after a header key was found. Without one, the block state

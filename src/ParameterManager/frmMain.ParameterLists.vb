@@ -54,7 +54,7 @@ Partial Public Class frmMain
                 dtgparmodel.Rows(ColCont).Height = 26
 
                 ' INSERT THE PARAMETER NAME
-                dtgparmodel.Rows(ColCont).Cells(1).Value = Catalog.Groups(kk).Prefix & UiStrings.NameSeparator() & Catalog.Groups(kk).Entries(ci).Name
+                dtgparmodel.Rows(ColCont).Cells(1).Value = Catalog.Groups(kk).Name & UiStrings.NameSeparator() & Catalog.Groups(kk).Entries(ci).Name
 
                 ' INSERT THE PARAMETER STATE
                 If LCase(Catalog.Groups(kk).Entries(ci).Kind).Trim = UiStrings.StateKind() Then
@@ -75,7 +75,7 @@ Partial Public Class frmMain
                         dtgparmodel.Rows(ColCont).Visible = False
                     End If
                     If (dlt = 3) And (ci = 2) Then
-                        dtgparmodel.Rows(ColCont).Cells(1).Value = Catalog.Groups(kk).Prefix & UiStrings.NameSeparator() & Catalog.Groups(kk).Entries(ci).Name & UiStrings.HiddenSuffix()
+                        dtgparmodel.Rows(ColCont).Cells(1).Value = Catalog.Groups(kk).Name & UiStrings.NameSeparator() & Catalog.Groups(kk).Entries(ci).Name & UiStrings.HiddenSuffix()
                     End If
                 Else
                     ' Rules apply in order: version 2 shows entry 8, then hides entries 13 and 14,
@@ -177,7 +177,7 @@ Partial Public Class frmMain
                 dtgpartamodel.Rows(ColCont).Height = 26
 
                 ' INSERT THE PARAMETER NAME
-                dtgpartamodel.Rows(ColCont).Cells(1).Value = FormTemplates.Templates(kk).Prefix & UiStrings.NameSeparator() & FormTemplates.Templates(kk).Entries(ci).Name
+                dtgpartamodel.Rows(ColCont).Cells(1).Value = FormTemplates.Templates(kk).Name & UiStrings.NameSeparator() & FormTemplates.Templates(kk).Entries(ci).Name
 
                 ' INSERT THE PARAMETER STATE
                 If LCase(FormTemplates.Templates(kk).Entries(ci).Kind).Trim = UiStrings.StateKind() Then

@@ -49,37 +49,37 @@ Partial Public Class frmMain
 
             ' A null catalog value is replaced with empty text, written back into the catalog, so
             ' ToString below cannot fail.
-            If IsNothing(Catalog.Groups(0).Details(2).Value) Then Catalog.Groups(0).Details(2).Value = UiStrings.EmptyText()
-            If server = Catalog.Groups(0).Details(2).Value.ToString() Then
+            If IsNothing(Catalog.Groups(0).Entries(2).Value) Then Catalog.Groups(0).Entries(2).Value = UiStrings.EmptyText()
+            If server = Catalog.Groups(0).Entries(2).Value.ToString() Then
                 AddInfor(2, 0, UiStrings.MsgServerConflict1())
                 Return -17
             End If
-            If IsNothing(Catalog.Groups(0).Details(4).Value) Then Catalog.Groups(0).Details(4).Value = UiStrings.EmptyText()
-            If server = Catalog.Groups(0).Details(4).Value.ToString() Then
+            If IsNothing(Catalog.Groups(0).Entries(4).Value) Then Catalog.Groups(0).Entries(4).Value = UiStrings.EmptyText()
+            If server = Catalog.Groups(0).Entries(4).Value.ToString() Then
                 AddInfor(2, 0, UiStrings.MsgServerConflict2())
                 Return -17
             End If
 
-            If IsNothing(Catalog.Groups(1).Details(2).Value) Then Catalog.Groups(1).Details(2).Value = UiStrings.EmptyText()
+            If IsNothing(Catalog.Groups(1).Entries(2).Value) Then Catalog.Groups(1).Entries(2).Value = UiStrings.EmptyText()
             ' Entries 1 and 2 only count as a conflict when their Details(0) is above 0; entry 0
             ' is always checked.
-            If server = Catalog.Groups(1).Details(2).Value.ToString() And Val(Catalog.Groups(1).Details(0).Value) > 0 Then
+            If server = Catalog.Groups(1).Entries(2).Value.ToString() And Val(Catalog.Groups(1).Entries(0).Value) > 0 Then
                 AddInfor(2, 0, UiStrings.MsgServerConflict3())
                 Return -17
             End If
-            If IsNothing(Catalog.Groups(1).Details(4).Value) Then Catalog.Groups(1).Details(4).Value = UiStrings.EmptyText()
-            If server = Catalog.Groups(1).Details(4).Value.ToString() And Val(Catalog.Groups(1).Details(0).Value) > 0 Then
+            If IsNothing(Catalog.Groups(1).Entries(4).Value) Then Catalog.Groups(1).Entries(4).Value = UiStrings.EmptyText()
+            If server = Catalog.Groups(1).Entries(4).Value.ToString() And Val(Catalog.Groups(1).Entries(0).Value) > 0 Then
                 AddInfor(2, 0, UiStrings.MsgServerConflict4())
                 Return -17
             End If
 
-            If IsNothing(Catalog.Groups(2).Details(2).Value) Then Catalog.Groups(2).Details(2).Value = UiStrings.EmptyText()
-            If server = Catalog.Groups(2).Details(2).Value.ToString() And Val(Catalog.Groups(2).Details(0).Value) > 0 Then
+            If IsNothing(Catalog.Groups(2).Entries(2).Value) Then Catalog.Groups(2).Entries(2).Value = UiStrings.EmptyText()
+            If server = Catalog.Groups(2).Entries(2).Value.ToString() And Val(Catalog.Groups(2).Entries(0).Value) > 0 Then
                 AddInfor(2, 0, UiStrings.MsgServerConflict5())
                 Return -17
             End If
-            If IsNothing(Catalog.Groups(2).Details(4).Value) Then Catalog.Groups(2).Details(4).Value = UiStrings.EmptyText()
-            If server = Catalog.Groups(2).Details(4).Value.ToString() And Val(Catalog.Groups(2).Details(0).Value) > 0 Then
+            If IsNothing(Catalog.Groups(2).Entries(4).Value) Then Catalog.Groups(2).Entries(4).Value = UiStrings.EmptyText()
+            If server = Catalog.Groups(2).Entries(4).Value.ToString() And Val(Catalog.Groups(2).Entries(0).Value) > 0 Then
                 AddInfor(2, 0, UiStrings.MsgServerConflict6())
                 Return -17
             End If

@@ -124,7 +124,7 @@ Partial Public Class frmMain
         ' UCase makes the match case-insensitive, so Msg_Auto has to be upper case to match.
         Select Case UCase(AppState.MqttConfig.Broker)
             Case UiStrings.Msg_Auto
-                MqttBrokerComboBox.Text = AppState.Localize(UiStrings.Msg_AutoKey, UiStrings.Msg_AutoText)
+                MqttBrokerComboBox.Text = TextHelper.Localize(UiStrings.Msg_AutoKey, UiStrings.Msg_AutoText)
             Case Else
                 MqttBrokerComboBox.Text = Replace(AppState.MqttConfig.Broker, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
         End Select
@@ -415,8 +415,8 @@ Partial Public Class frmMain
                 SendExWordCheckBox.Enabled = False
                 ReadExByteCheckBox.Enabled = False
                 ReadExWordCheckBox.Enabled = False
-                SMB_grd.Columns(7).HeaderText = AppState.Localize(UiStrings.Msg_SmbAltHeaderKey, UiStrings.Msg_SmbAltHeader)
-                SMB_grd.Columns(7).ToolTipText = AppState.Localize(UiStrings.Msg_SmbAltTipKey, UiStrings.Msg_SmbAltTip)
+                SMB_grd.Columns(7).HeaderText = TextHelper.Localize(UiStrings.Msg_SmbAltHeaderKey, UiStrings.Msg_SmbAltHeader)
+                SMB_grd.Columns(7).ToolTipText = TextHelper.Localize(UiStrings.Msg_SmbAltTipKey, UiStrings.Msg_SmbAltTip)
 
             Case Else
                 SMB_grd.Columns(6).Visible = True
@@ -424,8 +424,8 @@ Partial Public Class frmMain
                 SendExWordCheckBox.Enabled = True
                 ReadExByteCheckBox.Enabled = True
                 ReadExWordCheckBox.Enabled = True
-                SMB_grd.Columns(7).HeaderText = AppState.Localize(UiStrings.Msg_SmbNameHeaderKey, UiStrings.Msg_SmbNameHeader)
-                SMB_grd.Columns(7).ToolTipText = AppState.Localize(UiStrings.Msg_SmbNameTipKey, UiStrings.Msg_SmbNameTip)
+                SMB_grd.Columns(7).HeaderText = TextHelper.Localize(UiStrings.Msg_SmbNameHeaderKey, UiStrings.Msg_SmbNameHeader)
+                SMB_grd.Columns(7).ToolTipText = TextHelper.Localize(UiStrings.Msg_SmbNameTipKey, UiStrings.Msg_SmbNameTip)
 
         End Select
         ' The panel is enabled only for indexes 0 to 2, i.e. Modes 2, 5 and 7. With no selection
@@ -437,7 +437,7 @@ Partial Public Class frmMain
     Private Function LoadUrlDetails() As Integer
         Select Case UCase(AppState.UrlConfig.Address)
             Case UiStrings.Msg_Auto
-                UrlAddrNameComboBox.Text = AppState.Localize(UiStrings.Msg_AutoKey, UiStrings.Msg_AutoText)
+                UrlAddrNameComboBox.Text = TextHelper.Localize(UiStrings.Msg_AutoKey, UiStrings.Msg_AutoText)
             Case Else
                 UrlAddrNameComboBox.Text = AppState.UrlConfig.Address
         End Select

@@ -2,7 +2,7 @@ Namespace Resources
 ''' <summary>
 ''' The program's table of UI texts: captions, messages, separators, format strings, file keys and
 ''' markers. Read-only; an alias reads the text it names, so texts that must agree stay equal.
-''' Where two texts are picked by language (TextHelper.ays, AppState.Localize),
+''' Where two texts are picked by language (TextHelper.Localize),
 ''' the first is English and the second Korean.
 ''' </summary>
 Module UiStrings
