@@ -128,7 +128,7 @@ Public Class UploadTargetTests
     Public Sub AddressEditorOpensOnType12DataBlocks()
         AppState.DeviceType = 12
         Try
-            ' SQL opens it as frmCellEditor, MQTT as AssistantForm, URL as cDRefer_World: the item
+            ' SQL, MQTT and URL all open frmCellEditor; the item
             ' is two columns left of the clicked value cell.
             For Each t In {(Targets(0), 4), (Targets(1), 6), (Targets(3), 5)}
                 Dim f = Choose(t.Item1.radio, t.Item1.grid)

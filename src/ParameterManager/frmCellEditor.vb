@@ -1,6 +1,5 @@
 Namespace ParameterManager
-''' <summary>Edits the current cell of the main form's focused grid (the type-12 address editor;
-''' My.Forms also names it AssistantForm and cDRefer_World).</summary>
+''' <summary>Edits the current cell of the main form's focused grid (the type-12 address editor).</summary>
 Public Class frmCellEditor
     Inherits Form
 
@@ -35,21 +34,4 @@ Public Class frmCellEditor
         Return result
     End Function
 End Class
-End Namespace
-
-Namespace My
-    Partial Friend Module MyProject
-        Partial Friend Class MyForms
-            Public ReadOnly Property AssistantForm As ParameterManager.frmCellEditor
-                Get
-                    Return frmCellEditor
-                End Get
-            End Property
-            Public ReadOnly Property cDRefer_World As ParameterManager.frmCellEditor
-                Get
-                    Return frmCellEditor
-                End Get
-            End Property
-        End Class
-    End Module
 End Namespace

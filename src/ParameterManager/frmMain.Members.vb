@@ -26,20 +26,12 @@ Partial Public Class frmMain
             Return Catalog.RowCount
         End Get
     End Property
-    Private ReadOnly Property mGV As Integer
-        Get
-            Return AppState.DeviceType
-        End Get
-    End Property
 
 
     ''' <summary>Header and tooltip of the address column for a device type, by its address mode.</summary>
-    Private Function appC(ByVal type As Integer) As AddressColumn
+    Private Function GetAddressColumn(ByVal type As Integer) As AddressColumn
         Return New AddressColumn With {.HeadingCol = UiStrings.AddressHeading(), .ToolTip = UiStrings.AddressTip(),
             .HeadingDis = UiStrings.AddressHeadingAlt(), .Tip = UiStrings.AddressTipAlt(), .visible = AppState.DeviceInfo(type).ProtocolMode}
-    End Function
-    Private Function appL(ByVal type As Integer) As AddressColumn
-        Return appC(type)
     End Function
 
 

@@ -208,8 +208,8 @@ Namespace ParameterManager
             ' The dialog is modal and appears only in DeviceType 12 when either marker occurs in that
             ' text.
             If AppState.DeviceType = 12 And _
-                ((InStr(st, UiStrings.AssistantMarker1()) > 0) Or (InStr(st, UiStrings.AssistantMarker2()) > 0)) Then
-                My.Forms.AssistantForm().ShowDialog()
+                ((InStr(st, UiStrings.EditorKeyA()) > 0) Or (InStr(st, UiStrings.EditorKeyB()) > 0)) Then
+                My.Forms.frmCellEditor.ShowDialog()
             End If
 
             tab = Nothing
@@ -571,8 +571,8 @@ Namespace ParameterManager
 
             Dim sDveAL As String = tab.Rows(ik).Cells(k - 2).Value.ToString
             If AppState.DeviceType = 12 And _
-               (InStr(sDveAL, UiStrings.AssistantMarker1()) > 0 Or InStr(sDveAL, UiStrings.AssistantMarker2()) > 0) Then
-                My.Forms.AssistantForm().ShowDialog()
+               (InStr(sDveAL, UiStrings.EditorKeyA()) > 0 Or InStr(sDveAL, UiStrings.EditorKeyB()) > 0) Then
+                My.Forms.frmCellEditor.ShowDialog()
             End If
 
             tab = Nothing

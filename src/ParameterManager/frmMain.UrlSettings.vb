@@ -489,9 +489,9 @@ Partial Public Class frmMain
 
 
         str = tmpDG1.Rows(Rows).Cells(Cols - 2).Value.ToString
-        If AppState.DeviceType = 12 And (InStr(str, UiStrings.ReferKeyA) > 0 Or InStr(str, UiStrings.ReferKeyB) > 0) Then
+        If AppState.DeviceType = 12 And (InStr(str, UiStrings.EditorKeyA) > 0 Or InStr(str, UiStrings.EditorKeyB) > 0) Then
 
-            My.Forms.cDRefer_World.ShowDialog()
+            My.Forms.frmCellEditor.ShowDialog()
 
         End If
 

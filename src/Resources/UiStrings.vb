@@ -484,10 +484,6 @@ Module UiStrings
     Public ReadOnly Property MsgNoParameter As String = ": this type needs a parameter."
     Public ReadOnly Property EditorKeyA As String = "DB"
     Public ReadOnly Property EditorKeyB As String = "UDT"
-    Public ReadOnly Property AssistantMarker1 As String = EditorKeyA
-    Public ReadOnly Property AssistantMarker2 As String = EditorKeyB
-    Public ReadOnly Property ReferKeyA As String = EditorKeyA
-    Public ReadOnly Property ReferKeyB As String = EditorKeyB
 
     ' ---- upload targets: MQTT
     Public ReadOnly Property MqttTitle As String = "MQTT"
