@@ -261,7 +261,7 @@ Partial Public Class frmMain
 
         rec.Src_Addr = Trim(dgv.Rows(rowIndex).Cells(6).Value.ToString())
         dgv.Rows(rowIndex).Cells(6).Value = rec.Src_Addr
-        If Len(rec.Src_Addr.ToString()) > 64 Then
+        If Len(rec.Src_Addr) > 64 Then
             AddInfor(2, rowIndex, UiStrings.MsgRowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgNameTooLong())
             Return -12
         End If
@@ -287,7 +287,7 @@ Partial Public Class frmMain
             rec.Name = cellText
         End If
 
-        If Len(rec.Name.ToString()) > 64 Then
+        If Len(rec.Name) > 64 Then
             AddInfor(2, rowIndex, UiStrings.MsgRowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgColumnNameTooLong())
             Return -12
         End If
@@ -314,7 +314,7 @@ Partial Public Class frmMain
             rec.LocalAddr = CUInt((Val(dgv.Rows(rowIndex).Cells(9).Value) Mod 256 + 256) Mod 256)
             ' Address is the index wrapped to 0..255 plus 2048, so it always lies in 2048..2303;
             ' e.g. "300" gives index 44 and address 2092.
-            rec.Addr = CInt(rec.LocalAddr + 2048)
+            rec.Addr = rec.LocalAddr + 2048
             ret = 10
         Else
             rec.Addr = CInt(Val(dgv.Rows(rowIndex).Cells(9).Value) Mod 256 + 2048)

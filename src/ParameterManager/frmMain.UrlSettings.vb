@@ -9,24 +9,24 @@ Partial Public Class frmMain
 
 
     Private Sub OnBrowseImportClick(sender As Object, e As EventArgs)
-        Dim fullPath As String = UiStrings.EmptyText
-        Dim locName As String = UiStrings.EmptyText
+        Dim fileName As String = UiStrings.EmptyText
+        Dim targetFolder As String = UiStrings.EmptyText
 
         GetOpenFileDialog().FileName = UiStrings.EmptyText
-        Dim dxser = GetOpenFileDialog()
-        dxser.Title = UiStrings.OpenFileTitle
-        dxser.Filter = UiStrings.ImportFileFilter
+        Dim openDialog = GetOpenFileDialog()
+        openDialog.Title = UiStrings.OpenFileTitle
+        openDialog.Filter = UiStrings.ImportFileFilter
 
         If AppState.StartDirectory = UiStrings.EmptyText Then
             AppState.StartDirectory = UiStrings.DefaultDirectory
         End If
         If AppState.UploadFilePath <> UiStrings.EmptyText Then
-            dxser.InitialDirectory = AppState.UploadFilePath
+            openDialog.InitialDirectory = AppState.UploadFilePath
         Else
-            dxser.InitialDirectory = AppState.StartDirectory
+            openDialog.InitialDirectory = AppState.StartDirectory
         End If
 
-        dxser = Nothing
+        openDialog = Nothing
 
         If GetOpenFileDialog().ShowDialog() = DialogResult.OK Then
 
@@ -40,28 +40,28 @@ Partial Public Class frmMain
             If fi.Length \ 1024 > 1024 Then
                 AddInfor(2, 0, UiStrings.FileTooLargeMessage & AppState.UploadFilePath)
             Else
-                fullPath = AppState.GetFileName(AppState.UploadFilePath)
-                Dim lwchar As String = LCase(fullPath)
+                fileName = AppState.GetFileName(AppState.UploadFilePath)
+                Dim lowerName As String = LCase(fileName)
 
-                If InStr(lwchar, UiStrings.FileKeyA) > 0 Then
-                    locName = UiStrings.ImportFolderA
+                If InStr(lowerName, UiStrings.FileKeyA) > 0 Then
+                    targetFolder = UiStrings.ImportFolderA
                 End If
 
                 ' When both keys appear, this later match wins. When neither matches, the folder
                 ' name stays empty and the import still runs.
-                If InStr(lwchar, UiStrings.FileKeyB) > 0 Then
-                    locName = UiStrings.ImportFolderB
+                If InStr(lowerName, UiStrings.FileKeyB) > 0 Then
+                    targetFolder = UiStrings.ImportFolderB
                 End If
 
                 ' The grid is cleared before the transfer, so it stays empty if the transfer
                 ' fails.
                 GetImportGrid().Rows.Clear()
 
-                Dim rtn As String = FileFtpToBox(AppState.UploadFilePath, locName, UiStrings.EmptyText, False)
+                Dim rtn As String = FileFtpToBox(AppState.UploadFilePath, targetFolder, UiStrings.EmptyText, False)
                 If rtn = UiStrings.SuccessResult Then
-                    AddInfor(0, 0, UiStrings.ImportMessagePrefix & fullPath & UiStrings.ImportSucceededSuffix)
+                    AddInfor(0, 0, UiStrings.ImportMessagePrefix & fileName & UiStrings.ImportSucceededSuffix)
                 Else
-                    AddInfor(2, 0, UiStrings.ImportMessagePrefix & fullPath & UiStrings.ErrorSeparator & rtn)
+                    AddInfor(2, 0, UiStrings.ImportMessagePrefix & fileName & UiStrings.ErrorSeparator & rtn)
                 End If
             End If
         End If
@@ -79,24 +79,24 @@ Partial Public Class frmMain
 
 
     Private Sub OnBrowseImportAltClick(sender As Object, e As EventArgs)
-        Dim fullPath As String = UiStrings.EmptyText
-        Dim locName As String = UiStrings.EmptyText
+        Dim fileName As String = UiStrings.EmptyText
+        Dim targetFolder As String = UiStrings.EmptyText
 
         GetOpenFileDialog().FileName = UiStrings.EmptyText
-        Dim dxser = GetOpenFileDialog()
-        dxser.Title = UiStrings.OpenFileTitle
-        dxser.Filter = UiStrings.AltImportFileFilter
+        Dim openDialog = GetOpenFileDialog()
+        openDialog.Title = UiStrings.OpenFileTitle
+        openDialog.Filter = UiStrings.AltImportFileFilter
 
         If AppState.StartDirectory = UiStrings.EmptyText Then
             AppState.StartDirectory = UiStrings.DefaultDirectory
         End If
         If AppState.UploadFilePath <> UiStrings.EmptyText Then
-            dxser.InitialDirectory = AppState.UploadFilePath
+            openDialog.InitialDirectory = AppState.UploadFilePath
         Else
-            dxser.InitialDirectory = AppState.StartDirectory
+            openDialog.InitialDirectory = AppState.StartDirectory
         End If
 
-        dxser = Nothing
+        openDialog = Nothing
 
         If GetOpenFileDialog().ShowDialog() = DialogResult.OK Then
 
@@ -107,24 +107,24 @@ Partial Public Class frmMain
             If fi.Length \ 1024 > 1024 Then
                 AddInfor(2, 0, UiStrings.FileTooLargeMessage & AppState.UploadFilePath)
             Else
-                fullPath = AppState.GetFileName(AppState.UploadFilePath)
-                Dim lwchar As String = LCase(fullPath)
+                fileName = AppState.GetFileName(AppState.UploadFilePath)
+                Dim lowerName As String = LCase(fileName)
 
-                If InStr(lwchar, UiStrings.FileKeyA) > 0 Then
-                    locName = UiStrings.ImportFolderC
+                If InStr(lowerName, UiStrings.FileKeyA) > 0 Then
+                    targetFolder = UiStrings.ImportFolderC
                 End If
 
-                If InStr(lwchar, UiStrings.FileKeyC) > 0 Then
-                    locName = UiStrings.ImportFolderC
+                If InStr(lowerName, UiStrings.FileKeyC) > 0 Then
+                    targetFolder = UiStrings.ImportFolderC
                 End If
 
                 GetImportGrid().Rows.Clear()
 
-                Dim rtn As String = FileFtpToBox(AppState.UploadFilePath, locName, UiStrings.EmptyText, False)
+                Dim rtn As String = FileFtpToBox(AppState.UploadFilePath, targetFolder, UiStrings.EmptyText, False)
                 If rtn = UiStrings.SuccessResult Then
-                    AddInfor(0, 0, UiStrings.AltImportMessagePrefix & fullPath & UiStrings.ImportSucceededSuffix)
+                    AddInfor(0, 0, UiStrings.AltImportMessagePrefix & fileName & UiStrings.ImportSucceededSuffix)
                 Else
-                    AddInfor(2, 0, UiStrings.AltImportMessagePrefix & fullPath & UiStrings.ErrorSeparator & rtn)
+                    AddInfor(2, 0, UiStrings.AltImportMessagePrefix & fileName & UiStrings.ErrorSeparator & rtn)
                 End If
             End If
         End If
@@ -161,33 +161,33 @@ Partial Public Class frmMain
 
         End If
 
-        Dim calLocId As String = Trim(GetUrlAddrNameComboBox().Text)
-        calLocId = Replace(calLocId, UiStrings.ReplaceCharA, UiStrings.SeparatorChar)
-        calLocId = Replace(calLocId, UiStrings.ReplaceCharB, UiStrings.SeparatorChar)
-        calLocId = Replace(calLocId, UiStrings.ReplaceCharC, UiStrings.SeparatorChar)
+        Dim addressName As String = Trim(GetUrlAddrNameComboBox().Text)
+        addressName = Replace(addressName, UiStrings.ReplaceCharA, UiStrings.SeparatorChar)
+        addressName = Replace(addressName, UiStrings.ReplaceCharB, UiStrings.SeparatorChar)
+        addressName = Replace(addressName, UiStrings.ReplaceCharC, UiStrings.SeparatorChar)
 
-        GetUrlAddrNameComboBox().Text = calLocId
+        GetUrlAddrNameComboBox().Text = addressName
         ' The length limit also follows the previously stored ID: 128 characters when it is 0,
         ' otherwise 64.
         If AppState.UrlConfig.SerialLine = 0 Then
 
-            If Len(calLocId) > 128 Then
+            If Len(addressName) > 128 Then
                 AddInfor(2, 0, UiStrings.NameTooLong128Message)
                 Return -17
             End If
         Else
 
-            If Len(calLocId) > 64 Then
+            If Len(addressName) > 64 Then
                 AddInfor(2, 0, UiStrings.NameTooLong64Message)
                 Return -17
             End If
         End If
         ' The key can appear anywhere in the name. The whole name is then replaced after the
         ' length check, so the default name is never length-checked.
-        If InStr(calLocId, UiStrings.ReservedNameKey) > 0 Then
-            calLocId = UiStrings.DefaultItemName
+        If InStr(addressName, UiStrings.ReservedNameKey) > 0 Then
+            addressName = UiStrings.DefaultItemName
         End If
-        AppState.UrlConfig.Address = calLocId
+        AppState.UrlConfig.Address = addressName
 
         If Trim(GetRecvTimeBox().Text) = UiStrings.EmptyText Then
             ' An empty box falls back to 100. The fields below default to 10 and 241 in the same
@@ -245,94 +245,94 @@ Partial Public Class frmMain
     ''' code is returned. Without a grid argument, the URL grid is used and any pending edit is
     ''' committed first.
     ''' </summary>
-    Private Function ReadGridRowIntoEntry(ByVal rNum As Integer, ByRef rItem As AppState.GridRecord, Optional ByVal tDG1 As DataGridView = Nothing, Optional ByVal SerIn As Integer = 0) As Integer
+    Private Function ReadGridRowIntoEntry(ByVal rowIndex As Integer, ByRef rItem As AppState.GridRecord, Optional ByVal grid As DataGridView = Nothing, Optional ByVal deviceNumber As Integer = 0) As Integer
         Dim item As AppState.GridRecord = New AppState.GridRecord
         Dim cellNo As Integer
-        Dim strname As String = UiStrings.EmptyText
-        Dim str As String
+        Dim paramText As String = UiStrings.EmptyText
+        Dim rowType As String
 
-        Dim tDG11 As DataGridView
-        Dim rIsSer As Boolean = False
+        Dim dgv As DataGridView
+        Dim repair As Boolean = False
 
-        If IsNothing(tDG1) Then
-            tDG11 = New DataGridView
-            tDG11 = GetUrlGrid()
-            tDG11.EndEdit()
+        If IsNothing(grid) Then
+            dgv = New DataGridView
+            dgv = GetUrlGrid()
+            dgv.EndEdit()
 
         Else
-            tDG11 = tDG1
-            rIsSer = True
+            dgv = grid
+            repair = True
 
         End If
 
         ' Column 0 is always overwritten with the 1-based row number.
-        tDG11.Rows(rNum).Cells(0).Value = Format(rNum + 1, UiStrings.RowNumberFormat)
+        dgv.Rows(rowIndex).Cells(0).Value = Format(rowIndex + 1, UiStrings.RowNumberFormat)
 
         'form item type
-        If IsNothing(tDG11.Rows(rNum).Cells(1).Value) Then
-            AddInfor(2, rNum, UiStrings.RowPrefix & (rNum + 1).ToString & UiStrings.TypeMissingMessage)
+        If IsNothing(dgv.Rows(rowIndex).Cells(1).Value) Then
+            AddInfor(2, rowIndex, UiStrings.RowPrefix & (rowIndex + 1).ToString & UiStrings.TypeMissingMessage)
             Return -1
         Else
-            str = Trim(tDG11.Rows(rNum).Cells(1).Value.ToString)
+            rowType = Trim(dgv.Rows(rowIndex).Cells(1).Value.ToString)
             ' Each type string maps to a fixed ValueType and GBDisType pair. Any other text
             ' rejects the row.
-            If str = AppState.UrlTypeNames(4) Then
+            If rowType = AppState.UrlTypeNames(4) Then
                 item.Direction = 0
                 item.Kind = 0
 
-            ElseIf str = AppState.UrlTypeNames(10) Then
+            ElseIf rowType = AppState.UrlTypeNames(10) Then
                 item.Direction = 1
                 item.Kind = 1
 
-            ElseIf str = AppState.UrlTypeNames(8) Then
+            ElseIf rowType = AppState.UrlTypeNames(8) Then
                 item.Direction = 1
                 item.Kind = 2
 
-            ElseIf str = AppState.UrlTypeNames(2) Then
+            ElseIf rowType = AppState.UrlTypeNames(2) Then
                 item.Direction = 0
                 item.Kind = 4
 
-            ElseIf str = AppState.UrlTypeNames(7) Then
+            ElseIf rowType = AppState.UrlTypeNames(7) Then
                 item.Direction = 1
                 item.Kind = 6
 
-            ElseIf str = AppState.UrlTypeNames(1) Then
+            ElseIf rowType = AppState.UrlTypeNames(1) Then
                 item.Direction = 0
                 item.Kind = 3
 
-            ElseIf str = AppState.UrlTypeNames(5) Then
+            ElseIf rowType = AppState.UrlTypeNames(5) Then
                 item.Direction = 0
                 item.Kind = 5
 
-            ElseIf str = AppState.UrlTypeNames(0) Then
+            ElseIf rowType = AppState.UrlTypeNames(0) Then
                 item.Direction = 1
                 item.Kind = 7
 
-            ElseIf str = AppState.UrlTypeNames(11) Then
+            ElseIf rowType = AppState.UrlTypeNames(11) Then
                 item.Direction = 0
                 item.Kind = 8
 
-            ElseIf str = AppState.UrlTypeNames(12) Then
+            ElseIf rowType = AppState.UrlTypeNames(12) Then
                 item.Direction = 1
                 item.Kind = 9
 
-            ElseIf str = AppState.UrlTypeNames(13) Then
+            ElseIf rowType = AppState.UrlTypeNames(13) Then
                 item.Direction = 0
                 item.Kind = 10
 
-            ElseIf str = AppState.UrlTypeNames(6) Then
+            ElseIf rowType = AppState.UrlTypeNames(6) Then
                 item.Direction = 0
                 item.Kind = 11
 
-            ElseIf str = AppState.UrlTypeNames(3) Then
+            ElseIf rowType = AppState.UrlTypeNames(3) Then
                 item.Direction = 1
                 item.Kind = 12
 
-            ElseIf str = AppState.UrlTypeNames(9) Then
+            ElseIf rowType = AppState.UrlTypeNames(9) Then
                 item.Direction = 1
                 item.Kind = 13
             Else
-                AddInfor(2, rNum, UiStrings.RowPrefix & (rNum + 1).ToString & UiStrings.TypeInvalidMessage)
+                AddInfor(2, rowIndex, UiStrings.RowPrefix & (rowIndex + 1).ToString & UiStrings.TypeInvalidMessage)
                 Return -1
 
             End If
@@ -340,26 +340,26 @@ Partial Public Class frmMain
         End If
 
         'PName
-        If IsNothing(tDG11.Rows(rNum).Cells(2).Value) Then
-            AddInfor(2, rNum, UiStrings.RowPrefix & (rNum + 1).ToString & UiStrings.NameMissingMessage)
+        If IsNothing(dgv.Rows(rowIndex).Cells(2).Value) Then
+            AddInfor(2, rowIndex, UiStrings.RowPrefix & (rowIndex + 1).ToString & UiStrings.NameMissingMessage)
             Return -1
         Else
             ' A blank name is replaced by the prefix plus the row number. That generated name must
             ' still pass the ID check below.
-            If Trim(tDG11.Rows(rNum).Cells(2).Value.ToString) = UiStrings.EmptyText Then
-                tDG11.Rows(rNum).Cells(2).Value = UiStrings.DefaultParamNamePrefix & (rNum + 1).ToString
+            If Trim(dgv.Rows(rowIndex).Cells(2).Value.ToString) = UiStrings.EmptyText Then
+                dgv.Rows(rowIndex).Cells(2).Value = UiStrings.DefaultParamNamePrefix & (rowIndex + 1).ToString
             End If
 
-            If Not AppState.IsValidIdentifier(Trim(tDG11.Rows(rNum).Cells(2).Value.ToString)) Then
-                AddInfor(2, rNum, UiStrings.RowPrefix & (rNum + 1).ToString & UiStrings.NameInvalidMessage)
+            If Not AppState.IsValidIdentifier(Trim(dgv.Rows(rowIndex).Cells(2).Value.ToString)) Then
+                AddInfor(2, rowIndex, UiStrings.RowPrefix & (rowIndex + 1).ToString & UiStrings.NameInvalidMessage)
                 Return -5
             End If
             ' The trimmed name is written back so the grid matches the stored record.
-            item.Name = Trim(tDG11.Rows(rNum).Cells(2).Value)
-            tDG11.Rows(rNum).Cells(2).Value = item.Name
+            item.Name = Trim(dgv.Rows(rowIndex).Cells(2).Value)
+            dgv.Rows(rowIndex).Cells(2).Value = item.Name
 
-            If Len(item.Name.ToString) > 64 Then
-                AddInfor(2, rNum, UiStrings.RowPrefix & (rNum + 1).ToString & UiStrings.NameTooLongMessage)
+            If Len(item.Name) > 64 Then
+                AddInfor(2, rowIndex, UiStrings.RowPrefix & (rowIndex + 1).ToString & UiStrings.NameTooLongMessage)
                 Return -3
             End If
 
@@ -367,7 +367,7 @@ Partial Public Class frmMain
 
 
         'get bItemID
-        cellNo = ValidateAndParseRow(tDG11, 4, rNum, 3, rIsSer, item)
+        cellNo = ValidateAndParseRow(dgv, 4, rowIndex, 3, repair, item)
         ' A negative result from the row parser is passed through unchanged as this method's code.
         If cellNo < 0 Then
             Return cellNo
@@ -379,43 +379,43 @@ Partial Public Class frmMain
         End If
 
         'get ULTId
-        If IsNothing(tDG11.Rows(rNum).Cells(7).Value) Then
-            AddInfor(2, rNum, UiStrings.RowPrefix & (rNum + 1).ToString & UiStrings.LengthTypeMissingMessage)
+        If IsNothing(dgv.Rows(rowIndex).Cells(7).Value) Then
+            AddInfor(2, rowIndex, UiStrings.RowPrefix & (rowIndex + 1).ToString & UiStrings.LengthTypeMissingMessage)
             Return -4
         Else
-            item.Enable = AppState.ParseDataType(tDG11.Rows(rNum).Cells(7).Value.ToString)
+            item.Enable = AppState.ParseDataType(dgv.Rows(rowIndex).Cells(7).Value.ToString)
         End If
 
         'get bit start and len
-        If IsNothing(tDG11.Rows(rNum).Cells(8).Value) Then
-            tDG11.Rows(rNum).Cells(8).Value = UiStrings.EmptyText
+        If IsNothing(dgv.Rows(rowIndex).Cells(8).Value) Then
+            dgv.Rows(rowIndex).Cells(8).Value = UiStrings.EmptyText
         End If
         ' Only the text after the last separator is kept in cell 8. For example, "x" + separator +
         ' "12" leaves "12".
-        Dim tempstr() As String = Split(tDG11.Rows(rNum).Cells(8).Value.ToString, UiStrings.SeparatorChar)
-        If UBound(tempstr) >= 0 Then
-            tDG11.Rows(rNum).Cells(8).Value = tempstr(UBound(tempstr))
+        Dim parts() As String = Split(dgv.Rows(rowIndex).Cells(8).Value.ToString, UiStrings.SeparatorChar)
+        If UBound(parts) >= 0 Then
+            dgv.Rows(rowIndex).Cells(8).Value = parts(UBound(parts))
         End If
 
         ' The column layout depends on the cell count. With fewer than 12 cells, cell 8 holds the
         ' bit length, the start is that length plus 2048, and the flag is in cell 9. Otherwise
         ' cell 8 is the start, cell 9 the length, and the flag is in cell 10.
-        If tDG11.Rows(rNum).Cells.Count < 12 Then
+        If dgv.Rows(rowIndex).Cells.Count < 12 Then
             ' Example: "300" gives 300 Mod 256 = 44 and a start of 2092. Non-numeric text gives 0
             ' and a start of 2048.
-            item.LocalAddr = Val(tDG11.Rows(rNum).Cells(8).Value) Mod 256
+            item.LocalAddr = Val(dgv.Rows(rowIndex).Cells(8).Value) Mod 256
             item.Addr = item.LocalAddr + 2048
 
             cellNo = 9
         Else
-            item.Addr = Val(tDG11.Rows(rNum).Cells(8).Value) Mod 256 + 2048
+            item.Addr = Val(dgv.Rows(rowIndex).Cells(8).Value) Mod 256 + 2048
 
-            ' For SerIn between 101 and 199, cell 8 supplies both the start and the length.
-            If SerIn > 100 And SerIn < 200 Then
-                item.LocalAddr = Val(tDG11.Rows(rNum).Cells(8).Value) Mod 256
+            ' For deviceNumber between 101 and 199, cell 8 supplies both the start and the length.
+            If deviceNumber > 100 And deviceNumber < 200 Then
+                item.LocalAddr = Val(dgv.Rows(rowIndex).Cells(8).Value) Mod 256
 
             Else
-                item.LocalAddr = Val(tDG11.Rows(rNum).Cells(9).Value) Mod 256
+                item.LocalAddr = Val(dgv.Rows(rowIndex).Cells(9).Value) Mod 256
             End If
             cellNo = 10
 
@@ -423,7 +423,7 @@ Partial Public Class frmMain
 
 
         'get Mult
-        If CBool(tDG11.Rows(rNum).Cells(cellNo).Value) Then
+        If CBool(dgv.Rows(rowIndex).Cells(cellNo).Value) Then
             item.Enabled = 1
         Else
             item.Enabled = 0
@@ -433,7 +433,7 @@ Partial Public Class frmMain
             item.Enabled = 1
         End If
 
-        tDG11.Rows(rNum).Cells(cellNo).Value = item.Enabled
+        dgv.Rows(rowIndex).Cells(cellNo).Value = item.Enabled
 
         If item.Enabled <> 0 Then
             ' The count rises before the default value is checked, so a row that fails below still
@@ -443,21 +443,21 @@ Partial Public Class frmMain
 
         'get default values
         cellNo += 1
-        If IsNothing(tDG11.Rows(rNum).Cells(cellNo).Value) Then
-            tDG11.Rows(rNum).Cells(cellNo).Value = UiStrings.EmptyText
+        If IsNothing(dgv.Rows(rowIndex).Cells(cellNo).Value) Then
+            dgv.Rows(rowIndex).Cells(cellNo).Value = UiStrings.EmptyText
 
         End If
 
         ' Only display type 10 requires a default value. Other types pass an empty value on to
         ' ParseParameter.
-        If item.Kind = 10 And Trim(tDG11.Rows(rNum).Cells(cellNo).Value) = UiStrings.EmptyText Then
-            AddInfor(2, rNum, UiStrings.RowPrefix & (rNum + 1).ToString & UiStrings.DefaultValueMissingMessage)
+        If item.Kind = 10 And Trim(dgv.Rows(rowIndex).Cells(cellNo).Value) = UiStrings.EmptyText Then
+            AddInfor(2, rowIndex, UiStrings.RowPrefix & (rowIndex + 1).ToString & UiStrings.DefaultValueMissingMessage)
             Return -11
         Else
-            strname = Trim(tDG11.Rows(rNum).Cells(cellNo).Value.ToString)
+            paramText = Trim(dgv.Rows(rowIndex).Cells(cellNo).Value.ToString)
 
             ' Any negative result from ParseParameter is reported as -12.
-            If ParseParameter(rNum, strname, item) < 0 Then
+            If ParseParameter(rowIndex, paramText, item) < 0 Then
                 Return -12
             Else
                 rItem = item
@@ -467,80 +467,80 @@ Partial Public Class frmMain
     End Function
 
     Private Sub OnGridCellClick2(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
-        Dim tmpDG1 As DataGridView = GetUrlGrid()
-        Dim Rows As Integer
-        Dim Cols As Integer
-        Dim str As String
+        Dim dgv As DataGridView = GetUrlGrid()
+        Dim row As Integer
+        Dim col As Integer
+        Dim cellText As String
 
-        If tmpDG1.Rows.Count < 1 Then Return
+        If dgv.Rows.Count < 1 Then Return
 
 
-        Rows = tmpDG1.CurrentCell.RowIndex
-        Cols = tmpDG1.CurrentCell.ColumnIndex
+        row = dgv.CurrentCell.RowIndex
+        col = dgv.CurrentCell.ColumnIndex
 
-        If (Rows < 0 Or Cols < 0) = True Then
+        If (row < 0 Or col < 0) = True Then
             Return
         End If
 
         ' Only clicks in column 5 act. The value tested is two columns to the left, in column 3.
-        If Cols <> 5 Then Return
+        If col <> 5 Then Return
 
-        If IsNothing(tmpDG1.Rows(Rows).Cells(Cols - 2).Value) Then Return
+        If IsNothing(dgv.Rows(row).Cells(col - 2).Value) Then Return
 
 
-        str = tmpDG1.Rows(Rows).Cells(Cols - 2).Value.ToString
-        If AppState.DeviceType = 12 And (InStr(str, UiStrings.EditorKeyA) > 0 Or InStr(str, UiStrings.EditorKeyB) > 0) Then
+        cellText = dgv.Rows(row).Cells(col - 2).Value.ToString
+        If AppState.DeviceType = 12 And (InStr(cellText, UiStrings.EditorKeyA) > 0 Or InStr(cellText, UiStrings.EditorKeyB) > 0) Then
 
             My.Forms.frmCellEditor.ShowDialog()
 
         End If
 
-        tmpDG1 = Nothing
+        dgv = Nothing
 
     End Sub
 
     Private Sub OnGridEditingStarted(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellCancelEventArgs)
-        Dim tDG1 As DataGridView = GetUrlGrid()
-        Dim Rows As Integer
-        Dim Cols As Integer
+        Dim dgv As DataGridView = GetUrlGrid()
+        Dim row As Integer
+        Dim col As Integer
 
-        If tDG1.Rows.Count < 1 Then Return
+        If dgv.Rows.Count < 1 Then Return
 
-        Rows = tDG1.CurrentCell.RowIndex
-        Cols = tDG1.CurrentCell.ColumnIndex
+        row = dgv.CurrentCell.RowIndex
+        col = dgv.CurrentCell.ColumnIndex
 
-        If (Rows < 0 Or Cols < 0) = False Then
+        If (row < 0 Or col < 0) = False Then
             ' The edited cell gets size 10, and a content click sets it back to 9.
-            tDG1.Rows(Rows).Cells(Cols).Style.Font = New Font(UiStrings.GridFontName, 10)
+            dgv.Rows(row).Cells(col).Style.Font = New Font(UiStrings.GridFontName, 10)
         End If
 
 
-        tDG1 = Nothing
+        dgv = Nothing
     End Sub
 
     Private Sub OnGridCellContentClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
-        Dim tDG1 As DataGridView = GetUrlGrid()
-        Dim Rows As Integer
-        Dim Cols As Integer
+        Dim dgv As DataGridView = GetUrlGrid()
+        Dim row As Integer
+        Dim col As Integer
 
 
-        If tDG1.Rows.Count < 1 Then Return
+        If dgv.Rows.Count < 1 Then Return
 
-        If tDG1.Rows.Count >= 1 Then
+        If dgv.Rows.Count >= 1 Then
             ' Cells are normalized before the current cell is read.
-            NormalizeRowCells(tDG1, 3)
-            SetUrlGrid(tDG1)
+            NormalizeRowCells(dgv, 3)
+            SetUrlGrid(dgv)
         End If
 
-        Rows = tDG1.CurrentCell.RowIndex
-        Cols = tDG1.CurrentCell.ColumnIndex
+        row = dgv.CurrentCell.RowIndex
+        col = dgv.CurrentCell.ColumnIndex
 
-        If (Rows < 0 Or Cols < 0) = False Then
-            tDG1.Rows(Rows).Cells(Cols).Style.Font = New Font(UiStrings.GridFontName, 9)
+        If (row < 0 Or col < 0) = False Then
+            dgv.Rows(row).Cells(col).Style.Font = New Font(UiStrings.GridFontName, 9)
         End If
 
 
-        tDG1 = Nothing
+        dgv = Nothing
 
     End Sub
 
