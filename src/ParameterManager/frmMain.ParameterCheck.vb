@@ -22,12 +22,12 @@ Partial Public Class frmMain
 
         Dim m As Integer
         Dim n As Integer
-        Dim sTmp() As String
+        Dim parts() As String
         Dim Index As Integer
-        Dim iRtn As Integer = 0
-        Dim PrintIP(1) As Integer
-        Dim WarnIP(2) As String
-        Dim sIP As String
+        Dim result As Integer = 0
+        Dim portNumbers(1) As Integer
+        Dim ipPrefixes(2) As String
+        Dim paramName As String
         Dim GroupIndex As Integer
 
         ' Commits the cell being edited so its value is included in the check.
@@ -38,17 +38,17 @@ Partial Public Class frmMain
 
             ' Column 1 holds the group name, then the parameter name, and sometimes a third part
             ' that is joined back onto the name.
-            sTmp = Split(GetParameterGrid().Rows(m).Cells(1).Value, UiStrings.Separator())
-            'sTmp(0) -> Groups에서 검색
+            parts = Split(GetParameterGrid().Rows(m).Cells(1).Value, UiStrings.Separator())
+            'parts(0) -> Groups에서 검색
             For n = 0 To AppState.GroupCount - 1
-                If sTmp(0).Trim = Catalog.Groups(n).Name Then GroupIndex = n 'Index Save
+                If parts(0).Trim = Catalog.Groups(n).Name Then GroupIndex = n 'Index Save
             Next
 
             If GroupIndex >= 0 Then
-                'sTmp(1) -> 파라메타 이름 temp(2) -> 값 분리
-                If UBound(sTmp) = 2 Then sIP = sTmp(1).Trim & UiStrings.Separator() & sTmp(2).Trim Else sIP = sTmp(1).Trim
+                'parts(1) -> 파라메타 이름 parts(2) -> 값 분리
+                If UBound(parts) = 2 Then paramName = parts(1).Trim & UiStrings.Separator() & parts(2).Trim Else paramName = parts(1).Trim
 
-                If sIP = UiStrings.ParamAlias() Then sIP = UiStrings.ParamAliasTarget()
+                If paramName = UiStrings.ParamAlias() Then paramName = UiStrings.ParamAliasTarget()
 
                 For n = 0 To UBound(Catalog.Groups(GroupIndex).Entries)
                     ' Alternate separators are normalised before any splitting below, so the value
@@ -62,20 +62,20 @@ Partial Public Class frmMain
                         ' Except for DeviceType 18, only the text after the last separator is kept as
                         ' the computer name.
                         If AppState.DeviceType <> 18 Then
-                            sTmp = Split(GetParameterGrid().Rows(m).Cells(2).Value.ToString, UiStrings.Separator())
-                            If UBound(sTmp) >= 0 Then GetParameterGrid().Rows(m).Cells(2).Value = sTmp(UBound(sTmp))
+                            parts = Split(GetParameterGrid().Rows(m).Cells(2).Value.ToString, UiStrings.Separator())
+                            If UBound(parts) >= 0 Then GetParameterGrid().Rows(m).Cells(2).Value = parts(UBound(parts))
 
                         End If
                     End If
 
-                    If sIP = Catalog.Groups(GroupIndex).Entries(n).Name Then
+                    If paramName = Catalog.Groups(GroupIndex).Entries(n).Name Then
 
                         ' A parameter without a choice list stores the raw cell text. With a list
                         ' it stores the index of the matching entry, and if nothing matches, Value
                         ' keeps its previous value.
                         If IsNothing(Catalog.Groups(GroupIndex).Entries(n).Options) Then 'Options
 
-                            If InStr(sIP, UiStrings.ChannelKey(), CompareMethod.Binary) > 0 Then
+                            If InStr(paramName, UiStrings.ChannelKey(), CompareMethod.Binary) > 0 Then
                                 ' Channel values below 50 are raised to 50.
                                 If Val(GetParameterGrid().Rows(m).Cells(2).Value) < 50 Then GetParameterGrid().Rows(m).Cells(2).Value = 50
                             End If
@@ -88,35 +88,35 @@ Partial Public Class frmMain
                             Next
                         End If
 
-                        If sIP = UiStrings.PrinterPortName() Then
+                        If paramName = UiStrings.PrinterPortName() Then
                             ' A missing or non-positive printer port defaults to 102. A valid port
                             ' is 1 to 65535 and not 7001.
                             If Val(Catalog.Groups(GroupIndex).Entries(n).Value) <= 0 Then Catalog.Groups(GroupIndex).Entries(n).Value = 102
-                            PrintIP(0) = Val(Catalog.Groups(GroupIndex).Entries(n).Value)
-                            If PrintIP(0) <= 0 Or PrintIP(0) > 65535 Or PrintIP(0) = 7001 Then
+                            portNumbers(0) = Val(Catalog.Groups(GroupIndex).Entries(n).Value)
+                            If portNumbers(0) <= 0 Or portNumbers(0) > 65535 Or portNumbers(0) = 7001 Then
                                 AddInfor(2, m * Catalog.RowCount + n, UiStrings.PrinterPortError())
-                                iRtn = -1
+                                result = -1
                             End If
                         End If
 
-                        If sIP = UiStrings.ScanPortName() Then
+                        If paramName = UiStrings.ScanPortName() Then
                             ' A missing or non-positive scan port defaults to 502, with the same
                             ' range and 7001 exclusion as the printer port.
                             If Val(Catalog.Groups(GroupIndex).Entries(n).Value) <= 0 Then Catalog.Groups(GroupIndex).Entries(n).Value = 502
-                            PrintIP(1) = Val(Catalog.Groups(GroupIndex).Entries(n).Value)
-                            If PrintIP(1) <= 0 Or PrintIP(1) > 65535 Or PrintIP(1) = 7001 Then
+                            portNumbers(1) = Val(Catalog.Groups(GroupIndex).Entries(n).Value)
+                            If portNumbers(1) <= 0 Or portNumbers(1) > 65535 Or portNumbers(1) = 7001 Then
                                 AddInfor(2, m * Catalog.RowCount + n, UiStrings.ScanPortError())
-                                iRtn = -1
+                                result = -1
                             End If
                         End If
 
-                        If InStr(sIP, UiStrings.HostNameKey()) > 0 Then
+                        If InStr(paramName, UiStrings.HostNameKey()) > 0 Then
                             ' Host-name warnings apply only when the value is 1, the alarm grid is
                             ' empty and DeviceType is neither 0 nor 6.
                             If Val(Catalog.Groups(GroupIndex).Entries(n).Value) = 1 And GetAlarmGrid().Rows.Count < 1 And AppState.DeviceType <> 6 _
                                         And AppState.DeviceType <> 0 Then
-                                If sIP = UiStrings.PcNameParam() Then AddInfor(1, m * Catalog.RowCount + n, UiStrings.PcNameWarn())
-                                If sIP = UiStrings.DeviceNameParam() Then AddInfor(1, m * Catalog.RowCount + n, UiStrings.DeviceNameWarn())
+                                If paramName = UiStrings.PcNameParam() Then AddInfor(1, m * Catalog.RowCount + n, UiStrings.PcNameWarn())
+                                If paramName = UiStrings.DeviceNameParam() Then AddInfor(1, m * Catalog.RowCount + n, UiStrings.DeviceNameWarn())
                             End If
                         End If
 
@@ -124,7 +124,7 @@ Partial Public Class frmMain
                         ' must never be the group's first entry. It is forced to 0 when that one
                         ' is 1 with SMB mode index 3 and the error log unchecked, or when that one
                         ' is 3 or more.
-                        If InStr(sIP, UiStrings.CsvDateKey()) > 0 Then
+                        If InStr(paramName, UiStrings.CsvDateKey()) > 0 Then
 
                             If Val(Catalog.Groups(GroupIndex).Entries(n - 1).Value) = 1 And GetSmbModeComboBox().SelectedIndex = 3 And GetErrLogCheckBox().Checked = False Then
                                 Catalog.Groups(GroupIndex).Entries(n).Value = 0
@@ -135,8 +135,8 @@ Partial Public Class frmMain
                             End If
 
                             If Catalog.Groups(GroupIndex).Entries(n).Value = 0 Then
-                                If sIP = UiStrings.CustomerIdParam() Then AddInfor(1, m * Catalog.RowCount + n, UiStrings.CustomerIdWarn())
-                                If sIP = UiStrings.GroupIdParam() Then AddInfor(1, m * Catalog.RowCount + n, UiStrings.GroupIdWarn())
+                                If paramName = UiStrings.CustomerIdParam() Then AddInfor(1, m * Catalog.RowCount + n, UiStrings.CustomerIdWarn())
+                                If paramName = UiStrings.GroupIdParam() Then AddInfor(1, m * Catalog.RowCount + n, UiStrings.GroupIdWarn())
                             End If
                             Exit For
                         End If
@@ -147,21 +147,21 @@ Partial Public Class frmMain
                     End If
                 Next
                 ' The first port error stops the row scan, and the later checks are skipped.
-                If iRtn < 0 Then Exit For
+                If result < 0 Then Exit For
             End If
 
         Next m
 
-        If iRtn < 0 Then ValidateParameterGrid = iRtn : Exit Function
+        If result < 0 Then ValidateParameterGrid = result : Exit Function
 
         ' Printer and scan ports may not share a number on ServerOs 1. A 0 means that port row was
         ' never matched, so it is not compared.
-        If PrintIP(0) = PrintIP(1) And PrintIP(0) <> 0 And AppState.ServerOs = 1 Then
-            AddInfor(2, m * Catalog.RowCount + n, UiStrings.RealPortError() & PrintIP(0).ToString)
-            iRtn = -1
+        If portNumbers(0) = portNumbers(1) And portNumbers(0) <> 0 And AppState.ServerOs = 1 Then
+            AddInfor(2, m * Catalog.RowCount + n, UiStrings.RealPortError() & portNumbers(0).ToString)
+            result = -1
         End If
 
-        If iRtn < 0 Then ValidateParameterGrid = iRtn : Exit Function
+        If result < 0 Then ValidateParameterGrid = result : Exit Function
 
         For m = 0 To UBound(Catalog.Groups)
             ' Groups after the first are skipped when Param(0) is 0, meaning nothing is selected.
@@ -175,30 +175,30 @@ Partial Public Class frmMain
                        Catalog.Groups(m).Entries(n).Kind = UiStrings.ScanParamHost() Or _
                        Catalog.Groups(m).Entries(n).Kind = UiStrings.ScanParamDns() Then
 
-                        sTmp = Split(Catalog.Groups(m).Entries(n).Value, UiStrings.Separator())
+                        parts = Split(Catalog.Groups(m).Entries(n).Value, UiStrings.Separator())
 
                         ' IP, host and DNS values must split into exactly four parts, each from 0
                         ' to 255.
-                        If m < 3 And UBound(sTmp) <> 3 Then
+                        If m < 3 And UBound(parts) <> 3 Then
                             AddInfor(2, m * Catalog.RowCount + n, Catalog.Groups(m).Name + UiStrings.EthernetWarnPrefix() + Catalog.Groups(m).Entries(n).Name + UiStrings.EthernetWarnFormat())
-                            iRtn = -1 : Exit For
+                            result = -1 : Exit For
                         End If
 
-                        For Index = 0 To UBound(sTmp)
-                            If Val(sTmp(Index)) < 0 Or Val(sTmp(Index)) > 255 Then
+                        For Index = 0 To UBound(parts)
+                            If Val(parts(Index)) < 0 Or Val(parts(Index)) > 255 Then
                                 AddInfor(2, m * Catalog.RowCount + n, Catalog.Groups(m).Name + UiStrings.EthernetWarnPrefix() + Catalog.Groups(m).Entries(n).Name + UiStrings.EthernetWarnRange())
-                                iRtn = -1 : Exit For
+                                result = -1 : Exit For
                             End If
                         Next
 
-                        If iRtn < 0 Then Exit For
+                        If result < 0 Then Exit For
 
                         If m < 3 Then
                             If Catalog.Groups(m).Entries(n).Kind = UiStrings.ScanParamIp() Then
                                 ' Only the first three parts are kept, so the checks below flag
                                 ' two groups on the same three-part prefix even when the last part
                                 ' differs.
-                                WarnIP(m) = sTmp(0) & UiStrings.Separator() & sTmp(1) & UiStrings.Separator() & sTmp(2)
+                                ipPrefixes(m) = parts(0) & UiStrings.Separator() & parts(1) & UiStrings.Separator() & parts(2)
                             End If
 
                         End If
@@ -206,48 +206,48 @@ Partial Public Class frmMain
 
                     If AppState.ServerOs <> 2 Then
                         If Catalog.Groups(m).Entries(n).Kind = UiStrings.EthernetName() And AppState.DeviceType = 4 Then
-                            sTmp = Split(Catalog.Groups(m).Entries(n).Value.ToString, UiStrings.SubSeparator())
+                            parts = Split(Catalog.Groups(m).Entries(n).Value.ToString, UiStrings.SubSeparator())
                             ' For DeviceType 4 outside ServerOs 2, an Ethernet value whose second
                             ' field is 1 needs at least six fields.
-                            If UBound(sTmp) >= 1 AndAlso Val(sTmp(1)) = 1 And UBound(sTmp) < 5 Then
+                            If UBound(parts) >= 1 AndAlso Val(parts(1)) = 1 And UBound(parts) < 5 Then
                                 AddInfor(2, m * Catalog.RowCount + Index, Catalog.Groups(m).Name + UiStrings.EthernetWarnPrefix() + Catalog.Groups(m).Entries(n).Name + UiStrings.EthernetWarnMac())
-                                iRtn = -1 : Exit For
+                                result = -1 : Exit For
                             End If
                         End If
                     End If
 
                 Next n
                 ' Any address error skips the duplicate and mode checks that follow.
-                If iRtn < 0 Then GoTo Exit_Func
+                If result < 0 Then GoTo Exit_Func
             End If
         Next m
 
         ' Duplicates are errors, except on ServerOs 2 where they are only warnings. Group 0 is
         ' always compared, and groups 1 and 2 only when they are enabled.
-        If WarnIP(0) = WarnIP(1) And Val(Catalog.Groups(1).Entries(0).Value) > 0 Then
+        If ipPrefixes(0) = ipPrefixes(1) And Val(Catalog.Groups(1).Entries(0).Value) > 0 Then
             If AppState.ServerOs = 2 Then
                 AddInfor(1, 0, Catalog.Groups(0).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(1).Name & UiStrings.DuplicateIpWarn())
             Else
                 AddInfor(2, 0, Catalog.Groups(0).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(1).Name & UiStrings.DuplicateIpError())
-                iRtn = -1
+                result = -1
             End If
         End If
-        If WarnIP(0) = WarnIP(2) And Val(Catalog.Groups(2).Entries(0).Value) > 0 Then
+        If ipPrefixes(0) = ipPrefixes(2) And Val(Catalog.Groups(2).Entries(0).Value) > 0 Then
             If AppState.ServerOs = 2 Then
                 AddInfor(1, 0, Catalog.Groups(0).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(2).Name & UiStrings.DuplicateIpWarn())
             Else
                 AddInfor(2, 0, Catalog.Groups(0).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(2).Name & UiStrings.DuplicateIpError())
-                iRtn = -1
+                result = -1
             End If
         End If
         ' Groups 1 and 2 sharing the default IP are not treated as duplicates.
-        If WarnIP(1) = WarnIP(2) And Val(Catalog.Groups(1).Entries(0).Value) > 0 And Val(Catalog.Groups(2).Entries(0).Value) > 0 And
-           WarnIP(1) <> UiStrings.DefaultIp() Then
+        If ipPrefixes(1) = ipPrefixes(2) And Val(Catalog.Groups(1).Entries(0).Value) > 0 And Val(Catalog.Groups(2).Entries(0).Value) > 0 And
+           ipPrefixes(1) <> UiStrings.DefaultIp() Then
             If AppState.ServerOs = 2 Then
                 AddInfor(1, 0, Catalog.Groups(1).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(2).Name & UiStrings.DuplicateIpWarn())
             Else
                 AddInfor(2, 0, Catalog.Groups(1).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(2).Name & UiStrings.DuplicateIpError())
-                iRtn = -1
+                result = -1
             End If
         End If
 
@@ -260,16 +260,16 @@ Partial Public Class frmMain
             GetNetDisp(Device_IP, Device_name)
             If Device_name(0) = Device_name(1) And Val(Catalog.Groups(1).Entries(0).Value) > 0 Then
                 AddInfor(2, 0, Catalog.Groups(0).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(1).Name & UiStrings.DuplicateHostError())
-                iRtn = -1
+                result = -1
             End If
             If Device_name(0) = Device_name(2) And Val(Catalog.Groups(2).Entries(0).Value) > 0 Then
                 AddInfor(2, 0, Catalog.Groups(0).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(2).Name & UiStrings.DuplicateHostError())
-                iRtn = -1
+                result = -1
             End If
             If Device_name(1) = Device_name(2) And Val(Catalog.Groups(1).Entries(0).Value) > 0 And Val(Catalog.Groups(2).Entries(0).Value) > 0 And
-                WarnIP(1) <> UiStrings.DefaultIp() Then
+                ipPrefixes(1) <> UiStrings.DefaultIp() Then
                 AddInfor(2, 0, Catalog.Groups(1).Name & UiStrings.DuplicateWarnJoin() & Catalog.Groups(2).Name & UiStrings.DuplicateHostError())
-                iRtn = -1
+                result = -1
             End If
         End If
 
@@ -278,10 +278,10 @@ Partial Public Class frmMain
         If Len(AppState.RepIdentifer) > 2 Then
             ' Takes the last two characters. For a 10-character identifier, Mid starts at 9 and
             ' reads characters 9 and 10.
-            sIP = Mid(AppState.RepIdentifer, Len(AppState.RepIdentifer) - 1, 2)
+            paramName = Mid(AppState.RepIdentifer, Len(AppState.RepIdentifer) - 1, 2)
 
             ' The warning is raised only when group 1's first parameter is not 1.
-            If Val(Catalog.Groups(1).Entries(0).Value) <> 1 And (sIP = UiStrings.LinuxNoHostName() Or sIP = UiStrings.MacNoHostName()) Then
+            If Val(Catalog.Groups(1).Entries(0).Value) <> 1 And (paramName = UiStrings.LinuxNoHostName() Or paramName = UiStrings.MacNoHostName()) Then
                 AddInfor(1, 0, UiStrings.RepIdWarn())
             End If
         End If
@@ -290,16 +290,16 @@ Partial Public Class frmMain
         ' 4.
         If Val(Catalog.Groups(3).Entries(6).Value) = 3 And
            Val(Catalog.Groups(3).Entries(6).Value) = Val(Catalog.Groups(3).Entries(10).Value) Then
-            AddInfor(2, 0, UiStrings.DeviceModeError()) : iRtn = -1
+            AddInfor(2, 0, UiStrings.DeviceModeError()) : result = -1
         End If
 
         If Val(Catalog.Groups(3).Entries(6).Value) = 4 And
            Val(Catalog.Groups(3).Entries(6).Value) = Val(Catalog.Groups(3).Entries(10).Value) Then
-            AddInfor(2, 0, UiStrings.DeviceNoneError()) : iRtn = -1
+            AddInfor(2, 0, UiStrings.DeviceNoneError()) : result = -1
         End If
 
 Exit_Func:
-        ValidateParameterGrid = iRtn
+        ValidateParameterGrid = result
     End Function
 
     ''' <summary>
@@ -309,11 +309,11 @@ Exit_Func:
     Private Function ValidateTemplateGrid() As Integer
 
         Dim k, m, n As Integer
-        Dim sTmp() As String
-        Dim sCode As String
+        Dim parts() As String
+        Dim paramName As String
         Dim Index As Integer
         Dim MailSet(1) As Boolean
-        Dim iRtn As Integer = 0
+        Dim result As Integer = 0
         Dim GroupIndex As Integer
 
         MailSet(0) = False : MailSet(1) = False
@@ -321,17 +321,17 @@ Exit_Func:
         GetTemplateGrid().EndEdit()
         For m = 0 To GetTemplateGrid().RowCount - 1
             GroupIndex = -1
-            sTmp = Split(GetTemplateGrid().Rows(m).Cells(1).Value, UiStrings.Separator())
-            'sTmp(0) -> Templates에서 검색
+            parts = Split(GetTemplateGrid().Rows(m).Cells(1).Value, UiStrings.Separator())
+            'parts(0) -> Templates에서 검색
             For n = 0 To TextHelper.TemplateLimit - 11
-                If sTmp(0).Trim = FormTemplates.Templates(n).Name Then GroupIndex = n 'Index Save
+                If parts(0).Trim = FormTemplates.Templates(n).Name Then GroupIndex = n 'Index Save
             Next
             If GroupIndex >= 0 Then
-                'sTmp(1) -> 파라메타 이름 temp(2) -> 값 분리
-                If UBound(sTmp) = 2 Then sCode = sTmp(1).Trim & UiStrings.Separator() & sTmp(2).Trim Else sCode = sTmp(1).Trim
+                'parts(1) -> 파라메타 이름 parts(2) -> 값 분리
+                If UBound(parts) = 2 Then paramName = parts(1).Trim & UiStrings.Separator() & parts(2).Trim Else paramName = parts(1).Trim
 
                 For k = 0 To UBound(FormTemplates.Templates(GroupIndex).Entries)
-                    If sCode = FormTemplates.Templates(GroupIndex).Entries(k).Name Then
+                    If paramName = FormTemplates.Templates(GroupIndex).Entries(k).Name Then
                         If IsNothing(FormTemplates.Templates(GroupIndex).Entries(k).Options) Then
                             FormTemplates.Templates(GroupIndex).Entries(k).Value = GetTemplateGrid().Rows(m).Cells(2).Value
                             Exit For
@@ -403,7 +403,7 @@ Exit_Func:
                         If FormTemplates.Templates(m).Entries(n).Kind = UiStrings.ModeParam() AndAlso AppState.ServerOs = 1 AndAlso
                            Val(FormTemplates.Templates(m).Entries(n).Value) = m + 4 Then
                             AddInfor(2, m * FormTemplates.RowCount + Index, FormTemplates.Templates(m).Name + UiStrings.ModeWarnPrefix() + FormTemplates.Templates(m).Entries(n).Name + UiStrings.ModeWarnSuffix())
-                            iRtn = -1
+                            result = -1
                         End If
 
                     End If
@@ -415,10 +415,10 @@ Exit_Func:
         ' result -1.
         If MailSet(0) = MailSet(1) And MailSet(0) <> 0 Then
             AddInfor(1, 0, UiStrings.MailBothWarn())
-            iRtn = -1
+            result = -1
         End If
 
-        Return iRtn
+        Return result
 
     End Function
 
