@@ -17,11 +17,11 @@ Partial Public Class frmMain
         ' Validates the parameter inputs.
         ' Returns 0 on success.
         Dim n As Integer
-        Dim lngAddress, lngEndAddress As Integer
-        Dim intUnitType As Integer
-        Dim intIndex As Integer
+        Dim otherRow, otherChannel As Integer
+        Dim rowChannel As Integer
+        Dim rowIndex As Integer
         Dim intInputCheck As Integer = 0
-        Dim intRowCount As Integer
+        Dim lastRowIndex As Integer
 
 
         ' Check: there needs to be at least one unit configured.
@@ -47,14 +47,14 @@ Partial Public Class frmMain
             ' Unit 1: validate the Discrete parameters.
             If dtgsvparam.Rows.Count >= 1 Then
 
-                Dim udiUnit As AppState.ParamRow
+                Dim paramRow As AppState.ParamRow
 
-                intRowCount = dtgsvparam.Rows.Count - 1
-                For intIndex = 0 To intRowCount
+                lastRowIndex = dtgsvparam.Rows.Count - 1
+                For rowIndex = 0 To lastRowIndex
                     ' Each valid row is stored at its grid index; the first failing row stops the
                     ' pass with -5.
-                    If ValidateRowToRecord(intIndex, udiUnit) Then Return -5
-                    AppState.IoInRows(intIndex) = udiUnit
+                    If ValidateRowToRecord(rowIndex, paramRow) Then Return -5
+                    AppState.IoInRows(rowIndex) = paramRow
                 Next
 
             End If
@@ -72,7 +72,7 @@ Partial Public Class frmMain
                 ' leaves them saved.
                 If SaveSqlSettings() Then Return -6
 
-                Dim usiUnit As AppState.GridRecord
+                Dim sqlRecord As AppState.GridRecord
                 AppState.AnalogEntryCount = 0
 
 
@@ -85,14 +85,14 @@ Partial Public Class frmMain
                 ' Reset before the loop so a value left from an earlier call cannot satisfy the
                 ' mandatory check below.
                 _checkedRowCount = 0
-                intRowCount = SqlGrid.Rows.Count - 1
+                lastRowIndex = SqlGrid.Rows.Count - 1
 
-                For intIndex = 0 To intRowCount
+                For rowIndex = 0 To lastRowIndex
 
                     ' Only this row type receives the caller's e; the other analog types pass 0.
-                    If ParseRowValue(intIndex, usiUnit, Nothing, e) Then Return -7
+                    If ParseRowValue(rowIndex, sqlRecord, Nothing, e) Then Return -7
                     AppState.AnalogEntryCount = AppState.AnalogEntryCount + 1
-                    AppState.PLCAddr(intIndex) = usiUnit
+                    AppState.PLCAddr(rowIndex) = sqlRecord
 
                 Next
 
@@ -132,7 +132,7 @@ Partial Public Class frmMain
             ' Unit 1: validate the Heat/Cool Grouping parameters.
             If AppState.AnalogParameterType = 2 Then
                 If SaveMqttSettings() Then Return -6
-                Dim usiUnit As AppState.GridRecord
+                Dim mqttRecord As AppState.GridRecord
                 AppState.AnalogEntryCount = 0
 
 
@@ -141,13 +141,13 @@ Partial Public Class frmMain
                     Return -7
                 End If
                 _checkedRowCount = 0
-                intRowCount = GetMqttGrid.Rows.Count - 1
+                lastRowIndex = GetMqttGrid.Rows.Count - 1
 
-                For intIndex = 0 To intRowCount
+                For rowIndex = 0 To lastRowIndex
 
-                    If ValidateRowInput(intIndex, usiUnit, Nothing, 0) Then Return -7
+                    If ValidateRowInput(rowIndex, mqttRecord, Nothing, 0) Then Return -7
                     AppState.AnalogEntryCount = AppState.AnalogEntryCount + 1
-                    AppState.PLCAddr(intIndex) = usiUnit
+                    AppState.PLCAddr(rowIndex) = mqttRecord
 
                 Next
 
@@ -164,7 +164,7 @@ Partial Public Class frmMain
             If AppState.AnalogParameterType = 3 Then
 
                 If ApplyConfiguration() Then Return -6
-                Dim uaiUnit As AppState.GridRecord
+                Dim customRecord As AppState.GridRecord
                 AppState.AnalogEntryCount = 0
 
 
@@ -173,13 +173,13 @@ Partial Public Class frmMain
                     Return -7
                 End If
                 _checkedRowCount = 0
-                intRowCount = CustomGrid.Rows.Count - 1
+                lastRowIndex = CustomGrid.Rows.Count - 1
 
-                For intIndex = 0 To intRowCount
+                For rowIndex = 0 To lastRowIndex
 
-                    If ValidateDetailRow(intIndex, uaiUnit, Nothing, 0) Then Return -7
+                    If ValidateDetailRow(rowIndex, customRecord, Nothing, 0) Then Return -7
                     AppState.AnalogEntryCount = AppState.AnalogEntryCount + 1
-                    AppState.PLCAddr(intIndex) = uaiUnit
+                    AppState.PLCAddr(rowIndex) = customRecord
 
                 Next
 
@@ -201,7 +201,7 @@ Partial Public Class frmMain
             If AppState.AnalogParameterType = 4 Then
 
                 If ValidateAndStoreSettings() Then Return -6
-                Dim sa_Unit As AppState.GridRecord
+                Dim urlRecord As AppState.GridRecord
                 AppState.AnalogEntryCount = 0
 
 
@@ -210,13 +210,13 @@ Partial Public Class frmMain
                     Return -7
                 End If
                 _checkedRowCount = 0
-                intRowCount = GetUrlGrid.Rows.Count - 1
+                lastRowIndex = GetUrlGrid.Rows.Count - 1
 
-                For intIndex = 0 To intRowCount
+                For rowIndex = 0 To lastRowIndex
 
-                    If ReadGridRowIntoEntry(intIndex, sa_Unit, Nothing, 0) Then Return -7
+                    If ReadGridRowIntoEntry(rowIndex, urlRecord, Nothing, 0) Then Return -7
                     AppState.AnalogEntryCount = AppState.AnalogEntryCount + 1
-                    AppState.PLCAddr(intIndex) = sa_Unit
+                    AppState.PLCAddr(rowIndex) = urlRecord
 
                 Next
 
@@ -241,25 +241,25 @@ Partial Public Class frmMain
             ' Validate the Unit Type.
             ' Validate the Unit parameters.
 
-            Dim buiUnit As AppState.RowData
+            Dim rowData As AppState.RowData
 
             'Initialise the number of discretes and analogs in the controller
             AppState.AnalogCount = 0
             AppState.AnalogPointTotal = 0
 
-            For intIndex = 0 To dtgSetAdd.Rows.Count - 1
+            For rowIndex = 0 To dtgSetAdd.Rows.Count - 1
 
                 ' Validate the Address range of the Unit Type.
-                If intIndex >= AppState.MaxUnitRows Then AddInfor(2, 0, UiStrings.F1_859) : Exit For
+                If rowIndex >= AppState.MaxUnitRows Then AddInfor(2, 0, UiStrings.F1_859) : Exit For
 
 
-                If ValidateRow(intIndex, buiUnit) Then Return -6
+                If ValidateRow(rowIndex, rowData) Then Return -6
 
                 ' Only rows at even indexes (0, 2, 4, ...) are counted as analog. Column 8 goes
                 ' through Val and Fix, so non-numeric text adds 0 and 7.9 adds 7.
-                If intIndex Mod 2 = 0 Then
+                If rowIndex Mod 2 = 0 Then
                     AppState.AnalogCount = AppState.AnalogCount + 1           'Odd index represent Analog parameters
-                    AppState.AnalogPointTotal = AppState.AnalogPointTotal + Fix(Val(dtgSetAdd.Rows(intIndex).Cells(8).Value))           'The Max
+                    AppState.AnalogPointTotal = AppState.AnalogPointTotal + Fix(Val(dtgSetAdd.Rows(rowIndex).Cells(8).Value))           'The Max
                 End If
 
             Next
@@ -273,13 +273,13 @@ Partial Public Class frmMain
             If AppState.AnalogCount > 0 Then   'Only validate when there is at least one analog parameter defined
                 ' A result of 0 also returns -8 but adds no message. The message shows the row and
                 ' start address plus one, so they appear 1-based.
-                Dim nx As Integer = FindConflict(n, lngAddress, intUnitType, lngEndAddress)
-                If nx <= 0 Then
-                    If nx = -1 Then
-                        AddInfor(2, 0, UiStrings.F1_860 & (n + 1) & UiStrings.F1_861 & intUnitType & UiStrings.F1_862 & (lngAddress + 1) & UiStrings.F1_861 & lngEndAddress & UiStrings.F1_863)
+                Dim conflict As Integer = FindConflict(n, otherRow, rowChannel, otherChannel)
+                If conflict <= 0 Then
+                    If conflict = -1 Then
+                        AddInfor(2, 0, UiStrings.F1_860 & (n + 1) & UiStrings.F1_861 & rowChannel & UiStrings.F1_862 & (otherRow + 1) & UiStrings.F1_861 & otherChannel & UiStrings.F1_863)
                     End If
-                    If nx = -2 Then
-                        AddInfor(2, 0, UiStrings.F1_864 & (n + 1) & UiStrings.F1_861 & intUnitType & UiStrings.F1_862 & (lngAddress + 1) & UiStrings.F1_861 & lngEndAddress & UiStrings.F1_863)
+                    If conflict = -2 Then
+                        AddInfor(2, 0, UiStrings.F1_864 & (n + 1) & UiStrings.F1_861 & rowChannel & UiStrings.F1_862 & (otherRow + 1) & UiStrings.F1_861 & otherChannel & UiStrings.F1_863)
                     End If
                     Return -8
                 End If
@@ -350,12 +350,12 @@ Partial Public Class frmMain
     End Function
 
 
-    Private Sub OnOpenClick(ByVal e As System.Object, ByVal o As System.EventArgs)
+    Private Sub OnOpenClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
         ShowSettingsWindow(Nothing, Nothing)
 
     End Sub
-    Private Sub ShowSettingsWindow(ByVal e As System.Object, ByVal o As System.EventArgs)
+    Private Sub ShowSettingsWindow(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
         ' A visible window is only brought to the front, so Show is not called twice.
         If Not My.Forms.SettingsWindow.Visible Then
