@@ -14,9 +14,9 @@ Partial Public Class frmMain
         Dim s As String
         ' There are four counters (0 to 3), one per relation kind, so Kind must lie in 0 to 3. The
         ' counters start at zero on every call.
-        Dim slt(3) As Integer
-        Dim buf As Object
-        Dim sbuf() As String
+        Dim kindCounters(3) As Integer
+        Dim param10Text As Object
+        Dim valueFields() As String
         Dim outBuf As New List(Of String)
         outBuf.Clear()
         For i = 0 To UBound(Catalog.Groups)
@@ -45,16 +45,16 @@ Partial Public Class frmMain
                     ' ToString and Split do not fail.
                     If IsNothing(Catalog.Groups(i).Entries(j).Value) Then Catalog.Groups(i).Entries(j).Value = UiStrings.clsEmpty
 
-                    sbuf = Split(Catalog.Groups(i).Entries(j).Value.ToString, UiStrings.clsValueSplit)
+                    valueFields = Split(Catalog.Groups(i).Entries(j).Value.ToString, UiStrings.clsValueSplit)
                     ' Model 4 with at least six fields writes fields 2 to 5 converted by
                     ' GetHEXFromDEC. Fields after index 5 are not written.
-                    If AppState.DeviceType = 4 And UBound(sbuf) >= &H5 Then
-                        s = s & UiStrings.clsAssignSym & sbuf(0) & UiStrings.clsValueSplit &
-                        sbuf(1) & UiStrings.clsValueSplit &
-                        ValueConverter.GetHEXFromDEC(sbuf(2)).ToString & UiStrings.clsValueSplit &
-                        ValueConverter.GetHEXFromDEC(sbuf(3)).ToString & UiStrings.clsValueSplit &
-                        ValueConverter.GetHEXFromDEC(sbuf(4)).ToString & UiStrings.clsValueSplit &
-                        ValueConverter.GetHEXFromDEC(sbuf(5)).ToString
+                    If AppState.DeviceType = 4 And UBound(valueFields) >= &H5 Then
+                        s = s & UiStrings.clsAssignSym & valueFields(0) & UiStrings.clsValueSplit &
+                        valueFields(1) & UiStrings.clsValueSplit &
+                        ValueConverter.GetHEXFromDEC(valueFields(2)) & UiStrings.clsValueSplit &
+                        ValueConverter.GetHEXFromDEC(valueFields(3)) & UiStrings.clsValueSplit &
+                        ValueConverter.GetHEXFromDEC(valueFields(4)) & UiStrings.clsValueSplit &
+                        ValueConverter.GetHEXFromDEC(valueFields(5))
                     Else
                         s = s & UiStrings.clsAssignSym & Catalog.Groups(i).Entries(j).Value
                     End If
@@ -83,28 +83,28 @@ Partial Public Class frmMain
             ' lines: the 1-based option index, the option, the parameter and the value.
             For i = 0 To dtgsvparam.Rows.Count - 1
                 j = AppState.Relations(i).Kind
-                s = AppState.KindNames(j) & UiStrings.clsLstSpc & slt(j).ToString & UiStrings.clsRelIndex & (AppState.Relations(i).OptionIndex + 1)
+                s = AppState.KindNames(j) & UiStrings.clsLstSpc & kindCounters(j).ToString & UiStrings.clsRelIndex & (AppState.Relations(i).OptionIndex + 1)
                 outBuf.Add(s)
                 If AppState.Models(AppState.DeviceType).TextMode = 0 Then
-                    s = AppState.KindNames(j) & UiStrings.clsLstSpc & slt(j).ToString & UiStrings.clsRelOption & AppState.OptionTables(AppState.DeviceType).Options(AppState.Relations(i).OptionIndex)
+                    s = AppState.KindNames(j) & UiStrings.clsLstSpc & kindCounters(j).ToString & UiStrings.clsRelOption & AppState.OptionTables(AppState.DeviceType).Options(AppState.Relations(i).OptionIndex)
                 Else
-                    s = AppState.KindNames(j) & UiStrings.clsLstSpc & slt(j).ToString & UiStrings.clsRelOption & Trim(AppState.Relations(i).OptionText.ToString)
+                    s = AppState.KindNames(j) & UiStrings.clsLstSpc & kindCounters(j).ToString & UiStrings.clsRelOption & Trim(AppState.Relations(i).OptionText.ToString)
                 End If
                 outBuf.Add(s)
-                s = AppState.KindNames(j) & UiStrings.clsLstSpc & slt(j).ToString & UiStrings.clsRelParam & Trim(AppState.Relations(i).Param.ToString)
+                s = AppState.KindNames(j) & UiStrings.clsLstSpc & kindCounters(j).ToString & UiStrings.clsRelParam & Trim(AppState.Relations(i).Param.ToString)
                 outBuf.Add(s)
                 ' A missing value is stored back as the zero string before Trim and ToString are
                 ' called on it.
                 If IsNothing(AppState.Relations(i).Value) Then AppState.Relations(i).Value = UiStrings.clsZero
                 If AppState.DeviceType <> 19 Then
-                    s = AppState.KindNames(j) & UiStrings.clsLstSpc & slt(j).ToString & UiStrings.clsRelValue & Trim(AppState.Relations(i).Value.ToString)
+                    s = AppState.KindNames(j) & UiStrings.clsLstSpc & kindCounters(j).ToString & UiStrings.clsRelValue & Trim(AppState.Relations(i).Value.ToString)
                 Else
-                    s = AppState.KindNames(j) & UiStrings.clsLstSpc & slt(j).ToString & UiStrings.clsRelValue & ValueConverter.GetHEXFromDEC(Trim(AppState.Relations(i).Value.ToString).ToString)
+                    s = AppState.KindNames(j) & UiStrings.clsLstSpc & kindCounters(j).ToString & UiStrings.clsRelValue & ValueConverter.GetHEXFromDEC(Trim(AppState.Relations(i).Value.ToString))
                 End If
                 outBuf.Add(s)
                 ' The counter advances only after all four lines, so all four lines of a relation
                 ' carry the same number, and numbering is per kind.
-                slt(j) += 1
+                kindCounters(j) += 1
             Next
         Else
             ' Item 8 of groups 0 to 2 was skipped by the 5..12 filter above, so it is appended
@@ -187,7 +187,7 @@ Partial Public Class frmMain
                     End If
                     ' Param10 is the last field, and its separators are replaced so it does not
                     ' split into extra fields when the line is read back.
-                    buf = Replace(AppState.Sequences(i).Param10, UiStrings.clsValueSplit, UiStrings.clsCommaSignReplace)
+                    param10Text = Replace(AppState.Sequences(i).Param10, UiStrings.clsValueSplit, UiStrings.clsCommaSignReplace)
                     ' The field order does not follow the parameter numbers: Param14 is third and
                     ' the modified Param10 is last.
                     s = UiStrings.clsSequence_Cmt & AppState.Sequences(i).Param1 & UiStrings.clsValueSplit & AppState.Sequences(i).Param2 & UiStrings.clsValueSplit &
@@ -196,7 +196,7 @@ Partial Public Class frmMain
                     seqVal & UiStrings.clsValueSplit & AppState.Sequences(i).Param7 & UiStrings.clsValueSplit &
                     AppState.Sequences(i).Param8 & UiStrings.clsValueSplit & AppState.Sequences(i).Param9 & UiStrings.clsValueSplit &
                     AppState.Sequences(i).Param11 & UiStrings.clsValueSplit & AppState.Sequences(i).Param12 & UiStrings.clsValueSplit &
-                    AppState.Sequences(i).Param13 & UiStrings.clsValueSplit & buf
+                    AppState.Sequences(i).Param13 & UiStrings.clsValueSplit & param10Text
                     outBuf.Add(s)
                 Next
             End If
@@ -248,34 +248,34 @@ Partial Public Class frmMain
 
     Private Function AssignOffsets(isEncrypted As Boolean) As Object
         Dim i As Integer
-        Dim LA As Integer
-        Dim nums As Integer = 0
-        Dim buf_n As Integer = 0
-        Dim cT As AppState.RowData
-        Dim str As String
-        cT = New AppState.RowData()
+        Dim j As Integer
+        Dim storedCount As Integer = 0
+        Dim bufferNumber As Integer = 0
+        Dim rowData As AppState.RowData
+        Dim blockEndText As String
+        rowData = New AppState.RowData()
 
         ' Clearing the array keeps entries from an earlier export from being written again.
         Array.Clear(AppState.ScanRows, 0, AppState.ScanRows.Count)
         For i = 0 To dtgSetAdd.Rows.Count() - 1
-            ' Filling stops at the first row ValidateRow rejects. nums counts only the rows stored
+            ' Filling stops at the first row ValidateRow rejects. storedCount counts only the rows stored
             ' before it.
-            If (ValidateRow(i, cT) < 0) Then Exit For
+            If (ValidateRow(i, rowData) < 0) Then Exit For
 
             If isEncrypted Then
-                str = CStr(cT.BlockEnd)
-                cT.BlockEnd = str
+                blockEndText = CStr(rowData.BlockEnd)
+                rowData.BlockEnd = blockEndText
             End If
             ' sBack = 0 marks the row as not yet paired.
-            cT.sBack = 0
-            AppState.ScanRows(i) = cT
-            nums += 1
+            rowData.sBack = 0
+            AppState.ScanRows(i) = rowData
+            storedCount += 1
         Next
         ' With no valid rows, pairing and grouping are skipped.
-        If (nums < 1) Then Return 0
+        If (storedCount < 1) Then Return 0
 
         ' Rows are taken in pairs (i, i + 1), and both rows of a pair share one sUseSeq. The bound
-        ' is the grid row count, not nums, so ScanRows must hold index i + 1 for every even i
+        ' is the grid row count, not storedCount, so ScanRows must hold index i + 1 for every even i
         ' below that count.
         For i = 0 To dtgSetAdd.Rows.Count - 1 Step 2
             If AppState.ScanRows(i).sBack = 1 Then Continue For
@@ -298,19 +298,19 @@ Partial Public Class frmMain
         ' when TypeIndex is 10 or more, or when Number, EntryAddress and EntryType all match. For example, two
         ' label-12 rows with different Number still share one number. sBack = 2 marks a row as
         ' grouped, and the inner loop also marks row i itself.
-        For i = 0 To nums - 1
+        For i = 0 To storedCount - 1
             If AppState.ScanRows(i).sBack = 2 Then Continue For
-            buf_n += 1
-            AppState.ScanRows(i).sbuf_n = buf_n
-            For LA = 0 To nums - 1
-                If AppState.ScanRows(LA).sBack = 2 Then Continue For
-                If (AppState.ScanRows(LA).TypeIndex <> AppState.ScanRows(i).TypeIndex) Then Continue For
+            bufferNumber += 1
+            AppState.ScanRows(i).sbuf_n = bufferNumber
+            For j = 0 To storedCount - 1
+                If AppState.ScanRows(j).sBack = 2 Then Continue For
+                If (AppState.ScanRows(j).TypeIndex <> AppState.ScanRows(i).TypeIndex) Then Continue For
                 If (AppState.ScanRows(i).TypeIndex >= 10 OrElse
-                    (AppState.ScanRows(LA).Number = AppState.ScanRows(i).Number AndAlso
-                    AppState.ScanRows(LA).EntryAddress = AppState.ScanRows(i).EntryAddress AndAlso
-                    AppState.ScanRows(LA).EntryType = AppState.ScanRows(i).EntryType)) Then
-                    AppState.ScanRows(LA).sbuf_n = AppState.ScanRows(i).sbuf_n
-                    AppState.ScanRows(LA).sBack = 2
+                    (AppState.ScanRows(j).Number = AppState.ScanRows(i).Number AndAlso
+                    AppState.ScanRows(j).EntryAddress = AppState.ScanRows(i).EntryAddress AndAlso
+                    AppState.ScanRows(j).EntryType = AppState.ScanRows(i).EntryType)) Then
+                    AppState.ScanRows(j).sbuf_n = AppState.ScanRows(i).sbuf_n
+                    AppState.ScanRows(j).sBack = 2
                 End If
             Next
         Next
@@ -324,30 +324,30 @@ Partial Public Class frmMain
     ''' set only on a conflict. Column 2 of every row must hold a value because ToString is called
     ''' on it.
     ''' </summary>
-    Private Function FindConflict(ByRef i As Integer, ByRef LoopFlag2 As Integer, ByRef rowValue As Integer, ByRef otherValue As Integer) As Integer
-        Dim LoopFlag As Integer
-        Dim Flag As Integer
+    Private Function FindConflict(ByRef i As Integer, ByRef otherRowIndex As Integer, ByRef rowValue As Integer, ByRef otherValue As Integer) As Integer
+        Dim rowIndex As Integer
+        Dim otherIndex As Integer
         Dim rowVal As Integer
         Dim otherVal As Integer
         If dtgSetAdd.Rows.Count() <= 0 Then Return 0
 
-        For LoopFlag = 0 To dtgSetAdd.Rows.Count() - 1
-            rowVal = CInt(Val(dtgSetAdd.Rows(LoopFlag).Cells(0).Value))
-            For Flag = 0 To dtgSetAdd.Rows.Count() - 1
-                If (Flag = LoopFlag) Then Continue For
-                otherVal = CInt(Val(dtgSetAdd.Rows(Flag).Cells(0).Value))
-                If ((InStr(dtgSetAdd.Rows(Flag).Cells(2).Value.ToString, UiStrings.clsAppend, CompareMethod.Binary) > 0) And
-                    (dtgSetAdd.Rows(Flag).Cells(2).Value = dtgSetAdd.Rows(LoopFlag).Cells(2).Value) And
+        For rowIndex = 0 To dtgSetAdd.Rows.Count() - 1
+            rowVal = CInt(Val(dtgSetAdd.Rows(rowIndex).Cells(0).Value))
+            For otherIndex = 0 To dtgSetAdd.Rows.Count() - 1
+                If (otherIndex = rowIndex) Then Continue For
+                otherVal = CInt(Val(dtgSetAdd.Rows(otherIndex).Cells(0).Value))
+                If ((InStr(dtgSetAdd.Rows(otherIndex).Cells(2).Value.ToString, UiStrings.clsAppend, CompareMethod.Binary) > 0) And
+                    (dtgSetAdd.Rows(otherIndex).Cells(2).Value = dtgSetAdd.Rows(rowIndex).Cells(2).Value) And
                     (otherVal <> rowVal)) Then
-                    i = LoopFlag
-                    LoopFlag2 = Flag
+                    i = rowIndex
+                    otherRowIndex = otherIndex
                     rowValue = rowVal
                     otherValue = otherVal
-                    '无论如何，i的值恒比LoopFlag2的值小
+                    '无论如何，i的值恒比otherRowIndex的值小
                     Return -1
-                ElseIf ((otherVal = rowVal) And (dtgSetAdd.Rows(Flag).Cells(1).Value <> dtgSetAdd.Rows(LoopFlag).Cells(1).Value)) Then
-                    i = LoopFlag
-                    LoopFlag2 = Flag
+                ElseIf ((otherVal = rowVal) And (dtgSetAdd.Rows(otherIndex).Cells(1).Value <> dtgSetAdd.Rows(rowIndex).Cells(1).Value)) Then
+                    i = rowIndex
+                    otherRowIndex = otherIndex
                     rowValue = rowVal
                     otherValue = otherVal
                     Return -2
@@ -356,7 +356,7 @@ Partial Public Class frmMain
         Next
         ' After a full pass without a conflict, the loop variable equals the row count. For
         ' example, 5 rows return 5.
-        Return LoopFlag
+        Return rowIndex
     End Function
 
 #End Region
@@ -367,7 +367,7 @@ Partial Public Class frmMain
             Exit Sub
         End If
 
-        Dim BufLst As New List(Of String) '导出的文本
+        Dim exportLines As New List(Of String) '导出的文本
 
         With InfoGrid
             ' Clearing the message grid first means it shows only messages from this run.
@@ -381,11 +381,11 @@ Partial Public Class frmMain
         ' WriteExportFile.
         If (AppState.FileType = &H2) Then AssignOffsets(False)
 
-        BufLst = BuildExportLines(False)
-        If IsNothing(BufLst) Then Exit Sub
+        exportLines = BuildExportLines(False)
+        If IsNothing(exportLines) Then Exit Sub
 
         ' Export always passes True, so the file dialog always opens.
-        WriteExportFile(BufLst, True)
+        WriteExportFile(exportLines, True)
     End Sub
 
     Private Sub OnSaveClick(sender As Object, e As EventArgs)
@@ -394,7 +394,7 @@ Partial Public Class frmMain
             Exit Sub
         End If
 
-        Dim BufLst As New List(Of String) '导出的文本
+        Dim exportLines As New List(Of String) '导出的文本
 
         With InfoGrid
             .Rows.Clear()
@@ -404,11 +404,11 @@ Partial Public Class frmMain
 
         If (AppState.FileType = &H2) Then AssignOffsets(False)
 
-        BufLst = BuildExportLines(False)
-        If IsNothing(BufLst) Then Exit Sub
+        exportLines = BuildExportLines(False)
+        If IsNothing(exportLines) Then Exit Sub
 
         ' The flag is cleared even when the dialog is cancelled.
-        WriteExportFile(BufLst, AppState.SaveAsRequested)
+        WriteExportFile(exportLines, AppState.SaveAsRequested)
         AppState.SaveAsRequested = False
     End Sub
 
