@@ -10,7 +10,7 @@ Namespace ParameterManager
 Partial Public Class frmMain
    Inherits Form
 
-   Private Sub OpenTagFile_Click(e As Object, o As EventArgs)
+   Private Sub OpenTagFile_Click(sender As Object, e As EventArgs)
       LoadFileDialog.FileName = UiStrings.S001
       Try
          With LoadFileDialog
@@ -69,39 +69,39 @@ Partial Public Class frmMain
       '       Load Tag from File tag file
       '       Return value: >0 number of tag load
       '-------------------------------------
-      Dim tb, n As Integer
-      Dim dataLine() As String
-      Dim rTag As AppState.TagEntry
-      Dim bname As String
+      Dim lineCount, n As Integer
+      Dim fields() As String
+      Dim tagRecord As AppState.TagEntry
+      Dim lineText As String
       Dim filter As Integer
-      Dim lsData As New List(Of String)
+      Dim fileLines As New List(Of String)
       filter = -1
-      lsData.Clear()
+      fileLines.Clear()
       Try
-         Dim sw As New StreamReader(AppState.PRJ_Path, System.Text.Encoding.UTF8)
-         ' Peek returns -1 at end of stream, which ends the loop. Every line is kept in lsData so
+         Dim reader As New StreamReader(AppState.PRJ_Path, System.Text.Encoding.UTF8)
+         ' Peek returns -1 at end of stream, which ends the loop. Every line is kept in fileLines so
          ' the parse below works from memory after the reader is closed.
-         Do While sw.Peek() > 0
-            bname = sw.ReadLine()
-            lsData.Add(bname)
+         Do While reader.Peek() > 0
+            lineText = reader.ReadLine()
+            fileLines.Add(lineText)
             ' Any single line holding either marker accepts the whole file. filter is only ever -1
             ' or 12.
-            If InStr(bname, UiStrings.S121) > 0 Then
+            If InStr(lineText, UiStrings.S121) > 0 Then
                filter = 12
             End If
-            If InStr(bname, UiStrings.S124) > 0 Then
+            If InStr(lineText, UiStrings.S124) > 0 Then
                filter = 12
             End If
             n = n + 1
          Loop
-         sw.Close()
-         sw.Dispose()
-         tb = n
+         reader.Close()
+         reader.Dispose()
+         lineCount = n
       Catch ex As Exception
          Return -1
       End Try
-      If (tb <= 0) Then
-         Console.WriteLine(UiStrings.S125, tb)
+      If (lineCount <= 0) Then
+         Console.WriteLine(UiStrings.S125, lineCount)
          Return -2
       End If
       If (filter <= 0) Then
@@ -111,57 +111,57 @@ Partial Public Class frmMain
       ' TagList is emptied before parsing, so a -4 result leaves it empty.
       AppState.TagList.Clear()
       If (filter = 12) Then
-         For i As Integer = 0 To tb - 1
-            bname = Replace(lsData(i), UiStrings.S051, UiStrings.S001)
-            dataLine = Split(bname, UiStrings.FieldSeparator)
-            bname = LCase(dataLine(0).Trim())
+         For i As Integer = 0 To lineCount - 1
+            lineText = Replace(fileLines(i), UiStrings.S051, UiStrings.S001)
+            fields = Split(lineText, UiStrings.FieldSeparator)
+            lineText = LCase(fields(0).Trim())
             ' Lines whose first field starts with S098 are skipped.
-            If (Mid(bname, 1, 1) <> UiStrings.S098) Then
-               If (bname = UiStrings.IgnoredName1 Or bname = UiStrings.IgnoredName2) Then GoTo nexti
+            If (Mid(lineText, 1, 1) <> UiStrings.S098) Then
+               If (lineText = UiStrings.IgnoredName1 Or lineText = UiStrings.IgnoredName2) Then GoTo nexti
                ' At least six fields are needed because indexes 0, 2, 3 and 5 are read below.
-               If (UBound(dataLine) < 5) Then GoTo nexti
+               If (UBound(fields) < 5) Then GoTo nexti
                'Symple line form file
-               rTag = Nothing
-               rTag.TagName = Trim(dataLine(0))
-               bname = LCase(dataLine(2).Trim)
-               Select Case bname
+               tagRecord = Nothing
+               tagRecord.TagName = Trim(fields(0))
+               lineText = LCase(fields(2).Trim)
+               Select Case lineText
                   Case UiStrings.TypeKey01
-                     rTag.TagModule = 0
+                     tagRecord.TagModule = 0
                   Case UiStrings.TypeKey02
-                     rTag.TagModule = 1
+                     tagRecord.TagModule = 1
                   Case UiStrings.TypeKey03
-                     rTag.TagModule = 2
+                     tagRecord.TagModule = 2
                   Case UiStrings.TypeKey04
-                     rTag.TagModule = 3
+                     tagRecord.TagModule = 3
                   Case UiStrings.TypeKey05
-                     rTag.TagModule = 3
+                     tagRecord.TagModule = 3
                   Case UiStrings.TypeKey06
-                     rTag.TagModule = 4
+                     tagRecord.TagModule = 4
                   Case UiStrings.TypeKey07
-                     rTag.TagModule = 5
+                     tagRecord.TagModule = 5
                   Case UiStrings.TypeKey08
-                     rTag.TagModule = 5
+                     tagRecord.TagModule = 5
                   Case UiStrings.TypeKey09
-                     rTag.TagModule = 6
+                     tagRecord.TagModule = 6
                   Case UiStrings.TypeKey10
-                     rTag.TagModule = 6
+                     tagRecord.TagModule = 6
                   Case UiStrings.TypeKey11
-                     rTag.TagModule = 7
+                     tagRecord.TagModule = 7
                   Case UiStrings.TypeKey12
-                     rTag.TagModule = 7
+                     tagRecord.TagModule = 7
                   Case UiStrings.TypeKey13
-                     rTag.TagModule = 8
+                     tagRecord.TagModule = 8
                End Select
                ' Val gives 0 for non-numeric text, and CByte rounds, so "12.6" becomes 13. A value
                ' below zero is taken as 0 and one above 255 as 255.
-               rTag.TagLen = CByte(Math.Min(Math.Max(Val(dataLine(3)), 0), 255))
+               tagRecord.TagLen = CByte(Math.Min(Math.Max(Val(fields(3)), 0), 255))
                ' Lengths from 129 to 255 are clamped, so "200" is stored as 128.
-               If rTag.TagLen > 128 Then rTag.TagLen = 128
-               bname = dataLine(5).Trim
+               If tagRecord.TagLen > 128 Then tagRecord.TagLen = 128
+               lineText = fields(5).Trim
                ' This drops the first three characters of the sixth field. A field of three
                ' characters or fewer leaves an empty comment.
-               rTag.TagComment = Mid(bname, 4)
-               AppState.TagList.Add(rTag)
+               tagRecord.TagComment = Mid(lineText, 4)
+               AppState.TagList.Add(tagRecord)
             End If
 nexti:
          Next i
@@ -173,7 +173,7 @@ nexti:
          Return AppState.TagList.Count
       End If
    End Function
-   Private Sub ShowUpload_Click(e As Object, o As EventArgs)
+   Private Sub ShowUpload_Click(sender As Object, e As EventArgs)
       ' icoUpload_Click runs first. The upload form opens only if PRO_Status is 0 afterwards, and
       ' an already visible form is brought to the front instead.
       icoUpload_Click(Nothing, Nothing)
@@ -185,14 +185,14 @@ nexti:
          End If
       End If
    End Sub
-   Private Sub LinkFirstGridRow_Click(e As Object, o As EventArgs)
+   Private Sub LinkFirstGridRow_Click(sender As Object, e As EventArgs)
       Dim result As Integer
       Dim s As String = UiStrings.S001
-      Dim s1 As String = UiStrings.S001
+      Dim linkMessage As String = UiStrings.S001
       Dim row As Integer = -1
       Dim c As Integer = -1
-      Dim ip As Integer = -1
-      Dim tmp1 As String = UiStrings.S001
+      Dim pointNumber As Integer = -1
+      Dim infoText As String = UiStrings.S001
 
       'Check Connection
       If SqlPanel.Visible Then
@@ -204,29 +204,29 @@ nexti:
             If (row >= 0) And _
                (row < SqlGrid.RowCount) _
                And (c = 0) Then
-               ip = CInt(Val(SqlGrid.Rows(row).Cells(c).Value))
+               pointNumber = CInt(Val(SqlGrid.Rows(row).Cells(c).Value))
                AppState.LinkTagSize(SqlGrid.Rows(row).Cells(5).Value)
                ' With no mode chosen, index 0 is used.
                If ((GetSqlStrModeComboBox.SelectedIndex < 0)) Then GetSqlStrModeComboBox.SelectedIndex = 0
-               If (ip > 0) Then
+               If (pointNumber > 0) Then
                   'Check Connection
-                  result = TryLink(s1)
+                  result = TryLink(linkMessage)
                   ' On a failed link the handler returns before ClsLink. ClsLink is reached only
                   ' after TryLink returned 0.
                   If (result <> 0) Then
                      MsgBox(UiStrings.S053 & CStr(result), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S080)
                      Return
                   End If
-                  ' The grid value is one-based and SerLineValue_Load takes ip - 1, so row value 5
-                  ' reads index 4. A non-numeric cell gives ip 0, and then nothing is read.
-                  result = SerLineValue_Load(ip - 1, 0, s, 0)
+                  ' The grid value is one-based and SerLineValue_Load takes pointNumber - 1, so row value 5
+                  ' reads index 4. A non-numeric cell gives pointNumber 0, and then nothing is read.
+                  result = SerLineValue_Load(pointNumber - 1, 0, s, 0)
                   If (result <> 0) Then
-                     AddInfor(2, 0, UiStrings.S169 & Format(ip, UiStrings.S054) & UiStrings.S148 & result.ToString)
+                     AddInfor(2, 0, UiStrings.S169 & Format(pointNumber, UiStrings.S054) & UiStrings.S148 & result.ToString)
                   Else
-                     tmp1 = UiStrings.S169 & Format(ip, UiStrings.S054) & UiStrings.S055 & SqlGrid.Rows(row).Cells(7).Value & UiStrings.S170 & s
+                     infoText = UiStrings.S169 & Format(pointNumber, UiStrings.S054) & UiStrings.S055 & SqlGrid.Rows(row).Cells(7).Value & UiStrings.S170 & s
                      ' For double-word types the log also gives the length of the returned text.
-                     If (Trim(CStr(SqlGrid.Rows(row).Cells(5).Value)) = UiStrings.genType_Double_Word) Then tmp1 = tmp1 + UiStrings.S171 & CStr(Len(s)) + UiStrings.S176
-                     AddInfor(0, 0, tmp1)
+                     If (Trim(CStr(SqlGrid.Rows(row).Cells(5).Value)) = UiStrings.genType_Double_Word) Then infoText = infoText + UiStrings.S171 & CStr(Len(s)) + UiStrings.S176
+                     AddInfor(0, 0, infoText)
                   End If
                   ClsLink()
                End If
@@ -234,39 +234,39 @@ nexti:
          End If
       End If
    End Sub
-   Private Sub LinkSecondGridRow_Click(e As Object, o As EventArgs)
+   Private Sub LinkSecondGridRow_Click(sender As Object, e As EventArgs)
       Dim result As Integer
       Dim s As String = UiStrings.S001
-      Dim s1 As String = UiStrings.S001
+      Dim linkMessage As String = UiStrings.S001
       Dim row As Integer = -1
       Dim c As Integer = -1
-      Dim ip As Integer = -1
-      Dim tmp1 As String = UiStrings.S001
+      Dim pointNumber As Integer = -1
+      Dim infoText As String = UiStrings.S001
       If MqttPanel.Visible Then
          If GetMqttGrid.SelectedRows.Count >= 1 Then
             row = GetMqttGrid.SelectedRows.Item(0).Index
             If (row >= 0) And (row < GetMqttGrid.RowCount) Then
                c = GetMqttGrid.CurrentCell.ColumnIndex
                If (c = 0) Then
-                  ip = CInt(Val(GetMqttGrid.Rows(row).Cells(c).Value))
+                  pointNumber = CInt(Val(GetMqttGrid.Rows(row).Cells(c).Value))
                   ' The name and type are taken from columns 3 and 7 here, while LinkTagSize is
                   ' still given column 5.
                   AppState.LinkTagSize(GetMqttGrid.Rows(row).Cells(5).Value)
                   If ((GetMqttStrModeComboBox.SelectedIndex < 0)) Then GetMqttStrModeComboBox.SelectedIndex = 0
-                  If (ip > 0) Then
+                  If (pointNumber > 0) Then
                      'Check Connection
-                     result = TryLink(s1)
+                     result = TryLink(linkMessage)
                      If (result <> 0) Then
                         MsgBox(UiStrings.S053 & CStr(result), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S080)
                         Return
                      End If
-                     result = SerLineValue_Load(ip - 1, 0, s, 0)
+                     result = SerLineValue_Load(pointNumber - 1, 0, s, 0)
                      If (result <> 0) Then
-                        AddInfor(2, 0, UiStrings.S169 & Format(ip, UiStrings.S054) & UiStrings.S148 & result.ToString)
+                        AddInfor(2, 0, UiStrings.S169 & Format(pointNumber, UiStrings.S054) & UiStrings.S148 & result.ToString)
                      Else
-                        tmp1 = UiStrings.S169 & Format(ip, UiStrings.S054) & UiStrings.S055 & GetMqttGrid.Rows(row).Cells(3).Value & UiStrings.S170 & s
-                        If (Trim(CStr(GetMqttGrid.Rows(row).Cells(7).Value)) = UiStrings.genType_Double_Word) Then tmp1 = tmp1 + UiStrings.S171 & CStr(Len(s)) + UiStrings.S176
-                        AddInfor(0, 0, tmp1)
+                        infoText = UiStrings.S169 & Format(pointNumber, UiStrings.S054) & UiStrings.S055 & GetMqttGrid.Rows(row).Cells(3).Value & UiStrings.S170 & s
+                        If (Trim(CStr(GetMqttGrid.Rows(row).Cells(7).Value)) = UiStrings.genType_Double_Word) Then infoText = infoText + UiStrings.S171 & CStr(Len(s)) + UiStrings.S176
+                        AddInfor(0, 0, infoText)
                      End If
                      ClsLink()
                   End If
@@ -275,56 +275,56 @@ nexti:
          End If
       End If
    End Sub
-   Private Sub LinkThirdGridRow_Click(e As Object, o As EventArgs)
+   Private Sub LinkThirdGridRow_Click(sender As Object, e As EventArgs)
       Dim result As Integer
       Dim s As String = UiStrings.S001
-      Dim s1 As String = UiStrings.S001
+      Dim linkMessage As String = UiStrings.S001
       Dim row As Integer = -1
       Dim c As Integer = -1
-      Dim ip As Integer = -1
+      Dim pointNumber As Integer = -1
       Dim size As Integer = 0
-      Dim tmp As String = UiStrings.S001
-      Dim ch As Integer = 0
+      Dim infoText As String = UiStrings.S001
+      Dim channel As Integer = 0
       If CustomPanel.Visible Then
          If CustomGrid.SelectedRows.Count >= 1 Then
             row = CustomGrid.SelectedRows.Item(0).Index
             If (row >= 0) And (row < CustomGrid.RowCount) Then
                c = CustomGrid.CurrentCell.ColumnIndex
                If (c = 0) Then
-                  ip = CInt(Val(CustomGrid.Rows(row).Cells(c).Value))
+                  pointNumber = CInt(Val(CustomGrid.Rows(row).Cells(c).Value))
                   ' Mode index 4 forces size 0 without calling LinkTagSize.
                   If (GetSmbModeComboBox.SelectedIndex <> 4) Then
                      size = AppState.LinkTagSize(CustomGrid.Rows(row).Cells(5).Value)
                   Else
                      size = 0
                   End If
-                  If (ip > 0) Then
+                  If (pointNumber > 0) Then
                      'Check Connection
-                     result = TryLink(s1)
+                     result = TryLink(linkMessage)
                      If (result <> 0) Then
                         MsgBox(UiStrings.S053 & CStr(result), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S080)
                         Return
                      End If
                      'CheckByte
                      If (size > 8) Then size = 0
-                     ' ch becomes 1 only when column 5 contains S103 and column 2 or 6 contains
+                     ' channel becomes 1 only when column 5 contains S103 and column 2 or 6 contains
                      ' S104. Otherwise the read uses 0.
                      If InStr(CStr(CustomGrid.Rows(row).Cells(5).Value), UiStrings.S103) > 0 Then
                         If (InStr(CStr(CustomGrid.Rows(row).Cells(2).Value), UiStrings.S104) > 0) Or (InStr(CStr(CustomGrid.Rows(row).Cells(6).Value), UiStrings.S104) > 0) Then
-                           ch = 1
+                           channel = 1
                         End If
                      End If
-                     result = SerLineValue_Load(ip - 1, ch, s, size)
+                     result = SerLineValue_Load(pointNumber - 1, channel, s, size)
                      If (result <> 0) Then
-                        AddInfor(2, 0, UiStrings.S169 & Format(ip, UiStrings.S054) & UiStrings.S148 & result.ToString)
+                        AddInfor(2, 0, UiStrings.S169 & Format(pointNumber, UiStrings.S054) & UiStrings.S148 & result.ToString)
                      Else
                         If (size <> 0) Then
-                           tmp = UiStrings.S169 & Format(ip, UiStrings.S054) + UiStrings.S063 & s & UiStrings.S171 & size.ToString & UiStrings.S062
+                           infoText = UiStrings.S169 & Format(pointNumber, UiStrings.S054) + UiStrings.S063 & s & UiStrings.S171 & size.ToString & UiStrings.S062
                         Else
-                           tmp = UiStrings.S169 & Format(ip, UiStrings.S054) + UiStrings.S063 & s
-                           If (Trim(CStr(CustomGrid.Rows(row).Cells(5).Value)) = UiStrings.genType_Double_Word) Then tmp = tmp + UiStrings.S171 & CStr(Len(s)) + UiStrings.S176
+                           infoText = UiStrings.S169 & Format(pointNumber, UiStrings.S054) + UiStrings.S063 & s
+                           If (Trim(CStr(CustomGrid.Rows(row).Cells(5).Value)) = UiStrings.genType_Double_Word) Then infoText = infoText + UiStrings.S171 & CStr(Len(s)) + UiStrings.S176
                         End If
-                        AddInfor(0, 0, tmp)
+                        AddInfor(0, 0, infoText)
                      End If
                      ClsLink()
                   End If
@@ -333,14 +333,14 @@ nexti:
          End If
       End If
    End Sub
-   Private Sub LinkFourthGridRow_Click(e As Object, o As EventArgs)
+   Private Sub LinkFourthGridRow_Click(sender As Object, e As EventArgs)
       Dim result As Integer
       Dim s As String = UiStrings.S001
-      Dim s1 As String = UiStrings.S001
+      Dim linkMessage As String = UiStrings.S001
       Dim row As Integer = -1
       Dim c As Integer = -1
-      Dim ip As Integer = -1
-      Dim tmp1 As String = UiStrings.S001
+      Dim pointNumber As Integer = -1
+      Dim infoText As String = UiStrings.S001
       'Check Connection
       If GetUrlPanel.Visible Then
          If GetUrlGrid.SelectedRows.Count >= 1 Then
@@ -348,23 +348,23 @@ nexti:
             If (row >= 0) And (row < GetUrlGrid.RowCount) Then
                c = GetUrlGrid.CurrentCell.ColumnIndex
                If (c = 0) Then
-                  ip = CInt(Val(GetUrlGrid.Rows(row).Cells(c).Value))
+                  pointNumber = CInt(Val(GetUrlGrid.Rows(row).Cells(c).Value))
                   AppState.LinkTagSize(GetUrlGrid.Rows(row).Cells(5).Value)
                   If ((GetUrlStrModeComboBox.SelectedIndex < 0)) Then GetUrlStrModeComboBox.SelectedIndex = 0
-                  If (ip > 0) Then
+                  If (pointNumber > 0) Then
                      'Check Connection
-                     result = TryLink(s1)
+                     result = TryLink(linkMessage)
                      If (result <> 0) Then
                         MsgBox(UiStrings.S053 & CStr(result), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S080)
                         Return
                      End If
-                     result = SerLineValue_Load(ip - 1, 0, s, 0)
+                     result = SerLineValue_Load(pointNumber - 1, 0, s, 0)
                      If (result <> 0) Then
-                        AddInfor(2, 0, UiStrings.S169 & Format(ip, UiStrings.S054) & UiStrings.S148 & result.ToString)
+                        AddInfor(2, 0, UiStrings.S169 & Format(pointNumber, UiStrings.S054) & UiStrings.S148 & result.ToString)
                      Else
-                        tmp1 = UiStrings.S169 & Format(ip, UiStrings.S054) & UiStrings.S055 & GetUrlGrid.Rows(row).Cells(2).Value & UiStrings.S170 & s
-                        If (Trim(CStr(GetUrlGrid.Rows(row).Cells(6).Value)) = UiStrings.genType_Double_Word) Then tmp1 = tmp1 + UiStrings.S171 & CStr(Len(s)) + UiStrings.S176
-                        AddInfor(0, 0, tmp1)
+                        infoText = UiStrings.S169 & Format(pointNumber, UiStrings.S054) & UiStrings.S055 & GetUrlGrid.Rows(row).Cells(2).Value & UiStrings.S170 & s
+                        If (Trim(CStr(GetUrlGrid.Rows(row).Cells(6).Value)) = UiStrings.genType_Double_Word) Then infoText = infoText + UiStrings.S171 & CStr(Len(s)) + UiStrings.S176
+                        AddInfor(0, 0, infoText)
                      End If
                      ClsLink()
                   End If
@@ -373,13 +373,13 @@ nexti:
          End If
       End If
    End Sub
-   Private Sub MoveSelectedRowUp_Click(e As Object, o As EventArgs)
+   Private Sub MoveSelectedRowUp_Click(sender As Object, e As EventArgs)
       ' Rows can only be moved while the write-list selector is enabled.
       If Not cboMoveWriteList.Enabled Then
          MsgBox(UiStrings.S015, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S106)
          Return
       End If
-      Dim DstRow As Integer = 0
+      Dim selectedRow As Integer = 0
       Dim srcData As New List(Of Object)
       Dim dstData As New List(Of Object)
       If SqlPanel.Visible Then
@@ -390,22 +390,22 @@ nexti:
             MsgBox(UiStrings.S102, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S005)
             Return
          End If
-         DstRow = SqlGrid.SelectedRows.Item(0).Index
+         selectedRow = SqlGrid.SelectedRows.Item(0).Index
          ' Row 0 is already at the top and cannot move up.
-         If (DstRow = 0) Then Return
+         If (selectedRow = 0) Then Return
          For i As Integer = 0 To SqlGrid.ColumnCount - 1
-            dstData.Add(SqlGrid.Rows(DstRow - 1).Cells(i).Value)
-            srcData.Add(SqlGrid.Rows(DstRow).Cells(i).Value)
+            dstData.Add(SqlGrid.Rows(selectedRow - 1).Cells(i).Value)
+            srcData.Add(SqlGrid.Rows(selectedRow).Cells(i).Value)
          Next
-         SqlGrid.Rows(DstRow - 1).SetValues(srcData.ToArray())
-         SqlGrid.Rows(DstRow).SetValues(dstData.ToArray())
+         SqlGrid.Rows(selectedRow - 1).SetValues(srcData.ToArray())
+         SqlGrid.Rows(selectedRow).SetValues(dstData.ToArray())
          ' SetValues swapped every column, including column 0. Writing the old column 0 values
          ' back keeps that column tied to the position, so only the rest of the row moves. Rows
          ' numbered 3 and 4 swap their contents but still read 3 then 4.
-         SqlGrid.Rows(DstRow - 1).Cells(0).Value = dstData(0)
-         SqlGrid.Rows(DstRow).Cells(0).Value = srcData(0)
+         SqlGrid.Rows(selectedRow - 1).Cells(0).Value = dstData(0)
+         SqlGrid.Rows(selectedRow).Cells(0).Value = srcData(0)
          ' The selection follows the moved row to its new position.
-         SqlGrid.Rows(DstRow - 1).Selected = True
+         SqlGrid.Rows(selectedRow - 1).Selected = True
       End If
       If MqttPanel.Visible Then
          If GetMqttGrid.RowCount <= 1 Then Return
@@ -413,17 +413,17 @@ nexti:
             MsgBox(UiStrings.S102, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S005)
             Return
          End If
-         DstRow = GetMqttGrid.SelectedRows.Item(0).Index
-         If (DstRow = 0) Then Return
+         selectedRow = GetMqttGrid.SelectedRows.Item(0).Index
+         If (selectedRow = 0) Then Return
          For i As Integer = 0 To GetMqttGrid.ColumnCount - 1
-            dstData.Add(GetMqttGrid.Rows(DstRow - 1).Cells(i).Value)
-            srcData.Add(GetMqttGrid.Rows(DstRow).Cells(i).Value)
+            dstData.Add(GetMqttGrid.Rows(selectedRow - 1).Cells(i).Value)
+            srcData.Add(GetMqttGrid.Rows(selectedRow).Cells(i).Value)
          Next
-         GetMqttGrid.Rows(DstRow - 1).SetValues(srcData.ToArray())
-         GetMqttGrid.Rows(DstRow).SetValues(dstData.ToArray())
-         GetMqttGrid.Rows(DstRow - 1).Cells(0).Value = dstData(0)
-         GetMqttGrid.Rows(DstRow).Cells(0).Value = srcData(0)
-         GetMqttGrid.Rows(DstRow - 1).Selected = True
+         GetMqttGrid.Rows(selectedRow - 1).SetValues(srcData.ToArray())
+         GetMqttGrid.Rows(selectedRow).SetValues(dstData.ToArray())
+         GetMqttGrid.Rows(selectedRow - 1).Cells(0).Value = dstData(0)
+         GetMqttGrid.Rows(selectedRow).Cells(0).Value = srcData(0)
+         GetMqttGrid.Rows(selectedRow - 1).Selected = True
       End If
       If CustomPanel.Visible Then
          If CustomGrid.RowCount <= 1 Then Return
@@ -431,17 +431,17 @@ nexti:
             MsgBox(UiStrings.S102, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S005)
             Return
          End If
-         DstRow = CustomGrid.SelectedRows.Item(0).Index
-         If (DstRow = 0) Then Return
+         selectedRow = CustomGrid.SelectedRows.Item(0).Index
+         If (selectedRow = 0) Then Return
          For i As Integer = 0 To CustomGrid.ColumnCount - 1
-            dstData.Add(CustomGrid.Rows(DstRow - 1).Cells(i).Value)
-            srcData.Add(CustomGrid.Rows(DstRow).Cells(i).Value)
+            dstData.Add(CustomGrid.Rows(selectedRow - 1).Cells(i).Value)
+            srcData.Add(CustomGrid.Rows(selectedRow).Cells(i).Value)
          Next
-         CustomGrid.Rows(DstRow - 1).SetValues(srcData.ToArray())
-         CustomGrid.Rows(DstRow).SetValues(dstData.ToArray())
-         CustomGrid.Rows(DstRow - 1).Cells(0).Value = dstData(0)
-         CustomGrid.Rows(DstRow).Cells(0).Value = srcData(0)
-         CustomGrid.Rows(DstRow - 1).Selected = True
+         CustomGrid.Rows(selectedRow - 1).SetValues(srcData.ToArray())
+         CustomGrid.Rows(selectedRow).SetValues(dstData.ToArray())
+         CustomGrid.Rows(selectedRow - 1).Cells(0).Value = dstData(0)
+         CustomGrid.Rows(selectedRow).Cells(0).Value = srcData(0)
+         CustomGrid.Rows(selectedRow - 1).Selected = True
       End If
       If GetUrlPanel.Visible Then
          If GetUrlGrid.RowCount <= 1 Then Return
@@ -449,17 +449,17 @@ nexti:
             MsgBox(UiStrings.S102, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S005)
             Return
          End If
-         DstRow = GetUrlGrid.SelectedRows.Item(0).Index
-         If (DstRow = 0) Then Return
+         selectedRow = GetUrlGrid.SelectedRows.Item(0).Index
+         If (selectedRow = 0) Then Return
          For i As Integer = 0 To GetUrlGrid.ColumnCount - 1
-            dstData.Add(GetUrlGrid.Rows(DstRow - 1).Cells(i).Value)
-            srcData.Add(GetUrlGrid.Rows(DstRow).Cells(i).Value)
+            dstData.Add(GetUrlGrid.Rows(selectedRow - 1).Cells(i).Value)
+            srcData.Add(GetUrlGrid.Rows(selectedRow).Cells(i).Value)
          Next
-         GetUrlGrid.Rows(DstRow - 1).SetValues(srcData.ToArray())
-         GetUrlGrid.Rows(DstRow).SetValues(dstData.ToArray())
-         GetUrlGrid.Rows(DstRow - 1).Cells(0).Value = dstData(0)
-         GetUrlGrid.Rows(DstRow).Cells(0).Value = srcData(0)
-         GetUrlGrid.Rows(DstRow - 1).Selected = True
+         GetUrlGrid.Rows(selectedRow - 1).SetValues(srcData.ToArray())
+         GetUrlGrid.Rows(selectedRow).SetValues(dstData.ToArray())
+         GetUrlGrid.Rows(selectedRow - 1).Cells(0).Value = dstData(0)
+         GetUrlGrid.Rows(selectedRow).Cells(0).Value = srcData(0)
+         GetUrlGrid.Rows(selectedRow - 1).Selected = True
       End If
    End Sub
 End Class
