@@ -9,8 +9,8 @@ Partial Public Class frmMain
         Dim pnlSetup As Panel, pnlSystem As Panel
 
         Dim dgvSystem As DataGridView
-        Dim pnlMessagesIMG As Panel, dgvMessages As DataGridView
-        Dim fnt As Font
+        Dim pnlMessages As Panel, dgvMessages As DataGridView
+        Dim headerFont As Font
 
         Me.Height = 546
         Me.Width = 846
@@ -102,14 +102,14 @@ Partial Public Class frmMain
         dgvHistorical.Height = GetSystemPanel().Height
         dgvHistorical.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
 
-        pnlMessagesIMG = GetMessagesPanel()
-        pnlMessagesIMG.Top = 0
-        pnlMessagesIMG.Left = 0
-        pnlMessagesIMG.Width = GetMainSplit().Panel1.Width
-        pnlMessagesIMG.Height = GetMainSplit().Panel1.Height
-        pnlMessagesIMG.BackColor = Color.White
-        pnlMessagesIMG.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
-        pnlMessagesIMG.Visible = False
+        pnlMessages = GetMessagesPanel()
+        pnlMessages.Top = 0
+        pnlMessages.Left = 0
+        pnlMessages.Width = GetMainSplit().Panel1.Width
+        pnlMessages.Height = GetMainSplit().Panel1.Height
+        pnlMessages.BackColor = Color.White
+        pnlMessages.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
+        pnlMessages.Visible = False
 
         dgvMessages = GetMessagesGrid()
         dgvMessages.Top = 0
@@ -209,9 +209,9 @@ Partial Public Class frmMain
 
         ' One Font instance is shared by both header styles, so it must not be disposed while
         ' either grid uses it.
-        fnt = New Font(Resources.UiStrings.GridFontName(), 9)
-        GetHistoryGrid().ColumnHeadersDefaultCellStyle.Font = fnt
-        GetMessagesGrid().ColumnHeadersDefaultCellStyle.Font = fnt
+        headerFont = New Font(Resources.UiStrings.GridFontName(), 9)
+        GetHistoryGrid().ColumnHeadersDefaultCellStyle.Font = headerFont
+        GetMessagesGrid().ColumnHeadersDefaultCellStyle.Font = headerFont
 
         Dim AccessLevel As String, success As Boolean
         ' When the setting is absent, UserAccessLevel is not changed here.
@@ -255,24 +255,24 @@ Partial Public Class frmMain
         GetDeviceNameLabel().BackColor = SystemColors.Control
     End Sub
     Private Sub ResizeContentPanels(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim pnlHistorical As Panel, dgvHistorical As DataGridView
+        Dim pnlLower As Panel, dgvLower As DataGridView
 
-        pnlHistorical = GetLowerPanel()
-        pnlHistorical.Top = 0
-        pnlHistorical.Left = 0
-        pnlHistorical.Width = GetMainSplit().Panel2.Width
+        pnlLower = GetLowerPanel()
+        pnlLower.Top = 0
+        pnlLower.Left = 0
+        pnlLower.Width = GetMainSplit().Panel2.Width
         ' This leaves room for the alarms panel plus 5 px. For example, a Panel2 height of 466
         ' with an alarms panel of 100 gives 361.
-        pnlHistorical.Height = GetMainSplit().Panel2.Height - GetAlarmsPanel().Height - 5
-        pnlHistorical.BackColor = Color.White
-        pnlHistorical.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
+        pnlLower.Height = GetMainSplit().Panel2.Height - GetAlarmsPanel().Height - 5
+        pnlLower.BackColor = Color.White
+        pnlLower.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
 
-        dgvHistorical = GetLowerGrid()
-        dgvHistorical.Top = 0
-        dgvHistorical.Left = 0
-        dgvHistorical.Width = GetLowerPanel().Width - 5
-        dgvHistorical.Height = GetLowerPanel().Height - 5
-        dgvHistorical.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
+        dgvLower = GetLowerGrid()
+        dgvLower.Top = 0
+        dgvLower.Left = 0
+        dgvLower.Width = GetLowerPanel().Width - 5
+        dgvLower.Height = GetLowerPanel().Height - 5
+        dgvLower.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
     End Sub
     Private Sub ExitClick(ByVal sender As Object, ByVal e As System.EventArgs)
         Me.Close()
