@@ -18,9 +18,9 @@ Partial Public Class frmMain
     ''' </summary>
     Private Function ResolveTypeFlag() As Integer
         Dim result As Integer
-        Dim n As Integer, m As Integer, x As Integer
+        Dim n As Integer, fieldIndex As Integer, expectedValue As Integer
         Dim rowIndex As Integer
-        Dim strCheck As String, temp() As String
+        Dim cellText As String, fields() As String
 
         If AppState.ProtocolVersion <> 1 Then
             result = -1
@@ -33,20 +33,20 @@ Partial Public Class frmMain
         Else
             If AppState.DeviceType = 2 Then
                 n = 14
-                m = 1
-                x = 4
+                fieldIndex = 1
+                expectedValue = 4
                 AppState.gCfgChannel(AppState.DeviceType).isAmr = 0
             End If
             If AppState.DeviceType = 3 Then
                 n = 14
-                m = 1
-                x = 2
+                fieldIndex = 1
+                expectedValue = 2
                 AppState.gCfgChannel(AppState.DeviceType).isAmr = 0
             End If
             If AppState.DeviceType = 17 Then
                 n = 13
-                m = 2
-                x = 1
+                fieldIndex = 2
+                expectedValue = 1
                 AppState.gCfgChannel(AppState.DeviceType).isAmr = 1
             End If
             For i As Integer = 0 To 2 Step 1
@@ -54,16 +54,16 @@ Partial Public Class frmMain
                 ' at least n + 2 * RowsPerSet + 1 rows.
                 rowIndex = n + i * Catalog.RowsPerSet
                 If Not IsNothing(dtgDeviceInfo.Rows(rowIndex).Cells(2).Value) Then
-                    strCheck = dtgDeviceInfo.Rows(rowIndex).Cells(2).Value.ToString()
-                    If Trim(strCheck) <> UiStrings.StrNull() Then
+                    cellText = dtgDeviceInfo.Rows(rowIndex).Cells(2).Value.ToString()
+                    If Trim(cellText) <> UiStrings.StrNull() Then
                         ' Both alternative separators are folded into FieldSeparator so one Split
                         ' handles either notation.
-                        strCheck = Replace(strCheck, UiStrings.SeparatorA(), UiStrings.FieldSeparator())
-                        strCheck = Replace(strCheck, UiStrings.SeparatorB(), UiStrings.FieldSeparator())
-                        temp = Split(strCheck, UiStrings.FieldSeparator())
+                        cellText = Replace(cellText, UiStrings.SeparatorA(), UiStrings.FieldSeparator())
+                        cellText = Replace(cellText, UiStrings.SeparatorB(), UiStrings.FieldSeparator())
+                        fields = Split(cellText, UiStrings.FieldSeparator())
                         ' The UBound check skips values with too few fields. Val gives 0 for
-                        ' non-numeric text and x is never 0, so such fields never match.
-                        If UBound(temp) >= m AndAlso Val(temp(m)) = x Then
+                        ' non-numeric text and expectedValue is never 0, so such fields never match.
+                        If UBound(fields) >= fieldIndex AndAlso Val(fields(fieldIndex)) = expectedValue Then
                             ' Type 17 is inverted: it defaults to 1 and a match clears it, while
                             ' types 2 and 3 default to 0 and a match sets it.
                             If AppState.DeviceType = 17 Then
@@ -118,13 +118,13 @@ Partial Public Class frmMain
 
         If (curRow >= 0 And curRow < dtgShowInfo.Rows.Count) Then
             If curCol = 2 Then
-                Dim kRow As Integer
-                Dim eReg As Integer
+                Dim templateIndex As Integer
+                Dim optionIndex As Integer
 
                 ' Each template spans RowCount rows; with RowCount 10, row 23 belongs to template
                 ' 2.
-                kRow = curRow \ FormTemplates.RowCount
-                eReg = 0
+                templateIndex = curRow \ FormTemplates.RowCount
+                optionIndex = 0
                 Call ApplyRowVisibility(curRow)
 
                 If InStr(dtgShowInfo.Rows(curRow).Cells(1).Value.ToString, UiStrings.ExtendFlagLabel()) <> 0 Then
@@ -133,11 +133,11 @@ Partial Public Class frmMain
                             ' A non-zero device type selects the last option of entry 6, and type
                             ' 0 selects the first. The value goes into the row directly above, so
                             ' this row cannot be row 0.
-                            Call AddInfor(0, 0, UiStrings.ExtendInfoFull()) : eReg = FormTemplates.Templates(kRow).Entries(6).Options.Count - 1
-                            dtgShowInfo.Rows(curRow - 1).Cells(curCol).Value = FormTemplates.Templates(kRow).Entries(6).Options(eReg)
+                            Call AddInfor(0, 0, UiStrings.ExtendInfoFull()) : optionIndex = FormTemplates.Templates(templateIndex).Entries(6).Options.Count - 1
+                            dtgShowInfo.Rows(curRow - 1).Cells(curCol).Value = FormTemplates.Templates(templateIndex).Entries(6).Options(optionIndex)
                         Else
                             Call AddInfor(0, 0, UiStrings.ExtendInfoBasic())
-                            dtgShowInfo.Rows(curRow - 1).Cells(curCol).Value = FormTemplates.Templates(kRow).Entries(6).Options(0)
+                            dtgShowInfo.Rows(curRow - 1).Cells(curCol).Value = FormTemplates.Templates(templateIndex).Entries(6).Options(0)
                         End If
                     End If
                 End If
@@ -152,48 +152,48 @@ Partial Public Class frmMain
     Private Sub ApplyRowVisibility(ByVal curRow As Integer)
         If (InStr(dtgShowInfo.Rows(curRow).Cells(1).Value.ToString, UiStrings.ExtendGroupLabel()) <> 0) Then
             Dim k As Integer
-            Dim l As Integer
+            Dim rowOffset As Integer
 
             k = curRow \ FormTemplates.RowCount
-            l = curRow Mod FormTemplates.RowCount
+            rowOffset = curRow Mod FormTemplates.RowCount
 
             ' Unit type 2 always forces mode 1, overwriting what the user picked.
             If AppState.ProtocolVersion = 2 And dtgShowInfo.Rows(curRow).Cells(2).Value <> TextHelper.ExtendModes(1) Then
                 dtgShowInfo.Rows(curRow).Cells(2).Value = TextHelper.ExtendModes(1)
             End If
 
-            Dim strs As String
-            strs = Trim(dtgShowInfo.Rows(curRow).Cells(2).Value.ToString)
-            If strs = TextHelper.ExtendModes(0) Then
-                Dim ik As Integer
+            Dim modeText As String
+            modeText = Trim(dtgShowInfo.Rows(curRow).Cells(2).Value.ToString)
+            If modeText = TextHelper.ExtendModes(0) Then
+                Dim gridRow As Integer
 
                 ' Rows up to curRow + RowCount - 1 must exist.
-                For ik = curRow + 1 To (curRow + FormTemplates.RowCount - 1) Step 1
-                    dtgShowInfo.Rows(ik).Visible = False
+                For gridRow = curRow + 1 To (curRow + FormTemplates.RowCount - 1) Step 1
+                    dtgShowInfo.Rows(gridRow).Visible = False
                 Next
 
                 dtgShowInfo.Rows(curRow).Cells(0).Value = picCollapse.Image
             Else
-                If (strs = TextHelper.ExtendModes(1)) Then
-                    Dim ie As Integer
-                    Dim ip As Integer
+                If (modeText = TextHelper.ExtendModes(1)) Then
+                    Dim gridRow As Integer
+                    Dim entryIndex As Integer
 
                     dtgShowInfo.Rows(curRow).Cells(0).Value = picExpand.Image
 
-                    For ie = curRow + 1 To (curRow + FormTemplates.RowCount - 1) Step 1
+                    For gridRow = curRow + 1 To (curRow + FormTemplates.RowCount - 1) Step 1
                         ' The entry index is the row's offset in its block; with RowCount 10, row
                         ' 25 uses entry 5.
-                        ip = (ie Mod FormTemplates.RowCount)
+                        entryIndex = (gridRow Mod FormTemplates.RowCount)
 
                         ' Unit type 2 hides offsets 6, 7 and 9 regardless of the template.
-                        If AppState.ProtocolVersion = 2 And ip = 6 Then
-                            dtgShowInfo.Rows(ie).Visible = False
-                        ElseIf AppState.ProtocolVersion = 2 And ip = 7 Then
-                            dtgShowInfo.Rows(ie).Visible = False
-                        ElseIf AppState.ProtocolVersion = 2 And ip = 9 Then
-                            dtgShowInfo.Rows(ie).Visible = False
+                        If AppState.ProtocolVersion = 2 And entryIndex = 6 Then
+                            dtgShowInfo.Rows(gridRow).Visible = False
+                        ElseIf AppState.ProtocolVersion = 2 And entryIndex = 7 Then
+                            dtgShowInfo.Rows(gridRow).Visible = False
+                        ElseIf AppState.ProtocolVersion = 2 And entryIndex = 9 Then
+                            dtgShowInfo.Rows(gridRow).Visible = False
                         Else
-                            dtgShowInfo.Rows(ie).Visible = FormTemplates.Templates(k).Entries(ip).Visible
+                            dtgShowInfo.Rows(gridRow).Visible = FormTemplates.Templates(k).Entries(entryIndex).Visible
                         End If
                     Next
 
@@ -201,23 +201,23 @@ Partial Public Class frmMain
                     ' set for it.
                     dtgShowInfo.Rows(curRow + 1).Visible = False
                 Else
-                    If (strs = TextHelper.ExtendModes(2)) Then
-                        Dim il As Integer
-                        Dim ia As Integer
+                    If (modeText = TextHelper.ExtendModes(2)) Then
+                        Dim gridRow As Integer
+                        Dim entryIndex As Integer
 
                         dtgShowInfo.Rows(curRow).Cells(0).Value = picExpand.Image
 
-                        For il = curRow + 1 To (curRow + FormTemplates.RowCount - 1) Step 1
-                            ia = (il Mod FormTemplates.RowCount)
+                        For gridRow = curRow + 1 To (curRow + FormTemplates.RowCount - 1) Step 1
+                            entryIndex = (gridRow Mod FormTemplates.RowCount)
 
-                            If AppState.ProtocolVersion = 2 And ia = 6 Then
-                                dtgShowInfo.Rows(il).Visible = False
-                            ElseIf AppState.ProtocolVersion = 2 And ia = 7 Then
-                                dtgShowInfo.Rows(il).Visible = False
-                            ElseIf AppState.ProtocolVersion = 2 And ia = 9 Then
-                                dtgShowInfo.Rows(il).Visible = False
+                            If AppState.ProtocolVersion = 2 And entryIndex = 6 Then
+                                dtgShowInfo.Rows(gridRow).Visible = False
+                            ElseIf AppState.ProtocolVersion = 2 And entryIndex = 7 Then
+                                dtgShowInfo.Rows(gridRow).Visible = False
+                            ElseIf AppState.ProtocolVersion = 2 And entryIndex = 9 Then
+                                dtgShowInfo.Rows(gridRow).Visible = False
                             Else
-                                dtgShowInfo.Rows(il).Visible = FormTemplates.Templates(k).Entries(ia).Visible
+                                dtgShowInfo.Rows(gridRow).Visible = FormTemplates.Templates(k).Entries(entryIndex).Visible
                             End If
                         Next
 
@@ -299,22 +299,22 @@ Partial Public Class frmMain
                     Call AddInfor(0, 0, UiStrings.ChannelNoWarning())
                 End If
 
-                Dim retIdChan As Integer = -1
+                Dim channelIndex As Integer = -1
 
                 If curCol = 1 Then
                     If IsNothing(dtgSetAdd.Rows(curRow).Cells(1).Value) Then Exit Sub
 
                     For i As Integer = 0 To AppState.gCfgChannel.Count - 1 Step 1
                         If dtgSetAdd.Rows(curRow).Cells(1).Value = AppState.gCfgChannel(i).name Then
-                            retIdChan = i
+                            channelIndex = i
                             Exit For
                         End If
                     Next
 
-                    If (retIdChan >= 0) Then
+                    If (channelIndex >= 0) Then
                         ' The channel index is ORed in rather than assigned, so bit 256 and any
                         ' earlier low bits survive.
-                        AppState.gChanConfig(curRow) = AppState.gChanConfig(curRow) Or retIdChan
+                        AppState.gChanConfig(curRow) = AppState.gChanConfig(curRow) Or channelIndex
                     Else
                         Exit Sub
                     End If
@@ -341,7 +341,7 @@ Partial Public Class frmMain
         dtgShowAction.ClearSelection()
         If IsNothing(dtgSetAdd.CurrentRow) Then Exit Sub
         If IsNothing(dtgSetAdd.CurrentCell) Then Exit Sub
-        Dim curCell As String = UiStrings.StrNull()
+        Dim cellText As String = UiStrings.StrNull()
         Dim curRow As Integer
         Dim curCol As Integer
 
@@ -356,11 +356,11 @@ Partial Public Class frmMain
         End If
 
         If (curCol = 7 And Not IsNothing(dtgSetAdd.Rows(curRow).Cells(5).Value)) Then
-            curCell = CStr(dtgSetAdd.Rows(curRow).Cells(5).Value)
+            cellText = CStr(dtgSetAdd.Rows(curRow).Cells(5).Value)
 
             ' The IO setup dialog opens modally only when column 5 holds the data input or output
             ' label.
-            If (InStr(curCell, UiStrings.DataInputLabel()) > 0 Or InStr(curCell, UiStrings.DataOutputLabel()) > 0) Then
+            If (InStr(cellText, UiStrings.DataInputLabel()) > 0 Or InStr(cellText, UiStrings.DataOutputLabel()) > 0) Then
                 My.Forms.IOSetup.ShowDialog()
             End If
         End If
@@ -461,13 +461,13 @@ Partial Public Class frmMain
             If (curRow >= 0 And curRow < dtgSetAdd.Rows.Count) Then
                 dtgSetAdd.Rows(curRow).Cells(curCol).Style.Font = New Font(UiStrings.GridFontName(), 9.0F)
 
-                Dim radioChanId As Integer = -1
-                Dim contactChanId As Integer = -1
-                Dim strDataGrid(1) As String
+                Dim channelIndex As Integer = -1
+                Dim nameIndex As Integer = -1
+                Dim cellTexts(1) As String
                 Dim valConfig As Integer = AppState.gChanConfig(curRow)
                 Dim conflictRow As Integer = -1
-                Dim strShowValueAdd As String = UiStrings.StrNull()
-                Dim strTileNotic As String = UiStrings.StrNull()
+                Dim secondText As String = UiStrings.StrNull()
+                Dim firstText As String = UiStrings.StrNull()
 
                 If curCol = 0 Then
                     _pendingRowIndex = curRow
@@ -503,16 +503,16 @@ Partial Public Class frmMain
                     ' other values may differ across rows without notice.
                     If (conflictRow >= 0 And AppState.IsSetValue(Trim(dtgSetAdd.Rows(curRow).Cells(curCol).Value.ToString)) = True) Then
                         If AppState.gViewInforNotice = 0 Then
-                            strTileNotic = UiStrings.ConflictNoticeStart() + dtgSetAdd.Rows(curRow).Cells(0).Value.ToString + UiStrings.ConflictNoticeColumn() + Replace(dtgSetAdd.Columns(curCol).HeaderCell.Value.ToString, UiStrings.HeaderSuffix(), UiStrings.StrNull()) + UiStrings.ConflictNoticeValue() + dtgSetAdd.Rows(curRow).Cells(curCol).Value.ToString + UiStrings.ConflictNoticeEnd()
-                            strShowValueAdd = UiStrings.ConflictNoticeTitle()
+                            firstText = UiStrings.ConflictNoticeStart() + dtgSetAdd.Rows(curRow).Cells(0).Value.ToString + UiStrings.ConflictNoticeColumn() + Replace(dtgSetAdd.Columns(curCol).HeaderCell.Value.ToString, UiStrings.HeaderSuffix(), UiStrings.StrNull()) + UiStrings.ConflictNoticeValue() + dtgSetAdd.Rows(curRow).Cells(curCol).Value.ToString + UiStrings.ConflictNoticeEnd()
+                            secondText = UiStrings.ConflictNoticeTitle()
                         Else
-                            strTileNotic = UiStrings.ConflictNoticeStart() + dtgSetAdd.Rows(curRow).Cells(0).Value.ToString + UiStrings.ConflictNoticeColumn() + Replace(dtgSetAdd.Columns(curCol).HeaderCell.Value.ToString, UiStrings.HeaderSuffix(), UiStrings.StrNull()) + UiStrings.ConflictNoticeValue() + dtgSetAdd.Rows(curRow).Cells(curCol).Value.ToString + UiStrings.ConflictNoticeEnd()
-                            strShowValueAdd = UiStrings.ConflictNoticeTitle()
+                            firstText = UiStrings.ConflictNoticeStart() + dtgSetAdd.Rows(curRow).Cells(0).Value.ToString + UiStrings.ConflictNoticeColumn() + Replace(dtgSetAdd.Columns(curCol).HeaderCell.Value.ToString, UiStrings.HeaderSuffix(), UiStrings.StrNull()) + UiStrings.ConflictNoticeValue() + dtgSetAdd.Rows(curRow).Cells(curCol).Value.ToString + UiStrings.ConflictNoticeEnd()
+                            secondText = UiStrings.ConflictNoticeTitle()
                         End If
 
                         ' Yes copies the new value to every other row with the same channel
                         ' number, not only the conflicting one.
-                        If MsgBox(strTileNotic, vbYesNo + vbQuestion, strShowValueAdd) = vbYes Then
+                        If MsgBox(firstText, vbYesNo + vbQuestion, secondText) = vbYes Then
                             For i As Integer = 0 To dtgSetAdd.Rows.Count - 1 Step 1
                                 If Not IsNothing(dtgSetAdd.Rows(i).Cells(0).Value) Then
                                     If (i <> curRow And Val(dtgSetAdd.Rows(i).Cells(0).Value) = Val(dtgSetAdd.Rows(curRow).Cells(0).Value)) Then
@@ -528,20 +528,20 @@ Partial Public Class frmMain
                     If (Not IsNothing(dtgSetAdd.Rows(curRow).Cells(1).Value)) Then
                         For i As Integer = 0 To AppState.gCfgChannel.Count - 1 Step 1
                             If dtgSetAdd.Rows(curRow).Cells(1).Value = AppState.gCfgChannel(i).name Then
-                                radioChanId = i
+                                channelIndex = i
                                 Exit For
                             End If
                         Next
                     End If
 
                     If (Not IsNothing(dtgSetAdd.Rows(curRow).Cells(2).Value)) Then
-                        contactChanId = AppState.InterfaceIndex(dtgSetAdd.Rows(curRow).Cells(2).Value.ToString)
+                        nameIndex = AppState.InterfaceIndex(dtgSetAdd.Rows(curRow).Cells(2).Value.ToString)
                     End If
 
                     ' Column 3's list is rebuilt when column 1 or 2 changes or column 3 is empty.
                     ' An unknown channel name exits here and skips every later step.
                     If ((curCol = 1 Or curCol = 2) Or IsNothing(dtgSetAdd.Rows(curRow).Cells(3).Value)) Then
-                        If radioChanId < 0 Then Exit Sub
+                        If channelIndex < 0 Then Exit Sub
 
                         Dim cbInput As DataGridViewComboBoxCell
                         cbInput = New DataGridViewComboBoxCell()
@@ -552,16 +552,16 @@ Partial Public Class frmMain
                         ' Below 10, the input catalog is used and column 4 defaults to 100;
                         ' otherwise option labels are used and the default is 40. Val reads empty
                         ' or text as 0, so only a zero-like column 4 is replaced.
-                        If contactChanId < 10 Then
-                            Catalog.CreateDevicePrecise(AppState.ProtocolVersion, radioChanId)
-                            cbInput.Items.AddRange(Catalog.gCfgInputsInRange(radioChanId).ToArray())
+                        If nameIndex < 10 Then
+                            Catalog.CreateDevicePrecise(AppState.ProtocolVersion, channelIndex)
+                            cbInput.Items.AddRange(Catalog.gCfgInputsInRange(channelIndex).ToArray())
 
                             If Val(dtgSetAdd.Rows(curRow).Cells(4).Value) = 0 Then
                                 dtgSetAdd.Rows(curRow).Cells(4).Value = 100
                             End If
                         Else
-                            FormTemplates.PopulateOptionLabels(AppState.ProtocolVersion, radioChanId)
-                            cbInput.Items.AddRange(FormTemplates.OptionLabels(radioChanId).ToArray())
+                            FormTemplates.PopulateOptionLabels(AppState.ProtocolVersion, channelIndex)
+                            cbInput.Items.AddRange(FormTemplates.OptionLabels(channelIndex).ToArray())
 
                             If Val(dtgSetAdd.Rows(curRow).Cells(4).Value) = 0 Then
                                 dtgSetAdd.Rows(curRow).Cells(4).Value = 40
@@ -574,7 +574,7 @@ Partial Public Class frmMain
                     End If
 
                     If (curCol = 1 Or curCol = 3 Or IsNothing(dtgSetAdd.Rows(curRow).Cells(5).Value)) Then
-                        If radioChanId < 0 Then Exit Sub
+                        If channelIndex < 0 Then Exit Sub
 
                         Dim cbFunc As DataGridViewComboBoxCell
                         cbFunc = New DataGridViewComboBoxCell()
@@ -588,32 +588,32 @@ Partial Public Class frmMain
                         ' Marker and key texts come in two sets chosen by gViewInforNotice, and
                         ' both checks below use the same set.
                         If AppState.gViewInforNotice = 0 Then
-                            strTileNotic = UiStrings.KeyMarkerFirst()
-                            strShowValueAdd = UiStrings.KeySettingFirst()
+                            firstText = UiStrings.KeyMarkerFirst()
+                            secondText = UiStrings.KeySettingFirst()
                         Else
-                            strTileNotic = UiStrings.KeyMarkerSecond()
-                            strShowValueAdd = UiStrings.KeySettingSecond()
+                            firstText = UiStrings.KeyMarkerSecond()
+                            secondText = UiStrings.KeySettingSecond()
                         End If
 
                         ' A function list is offered only when column 3 holds a value without the
                         ' marker text; otherwise column 5 is fixed to the single BindingText
                         ' entry.
-                        If (dtgSetAdd.Rows(curRow).Cells(3).Value.ToString <> UiStrings.StrNull() And InStr(dtgSetAdd.Rows(curRow).Cells(3).Value.ToString, strTileNotic) <= 0) Then
-                            If Not IsNothing(dtgSetAdd.Rows(curRow).Cells(1).Value) Then strDataGrid(0) = dtgSetAdd.Rows(curRow).Cells(1).Value.ToString
+                        If (dtgSetAdd.Rows(curRow).Cells(3).Value.ToString <> UiStrings.StrNull() And InStr(dtgSetAdd.Rows(curRow).Cells(3).Value.ToString, firstText) <= 0) Then
+                            If Not IsNothing(dtgSetAdd.Rows(curRow).Cells(1).Value) Then cellTexts(0) = dtgSetAdd.Rows(curRow).Cells(1).Value.ToString
 
-                            If Not IsNothing(dtgSetAdd.Rows(curRow).Cells(3).Value) Then strDataGrid(1) = dtgSetAdd.Rows(curRow).Cells(3).Value.ToString
+                            If Not IsNothing(dtgSetAdd.Rows(curRow).Cells(3).Value) Then cellTexts(1) = dtgSetAdd.Rows(curRow).Cells(3).Value.ToString
 
                             ' If column 1 or 3 contains the key-setting text, the full function
                             ' list is shown, with channel 18 limited to its first entry. Otherwise
                             ' the "none" list is shown.
-                            If InStr(strDataGrid(0), strShowValueAdd) > 0 Or InStr(strDataGrid(1), strShowValueAdd) > 0 Then
-                                If radioChanId = 18 Then
-                                    cbFunc.Items.Add(AppState.gCfgWrdFunc(radioChanId).strWrdFunc(0))
+                            If InStr(cellTexts(0), secondText) > 0 Or InStr(cellTexts(1), secondText) > 0 Then
+                                If channelIndex = 18 Then
+                                    cbFunc.Items.Add(AppState.gCfgWrdFunc(channelIndex).strWrdFunc(0))
                                 Else
-                                    cbFunc.Items.AddRange(AppState.gCfgWrdFunc(radioChanId).strWrdFunc)
+                                    cbFunc.Items.AddRange(AppState.gCfgWrdFunc(channelIndex).strWrdFunc)
                                 End If
                             Else
-                                cbFunc.Items.AddRange(AppState.gCfgWrdFunc(radioChanId).strWrdNone)
+                                cbFunc.Items.AddRange(AppState.gCfgWrdFunc(channelIndex).strWrdNone)
                             End If
                         Else
                             cbFunc.Items.Add(UiStrings.BindingText())
@@ -626,17 +626,17 @@ Partial Public Class frmMain
                     ' The column 11 default is filled only after a column 3 edit and only while
                     ' column 11 is empty, so a value the user entered is kept.
                     If (curCol = 3 And (IsNothing(dtgSetAdd.Rows(curRow).Cells(11).Value) OrElse dtgSetAdd.Rows(curRow).Cells(11).Value.ToString().Trim() = UiStrings.StrNull())) Then
-                        ' A contactChanId of exactly 10 still reaches these defaults, even though
+                        ' A nameIndex of exactly 10 still reaches these defaults, even though
                         ' it took the option-label branch above.
-                        If contactChanId > 10 Then Exit Sub
+                        If nameIndex > 10 Then Exit Sub
                         If IsNothing(dtgSetAdd.Rows(curRow).Cells(3).Value) Then dtgSetAdd.Rows(curRow).Cells(3).Value = UiStrings.StrNull()
-                        strShowValueAdd = dtgSetAdd.Rows(curRow).Cells(3).Value.ToString
+                        secondText = dtgSetAdd.Rows(curRow).Cells(3).Value.ToString
 
-                        If strShowValueAdd = UiStrings.StrNull() Then Exit Sub
+                        If secondText = UiStrings.StrNull() Then Exit Sub
 
                         ' Channels without a case here, such as 0, 8, 10, 13, 14 and 17 to 19,
                         ' leave column 11 empty.
-                        Select Case radioChanId
+                        Select Case channelIndex
                             Case 1
                                 dtgSetAdd.Rows(curRow).Cells(11).Value = 4998
 
@@ -644,9 +644,9 @@ Partial Public Class frmMain
                                 dtgSetAdd.Rows(curRow).Cells(11).Value = 4998
 
                             Case 3
-                                strTileNotic = TextHelper.Localize(UiStrings.KeySettingFirst(), UiStrings.KeySettingSecond())
+                                firstText = TextHelper.Localize(UiStrings.KeySettingFirst(), UiStrings.KeySettingSecond())
 
-                                If InStr(strShowValueAdd, strTileNotic) <= 0 Then
+                                If InStr(secondText, firstText) <= 0 Then
                                     dtgSetAdd.Rows(curRow).Cells(11).Value = 9600
                                 Else
                                     dtgSetAdd.Rows(curRow).Cells(11).Value = 44818
@@ -678,9 +678,9 @@ Partial Public Class frmMain
                             ' 12 to 0 even over a user value, while the other variant only fills
                             ' an empty column 12 with 1.
                             Case 12
-                                strTileNotic = TextHelper.Localize(UiStrings.DataInputLabel(), UiStrings.DataOutputLabel())
+                                firstText = TextHelper.Localize(UiStrings.DataInputLabel(), UiStrings.DataOutputLabel())
 
-                                If InStr(strShowValueAdd, strTileNotic) <= 0 Then
+                                If InStr(secondText, firstText) <= 0 Then
                                     dtgSetAdd.Rows(curRow).Cells(11).Value = 502
 
                                     If (IsNothing(dtgSetAdd.Rows(curRow).Cells(12).Value) OrElse dtgSetAdd.Rows(curRow).Cells(12).Value.ToString.Trim() = UiStrings.StrNull()) Then
@@ -705,15 +705,15 @@ Partial Public Class frmMain
 
                     ' numCheck starts at -1, and column 5 changes only if it comes back
                     ' non-negative, where it then indexes strWrdNone.
-                    If (curCol = 7 And radioChanId = 6) Then
+                    If (curCol = 7 And channelIndex = 6) Then
                         If (IsNothing(dtgSetAdd.CurrentCell.Value)) Then dtgSetAdd.CurrentCell.Value = UiStrings.StrNull()
                         Dim numCheck As Integer = -1
 
-                        strShowValueAdd = dtgSetAdd.CurrentCell.Value.ToString
-                        dtgSetAdd.Rows(curRow).Cells(curCol).Value = AppState.ExtractAddressType(strShowValueAdd, numCheck, False)
+                        secondText = dtgSetAdd.CurrentCell.Value.ToString
+                        dtgSetAdd.Rows(curRow).Cells(curCol).Value = AppState.ExtractAddressType(secondText, numCheck, False)
 
                         If (numCheck >= 0) Then
-                            dtgSetAdd.Rows(curRow).Cells(5).Value = AppState.gCfgWrdFunc(radioChanId).strWrdNone(numCheck)
+                            dtgSetAdd.Rows(curRow).Cells(5).Value = AppState.gCfgWrdFunc(channelIndex).strWrdNone(numCheck)
                         End If
                     End If
                 End If
