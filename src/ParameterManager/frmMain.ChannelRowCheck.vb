@@ -14,12 +14,12 @@ Partial Public Class frmMain
     Private Function ValidateRow(ByVal i As Integer, ByRef Result As AppState.RowData) As Integer
         Dim tmpInt As Integer, ID As Integer
         Dim Ret As AppState.RowData = Nothing
-        Dim tmpFG As Integer
-        Dim TmpVal As Double, TmpStr As String
-        Dim AIData(1) As String
-        Dim chk As Boolean
-        Dim DH() As String
-        chk = False
+        Dim numericValue As Integer
+        Dim codeValue As Double, TmpStr As String
+        Dim cellTexts(1) As String
+        Dim isPrimaryOption As Boolean
+        Dim parts() As String
+        isPrimaryOption = False
         ' Commits the cell being edited so its new value is checked.
         CurrentGrid().EndEdit()
         ' Clears this row's flag, which is kept at index i + 16.
@@ -52,8 +52,8 @@ Partial Public Class frmMain
         Else
             ' The first item with a matching name gives the kind. With no match, TypeIndex
             ' keeps its initial value.
-            Dim tSum As Integer = AppState.gCfgChannel.Count - 1
-            For tmpInt = 0 To tSum
+            Dim lastIndex As Integer = AppState.gCfgChannel.Count - 1
+            For tmpInt = 0 To lastIndex
                 If CurrentGrid().Rows(i).Cells(1).Value = AppState.gCfgChannel(tmpInt).Name Then Ret.TypeIndex = tmpInt : Exit For
             Next
         End If
@@ -92,12 +92,12 @@ Partial Public Class frmMain
         ' Values above 4 are rounded up to the next multiple of 4, so 41 becomes 44. Values 1 to 4
         ' stay as typed.
         If Val(Ret.Channel) > 4 Then
-            tmpFG = Val(Ret.Channel) Mod 4
+            numericValue = Val(Ret.Channel) Mod 4
         Else
-            tmpFG = 0
+            numericValue = 0
         End If
-        If tmpFG > 0 Then
-            Ret.Channel += (4 - tmpFG)
+        If numericValue > 0 Then
+            Ret.Channel += (4 - numericValue)
         End If
         CurrentGrid().Rows(i).Cells(4).Value = Ret.Channel
 
@@ -108,16 +108,16 @@ Partial Public Class frmMain
             If Ret.SubTypeIndex > 0 Then
                 TmpStr = TextHelper.Localize(UiStrings.MainOptionPrefix(), UiStrings.MainOptionSuffix())
                 If Not IsNothing(CurrentGrid().Rows(i).Cells(1).Value) Then
-                    AIData(0) = CurrentGrid().Rows(i).Cells(1).Value.ToString
+                    cellTexts(0) = CurrentGrid().Rows(i).Cells(1).Value.ToString
                 End If
                 If Not IsNothing(CurrentGrid().Rows(i).Cells(3).Value) Then
-                    AIData(1) = CurrentGrid().Rows(i).Cells(3).Value.ToString
+                    cellTexts(1) = CurrentGrid().Rows(i).Cells(3).Value.ToString
                 End If
 
-                ' chk set here decides later steps. When true, the link stays text and cell 8 must
+                ' isPrimaryOption set here decides later steps. When true, the link stays text and cell 8 must
                 ' hold a pair. When false, the link text is decoded by its prefix letter.
-                If (InStr(AIData(0), TmpStr) > 0) Or (InStr(AIData(1), TmpStr) > 0) Then
-                    chk = True
+                If (InStr(cellTexts(0), TmpStr) > 0) Or (InStr(cellTexts(1), TmpStr) > 0) Then
+                    isPrimaryOption = True
                     ' ParamIndex is the 1-based position of the option in the chosen list, so 0
                     ' means no match.
                     For tmpInt = 0 To AppState.gCfgWrdFunc(Ret.TypeIndex).strWrdFunc.Count - 1
@@ -127,7 +127,7 @@ Partial Public Class frmMain
                         End If
                     Next
                 Else
-                    chk = False
+                    isPrimaryOption = False
                     For tmpInt = 0 To AppState.gCfgWrdFunc(Ret.TypeIndex).strWrdNone.Count - 1
                         If CurrentGrid().Rows(i).Cells(5).Value.ToString = AppState.gCfgWrdFunc(Ret.TypeIndex).strWrdNone(tmpInt) Then
                             Ret.ParamIndex = tmpInt + 1
@@ -163,14 +163,14 @@ Partial Public Class frmMain
             TmpStr = Replace(TmpStr, UiStrings.AltSeparator1(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
             TmpStr = Replace(TmpStr, UiStrings.AltSeparator2(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
             TmpStr = Replace(TmpStr, UiStrings.AltSeparator3(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
-            tmpFG = 0
-            If IsNumeric(TmpStr) Then tmpFG = Val(TmpStr)
-            ' The cell text is replaced here, but tmpFG still holds the number typed, and the next
+            numericValue = 0
+            If IsNumeric(TmpStr) Then numericValue = Val(TmpStr)
+            ' The cell text is replaced here, but numericValue still holds the number typed, and the next
             ' check needs it to be positive.
             If (Ret.TypeIndex = 4) And (Ret.ParamIndex = 4) Then
                 TmpStr = UiStrings.PathValueText()
             End If
-            If ((Ret.TypeIndex = 4) Or (Ret.TypeIndex = 5) Or (Ret.TypeIndex = 7)) And (tmpFG <= 0) Then
+            If ((Ret.TypeIndex = 4) Or (Ret.TypeIndex = 5) Or (Ret.TypeIndex = 7)) And (numericValue <= 0) Then
                 If Ret.ParamIndex = 4 Then
                     AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrModifierMissing())
                     ValidateRow = -8 : Exit Function
@@ -183,17 +183,17 @@ Partial Public Class frmMain
             ' 16, e.g. 37 to 32. Other options give 0.
             If (Ret.TypeIndex = 12) And (Ret.SubTypeIndex = 2) Then
                 If Ret.ParamIndex = 7 Then
-                    chk = True
-                    tmpFG = ValueConverter.ParseUInt(TmpStr)
-                    tmpFG = (tmpFG \ 16) * 16
-                Else : tmpFG = 0
+                    isPrimaryOption = True
+                    numericValue = ValueConverter.ParseUInt(TmpStr)
+                    numericValue = (numericValue \ 16) * 16
+                Else : numericValue = 0
                 End If
             End If
             ' Text containing a separator is stored as text, and anything else is stored as the
-            ' number in tmpFG.
+            ' number in numericValue.
             If InStr(TmpStr, UiStrings.Separator()) > 0 Then
                 Ret.BlockStart = TmpStr
-            Else : Ret.BlockStart = tmpFG
+            Else : Ret.BlockStart = numericValue
             End If
             CurrentGrid().Rows(i).Cells(6).Value = TmpStr
         Else
@@ -219,82 +219,82 @@ Partial Public Class frmMain
             TmpStr = Replace(TmpStr, UiStrings.AltSeparator3(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
             ' Decodes a non-numeric link by its first letter, compared in upper case. Where the
             ' result is split by 16, 37 becomes "2", separator, "5", and 32 becomes just "2".
-            If Not chk Then
+            If Not isPrimaryOption Then
                 If (Ret.TypeIndex = 2) And (Not AppState.IsNumericValue(TmpStr, True, False)) Then
-                    ReDim DH(1)
-                    DH(0) = UCase(Mid(TmpStr, 1, 1))
-                    DH(1) = UiStrings.NotDefined()
-                    If (DH(0) = UiStrings.PrefixA()) Or (DH(0) = UiStrings.PrefixB()) Then
-                        DH(1) = Mid(TmpStr, 2, Len(TmpStr) - 1)
-                    ElseIf (DH(0) = UiStrings.PrefixC()) Or (DH(0) = UiStrings.PrefixD()) Or (DH(0) = UiStrings.PrefixE()) Then
-                        DH(1) = ValueConverter.ParseUInt(Mid(TmpStr, 2, Len(TmpStr) - 1))
+                    ReDim parts(1)
+                    parts(0) = UCase(Mid(TmpStr, 1, 1))
+                    parts(1) = UiStrings.NotDefined()
+                    If (parts(0) = UiStrings.PrefixA()) Or (parts(0) = UiStrings.PrefixB()) Then
+                        parts(1) = Mid(TmpStr, 2, Len(TmpStr) - 1)
+                    ElseIf (parts(0) = UiStrings.PrefixC()) Or (parts(0) = UiStrings.PrefixD()) Or (parts(0) = UiStrings.PrefixE()) Then
+                        parts(1) = ValueConverter.ParseUInt(Mid(TmpStr, 2, Len(TmpStr) - 1))
                     End If
-                    If DH(1) <> UiStrings.NotDefined() Then
-                        tmpFG = Val(DH(1))
-                        TmpStr = (tmpFG \ 16).ToString : If (tmpFG Mod 16) <> 0 Then TmpStr += UiStrings.Separator() + (tmpFG Mod 16).ToString
+                    If parts(1) <> UiStrings.NotDefined() Then
+                        numericValue = Val(parts(1))
+                        TmpStr = (numericValue \ 16).ToString : If (numericValue Mod 16) <> 0 Then TmpStr += UiStrings.Separator() + (numericValue Mod 16).ToString
                     Else
-                        If DH(0) = UiStrings.PrefixF() Then
+                        If parts(0) = UiStrings.PrefixF() Then
                             TmpStr = ValueConverter.ParseUInt(Mid(TmpStr, 2, Len(TmpStr) - 1)).ToString
                         Else
                             TmpStr = Mid(TmpStr, 2, Len(TmpStr) - 1)
                         End If
                     End If
                 ElseIf (Ret.TypeIndex = 9) And (Not AppState.IsNumericValue(TmpStr, True, False)) Then
-                    ReDim DH(1)
-                    DH(0) = UCase(Mid(TmpStr, 1, 1))
-                    If (DH(0) = UiStrings.PrefixE()) Or (DH(0) = UiStrings.PrefixF()) Then
+                    ReDim parts(1)
+                    parts(0) = UCase(Mid(TmpStr, 1, 1))
+                    If (parts(0) = UiStrings.PrefixE()) Or (parts(0) = UiStrings.PrefixF()) Then
                         TmpStr = ValueConverter.ParseUInt(Mid(TmpStr, 2, Len(TmpStr) - 1)).ToString
                     Else
                         TmpStr = Mid(TmpStr, 2, Len(TmpStr) - 1)
                     End If
                 ElseIf (Ret.TypeIndex = 11) And (Not AppState.IsNumericValue(TmpStr, True, False)) Then
-                    ReDim DH(1)
-                    DH(0) = UCase(Mid(TmpStr, 1, 1))
-                    If (DH(0) = UiStrings.PrefixG()) Or (DH(0) = UiStrings.PrefixF()) Then
-                        DH(1) = Mid(TmpStr, 2, Len(TmpStr) - 1)
+                    ReDim parts(1)
+                    parts(0) = UCase(Mid(TmpStr, 1, 1))
+                    If (parts(0) = UiStrings.PrefixG()) Or (parts(0) = UiStrings.PrefixF()) Then
+                        parts(1) = Mid(TmpStr, 2, Len(TmpStr) - 1)
                         ' These prefixes take the number after the letter as 1-based, so 5 gives
                         ' 4.
-                        tmpFG = CInt(Val(DH(1))) - 1
-                        TmpStr = tmpFG.ToString
-                    ElseIf (DH(0) = UiStrings.PrefixH()) Or (DH(0) = UiStrings.PrefixI()) Or (DH(0) = UiStrings.PrefixA()) Or (DH(0) = UiStrings.PrefixJ()) Or (DH(0) = UiStrings.PrefixK()) Or (DH(0) = UiStrings.PrefixL()) Then
-                        DH(1) = Mid(TmpStr, 2, Len(TmpStr) - 1)
+                        numericValue = CInt(Val(parts(1))) - 1
+                        TmpStr = numericValue.ToString
+                    ElseIf (parts(0) = UiStrings.PrefixH()) Or (parts(0) = UiStrings.PrefixI()) Or (parts(0) = UiStrings.PrefixA()) Or (parts(0) = UiStrings.PrefixJ()) Or (parts(0) = UiStrings.PrefixK()) Or (parts(0) = UiStrings.PrefixL()) Then
+                        parts(1) = Mid(TmpStr, 2, Len(TmpStr) - 1)
                         ' Here the 1-based number is also split by 16: 38 gives 37, written as
                         ' "2", separator, "5".
-                        tmpFG = CInt(Val(DH(1))) - 1
-                        TmpStr = (tmpFG \ 16).ToString : If (tmpFG Mod 16) <> 0 Then TmpStr += UiStrings.Separator() + (tmpFG Mod 16).ToString
+                        numericValue = CInt(Val(parts(1))) - 1
+                        TmpStr = (numericValue \ 16).ToString : If (numericValue Mod 16) <> 0 Then TmpStr += UiStrings.Separator() + (numericValue Mod 16).ToString
                     End If
                 End If
 
                 ' Exactly two parts mark a value and sub-value pair. The sub-value must lie in 0
-                ' to 15, or 0 to 7 for _smallRangeKinds, and tmpFG = -1 keeps the link as text.
+                ' to 15, or 0 to 7 for _smallRangeKinds, and numericValue = -1 keeps the link as text.
                 ' Anything else is read as one number.
-                DH = Split(TmpStr, UiStrings.Separator())
-                If UBound(DH) <> 1 Then
-                    tmpFG = Val(TmpStr)
+                parts = Split(TmpStr, UiStrings.Separator())
+                If UBound(parts) <> 1 Then
+                    numericValue = Val(TmpStr)
                 Else
                     tmpInt = 15
                     If Array.IndexOf(_smallRangeKinds, Ret.TypeIndex) >= 0 Then tmpInt = 7
-                    If (Val(DH(1)) < 0) Or (Val(DH(1)) > tmpInt) Then
+                    If (Val(parts(1)) < 0) Or (Val(parts(1)) > tmpInt) Then
                         AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrSubValueRange())
                         ValidateRow = -9 : Exit Function
                     Else
-                        tmpFG = -1
+                        numericValue = -1
                     End If
                 End If
             End If
 
-            ' Overrides tmpFG from above. The stripped text is parsed and rounded down to a
-            ' multiple of 16, e.g. 37 to 32, so the link is stored as that number unless chk is
+            ' Overrides numericValue from above. The stripped text is parsed and rounded down to a
+            ' multiple of 16, e.g. 37 to 32, so the link is stored as that number unless isPrimaryOption is
             ' set.
             If Ret.TypeIndex = 12 And Ret.SubTypeIndex = 1 And Ret.ParamIndex = 6 Then
                 TmpStr = Replace(TmpStr, UiStrings.StripText1(), UiStrings.NotDefined(), 1, -1, vbBinaryCompare)
                 TmpStr = Replace(TmpStr, UiStrings.StripText2(), UiStrings.NotDefined(), 1, -1, vbBinaryCompare)
-                tmpFG = ValueConverter.ParseUInt(TmpStr)
-                tmpFG = (tmpFG \ 16) * 16
+                numericValue = ValueConverter.ParseUInt(TmpStr)
+                numericValue = (numericValue \ 16) * 16
             End If
-            If chk Or (tmpFG < 0) Then
+            If isPrimaryOption Or (numericValue < 0) Then
                 Ret.BlockEnd = TmpStr
-            Else : Ret.BlockEnd = tmpFG
+            Else : Ret.BlockEnd = numericValue
             End If
         Else
             TmpStr = UiStrings.NotDefined()
@@ -304,34 +304,34 @@ Partial Public Class frmMain
 
         ' Cells 8 and 9 belong to the even row of each pair, so an odd row reads and writes them
         ' on row i - 1, and messages give that row's number.
-        If Ret.OffsetFlag > 0 Then tmpFG = i Else tmpFG = i - 1
+        If Ret.OffsetFlag > 0 Then numericValue = i Else numericValue = i - 1
 
-        If IsNothing(CurrentGrid().Rows(tmpFG).Cells(8).Value) Then
-            AddInfor(2, i, UiStrings.ErrStart() & CStr(tmpFG + 1) & UiStrings.ErrValueMissing())
+        If IsNothing(CurrentGrid().Rows(numericValue).Cells(8).Value) Then
+            AddInfor(2, i, UiStrings.ErrStart() & CStr(numericValue + 1) & UiStrings.ErrValueMissing())
             ValidateRow = -10 : Exit Function
         End If
-        If Trim(CurrentGrid().Rows(tmpFG).Cells(8).Value.ToString) = UiStrings.NotDefined() Then
-            AddInfor(2, i, UiStrings.ErrStart() & CStr(tmpFG + 1) & UiStrings.ErrValueInvalid())
+        If Trim(CurrentGrid().Rows(numericValue).Cells(8).Value.ToString) = UiStrings.NotDefined() Then
+            AddInfor(2, i, UiStrings.ErrStart() & CStr(numericValue + 1) & UiStrings.ErrValueInvalid())
             ValidateRow = -10 : Exit Function
         End If
-        TmpStr = Replace(CurrentGrid().Rows(tmpFG).Cells(8).Value.ToString, UiStrings.AltSeparator1(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
+        TmpStr = Replace(CurrentGrid().Rows(numericValue).Cells(8).Value.ToString, UiStrings.AltSeparator1(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
         TmpStr = Replace(TmpStr.Trim, UiStrings.AltSeparator2(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
         Ret.Offset = Replace(TmpStr, UiStrings.AltSeparator3(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
-        DH = Split(Ret.Offset, UiStrings.Separator())
-        If Val(DH(0)) < 0 Then
-            AddInfor(2, i, UiStrings.ErrStart() & CStr(tmpFG + 1) & UiStrings.ErrValueInvalid())
+        parts = Split(Ret.Offset, UiStrings.Separator())
+        If Val(parts(0)) < 0 Then
+            AddInfor(2, i, UiStrings.ErrStart() & CStr(numericValue + 1) & UiStrings.ErrValueInvalid())
             ValidateRow = -10 : Exit Function
         End If
 
         ' A primary option needs a value pair whose second part is 0 to 8, 10, 12 or 14.
-        If chk Then
-            If UBound(DH) <> 1 Then
-                AddInfor(2, i, UiStrings.ErrStart() & CStr(tmpFG + 1) & UiStrings.ErrValuePairRequired())
+        If isPrimaryOption Then
+            If UBound(parts) <> 1 Then
+                AddInfor(2, i, UiStrings.ErrStart() & CStr(numericValue + 1) & UiStrings.ErrValuePairRequired())
                 ValidateRow = -10 : Exit Function
             Else
-                tmpInt = Val(DH(1))
+                tmpInt = Val(parts(1))
                 If (tmpInt < 0) Or ((tmpInt > 8) And (tmpInt <> 10) And (tmpInt <> 12) And (tmpInt <> 14)) Then
-                    AddInfor(2, i, UiStrings.ErrStart() & CStr(tmpFG + 1) & UiStrings.ErrValuePairRange())
+                    AddInfor(2, i, UiStrings.ErrStart() & CStr(numericValue + 1) & UiStrings.ErrValuePairRange())
                     ValidateRow = -10 : Exit Function
                 End If
             End If
@@ -339,7 +339,7 @@ Partial Public Class frmMain
 
         ' Outside _smallRangeKinds the first part must be even: 7 becomes 6, and 1 becomes 2
         ' rather than 0. Negative values were already rejected.
-        tmpInt = Val(DH(0))
+        tmpInt = Val(parts(0))
         If ((tmpInt Mod 2) > 0) And (Array.IndexOf(_smallRangeKinds, Ret.TypeIndex) < 0) Then
             tmpInt -= 1
             If tmpInt <= 0 Then tmpInt = 2
@@ -347,21 +347,21 @@ Partial Public Class frmMain
         ' For a primary option whose second part is not 0, 6, 7 or 10, the first part is raised to
         ' at least the grid step and cut down to a multiple of it. With step 4, 2 becomes 4 and 10
         ' becomes 8. ID is reused here and no longer holds the column position.
-        If (chk) Then
-            If (Val(DH(1)) <> 0) And (Val(DH(1)) <> 10) And (Val(DH(1)) <> 6) And (Val(DH(1)) <> 7) Then
-                ID = AppState.GetGridStep(DH(1))
+        If (isPrimaryOption) Then
+            If (Val(parts(1)) <> 0) And (Val(parts(1)) <> 10) And (Val(parts(1)) <> 6) And (Val(parts(1)) <> 7) Then
+                ID = AppState.GetGridStep(parts(1))
                 If (tmpInt < ID) Then tmpInt = ID
                 If (tmpInt Mod ID) > 0 Then tmpInt -= (tmpInt Mod ID)
             End If
         End If
-        DH(0) = tmpInt.ToString
+        parts(0) = tmpInt.ToString
 
         ' Only the first two parts are written back, and any further parts are dropped.
-        If UBound(DH) >= 1 Then
-            Ret.Offset = DH(0) + UiStrings.Separator() + DH(1)
-        Else : Ret.Offset = DH(0)
+        If UBound(parts) >= 1 Then
+            Ret.Offset = parts(0) + UiStrings.Separator() + parts(1)
+        Else : Ret.Offset = parts(0)
         End If
-        CurrentGrid().Rows(tmpFG).Cells(8).Value = Ret.Offset
+        CurrentGrid().Rows(numericValue).Cells(8).Value = Ret.Offset
 
         ' For kind 16 with option 2 or lower, the name value is raised to the whole part of the
         ' stored value when that is larger.
@@ -390,12 +390,12 @@ Partial Public Class frmMain
             End If
             ' GetLevel returns 0 for a valid list, -1 for an invalid list and -2 for a bad
             ' separator. Any other result is let through.
-            tmpFG = AppState.GetLevel(CurrentGrid().Rows(i).Cells(10).Value.ToString, Ret.EntryAddress)
-            If tmpFG <> 0 Then
-                If tmpFG = -1 Then
+            numericValue = AppState.GetLevel(CurrentGrid().Rows(i).Cells(10).Value.ToString, Ret.EntryAddress)
+            If numericValue <> 0 Then
+                If numericValue = -1 Then
                     AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelInvalid())
                     ValidateRow = -17 : Exit Function
-                ElseIf tmpFG = -2 Then
+                ElseIf numericValue = -2 Then
                     AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelSeparator())
                     ValidateRow = -17 : Exit Function
                 End If
@@ -478,11 +478,11 @@ Partial Public Class frmMain
         If Not (Ret.TypeIndex = 4) Or Not (Ret.SubTypeIndex = 1) Then
             Ret.HighValue = Val(CurrentGrid().Rows(i).Cells(13).Value)
         Else
-            TmpVal = Val(CurrentGrid().Rows(i).Cells(13).Value)
-            If TmpVal < 9999 Then TmpVal *= 100
-            TmpStr = Mid(TmpVal.ToString + UiStrings.PadText(), 1, 4)
-            If (Mid(TmpStr, 1, 2)) <> UiStrings.RawCodePrefix() Then tmpFG = ValueConverter.ParseUInt(Mid(TmpStr, 1, 2)) * 100 + ValueConverter.ParseUInt(CDbl(Mid(TmpStr, 3, 2))) Else tmpFG = Val(TmpStr)
-            Ret.HighValue = tmpFG
+            codeValue = Val(CurrentGrid().Rows(i).Cells(13).Value)
+            If codeValue < 9999 Then codeValue *= 100
+            TmpStr = Mid(codeValue.ToString + UiStrings.PadText(), 1, 4)
+            If (Mid(TmpStr, 1, 2)) <> UiStrings.RawCodePrefix() Then numericValue = ValueConverter.ParseUInt(Mid(TmpStr, 1, 2)) * 100 + ValueConverter.ParseUInt(CDbl(Mid(TmpStr, 3, 2))) Else numericValue = Val(TmpStr)
+            Ret.HighValue = numericValue
         End If
         CurrentGrid().Rows(i).Cells(13).Value = Ret.HighValue.ToString
 
@@ -502,11 +502,11 @@ Partial Public Class frmMain
         If Not (Ret.TypeIndex = 4) Or Not (Ret.SubTypeIndex = 1) Then
             Ret.LowValue = Val(CurrentGrid().Rows(i).Cells(14).Value)
         Else
-            TmpVal = Val(CurrentGrid().Rows(i).Cells(14).Value)
-            If TmpVal < 9999 Then TmpVal *= 100
-            TmpStr = Mid(TmpVal.ToString + UiStrings.PadText(), 1, 4)
-            If (Mid(TmpStr, 1, 2)) <> UiStrings.RawCodePrefix() Then tmpFG = ValueConverter.ParseUInt(Mid(TmpStr, 1, 2)) * 100 + ValueConverter.ParseUInt(Mid(TmpStr, 3, 2)) Else tmpFG = Val(TmpStr)
-            Ret.LowValue = tmpFG
+            codeValue = Val(CurrentGrid().Rows(i).Cells(14).Value)
+            If codeValue < 9999 Then codeValue *= 100
+            TmpStr = Mid(codeValue.ToString + UiStrings.PadText(), 1, 4)
+            If (Mid(TmpStr, 1, 2)) <> UiStrings.RawCodePrefix() Then numericValue = ValueConverter.ParseUInt(Mid(TmpStr, 1, 2)) * 100 + ValueConverter.ParseUInt(Mid(TmpStr, 3, 2)) Else numericValue = Val(TmpStr)
+            Ret.LowValue = numericValue
         End If
         CurrentGrid().Rows(i).Cells(14).Value = Ret.LowValue.ToString
 
