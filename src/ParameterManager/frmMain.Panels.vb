@@ -28,7 +28,7 @@ Partial Public Class frmMain
                     result &= token & ItemSeparator()
                     ' The token is removed from Text so it does not appear twice, once in the
                     ' prefix built here and again when Text is appended at the end.
-                    .Text = Replace(CStr(.Text), token, EmptyText())
+                    .Text = Replace(.Text, token, EmptyText())
                 End If
             End If
 
@@ -37,7 +37,7 @@ Partial Public Class frmMain
                 If code = 201 Then
                     token = Code201Label()
                     result &= token & ItemSeparator()
-                    .Text = Replace(CStr(.Text), token, EmptyText())
+                    .Text = Replace(.Text, token, EmptyText())
                 End If
             End If
 
@@ -47,7 +47,7 @@ Partial Public Class frmMain
                 If code = 1 Or code = 10 Or code = 11 Then
                     token = ModeLabelPrefix() & Format(code, IntegerFormat()) & ModeLabelSuffix()
                     result &= token & ItemSeparator()
-                    .Text = Replace(CStr(.Text), token, EmptyText())
+                    .Text = Replace(.Text, token, EmptyText())
                 End If
             End If
 
@@ -75,7 +75,7 @@ Partial Public Class frmMain
                 If code > 0 And code <> LocalLinkCode Mod 256 Then
                     token = HostPrefix() & code.ToString & HostSuffix()
                     result &= token
-                    .Text = Replace(CStr(.Text), token, EmptyText())
+                    .Text = Replace(.Text, token, EmptyText())
                 End If
             End If
 
@@ -92,7 +92,7 @@ Partial Public Class frmMain
                 If code > 1 Then
                     token = HostPrefix() & code.ToString & HostSuffix()
                     result &= token
-                    .Text = Replace(CStr(.Text), token, EmptyText())
+                    .Text = Replace(.Text, token, EmptyText())
                 End If
             End If
         End With
@@ -102,11 +102,11 @@ Partial Public Class frmMain
         If DeviceType = 19 And result = EmptyText() And record.Level > 0 And record.Kind > 0 And record.Kind <> 6 Then
             token = PowerPrefix() & (10 ^ record.Level).ToString & HostSuffix()
             result &= token
-            record.Text = Replace(CStr(record.Text), token, EmptyText())
+            record.Text = Replace(record.Text, token, EmptyText())
         End If
 
         ' Line-break tokens are replaced last, after every tag has been stripped from Text.
-        Return result & Replace(CStr(record.Text), LineBreakToken(), LineBreakReplacement())
+        Return result & Replace(record.Text, LineBreakToken(), LineBreakReplacement())
     End Function
 
     '------------------------------------------------------------------------------
