@@ -14,7 +14,7 @@ Partial Public Class frmMain
     Function Fill_SqlGrd() As Integer
         On Error Resume Next
         Dim I As Integer
-        Dim tmp_int As Int16 = 0
+        Dim rowResult As Int16 = 0
         SqlShowDB()
 
         SQL_grd.Rows.Clear()
@@ -41,8 +41,8 @@ Partial Public Class frmMain
             SQL_grd.Rows(I).Cells(0).Value = Format(I + 1, UiStrings.Msg_StringFmt)
 
             'Cell's Comobox
-            Dim SQL_cmb As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
-            With SQL_cmb
+            Dim modeCell As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
+            With modeCell
                 .FlatStyle = FlatStyle.Popup
                 .Style.ForeColor = Color.Navy
                 .Items.Clear()
@@ -77,9 +77,9 @@ Partial Public Class frmMain
                         .Value = .Items(0)
                 End Select
             End With
-            SQL_grd.Rows(I).Cells(1) = SQL_cmb
+            SQL_grd.Rows(I).Cells(1) = modeCell
 
-            tmp_int = FillParameterRow(SQL_grd, 1, I, 2)
+            rowResult = FillParameterRow(SQL_grd, 1, I, 2)
 
             'criNum selectindex to ComboNum
             If AppState.PLCAddr(I).AddrType = 6 And SqlStrModeComboBox.Tag < 0 Then
@@ -91,15 +91,15 @@ Partial Public Class frmMain
             SQL_grd.Rows(I).Cells(6).Value = AppState.PLCAddr(I).Src_Addr
             SQL_grd.Rows(I).Cells(7).Value = Replace(AppState.PLCAddr(I).Name, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
 
-            Dim Stauscmb As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
-            With Stauscmb
+            Dim statusCell As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
+            With statusCell
                 .FlatStyle = FlatStyle.Popup
                 .Style.ForeColor = Color.Navy
                 .Items.Clear()
                 .Items.AddRange(AppState.statusstr)
                 .Value = AppState.StatusTostr(AppState.PLCAddr(I).Enable)
             End With
-            SQL_grd.Rows(I).Cells(8) = Stauscmb
+            SQL_grd.Rows(I).Cells(8) = statusCell
 
             ' Addresses from &H800 (2048) up are shown less that offset, e.g. 2100 shows as 52.
             ' Lower addresses show LocalAddr instead. Column 10 always shows LocalAddr.
@@ -117,7 +117,7 @@ Partial Public Class frmMain
 
         SQL_grd.Columns(0).ToolTipText = UiStrings.Msg_NumberOfItem & CStr(SQL_grd.RowCount)
 
-        Return tmp_int
+        Return rowResult
     End Function
 
     Private Function LoadPrimaryDetails() As Integer
@@ -165,7 +165,7 @@ Partial Public Class frmMain
     Private Function FillMqttGrid() As Integer
         On Error Resume Next
         Dim I As Integer
-        Dim tmp_int As Int16 = 0
+        Dim rowResult As Int16 = 0
         MqttShowDB()
 
         MqttGrid.Rows.Clear()
@@ -188,8 +188,8 @@ Partial Public Class frmMain
             MqttGrid.Rows(I).Cells(0).Value = Format(I + 1, UiStrings.Msg_StringFmt)
 
             'Cell's Comobox
-            Dim MQTT_cmb As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
-            With MQTT_cmb
+            Dim modeCell As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
+            With modeCell
                 .FlatStyle = FlatStyle.Popup
                 .Style.ForeColor = Color.Navy
                 .Items.Clear()
@@ -223,7 +223,7 @@ Partial Public Class frmMain
                         .Value = .Items(0)
                 End Select
             End With
-            MqttGrid.Rows(I).Cells(1) = MQTT_cmb
+            MqttGrid.Rows(I).Cells(1) = modeCell
 
             ' A missing Src_Addr is replaced in the stored settings, not just in the grid, so the
             ' default stays after this load.
@@ -234,7 +234,7 @@ Partial Public Class frmMain
             MqttGrid.Rows(I).Cells(2).Value = Trim(AppState.PLCAddr(I).Src_Addr.ToString)
             MqttGrid.Rows(I).Cells(3).Value = AppState.PLCAddr(I).Name
 
-            tmp_int = FillParameterRow(MqttGrid, 2, I, 4)
+            rowResult = FillParameterRow(MqttGrid, 2, I, 4)
 
             'criNum selectindex to ComboNum
             If AppState.PLCAddr(I).AddrType = 6 And MqttStrModeComboBox.Tag < 0 Then
@@ -242,15 +242,15 @@ Partial Public Class frmMain
                 MqttStrModeComboBox.Tag = MqttStrModeComboBox.SelectedIndex
             End If
 
-            Dim Stauscmb As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
-            With Stauscmb
+            Dim statusCell As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
+            With statusCell
                 .FlatStyle = FlatStyle.Popup
                 .Style.ForeColor = Color.Navy
                 .Items.Clear()
                 .Items.AddRange(AppState.statusstr)
                 .Value = AppState.StatusTostr(AppState.PLCAddr(I).Enable)
             End With
-            MqttGrid.Rows(I).Cells(8) = Stauscmb
+            MqttGrid.Rows(I).Cells(8) = statusCell
 
             ' Same &H800 offset rule as the database grid. Here there is only one address column.
             If AppState.PLCAddr(I).Addr < 2048 Then
@@ -265,7 +265,7 @@ Partial Public Class frmMain
 
         MqttGrid.Columns(0).ToolTipText = UiStrings.Msg_NumberOfItem & CStr(MqttGrid.RowCount)
 
-        Return tmp_int
+        Return rowResult
     End Function
 
     'SMB
@@ -309,7 +309,7 @@ Partial Public Class frmMain
     Private Function FillSmbGrid() As Integer
         On Error Resume Next
         Dim I As Integer
-        Dim tmp_int As Int16 = 0
+        Dim rowResult As Int16 = 0
         SmbShowDB()
 
         SMB_grd.Rows.Clear()
@@ -332,8 +332,8 @@ Partial Public Class frmMain
             SMB_grd.Rows(I).Cells(0).Value = Format(I + 1, UiStrings.Msg_StringFmt)
 
             'Cell's Comobox
-            Dim UrlModecmb As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
-            With UrlModecmb
+            Dim modeCell As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
+            With modeCell
                 .FlatStyle = FlatStyle.Popup
                 .Style.ForeColor = Color.Navy
 
@@ -358,12 +358,12 @@ Partial Public Class frmMain
                         .Value = .Items(0)
                 End Select
             End With
-            SMB_grd.Rows(I).Cells(1) = UrlModecmb
+            SMB_grd.Rows(I).Cells(1) = modeCell
 
-            tmp_int = FillParameterRow(SMB_grd, 3, I, 2)
+            rowResult = FillParameterRow(SMB_grd, 3, I, 2)
 
-            Dim DatatypeCmb As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
-            With DatatypeCmb
+            Dim dataTypeCell As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
+            With dataTypeCell
                 .FlatStyle = FlatStyle.Popup
                 .Style.ForeColor = Color.Navy
                 .Items.Clear()
@@ -373,19 +373,19 @@ Partial Public Class frmMain
                 .Items.AddRange(AppState.OptionNames)
                 .Value = AppState.OptionNames(Val(AppState.PLCAddr(I).Src_Addr))
             End With
-            SMB_grd.Rows(I).Cells(6) = DatatypeCmb
+            SMB_grd.Rows(I).Cells(6) = dataTypeCell
 
             SMB_grd.Rows(I).Cells(7).Value = AppState.PLCAddr(I).Name
 
-            Dim Stauscmb As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
-            With Stauscmb
+            Dim statusCell As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
+            With statusCell
                 .FlatStyle = FlatStyle.Popup
                 .Style.ForeColor = Color.Navy
                 .Items.Clear()
                 .Items.AddRange(AppState.statusstr)
                 .Value = AppState.StatusTostr(AppState.PLCAddr(I).Enable)
             End With
-            SMB_grd.Rows(I).Cells(8) = Stauscmb
+            SMB_grd.Rows(I).Cells(8) = statusCell
 
             If AppState.PLCAddr(I).Addr < 2048 Then
                 SMB_grd.Rows(I).Cells(9).Value = AppState.PLCAddr(I).LocalAddr
@@ -401,7 +401,7 @@ Partial Public Class frmMain
 
         SMB_grd.Columns(0).ToolTipText = UiStrings.Msg_NumberOfItem & CStr(SMB_grd.RowCount)
 
-        Return tmp_int
+        Return rowResult
     End Function
 
     Private Sub UpdateColumnsForMode(sender As Object, e As EventArgs)
@@ -467,7 +467,7 @@ Partial Public Class frmMain
     Private Function FillUrlGrid() As Integer
         On Error Resume Next
         Dim I As Integer
-        Dim tmp_int As Int16 = 0
+        Dim rowResult As Int16 = 0
         UrlShowDB()
 
         UrlGrid.Rows.Clear()
@@ -490,8 +490,8 @@ Partial Public Class frmMain
             UrlGrid.Rows(I).Cells(0).Value = Format(I + 1, UiStrings.Msg_StringFmt)
 
             'Cell's Comobox
-            Dim UrlModecmb As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
-            With UrlModecmb
+            Dim modeCell As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
+            With modeCell
                 .FlatStyle = FlatStyle.Popup
                 .Style.ForeColor = Color.Navy
                 .Items.Clear()
@@ -531,10 +531,10 @@ Partial Public Class frmMain
                         .Value = .Items(4)
                 End Select
             End With
-            UrlGrid.Rows(I).Cells(1) = UrlModecmb
+            UrlGrid.Rows(I).Cells(1) = modeCell
             UrlGrid.Rows(I).Cells(2).Value = AppState.PLCAddr(I).Name
 
-            tmp_int = FillParameterRow(UrlGrid, 4, I, 3)
+            rowResult = FillParameterRow(UrlGrid, 4, I, 3)
 
             'criNum selectindex to ComboNum
             If AppState.PLCAddr(I).AddrType = 6 And UrlStrModeComboBox.Tag < 0 Then
@@ -542,8 +542,8 @@ Partial Public Class frmMain
                 UrlStrModeComboBox.Tag = UrlStrModeComboBox.SelectedIndex
             End If
 
-            Dim Stauscmb As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
-            With Stauscmb
+            Dim statusCell As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
+            With statusCell
                 .FlatStyle = FlatStyle.Popup
                 .Style.ForeColor = Color.Navy
 
@@ -551,7 +551,7 @@ Partial Public Class frmMain
                 .Items.AddRange(AppState.statusstr)
                 .Value = AppState.StatusTostr(AppState.PLCAddr(I).Enable)
             End With
-            UrlGrid.Rows(I).Cells(7) = Stauscmb
+            UrlGrid.Rows(I).Cells(7) = statusCell
 
             ' Same &H800 offset rule as the database grid. Column 9 always shows LocalAddr.
             If AppState.PLCAddr(I).Addr < 2048 Then
@@ -568,7 +568,7 @@ Partial Public Class frmMain
 
         UrlGrid.Columns(0).ToolTipText = UiStrings.Msg_NumberOfItem & CStr(UrlGrid.RowCount)
 
-        Return tmp_int
+        Return rowResult
     End Function
 End Class
 End Namespace
