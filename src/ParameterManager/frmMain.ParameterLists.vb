@@ -18,15 +18,15 @@ Partial Public Class frmMain
     ''' </summary>
     Private Function LoadParameterGrids() As Integer 'INTRODUZIDA VERSÃO 2.0.5
 
-        Dim kk As Integer, ci As Integer
-        Dim kcol As Integer = 0
+        Dim kk As Integer, entryIndex As Integer
+        Dim lastSlot As Integer = 0
 
-        Dim ccol As Integer = 0
-        Dim ColCont As Integer = 0
+        Dim comboSlot As Integer = 0
+        Dim rowIndex As Integer = 0
 
-        Dim btxt() As String
-        Dim idx As Integer
-        Dim dlt As Integer
+        Dim valueParts() As String
+        Dim optionIndex As Integer
+        Dim groupState As Integer
 
         ' Requires _comboCells to be allocated already. Clearing alone is not enough, because the
         ' loop below must replace every slot.
@@ -34,8 +34,8 @@ Partial Public Class frmMain
 
         ' Fresh cells are needed each load; reusing a cell would append a second copy of its
         ' options through AddRange.
-        kcol = UBound(_comboCells)      ' CREATE A COMBO ARRAY
-        While (kk <= kcol)
+        lastSlot = UBound(_comboCells)      ' CREATE A COMBO ARRAY
+        While (kk <= lastSlot)
             _comboCells(kk) = New DataGridViewComboBoxCell
             kk = kk + 1
         End While
@@ -46,116 +46,116 @@ Partial Public Class frmMain
             If AppState.ProtocolVersion = 2 And kk > 2 Then Exit For
             ' The state resets to on for each group. Entries after the state entry inherit its
             ' value; entries before it use 1.
-            dlt = 1
+            groupState = 1
 
-            For ci = 0 To UBound(Catalog.Groups(kk).Entries)
+            For entryIndex = 0 To UBound(Catalog.Groups(kk).Entries)
 
                 dtgparmodel.Rows.Add(1)     ' Add the row and sets the height
-                dtgparmodel.Rows(ColCont).Height = 26
+                dtgparmodel.Rows(rowIndex).Height = 26
 
                 ' INSERT THE PARAMETER NAME
-                dtgparmodel.Rows(ColCont).Cells(1).Value = Catalog.Groups(kk).Name & UiStrings.NameSeparator() & Catalog.Groups(kk).Entries(ci).Name
+                dtgparmodel.Rows(rowIndex).Cells(1).Value = Catalog.Groups(kk).Name & UiStrings.NameSeparator() & Catalog.Groups(kk).Entries(entryIndex).Name
 
                 ' INSERT THE PARAMETER STATE
-                If LCase(Catalog.Groups(kk).Entries(ci).Kind).Trim = UiStrings.StateKind() Then
-                    dlt = Val(Catalog.Groups(kk).Entries(ci).Value)
+                If LCase(Catalog.Groups(kk).Entries(entryIndex).Kind).Trim = UiStrings.StateKind() Then
+                    groupState = Val(Catalog.Groups(kk).Entries(entryIndex).Value)
                     ' Group 0 never shows the off icon, whatever its state.
-                    If (dlt = 0 Or dlt = 3) And kk > 0 Then
-                        dtgparmodel.Rows(ColCont).Cells(0).Value = picStateOff.Image
-                    Else : dtgparmodel.Rows(ColCont).Cells(0).Value = picStateOn.Image
+                    If (groupState = 0 Or groupState = 3) And kk > 0 Then
+                        dtgparmodel.Rows(rowIndex).Cells(0).Value = picStateOff.Image
+                    Else : dtgparmodel.Rows(rowIndex).Cells(0).Value = picStateOn.Image
                     End If
-                Else : dtgparmodel.Rows(ColCont).Cells(0).Value = picStateNone.Image
+                Else : dtgparmodel.Rows(rowIndex).Cells(0).Value = picStateNone.Image
                 End If
 
                 'IF NOT PRINT THE HIDDEN VALUES
-                If (dlt = 0 Or dlt = 3) And kk > 0 Then
+                If (groupState = 0 Or groupState = 3) And kk > 0 Then
                     ' With state 0 or 3, entry 0 stays visible, and with state 3 entry 2 also
                     ' stays visible. Every other entry of the group is hidden.
-                    If (ci > 0) And (dlt <> 3 Or ci <> 2) Then
-                        dtgparmodel.Rows(ColCont).Visible = False
+                    If (entryIndex > 0) And (groupState <> 3 Or entryIndex <> 2) Then
+                        dtgparmodel.Rows(rowIndex).Visible = False
                     End If
-                    If (dlt = 3) And (ci = 2) Then
-                        dtgparmodel.Rows(ColCont).Cells(1).Value = Catalog.Groups(kk).Name & UiStrings.NameSeparator() & Catalog.Groups(kk).Entries(ci).Name & UiStrings.HiddenSuffix()
+                    If (groupState = 3) And (entryIndex = 2) Then
+                        dtgparmodel.Rows(rowIndex).Cells(1).Value = Catalog.Groups(kk).Name & UiStrings.NameSeparator() & Catalog.Groups(kk).Entries(entryIndex).Name & UiStrings.HiddenSuffix()
                     End If
                 Else
                     ' Rules apply in order: version 2 shows entry 8, then hides entries 13 and 14,
                     ' then state 2 overrides, then the entry's own flag.
-                    If (AppState.ProtocolVersion = 2) And ci = 8 Then
-                        dtgparmodel.Rows(ColCont).Visible = True
+                    If (AppState.ProtocolVersion = 2) And entryIndex = 8 Then
+                        dtgparmodel.Rows(rowIndex).Visible = True
                     Else
-                        If (AppState.ProtocolVersion = 2) And ci >= 13 And ci <= 14 Then
-                            dtgparmodel.Rows(ColCont).Visible = False
+                        If (AppState.ProtocolVersion = 2) And entryIndex >= 13 And entryIndex <= 14 Then
+                            dtgparmodel.Rows(rowIndex).Visible = False
                         Else
                             ' State 2 forces entries 1, 15 and 16 visible. Entry 4 is shown only
                             ' while entry 1 holds 0.
-                            If dlt = 2 And (ci = 15 Or ci = 16 Or ci = 1 Or ci = 4) Then    ' version 2.0.B, 2.0.C
-                                dtgparmodel.Rows(ColCont).Visible = True
-                                If ci = 4 Then
-                                    dtgparmodel.Rows(ColCont).Visible = (Catalog.Groups(kk).Entries(1).Value = 0)
+                            If groupState = 2 And (entryIndex = 15 Or entryIndex = 16 Or entryIndex = 1 Or entryIndex = 4) Then    ' version 2.0.B, 2.0.C
+                                dtgparmodel.Rows(rowIndex).Visible = True
+                                If entryIndex = 4 Then
+                                    dtgparmodel.Rows(rowIndex).Visible = (Catalog.Groups(kk).Entries(1).Value = 0)
                                 End If
                             Else
-                                dtgparmodel.Rows(ColCont).Visible = Catalog.Groups(kk).Entries(ci).Visible
+                                dtgparmodel.Rows(rowIndex).Visible = Catalog.Groups(kk).Entries(entryIndex).Visible
                             End If
                         End If
                     End If
                 End If
 
-                If IsNothing(Catalog.Groups(kk).Entries(ci).Options) Then       ' IF IS A FIXED VALUE
-                    dtgparmodel.Rows(ColCont).Cells(2).Style.ForeColor = Color.Navy
+                If IsNothing(Catalog.Groups(kk).Entries(entryIndex).Options) Then       ' IF IS A FIXED VALUE
+                    dtgparmodel.Rows(rowIndex).Cells(2).Style.ForeColor = Color.Navy
 
                     ' Hex display applies only to device type 4 with at least six fields. Fields 2
                     ' to 5 become hex unless field 2 or field 4 is 16, e.g. 255 shows as FF.
-                    If Catalog.Groups(kk).Entries(ci).Kind = UiStrings.HexKind() And AppState.DeviceType = 4 Then
-                        btxt = Split(Catalog.Groups(kk).Entries(ci).Value.ToString, UiStrings.ValueSeparator()) ' version 2.0.C
-                        If UBound(btxt) >= 5 Then
-                            If Val(btxt(2)) <> 16 And Val(btxt(4)) <> 16 Then
-                                dtgparmodel.Rows(ColCont).Cells(2).Value = btxt(0) & UiStrings.ValueSeparator() & btxt(1) & UiStrings.ValueSeparator() & Hex(btxt(2)) & UiStrings.ValueSeparator() & Hex(btxt(3)) & UiStrings.ValueSeparator() & Hex(btxt(4)) & UiStrings.ValueSeparator() & Hex(btxt(5))
-                            Else : dtgparmodel.Rows(ColCont).Cells(2).Value = btxt(0) & UiStrings.ValueSeparator() & btxt(1) & UiStrings.ValueSeparator() & btxt(2) & UiStrings.ValueSeparator() & btxt(3) & UiStrings.ValueSeparator() & btxt(4) & UiStrings.ValueSeparator() & btxt(5)
+                    If Catalog.Groups(kk).Entries(entryIndex).Kind = UiStrings.HexKind() And AppState.DeviceType = 4 Then
+                        valueParts = Split(Catalog.Groups(kk).Entries(entryIndex).Value.ToString, UiStrings.ValueSeparator()) ' version 2.0.C
+                        If UBound(valueParts) >= 5 Then
+                            If Val(valueParts(2)) <> 16 And Val(valueParts(4)) <> 16 Then
+                                dtgparmodel.Rows(rowIndex).Cells(2).Value = valueParts(0) & UiStrings.ValueSeparator() & valueParts(1) & UiStrings.ValueSeparator() & Hex(valueParts(2)) & UiStrings.ValueSeparator() & Hex(valueParts(3)) & UiStrings.ValueSeparator() & Hex(valueParts(4)) & UiStrings.ValueSeparator() & Hex(valueParts(5))
+                            Else : dtgparmodel.Rows(rowIndex).Cells(2).Value = valueParts(0) & UiStrings.ValueSeparator() & valueParts(1) & UiStrings.ValueSeparator() & valueParts(2) & UiStrings.ValueSeparator() & valueParts(3) & UiStrings.ValueSeparator() & valueParts(4) & UiStrings.ValueSeparator() & valueParts(5)
                             End If
-                        Else : dtgparmodel.Rows(ColCont).Cells(2).Value = Catalog.Groups(kk).Entries(ci).Value
+                        Else : dtgparmodel.Rows(rowIndex).Cells(2).Value = Catalog.Groups(kk).Entries(entryIndex).Value
                         End If
-                    Else : dtgparmodel.Rows(ColCont).Cells(2).Value = Catalog.Groups(kk).Entries(ci).Value
+                    Else : dtgparmodel.Rows(rowIndex).Cells(2).Value = Catalog.Groups(kk).Entries(entryIndex).Value
                     End If
 
                 Else
-                    ' ccol is not reset between the two grids, so template combos take the slots
+                    ' comboSlot is not reset between the two grids, so template combos take the slots
                     ' after the parameter combos.
-                    _comboCells(ccol).FlatStyle = FlatStyle.Popup
-                    _comboCells(ccol).Style.ForeColor = Color.Navy
-                    _comboCells(ccol).Items.AddRange(Catalog.Groups(kk).Entries(ci).Options)
+                    _comboCells(comboSlot).FlatStyle = FlatStyle.Popup
+                    _comboCells(comboSlot).Style.ForeColor = Color.Navy
+                    _comboCells(comboSlot).Items.AddRange(Catalog.Groups(kk).Entries(entryIndex).Options)
                     ' The stored value is an index into the options; a value past the end selects
                     ' the first option. Options must hold at least one item.
-                    If Val(Catalog.Groups(kk).Entries(ci).Value) < _comboCells(ccol).Items.Count Then
-                        _comboCells(ccol).Value = _comboCells(ccol).Items(Val(Catalog.Groups(kk).Entries(ci).Value))
-                    Else : _comboCells(ccol).Value = _comboCells(ccol).Items(0)
+                    If Val(Catalog.Groups(kk).Entries(entryIndex).Value) < _comboCells(comboSlot).Items.Count Then
+                        _comboCells(comboSlot).Value = _comboCells(comboSlot).Items(Val(Catalog.Groups(kk).Entries(entryIndex).Value))
+                    Else : _comboCells(comboSlot).Value = _comboCells(comboSlot).Items(0)
                     End If
 
                     ' Offset kinds map stored values 11 to 19 onto value minus 11 plus
                     ' IndexOffset, e.g. 13 with offset 2 selects item 4. Other values are used as
                     ' given. An index past the list keeps the earlier selection.
-                    If InStr(Catalog.Groups(kk).Entries(ci).Kind, UiStrings.OffsetKind()) Then        ' version V 2.0.9.2
-                        If Val(Catalog.Groups(kk).Entries(ci).Value) > 10 And Val(Catalog.Groups(kk).Entries(ci).Value) < 20 Then
-                            idx = Val(Catalog.Groups(kk).Entries(ci).Value) - 11 + AppState.IndexOffset
-                        Else : idx = Val(Catalog.Groups(kk).Entries(ci).Value)
+                    If InStr(Catalog.Groups(kk).Entries(entryIndex).Kind, UiStrings.OffsetKind()) Then        ' version V 2.0.9.2
+                        If Val(Catalog.Groups(kk).Entries(entryIndex).Value) > 10 And Val(Catalog.Groups(kk).Entries(entryIndex).Value) < 20 Then
+                            optionIndex = Val(Catalog.Groups(kk).Entries(entryIndex).Value) - 11 + AppState.IndexOffset
+                        Else : optionIndex = Val(Catalog.Groups(kk).Entries(entryIndex).Value)
                         End If
-                        If idx < _comboCells(ccol).Items.Count Then
-                            _comboCells(ccol).Value = _comboCells(ccol).Items(idx)
+                        If optionIndex < _comboCells(comboSlot).Items.Count Then
+                            _comboCells(comboSlot).Value = _comboCells(comboSlot).Items(optionIndex)
                         End If
                     End If
 
                     ' Replaces the plain cell in column 2 with the combo.
-                    dtgparmodel.Rows(ColCont).Cells(2) = _comboCells(ccol)
+                    dtgparmodel.Rows(rowIndex).Cells(2) = _comboCells(comboSlot)
 
-                    ccol = ccol + 1
+                    comboSlot = comboSlot + 1
                 End If
 
                 ' IF HAS PARAMETER NOTES, CREATE A TOOL TIP
-                If InStr(dtgparmodel.Rows(ColCont).Cells(1).Value.ToString, UiStrings.NoteMarker()) > 0 Then dtgparmodel.Rows(ColCont).Cells(1).ToolTipText = AppState.NoteToolTip
+                If InStr(dtgparmodel.Rows(rowIndex).Cells(1).Value.ToString, UiStrings.NoteMarker()) > 0 Then dtgparmodel.Rows(rowIndex).Cells(1).ToolTipText = AppState.NoteToolTip
                 ' Checked after the note marker, so the warning tooltip wins when a name has both.
-                If InStr(dtgparmodel.Rows(ColCont).Cells(1).Value.ToString, UiStrings.WarningMarker()) > 0 Then dtgparmodel.Rows(ColCont).Cells(1).ToolTipText = AppState.WarningToolTip
+                If InStr(dtgparmodel.Rows(rowIndex).Cells(1).Value.ToString, UiStrings.WarningMarker()) > 0 Then dtgparmodel.Rows(rowIndex).Cells(1).ToolTipText = AppState.WarningToolTip
                 ' Equals the row index, since the grid was cleared and every entry adds exactly
                 ' one row.
-                ColCont = ColCont + 1
+                rowIndex = rowIndex + 1
             Next
         Next
 
@@ -166,92 +166,92 @@ Partial Public Class frmMain
         '*********************************************************************************
 
         ' INITIALISE FOR THE CONFIGURATION PART
-        ColCont = 0
+        rowIndex = 0
         dtgpartamodel.Rows.Clear()
         For kk = 0 To (FormTemplates.Templates.Count - 1)
-            dlt = 1
+            groupState = 1
 
-            For ci = 0 To UBound(FormTemplates.Templates(kk).Entries)
+            For entryIndex = 0 To UBound(FormTemplates.Templates(kk).Entries)
 
                 dtgpartamodel.Rows.Add(1)     ' Add the row and sets the height
-                dtgpartamodel.Rows(ColCont).Height = 26
+                dtgpartamodel.Rows(rowIndex).Height = 26
 
                 ' INSERT THE PARAMETER NAME
-                dtgpartamodel.Rows(ColCont).Cells(1).Value = FormTemplates.Templates(kk).Name & UiStrings.NameSeparator() & FormTemplates.Templates(kk).Entries(ci).Name
+                dtgpartamodel.Rows(rowIndex).Cells(1).Value = FormTemplates.Templates(kk).Name & UiStrings.NameSeparator() & FormTemplates.Templates(kk).Entries(entryIndex).Name
 
                 ' INSERT THE PARAMETER STATE
-                If LCase(FormTemplates.Templates(kk).Entries(ci).Kind).Trim = UiStrings.StateKind() Then
-                    dlt = Val(FormTemplates.Templates(kk).Entries(ci).Value)
+                If LCase(FormTemplates.Templates(kk).Entries(entryIndex).Kind).Trim = UiStrings.StateKind() Then
+                    groupState = Val(FormTemplates.Templates(kk).Entries(entryIndex).Value)
                     ' Unlike the parameter grid, only state 0 counts as off here, and group 0 can
                     ' show the off icon.
-                    If dlt = 0 Then
-                        dtgpartamodel.Rows(ColCont).Cells(0).Value = picStateOff.Image
+                    If groupState = 0 Then
+                        dtgpartamodel.Rows(rowIndex).Cells(0).Value = picStateOff.Image
                     Else
-                        dtgpartamodel.Rows(ColCont).Cells(0).Value = picStateOn.Image
+                        dtgpartamodel.Rows(rowIndex).Cells(0).Value = picStateOn.Image
                     End If
-                Else : dtgpartamodel.Rows(ColCont).Cells(0).Value = picStateNone.Image
+                Else : dtgpartamodel.Rows(rowIndex).Cells(0).Value = picStateNone.Image
                 End If
 
                 'IF NOT PRINT THE HIDDEN VALUES
-                If dlt = 0 Then
+                If groupState = 0 Then
                     ' Entry 0 of an off template stays visible.
-                    If (ci > 0) Then dtgpartamodel.Rows(ColCont).Visible = False
+                    If (entryIndex > 0) Then dtgpartamodel.Rows(rowIndex).Visible = False
                 Else
                     ' Version 2 hides entries 6 to 9 regardless of their own flag.
-                    If (AppState.ProtocolVersion = 2) And ci = 6 Then
-                        dtgpartamodel.Rows(ColCont).Visible = False
-                    ElseIf (AppState.ProtocolVersion = 2) And ci = 7 Then
-                        dtgpartamodel.Rows(ColCont).Visible = False
-                    ElseIf (AppState.ProtocolVersion = 2) And ci = 8 Then
-                        dtgpartamodel.Rows(ColCont).Visible = False
-                    ElseIf (AppState.ProtocolVersion = 2) And ci = 9 Then
-                        dtgpartamodel.Rows(ColCont).Visible = False
+                    If (AppState.ProtocolVersion = 2) And entryIndex = 6 Then
+                        dtgpartamodel.Rows(rowIndex).Visible = False
+                    ElseIf (AppState.ProtocolVersion = 2) And entryIndex = 7 Then
+                        dtgpartamodel.Rows(rowIndex).Visible = False
+                    ElseIf (AppState.ProtocolVersion = 2) And entryIndex = 8 Then
+                        dtgpartamodel.Rows(rowIndex).Visible = False
+                    ElseIf (AppState.ProtocolVersion = 2) And entryIndex = 9 Then
+                        dtgpartamodel.Rows(rowIndex).Visible = False
                     Else
-                        dtgpartamodel.Rows(ColCont).Visible = FormTemplates.Templates(kk).Entries(ci).Visible
+                        dtgpartamodel.Rows(rowIndex).Visible = FormTemplates.Templates(kk).Entries(entryIndex).Visible
                     End If
                 End If
 
-                If IsNothing(FormTemplates.Templates(kk).Entries(ci).Options) Then       ' IF IS A FIXED VALUE
-                    dtgpartamodel.Rows(ColCont).Cells(2).Style.ForeColor = Color.Navy
-                    dtgpartamodel.Rows(ColCont).Cells(2).Value = FormTemplates.Templates(kk).Entries(ci).Value
+                If IsNothing(FormTemplates.Templates(kk).Entries(entryIndex).Options) Then       ' IF IS A FIXED VALUE
+                    dtgpartamodel.Rows(rowIndex).Cells(2).Style.ForeColor = Color.Navy
+                    dtgpartamodel.Rows(rowIndex).Cells(2).Value = FormTemplates.Templates(kk).Entries(entryIndex).Value
                 Else
-                    _comboCells(ccol).FlatStyle = FlatStyle.Popup
-                    _comboCells(ccol).Style.ForeColor = Color.Navy
-                    _comboCells(ccol).Items.AddRange(FormTemplates.Templates(kk).Entries(ci).Options)
-                    If Val(FormTemplates.Templates(kk).Entries(ci).Value) < _comboCells(ccol).Items.Count Then
-                        _comboCells(ccol).Value = _comboCells(ccol).Items(Val(FormTemplates.Templates(kk).Entries(ci).Value))
-                    Else : _comboCells(ccol).Value = _comboCells(ccol).Items(0)
+                    _comboCells(comboSlot).FlatStyle = FlatStyle.Popup
+                    _comboCells(comboSlot).Style.ForeColor = Color.Navy
+                    _comboCells(comboSlot).Items.AddRange(FormTemplates.Templates(kk).Entries(entryIndex).Options)
+                    If Val(FormTemplates.Templates(kk).Entries(entryIndex).Value) < _comboCells(comboSlot).Items.Count Then
+                        _comboCells(comboSlot).Value = _comboCells(comboSlot).Items(Val(FormTemplates.Templates(kk).Entries(entryIndex).Value))
+                    Else : _comboCells(comboSlot).Value = _comboCells(comboSlot).Items(0)
                     End If
 
-                    If InStr(FormTemplates.Templates(kk).Entries(ci).Kind, UiStrings.OffsetKind()) Then        ' version V 2.0.9.2
-                        If Val(FormTemplates.Templates(kk).Entries(ci).Value) > 10 And Val(FormTemplates.Templates(kk).Entries(ci).Value) < 20 Then
-                            idx = Val(FormTemplates.Templates(kk).Entries(ci).Value) - 11 + AppState.IndexOffset
-                        Else : idx = Val(FormTemplates.Templates(kk).Entries(ci).Value)
+                    If InStr(FormTemplates.Templates(kk).Entries(entryIndex).Kind, UiStrings.OffsetKind()) Then        ' version V 2.0.9.2
+                        If Val(FormTemplates.Templates(kk).Entries(entryIndex).Value) > 10 And Val(FormTemplates.Templates(kk).Entries(entryIndex).Value) < 20 Then
+                            optionIndex = Val(FormTemplates.Templates(kk).Entries(entryIndex).Value) - 11 + AppState.IndexOffset
+                        Else : optionIndex = Val(FormTemplates.Templates(kk).Entries(entryIndex).Value)
                         End If
-                        If idx < _comboCells(ccol).Items.Count Then
-                            _comboCells(ccol).Value = _comboCells(ccol).Items(idx)
+                        If optionIndex < _comboCells(comboSlot).Items.Count Then
+                            _comboCells(comboSlot).Value = _comboCells(comboSlot).Items(optionIndex)
                         End If
                     End If
 
                     ' Common kinds store the option text rather than an index. This overrides the
                     ' index selection above, and text not in the list shows the no-change text
                     ' instead.
-                    If InStr(FormTemplates.Templates(kk).Entries(ci).Kind, UiStrings.CommonKind()) Then    '  VALUES COMMON WITH THE PARAMETER LIST
-                        If _comboCells(ccol).Items.IndexOf(FormTemplates.Templates(kk).Entries(ci).Value) >= 0 Then
-                            _comboCells(ccol).Value = FormTemplates.Templates(kk).Entries(ci).Value
+                    If InStr(FormTemplates.Templates(kk).Entries(entryIndex).Kind, UiStrings.CommonKind()) Then    '  VALUES COMMON WITH THE PARAMETER LIST
+                        If _comboCells(comboSlot).Items.IndexOf(FormTemplates.Templates(kk).Entries(entryIndex).Value) >= 0 Then
+                            _comboCells(comboSlot).Value = FormTemplates.Templates(kk).Entries(entryIndex).Value
                         Else
-                            _comboCells(ccol).Value = UiStrings.NoChangeText()  'NÃO ALTERAR
+                            _comboCells(comboSlot).Value = UiStrings.NoChangeText()  'NÃO ALTERAR
                         End If
                     End If
 
-                    dtgpartamodel.Rows(ColCont).Cells(2) = _comboCells(ccol)
+                    dtgpartamodel.Rows(rowIndex).Cells(2) = _comboCells(comboSlot)
 
-                    ccol = ccol + 1
+                    comboSlot = comboSlot + 1
                 End If
 
                 ' IF HAS PARAMETER NOTES, CREATE A TOOL TIP
-                If InStr(dtgpartamodel.Rows(ColCont).Cells(1).Value.ToString, UiStrings.ConfigNoteMarker()) > 0 Then dtgpartamodel.Rows(ColCont).Cells(1).ToolTipText = AppState.ConfigNoteToolTip
-                ColCont = ColCont + 1
+                If InStr(dtgpartamodel.Rows(rowIndex).Cells(1).Value.ToString, UiStrings.ConfigNoteMarker()) > 0 Then dtgpartamodel.Rows(rowIndex).Cells(1).ToolTipText = AppState.ConfigNoteToolTip
+                rowIndex = rowIndex + 1
             Next
         Next
         ' FIM VERSION 2.0.B & C
@@ -269,78 +269,78 @@ Partial Public Class frmMain
     Private Function FillIndexedRows() As Integer
 
         dtgsvparam.Rows.Clear()
-        Dim lstd As UInteger
+        Dim dataValue As UInteger
 
         ' Device type 6 leaves the grid empty.
         If AppState.DeviceType <> 6 Then
 
-            For LKK = 0 To AppState.IoInRows.Count - 1
+            For rowIndex = 0 To AppState.IoInRows.Count - 1
 
                 ' Stops at the first parameter with no address or an address of 0 or less, or when
                 ' the mode list for the protocol mode is missing. Later parameters are not shown.
-                If (IsNothing(AppState.IoInRows(LKK).Address)) OrElse (Val(AppState.IoInRows(LKK).Address) <= 0) OrElse (IsNothing(AppState.DeviceModes(AppState.DeviceType).BasicModes) And AppState.DeviceInfo(AppState.DeviceType).ProtocolMode = 0) OrElse (IsNothing(AppState.DeviceModes(AppState.DeviceType).ExtendedModes) And AppState.DeviceInfo(AppState.DeviceType).ProtocolMode = 1) Then Exit For
+                If (IsNothing(AppState.IoInRows(rowIndex).Address)) OrElse (Val(AppState.IoInRows(rowIndex).Address) <= 0) OrElse (IsNothing(AppState.DeviceModes(AppState.DeviceType).BasicModes) And AppState.DeviceInfo(AppState.DeviceType).ProtocolMode = 0) OrElse (IsNothing(AppState.DeviceModes(AppState.DeviceType).ExtendedModes) And AppState.DeviceInfo(AppState.DeviceType).ProtocolMode = 1) Then Exit For
 
                 ' Adds a row only when the index is not yet covered.
-                If LKK >= dtgsvparam.Rows.Count Then dtgsvparam.Rows.Add(1)
-                dtgsvparam.Rows(LKK).Height = 26
-                dtgsvparam.Rows(LKK).DefaultCellStyle.BackColor = Color.White
-                dtgsvparam.Rows(LKK).Cells(0).Value = Format(LKK + 1, UiStrings.IndexFormat())
+                If rowIndex >= dtgsvparam.Rows.Count Then dtgsvparam.Rows.Add(1)
+                dtgsvparam.Rows(rowIndex).Height = 26
+                dtgsvparam.Rows(rowIndex).DefaultCellStyle.BackColor = Color.White
+                dtgsvparam.Rows(rowIndex).Cells(0).Value = Format(rowIndex + 1, UiStrings.IndexFormat())
 
-                Dim cmb As New DataGridViewComboBoxCell
-                cmb.FlatStyle = FlatStyle.Popup
-                With cmb
+                Dim typeCell As New DataGridViewComboBoxCell
+                typeCell.FlatStyle = FlatStyle.Popup
+                With typeCell
                     .Style.ForeColor = Color.Navy
                     .Items.Clear()
                     .Items.AddRange(AppState.TypeNames)
                     ' TypeIndex must be valid for both TypeNames and TypeDescriptions.
-                    .Value = AppState.TypeNames(AppState.IoInRows(LKK).TypeIndex)
+                    .Value = AppState.TypeNames(AppState.IoInRows(rowIndex).TypeIndex)
                 End With
-                dtgsvparam.Rows(LKK).Cells(1) = cmb
-                dtgsvparam.Rows(LKK).Cells(2).Value = AppState.TypeDescriptions(AppState.IoInRows(LKK).TypeIndex)
-                dtgsvparam.Rows(LKK).Cells(3).Value = AppState.IoInRows(LKK).Address.ToString
+                dtgsvparam.Rows(rowIndex).Cells(1) = typeCell
+                dtgsvparam.Rows(rowIndex).Cells(2).Value = AppState.TypeDescriptions(AppState.IoInRows(rowIndex).TypeIndex)
+                dtgsvparam.Rows(rowIndex).Cells(3).Value = AppState.IoInRows(rowIndex).Address.ToString
 
-                Dim cmb1 As New DataGridViewComboBoxCell
-                cmb1.FlatStyle = FlatStyle.Popup
-                cmb1.Style.ForeColor = Color.Navy
-                cmb1.Items.Clear()
+                Dim modeCell As New DataGridViewComboBoxCell
+                modeCell.FlatStyle = FlatStyle.Popup
+                modeCell.Style.ForeColor = Color.Navy
+                modeCell.Items.Clear()
 
                 ' Any protocol mode other than 0 uses the extended list.
                 If AppState.DeviceInfo(AppState.DeviceType).ProtocolMode = 0 Then
-                    cmb1.Items.AddRange(AppState.DeviceModes(AppState.DeviceType).BasicModes)
+                    modeCell.Items.AddRange(AppState.DeviceModes(AppState.DeviceType).BasicModes)
                     ' An out-of-range mode is reset to 0 in the stored parameter, not just in the
                     ' display.
-                    If AppState.IoInRows(LKK).ModeIndex >= AppState.DeviceModes(AppState.DeviceType).BasicModes.Length Then AppState.IoInRows(LKK).ModeIndex = 0
+                    If AppState.IoInRows(rowIndex).ModeIndex >= AppState.DeviceModes(AppState.DeviceType).BasicModes.Length Then AppState.IoInRows(rowIndex).ModeIndex = 0
                 Else
-                    cmb1.Items.AddRange(AppState.DeviceModes(AppState.DeviceType).ExtendedModes)
-                    If AppState.IoInRows(LKK).ModeIndex >= AppState.DeviceModes(AppState.DeviceType).ExtendedModes.Length Then AppState.IoInRows(LKK).ModeIndex = 0
+                    modeCell.Items.AddRange(AppState.DeviceModes(AppState.DeviceType).ExtendedModes)
+                    If AppState.IoInRows(rowIndex).ModeIndex >= AppState.DeviceModes(AppState.DeviceType).ExtendedModes.Length Then AppState.IoInRows(rowIndex).ModeIndex = 0
                 End If
-                cmb1.Value = cmb1.Items(AppState.IoInRows(LKK).ModeIndex)
-                dtgsvparam.Rows(LKK).Cells(4) = cmb1
+                modeCell.Value = modeCell.Items(AppState.IoInRows(rowIndex).ModeIndex)
+                dtgsvparam.Rows(rowIndex).Cells(4) = modeCell
 
                 ' A zero value under this mode is written back as 1 to the stored parameter.
-                If Val(AppState.IoInRows(LKK).DataValue) = 0 And Trim(dtgsvparam.Rows(LKK).Cells(4).Value) = UiStrings.DefaultOneMode() Then AppState.IoInRows(LKK).DataValue = 1
+                If Val(AppState.IoInRows(rowIndex).DataValue) = 0 And Trim(dtgsvparam.Rows(rowIndex).Cells(4).Value) = UiStrings.DefaultOneMode() Then AppState.IoInRows(rowIndex).DataValue = 1
 
                 If AppState.DeviceType = 19 Then
                     ' Val returns a Double; the conversion rounds fractions to a whole number.
-                    lstd = Val(AppState.IoInRows(LKK).DataValue)
-                    dtgsvparam.Rows(LKK).Cells(5).Value = lstd.ToString(UiStrings.ValueFormat())
-                Else : dtgsvparam.Rows(LKK).Cells(5).Value = AppState.IoInRows(LKK).DataValue.ToString
+                    dataValue = Val(AppState.IoInRows(rowIndex).DataValue)
+                    dtgsvparam.Rows(rowIndex).Cells(5).Value = dataValue.ToString(UiStrings.ValueFormat())
+                Else : dtgsvparam.Rows(rowIndex).Cells(5).Value = AppState.IoInRows(rowIndex).DataValue.ToString
                 End If
                 dtgsvparam.Columns(6).Visible = (AppState.DeviceInfo(AppState.DeviceType).ProtocolMode = 1)
 
                 If dtgsvparam.Columns(6).Visible Then
                     ' An invalid format index falls back to the format of parameter 2 when that one
                     ' is valid; otherwise the cell stays empty.
-                    If (AppState.IoInRows(LKK).FormatIndex >= 0) And (AppState.IoInRows(LKK).FormatIndex <= UBound(AppState.FormatNames)) Then
-                        dtgsvparam.Rows(LKK).Cells(6).Value = AppState.FormatNames(AppState.IoInRows(LKK).FormatIndex)
+                    If (AppState.IoInRows(rowIndex).FormatIndex >= 0) And (AppState.IoInRows(rowIndex).FormatIndex <= UBound(AppState.FormatNames)) Then
+                        dtgsvparam.Rows(rowIndex).Cells(6).Value = AppState.FormatNames(AppState.IoInRows(rowIndex).FormatIndex)
                     ElseIf (AppState.IoInRows(2).FormatIndex >= 0) And (AppState.IoInRows(2).FormatIndex <= UBound(AppState.FormatNames)) Then
-                        dtgsvparam.Rows(LKK).Cells(6).Value = AppState.FormatNames(AppState.IoInRows(2).FormatIndex)
+                        dtgsvparam.Rows(rowIndex).Cells(6).Value = AppState.FormatNames(AppState.IoInRows(2).FormatIndex)
                     End If
                 End If
 
                 dtgsvparam.Columns(7).Visible = (AppState.DeviceType = 18)
                 ' Device type 18 shows the raw format number as well.
-                If dtgsvparam.Columns(7).Visible Then dtgsvparam.Rows(LKK).Cells(7).Value = AppState.IoInRows(LKK).FormatIndex
+                If dtgsvparam.Columns(7).Visible Then dtgsvparam.Rows(rowIndex).Cells(7).Value = AppState.IoInRows(rowIndex).FormatIndex
 
             Next
         End If
@@ -349,79 +349,79 @@ Partial Public Class frmMain
     End Function
 
     ' Function to fill the cell values
-    Private Function FillParameterRow(ByRef dtgr As DataGridView, idx As Integer, row As Integer, col As Integer) As Integer
+    Private Function FillParameterRow(ByRef grid As DataGridView, gridNo As Integer, row As Integer, col As Integer) As Integer
 
         Dim tmp As Integer
-        Dim dtxt As String
+        Dim cellText As String
         ' Uses four adjacent columns from col: code combo, address, value, format.
-        Dim cmb2 As Integer = col + 1
-        Dim cmb3 As Integer = col + 2
-        Dim cmb4 As Integer = col + 3
-        Dim CelCarr As New DataGridViewComboBoxCell
-        With CelCarr
+        Dim addressCol As Integer = col + 1
+        Dim valueCol As Integer = col + 2
+        Dim formatCol As Integer = col + 3
+        Dim codeCell As New DataGridViewComboBoxCell
+        With codeCell
             .FlatStyle = FlatStyle.Popup
             .Style.ForeColor = Color.Navy
             .Items.Clear()
         End With
-        tmp = PopulateComboItems(CelCarr)
+        tmp = PopulateComboItems(codeCell)
 
         ' Its result is what this function returns.
-        Dim res As Integer = SetComboCellValue(AppState.PLCAddr(row).AddrType, CelCarr)
-        dtgr.Rows(row).Cells(col) = CelCarr
+        Dim res As Integer = SetComboCellValue(AppState.PLCAddr(row).AddrType, codeCell)
+        grid.Rows(row).Cells(col) = codeCell
 
         ' Codes below 101 show an address and a described value. Codes from 101 up show address 0.
         If AppState.PLCAddr(row).AddrType < 101 Then
             If AppState.DeviceType = 12 And AppState.PLCAddr(row).AddrType = 6 Then
                 ' For device 12 code 6 the address is described and the raw value goes in the
                 ' value column.
-                dtxt = AppState.FormatAddressValue(AppState.DeviceType, AppState.PLCAddr(row).AddrType, AppState.PLCAddr(row).AddrValue, AppState.PLCAddr(row).BitIndex, AppState.PLCAddr(row).StateIndex)
-                dtgr.Rows(row).Cells(cmb2).Value = dtxt
-                dtgr.Rows(row).Cells(cmb3).Value = AppState.PLCAddr(row).DataValue
+                cellText = AppState.FormatAddressValue(AppState.DeviceType, AppState.PLCAddr(row).AddrType, AppState.PLCAddr(row).AddrValue, AppState.PLCAddr(row).BitIndex, AppState.PLCAddr(row).StateIndex)
+                grid.Rows(row).Cells(addressCol).Value = cellText
+                grid.Rows(row).Cells(valueCol).Value = AppState.PLCAddr(row).DataValue
             Else
                 If IsNothing(AppState.PLCAddr(row).AddrValue) Then
                     ' A missing address is stored back as 0.
                     AppState.PLCAddr(row).AddrValue = 0
                 End If
-                dtgr.Rows(row).Cells(cmb2).Value = AppState.PLCAddr(row).AddrValue.ToString
-                dtxt = AppState.FormatAddressValue(AppState.DeviceType, AppState.PLCAddr(row).AddrType, AppState.PLCAddr(row).DataValue, AppState.PLCAddr(row).BitIndex, AppState.PLCAddr(row).StateIndex)
+                grid.Rows(row).Cells(addressCol).Value = AppState.PLCAddr(row).AddrValue.ToString
+                cellText = AppState.FormatAddressValue(AppState.DeviceType, AppState.PLCAddr(row).AddrType, AppState.PLCAddr(row).DataValue, AppState.PLCAddr(row).BitIndex, AppState.PLCAddr(row).StateIndex)
                 ' Device 2, code 0, with a non-zero protocol shows the value followed by the
                 ' address in brackets.
-                If AppState.DeviceType = 2 And AppState.DeviceInfo(AppState.DeviceType).ProtocolMode <> 0 And AppState.PLCAddr(row).AddrType = 0 And Len(AppState.PLCAddr(row).AddrValue.ToString) > 0 Then dtxt = AppState.PLCAddr(row).DataValue & UiStrings.OpenBracket() & AppState.PLCAddr(row).AddrValue & UiStrings.CloseBracket()
-                dtgr.Rows(row).Cells(cmb3).Value = dtxt
+                If AppState.DeviceType = 2 And AppState.DeviceInfo(AppState.DeviceType).ProtocolMode <> 0 And AppState.PLCAddr(row).AddrType = 0 And Len(AppState.PLCAddr(row).AddrValue.ToString) > 0 Then cellText = AppState.PLCAddr(row).DataValue & UiStrings.OpenBracket() & AppState.PLCAddr(row).AddrValue & UiStrings.CloseBracket()
+                grid.Rows(row).Cells(valueCol).Value = cellText
             End If
         Else
-            dtgr.Rows(row).Cells(cmb2).Value = 0
+            grid.Rows(row).Cells(addressCol).Value = 0
             tmp = 1
             ' Code 101 outside group 3 shows 0 below 64000, e.g. 500 shows 0 and 64000 shows as
             ' is.
-            If AppState.PLCAddr(row).AddrType = 101 And idx <> 3 And Val(AppState.PLCAddr(row).DataValue) < 64000 Then tmp = 0 ' version 1.3.2.c
+            If AppState.PLCAddr(row).AddrType = 101 And gridNo <> 3 And Val(AppState.PLCAddr(row).DataValue) < 64000 Then tmp = 0 ' version 1.3.2.c
             ' In group 3, code 101 shows 0 for protocols 1, 3 and 9.
-            If AppState.PLCAddr(row).AddrType = 101 And idx = 3 And (AppState.DeviceConfig.Protocol = 1 Or AppState.DeviceConfig.Protocol = 3 Or AppState.DeviceConfig.Protocol = 9) Then tmp = -1 ' version 1.3.2.c
+            If AppState.PLCAddr(row).AddrType = 101 And gridNo = 3 And (AppState.DeviceConfig.Protocol = 1 Or AppState.DeviceConfig.Protocol = 3 Or AppState.DeviceConfig.Protocol = 9) Then tmp = -1 ' version 1.3.2.c
             ' Codes 103, 104 and 106 always show 0.
             If AppState.PLCAddr(row).AddrType = 103 Or AppState.PLCAddr(row).AddrType = 104 Or AppState.PLCAddr(row).AddrType = 106 Then tmp = -2
             If tmp <= 0 Then
-                dtgr.Rows(row).Cells(cmb3).Value = 0
-            Else : dtgr.Rows(row).Cells(cmb3).Value = AppState.PLCAddr(row).DataValue
+                grid.Rows(row).Cells(valueCol).Value = 0
+            Else : grid.Rows(row).Cells(valueCol).Value = AppState.PLCAddr(row).DataValue
             End If
 
             If AppState.PLCAddr(row).AddrType = 103 Or AppState.PLCAddr(row).AddrType = 104 Or AppState.PLCAddr(row).AddrType = 106 Then
                 ' These codes also take their label from the label table of group 1 to 4. Any
                 ' other group keeps the label.
-                If idx = 1 Then dtgr.Rows(row).Cells(1).Value = AppState.RowTypes(8)
-                If idx = 2 Then dtgr.Rows(row).Cells(1).Value = AppState.ItemTypeNames(9)
-                If idx = 3 Then dtgr.Rows(row).Cells(1).Value = AppState.DetailTypeNames(4)
-                If idx = 4 Then dtgr.Rows(row).Cells(1).Value = AppState.UrlTypeNames(12)
+                If gridNo = 1 Then grid.Rows(row).Cells(1).Value = AppState.RowTypes(8)
+                If gridNo = 2 Then grid.Rows(row).Cells(1).Value = AppState.ItemTypeNames(9)
+                If gridNo = 3 Then grid.Rows(row).Cells(1).Value = AppState.DetailTypeNames(4)
+                If gridNo = 4 Then grid.Rows(row).Cells(1).Value = AppState.UrlTypeNames(12)
             End If
         End If
 
         ' Column-wide settings, reapplied on every row call.
-        If AppState.DeviceType = 18 Then dtgr.Columns(cmb3).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
-        If AppState.DeviceType = 19 Then dtgr.Columns(cmb3).SortMode = DataGridViewColumnSortMode.NotSortable
+        If AppState.DeviceType = 18 Then grid.Columns(valueCol).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
+        If AppState.DeviceType = 19 Then grid.Columns(valueCol).SortMode = DataGridViewColumnSortMode.NotSortable
 
         ' An invalid format shows FormatNames(1).
         If (AppState.PLCAddr(row).StateIndex >= 0) And (AppState.PLCAddr(row).StateIndex <= UBound(AppState.FormatNames)) Then
-            dtgr.Rows(row).Cells(cmb4).Value = AppState.FormatNames(AppState.PLCAddr(row).StateIndex)
-        Else : dtgr.Rows(row).Cells(cmb4).Value = AppState.FormatNames(1)
+            grid.Rows(row).Cells(formatCol).Value = AppState.FormatNames(AppState.PLCAddr(row).StateIndex)
+        Else : grid.Rows(row).Cells(formatCol).Value = AppState.FormatNames(1)
         End If
         Return res
 
