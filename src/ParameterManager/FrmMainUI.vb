@@ -90,13 +90,13 @@ Partial Public Class frmMain
     ''' the grid even when a later check fails.
     ''' </summary>
     Private Function ValidateRowToRecord(ByVal rowIdx As Integer, ByRef p As AppState.ParamRow) As Integer
-        Dim tempErr As Integer
-        Dim tmpOtPos As AppState.ParamRow
-        Dim tmpString As String
+        Dim flagsValue As Integer
+        Dim parsedRow As AppState.ParamRow
+        Dim flagsText As String
         Dim i As Integer
 
-        tmpOtPos = Nothing
-        tmpString = UiStrings.EmptyText()
+        parsedRow = Nothing
+        flagsText = UiStrings.EmptyText()
 
         ' Commits any pending edit so the checks read the typed text and not the last committed
         ' value.
@@ -110,16 +110,16 @@ Partial Public Class frmMain
         End If
 
         'Pos No must be one of values from list
-        tmpOtPos.TypeIndex = -1
+        parsedRow.TypeIndex = -1
         ' The type text must equal a TypeNames entry exactly, without trimming. The
         ' matching index becomes TypeIndex.
         For i = 0 To UBound(AppState.TypeNames)
             If Me.dgvParamRows.Rows(rowIdx).Cells(1).Value.ToString = AppState.TypeNames(i) Then
-                tmpOtPos.TypeIndex = i
+                parsedRow.TypeIndex = i
                 Exit For
             End If
         Next
-        If tmpOtPos.TypeIndex < 0 Then
+        If parsedRow.TypeIndex < 0 Then
             AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.PosNoNotValid())
             ValidateRowToRecord = -2
             Exit Function
@@ -135,19 +135,19 @@ Partial Public Class frmMain
                 Me.dgvParamRows.Rows(rowIdx).Cells(3).Value = (Val(dgvParamRows.Rows(rowIdx - 1).Cells(3).Value) + 100)
             End If
         End If
-        tempErr = Val(Me.dgvParamRows.Rows(rowIdx).Cells(3).Value)
-        tmpString = Trim(Me.dgvParamRows.Rows(rowIdx).Cells(3).Value.ToString)
+        flagsValue = Val(Me.dgvParamRows.Rows(rowIdx).Cells(3).Value)
+        flagsText = Trim(Me.dgvParamRows.Rows(rowIdx).Cells(3).Value.ToString)
         ' Under project 16 flags are free text that must be non-empty, and a leading number in it
         ' must lie from 0 to 65535. Other projects need a number from 1 to 65535. Either fits the
         ' UShort below.
-        If (AppState.DeviceType = 16 And (tmpString = UiStrings.EmptyText() Or tempErr < 0 Or tempErr > 65535)) Or (Not AppState.DeviceType = 16 And (tempErr < 1 Or tempErr > 65535)) Then
+        If (AppState.DeviceType = 16 And (flagsText = UiStrings.EmptyText() Or flagsValue < 0 Or flagsValue > 65535)) Or (Not AppState.DeviceType = 16 And (flagsValue < 1 Or flagsValue > 65535)) Then
             AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.FlagsNotValid())
             ValidateRowToRecord = -3
             Exit Function
         End If
         ' Val reads only the leading number, so under project 16 non-numeric flags text is stored
         ' as 0.
-        tmpOtPos.Address = CType(Val(dgvParamRows.Rows(rowIdx).Cells(3).Value), UShort)
+        parsedRow.Address = CType(Val(dgvParamRows.Rows(rowIdx).Cells(3).Value), UShort)
 
         'Must contain x value or rx value
         If IsNothing(Me.dgvParamRows.Rows(rowIdx).Cells(4).Value) Then
@@ -156,25 +156,25 @@ Partial Public Class frmMain
             Exit Function
         End If
 
-        tmpOtPos.ModeIndex = -1
+        parsedRow.ModeIndex = -1
         ' ProtocolMode 0 looks the frame up in BasicModes, any other mode in ExtendedModes.
         ' ModeIndex is the index in whichever list was searched.
         If AppState.DeviceInfo(AppState.DeviceType).ProtocolMode = 0 Then
             For i = 0 To UBound(AppState.DeviceModes(AppState.DeviceType).BasicModes)
                 If Me.dgvParamRows.Rows(rowIdx).Cells(4).Value.ToString = AppState.DeviceModes(AppState.DeviceType).BasicModes(i) Then
-                    tmpOtPos.ModeIndex = i
+                    parsedRow.ModeIndex = i
                     Exit For
                 End If
             Next
         Else
             For i = 0 To UBound(AppState.DeviceModes(AppState.DeviceType).ExtendedModes)
                 If Me.dgvParamRows.Rows(rowIdx).Cells(4).Value.ToString = AppState.DeviceModes(AppState.DeviceType).ExtendedModes(i) Then
-                    tmpOtPos.ModeIndex = i
+                    parsedRow.ModeIndex = i
                     Exit For
                 End If
             Next
         End If
-        If tmpOtPos.ModeIndex < 0 Then
+        If parsedRow.ModeIndex < 0 Then
             AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.FrameNotValid())
             ValidateRowToRecord = -5
             Exit Function
@@ -190,27 +190,27 @@ Partial Public Class frmMain
             ValidateRowToRecord = -6
             Exit Function
         End If
-        tmpOtPos.DataValue = Me.dgvParamRows.Rows(rowIdx).Cells(5).Value
+        parsedRow.DataValue = Me.dgvParamRows.Rows(rowIdx).Cells(5).Value
 
         'Read and check VarState
         If Me.dgvParamRows.Columns(6).Visible Then
             ' A state text matching no FormatNames entry, or an empty cell, gives 2. When
             ' column 7 is visible its number overrides this. With both columns hidden, FormatIndex keeps
             ' the zero of the record reset above.
-            tmpOtPos.FormatIndex = 2
+            parsedRow.FormatIndex = 2
             For i = 0 To UBound(AppState.FormatNames)
                 If CStr(Me.dgvParamRows.Rows(rowIdx).Cells(6).Value) = AppState.FormatNames(i) Then
-                    tmpOtPos.FormatIndex = i
+                    parsedRow.FormatIndex = i
                     Exit For
                 End If
             Next
         End If
 
         If Me.dgvParamRows.Columns(7).Visible Then
-            tmpOtPos.FormatIndex = CInt(Val(Me.dgvParamRows.Rows(rowIdx).Cells(7).Value))
+            parsedRow.FormatIndex = CInt(Val(Me.dgvParamRows.Rows(rowIdx).Cells(7).Value))
         End If
 
-        p = tmpOtPos
+        p = parsedRow
         ValidateRowToRecord = 0
     End Function
 
@@ -223,18 +223,18 @@ Partial Public Class frmMain
         Dim colIdx As Integer = dgv.CurrentCell.ColumnIndex
         Dim typeCol As Integer = col + 1
         Dim valueCol As Integer = col + 2
-        Dim tmpIdx As Integer = -1
-        Dim tmpString As String
+        Dim modeIndex As Integer = -1
+        Dim nameText As String
         Dim addrText As String
 
         If Not IsNothing(dgv.Rows(rowIdx).Cells(col).Value) Then
-            tmpString = dgv.Rows(rowIdx).Cells(col).Value.ToString
+            nameText = dgv.Rows(rowIdx).Cells(col).Value.ToString
 
             If colIdx = col Then
                 ' Under project 4 the type cell follows the name: 1 when it contains BitMarker,
                 ' otherwise 0.
                 If AppState.DeviceType = 4 Then
-                    If InStr(tmpString, UiStrings.BitMarker()) <> 0 Then
+                    If InStr(nameText, UiStrings.BitMarker()) <> 0 Then
                         dgv.Rows(rowIdx).Cells(typeCol).Value = 1
                     Else
                         dgv.Rows(rowIdx).Cells(typeCol).Value = 0
@@ -246,7 +246,7 @@ Partial Public Class frmMain
                 End If
 
                 If AppState.DeviceType = 19 Then
-                    If InStr(tmpString, UiStrings.TextMarkerA()) > 0 Or InStr(tmpString, UiStrings.TextMarkerB()) > 0 Then
+                    If InStr(nameText, UiStrings.TextMarkerA()) > 0 Or InStr(nameText, UiStrings.TextMarkerB()) > 0 Then
                         If dgv.Rows(rowIdx).Cells(valueCol).Value.ToString = UiStrings.EmptyText() Then dgv.Rows(rowIdx).Cells(valueCol).Value = UiStrings.TextTypeValue()
                     ElseIf dgv.Rows(rowIdx).Cells(valueCol).Value.ToString = UiStrings.TextTypeValue() Then
                         dgv.Rows(rowIdx).Cells(valueCol).Value = UiStrings.EmptyText()
@@ -258,23 +258,23 @@ Partial Public Class frmMain
             ' by ExtractAddressType and the index it reports picks the new name. Outside project 6
             ' that index is shifted by one, so 2 selects list entry 3. An index of -1 leaves the
             ' name unchanged.
-            If colIdx = valueCol AndAlso InStr(tmpString, UiStrings.AddressMarker()) > 0 AndAlso Not IsNothing(dgv.Rows(rowIdx).Cells(valueCol).Value) Then
+            If colIdx = valueCol AndAlso InStr(nameText, UiStrings.AddressMarker()) > 0 AndAlso Not IsNothing(dgv.Rows(rowIdx).Cells(valueCol).Value) Then
                 addrText = dgv.Rows(rowIdx).Cells(valueCol).Value.ToString
-                tmpIdx = -1
+                modeIndex = -1
                 If AppState.DeviceType = 6 Then
-                    dgv.Rows(rowIdx).Cells(valueCol).Value = AppState.ExtractAddressType(addrText, tmpIdx, False)
+                    dgv.Rows(rowIdx).Cells(valueCol).Value = AppState.ExtractAddressType(addrText, modeIndex, False)
                 Else
-                    dgv.Rows(rowIdx).Cells(valueCol).Value = AppState.ExtractAddressType(addrText, tmpIdx, True)
-                    If tmpIdx >= 0 Then
-                        tmpIdx = tmpIdx + 1
+                    dgv.Rows(rowIdx).Cells(valueCol).Value = AppState.ExtractAddressType(addrText, modeIndex, True)
+                    If modeIndex >= 0 Then
+                        modeIndex = modeIndex + 1
                     End If
                 End If
 
-                If tmpIdx >= 0 Then
+                If modeIndex >= 0 Then
                     If AppState.DeviceInfo(AppState.DeviceType).ProtocolMode = 0 Then
-                        dgv.Rows(rowIdx).Cells(col).Value = AppState.DeviceModes(AppState.DeviceType).BasicModes(tmpIdx)
+                        dgv.Rows(rowIdx).Cells(col).Value = AppState.DeviceModes(AppState.DeviceType).BasicModes(modeIndex)
                     Else
-                        dgv.Rows(rowIdx).Cells(col).Value = AppState.DeviceModes(AppState.DeviceType).ExtendedModes(tmpIdx)
+                        dgv.Rows(rowIdx).Cells(col).Value = AppState.DeviceModes(AppState.DeviceType).ExtendedModes(modeIndex)
                     End If
                 End If
             End If
@@ -288,7 +288,7 @@ Partial Public Class frmMain
     ''' </summary>
     Private Function ValidateAndParseRow(ByRef dgv As DataGridView, ByVal gridNo As Integer, ByVal rowIdx As Integer, ByVal col As Integer, ByVal repair As Boolean, ByRef rec As AppState.GridRecord) As Integer
         Dim tmpIdx As Integer
-        Dim tmpString As String
+        Dim addressText As String
         Dim i As Integer
         Dim valueCol As Integer = col + 1
         Dim dataCol As Integer = col + 2
@@ -338,45 +338,45 @@ Partial Public Class frmMain
         If IsNothing(dgv.Rows(rowIdx).Cells(valueCol).Value) Then
             dgv.Rows(rowIdx).Cells(valueCol).Value = UiStrings.EmptyText()
         End If
-        tmpString = dgv.Rows(rowIdx).Cells(valueCol).Value.ToString.Trim
-        tmpString = Replace(tmpString, UiStrings.StripCharA(), UiStrings.ReplaceText())
-        tmpString = Replace(tmpString, UiStrings.StripCharB(), UiStrings.ReplaceText())
+        addressText = dgv.Rows(rowIdx).Cells(valueCol).Value.ToString.Trim
+        addressText = Replace(addressText, UiStrings.StripCharA(), UiStrings.ReplaceText())
+        addressText = Replace(addressText, UiStrings.StripCharB(), UiStrings.ReplaceText())
 
         If AppState.DeviceType = 4 Or AppState.DeviceType = 5 Or AppState.DeviceType = 7 Or AppState.DeviceType = 15 Then
-            If tmpString = UiStrings.EmptyText() Then
-                tmpString = UiStrings.DefaultFlags()
+            If addressText = UiStrings.EmptyText() Then
+                addressText = UiStrings.DefaultFlags()
             End If
         ElseIf AppState.DeviceType = 12 Then
             ' Under project 12 only type 6 needs an address. Every other type is forced to
             ' DefaultValue.
-            If tmpString = UiStrings.EmptyText() And rec.AddrType = 6 Then
+            If addressText = UiStrings.EmptyText() And rec.AddrType = 6 Then
                 AddInfor(2, rowIdx, UiStrings.LinePrefix() & CStr(rowIdx + 1) & UiStrings.AddressMissing())
                 ValidateAndParseRow = -3
                 Exit Function
             End If
             If rec.AddrType <> 6 Then
-                tmpString = UiStrings.DefaultValue()
+                addressText = UiStrings.DefaultValue()
             End If
         ElseIf AppState.DeviceType = 18 Then
             ' Under project 18 only type 0 keeps its address, and zero or negative values become
             ' MinimumValue.
             If rec.AddrType <> 0 Then
-                tmpString = UiStrings.DefaultValue()
-            ElseIf Val(tmpString) <= 0 Then
-                tmpString = UiStrings.MinimumValue()
+                addressText = UiStrings.DefaultValue()
+            ElseIf Val(addressText) <= 0 Then
+                addressText = UiStrings.MinimumValue()
             End If
-        ElseIf tmpString = UiStrings.EmptyText() Then
-            tmpString = UiStrings.DefaultValue()
+        ElseIf addressText = UiStrings.EmptyText() Then
+            addressText = UiStrings.DefaultValue()
         End If
 
         ' AddrValue holds an Integer when the text is numeric and the text itself otherwise, so
         ' readers must handle both.
-        If AppState.IsNumericValue(tmpString, False, False) Then
-            rec.AddrValue = CInt(Val(tmpString))
+        If AppState.IsNumericValue(addressText, False, False) Then
+            rec.AddrValue = CInt(Val(addressText))
         Else
-            rec.AddrValue = tmpString
+            rec.AddrValue = addressText
         End If
-        dgv.Rows(rowIdx).Cells(valueCol).Value = tmpString
+        dgv.Rows(rowIdx).Cells(valueCol).Value = addressText
 
         'Data value
         If IsNothing(dgv.Rows(rowIdx).Cells(dataCol).Value) OrElse Trim(dgv.Rows(rowIdx).Cells(dataCol).Value.ToString) = UiStrings.EmptyText() Then
@@ -478,9 +478,9 @@ Partial Public Class frmMain
             If AppState.DeviceType = 2 And AppState.DeviceInfo(AppState.DeviceType).ProtocolMode <> 0 And rec.AddrType = 0 Then
                 tmpIdx = InStr(CStr(rec.DataValue), UiStrings.OpenBracket())
                 If tmpIdx > 0 And Mid(CStr(rec.DataValue), Len(rec.DataValue), 1) = UiStrings.CloseBracket() Then
-                    tmpString = Mid(CStr(rec.DataValue), tmpIdx + 1, Len(rec.DataValue) - tmpIdx - 1)
-                    If tmpString <> UiStrings.EmptyText() Then
-                        rec.AddrValue = tmpString
+                    addressText = Mid(CStr(rec.DataValue), tmpIdx + 1, Len(rec.DataValue) - tmpIdx - 1)
+                    If addressText <> UiStrings.EmptyText() Then
+                        rec.AddrValue = addressText
                         rec.DataValue = Mid(CStr(rec.DataValue), 1, tmpIdx - 1)
                     End If
                 End If
