@@ -11,7 +11,7 @@ Module Issue5Ui
         IO.Directory.CreateDirectory(Dir)
         f.DataUploadMenuItem.PerformClick()
         Core.AppState.AnalogParameterType = 0
-        f.dtgpartamodel.Rows(Core.FormTemplates.RowCount + 5).Cells(2).Value = UiStrings.ftn
+        f.dtgpartamodel.Rows(Core.FormTemplates.RowCount + 5).Cells(2).Value = UiStrings.NotifyNoneOption
         f.errLogCheckBox.Checked = True
         Return f
     End Function
@@ -102,7 +102,7 @@ Public Class Issue5Tests
         f.ParameterCheckMenu.PerformClick()
         Assert.Contains(UiStrings.PrinterPortError, Issue5Ui.Messages(f))
         g.Rows(7).Cells(2).Value = "102"
-        f.dtgpartamodel.Rows(Core.FormTemplates.RowCount + 5).Cells(2).Value = UiStrings.fto
+        f.dtgpartamodel.Rows(Core.FormTemplates.RowCount + 5).Cells(2).Value = UiStrings.NotifyMailOption
         f.ParameterCheckMenu.PerformClick()
         Assert.Contains(UiStrings.MailBothWarn, Issue5Ui.Messages(f))
         Assert.DoesNotContain(UiStrings.BoardOk, Issue5Ui.Messages(f))

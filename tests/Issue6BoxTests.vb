@@ -226,17 +226,17 @@ Public Class Issue6ValueTests
     Public Sub ReadValueShowsThePointsValue()
         Dim f = UiTest.StartMain()
         Read(f, "2", "7", "21.5")
-        Assert.Equal(UiStrings.S169 & "02" & UiStrings.S055 & UiStrings.S170 & "21.5", Issue6.LastMessage(f))
+        Assert.Equal(UiStrings.PointReadPrefix & "02" & UiStrings.PointNameSeparator & UiStrings.NamedPointValueSeparator & "21.5", Issue6.LastMessage(f))
         ReadIn(f, f.CustomGrid, "2", {"7", "21.5"})
-        Assert.Equal(UiStrings.S169 & "02" & UiStrings.S063 & "21.5", Issue6.LastMessage(f))
+        Assert.Equal(UiStrings.PointReadPrefix & "02" & UiStrings.PointValueSeparator & "21.5", Issue6.LastMessage(f))
     End Sub
 
     <Fact>
     Public Sub RefusedLinkAndUnansweredReadShowTheirCodes()
         Dim f = UiTest.StartMain()
-        Assert.Equal(UiStrings.S053 & "10061", Issue6.MessageOf(Sub() Read(f, "5")))
+        Assert.Equal(UiStrings.ConnectionFailedPrefix & "10061", Issue6.MessageOf(Sub() Read(f, "5")))
         Read(f, "5", "7")
-        Assert.Equal(UiStrings.S169 & "05" & UiStrings.S148 & "-1", Issue6.LastMessage(f))
+        Assert.Equal(UiStrings.PointReadPrefix & "05" & UiStrings.PointReadFailedMiddle & "-1", Issue6.LastMessage(f))
     End Sub
 End Class
 
@@ -252,7 +252,7 @@ Public Class Issue6TagFileTests
     Public Sub TagFileListsItsTagsForSending()
         Dim msg As String = Open(Issue6.TempFile("tags.csv", "Tag Name=Address=Type=Length=Scan=Comment" & vbLf & "Speed=1=int=2=1=// motor speed" & vbLf & "Label=2=string=200=1=// text" &
                                                  vbLf & "Long=3=string=300=1=// long" & vbLf & "Odd=4=int=-1=1=// odd"))
-        Assert.Equal(UiStrings.S141 & "4" & UiStrings.S142, msg)
+        Assert.Equal(UiStrings.TagsLoadedPrefix & "4" & UiStrings.TagsLoadedSuffix, msg)
         Assert.Equal({"Speed", "Label", "Long", "Odd"}, My.MyProject.Forms.frmEthernet.cboSendData.Items.Cast(Of String)())
         Assert.Equal({128, 128, 0}, Core.AppState.TagList.Skip(1).Select(Function(t) CInt(t.TagLen)))
     End Sub
@@ -261,10 +261,10 @@ Public Class Issue6TagFileTests
     Public Sub EachTagFileErrorShowsItsMessage()
         Dim f = UiTest.StartMain()
         f.LoadFileDialog.CheckFileExists = False
-        Assert.Equal(UiStrings.S138, Open(Path.Combine(Path.GetTempPath(), "missing.csv")))
+        Assert.Equal(UiStrings.TagFileReadErrorMessage, Open(Path.Combine(Path.GetTempPath(), "missing.csv")))
         f.LoadFileDialog.CheckFileExists = True
-        Assert.Equal(UiStrings.S039, Open(Issue6.TempFile("empty.csv", "")))
-        Assert.Equal(UiStrings.S139, Open(Issue6.TempFile("nomarker.csv", "Speed=1=int=2=1=// motor speed")))
-        Assert.Equal(UiStrings.S140, Open(Issue6.TempFile("notags.csv", "Tag Name=Address=Type=Length=Scan=Comment" & vbLf & "# none")))
+        Assert.Equal(UiStrings.TagFileEmptyMessage, Open(Issue6.TempFile("empty.csv", "")))
+        Assert.Equal(UiStrings.NotTagFileMessage, Open(Issue6.TempFile("nomarker.csv", "Speed=1=int=2=1=// motor speed")))
+        Assert.Equal(UiStrings.NoTagsFoundMessage, Open(Issue6.TempFile("notags.csv", "Tag Name=Address=Type=Length=Scan=Comment" & vbLf & "# none")))
     End Sub
 End Class

@@ -25,11 +25,11 @@ Partial Public Class frmMain
 
 
         ' Check: there needs to be at least one unit configured.
-        If AppState.UnitCount < 1 Then MsgBox(UiStrings.F1_808, MsgBoxStyle.Exclamation, UiStrings.F1_809) : ShowHomePanel(Nothing, Nothing) : Return -1
+        If AppState.UnitCount < 1 Then MsgBox(UiStrings.NoUnitMessage, MsgBoxStyle.Exclamation, UiStrings.ParameterCheckTitle) : ShowHomePanel(Nothing, Nothing) : Return -1
 
 
         ' Have any General (packet) parameters been entered?
-        If AppState.GeneralParameterCount < 1 Then MsgBox(UiStrings.F1_818, MsgBoxStyle.Exclamation, UiStrings.F1_809) : ShowHomePanel(Nothing, Nothing) : Return -2
+        If AppState.GeneralParameterCount < 1 Then MsgBox(UiStrings.NoGeneralParametersMessage, MsgBoxStyle.Exclamation, UiStrings.ParameterCheckTitle) : ShowHomePanel(Nothing, Nothing) : Return -2
 
 
         ' Validate the Master parameters.
@@ -62,7 +62,7 @@ Partial Public Class frmMain
             ' Unit 1: validate the Setpoint parameters.
             If AppState.AnalogParameterType > 0 And AppState.GeneralParameterCount = 0 Then
                 ' Error - Unit 1 - Setpoints have been entered. But, no setpoints exist in the controller.
-                AddInfor(2, 0, UiStrings.F1_821)
+                AddInfor(2, 0, UiStrings.BoxHasNoDataPointsMessage)
                 Return -7
             End If
             ' AnalogParameterType selects one of four grids (1 to 4); any other value skips analog
@@ -79,7 +79,7 @@ Partial Public Class frmMain
                 ' Too many rows are rejected before any row is parsed, so PLCAddr is not
                 ' written.
                 If SqlGrid.Rows.Count > AppState.MaxItem Then
-                    AddInfor(2, 0, UiStrings.F1_823 & AppState.MaxItem)
+                    AddInfor(2, 0, UiStrings.TooManyDatabaseRowsPrefix & AppState.MaxItem)
                     Return -7
                 End If
                 ' Reset before the loop so a value left from an earlier call cannot satisfy the
@@ -99,7 +99,7 @@ Partial Public Class frmMain
 
                 ' Have any mandatory Setpoints been omitted from the data entry fields?
                 If AppState.SqlConfig.SetpointRequired <= 0 And _checkedRowCount <= 0 And AppState.AnalogEntryCount > 0 Then
-                    AddInfor(2, 0, UiStrings.F1_827)
+                    AddInfor(2, 0, UiStrings.NoEnabledRowMessage)
                     Return -7
                 End If
 
@@ -107,11 +107,11 @@ Partial Public Class frmMain
                 ' elements when the analog type is 1. A positive first value of a pair needs a
                 ' positive second value.
                 If _detailValues(0) > 0 And _detailValues(1) <= 0 Then
-                    AddInfor(2, 0, UiStrings.F1_825 & _detailValues(0).ToString & UiStrings.F1_828 & AppState.RowTypes(0) & UiStrings.F1_829)
+                    AddInfor(2, 0, UiStrings.UnmatchedRowPrefix & _detailValues(0).ToString & UiStrings.MatchingRowTypeMiddle & AppState.RowTypes(0) & UiStrings.MatchingRowTypeSuffix)
                     Return -8
                 End If
                 If _detailValues(2) > 0 And _detailValues(3) <= 0 Then
-                    AddInfor(2, 0, UiStrings.F1_825 & _detailValues(2).ToString & UiStrings.F1_830 & AppState.RowTypes(4) & UiStrings.F1_829)
+                    AddInfor(2, 0, UiStrings.UnmatchedRowPrefix & _detailValues(2).ToString & UiStrings.MatchingRowTypeMiddle2 & AppState.RowTypes(4) & UiStrings.MatchingRowTypeSuffix)
                     Return -8
                 End If
 
@@ -124,7 +124,7 @@ Partial Public Class frmMain
                     AppState.SqlConfig.GroupBLevel = 4
                 End If
 
-                Console.WriteLine(UiStrings.F1_831 & AppState.SqlConfig.GroupALevel & UiStrings.F1_832 & AppState.SqlConfig.GroupBLevel)
+                Console.WriteLine(UiStrings.DualSetpointLogPrefix & AppState.SqlConfig.GroupALevel & UiStrings.DualSetpointLogMiddle & AppState.SqlConfig.GroupBLevel)
 
             End If
 
@@ -137,7 +137,7 @@ Partial Public Class frmMain
 
 
                 If GetMqttGrid.Rows.Count > AppState.MaxItem Then
-                    AddInfor(2, 0, UiStrings.F1_841 & AppState.MaxItem)
+                    AddInfor(2, 0, UiStrings.TooManyMqttRowsPrefix & AppState.MaxItem)
                     Return -7
                 End If
                 _checkedRowCount = 0
@@ -154,7 +154,7 @@ Partial Public Class frmMain
 
                 ' Have any mandatory Heat/Cool Grouping parameters been omitted from the data entry fields?
                 If AppState.MqttConfig.GroupRequired <= 0 And _checkedRowCount <= 0 And AppState.AnalogEntryCount > 0 Then
-                    AddInfor(2, 0, UiStrings.F1_827)
+                    AddInfor(2, 0, UiStrings.NoEnabledRowMessage)
                     Return -7
                 End If
             End If
@@ -169,7 +169,7 @@ Partial Public Class frmMain
 
 
                 If CustomGrid.Rows.Count > AppState.MaxItem Then
-                    AddInfor(2, 0, UiStrings.F1_854 & AppState.MaxItem)
+                    AddInfor(2, 0, UiStrings.TooManySmbRowsPrefix & AppState.MaxItem)
                     Return -7
                 End If
                 _checkedRowCount = 0
@@ -190,7 +190,7 @@ Partial Public Class frmMain
                     intInputCheck = 1
                 End If
                 If AppState.SmbConfig.InputRequired <= 0 And _checkedRowCount <= 0 And AppState.AnalogEntryCount > 0 And intInputCheck > 0 Then
-                    AddInfor(2, 0, UiStrings.F1_827)
+                    AddInfor(2, 0, UiStrings.NoEnabledRowMessage)
                     Return -7
                 End If
 
@@ -206,7 +206,7 @@ Partial Public Class frmMain
 
 
                 If GetUrlGrid.Rows.Count > AppState.MaxItem Then
-                    AddInfor(2, 0, UiStrings.F1_855 & AppState.MaxItem)
+                    AddInfor(2, 0, UiStrings.TooManyUrlRowsPrefix & AppState.MaxItem)
                     Return -7
                 End If
                 _checkedRowCount = 0
@@ -222,12 +222,12 @@ Partial Public Class frmMain
 
                 ' Have any mandatory Software Analog Input parameters been omitted from the data entry fields?
                 If AppState.UrlConfig.SoftInputRequired <= 0 And _checkedRowCount <= 0 And AppState.AnalogEntryCount > 0 Then
-                    AddInfor(2, 0, UiStrings.F1_827)
+                    AddInfor(2, 0, UiStrings.NoEnabledRowMessage)
                     Return -7
                 End If
                 ' The address must lie in 0 to 255.
                 If AppState.UrlConfig.SerialLine < 0 Or AppState.UrlConfig.SerialLine > 255 Then
-                    AddInfor(2, 0, UiStrings.F1_856)
+                    AddInfor(2, 0, UiStrings.SerialAddressRangeMessage)
                     Return -7
                 End If
 
@@ -250,7 +250,7 @@ Partial Public Class frmMain
             For rowIndex = 0 To dtgSetAdd.Rows.Count - 1
 
                 ' Validate the Address range of the Unit Type.
-                If rowIndex >= AppState.MaxUnitRows Then AddInfor(2, 0, UiStrings.F1_859) : Exit For
+                If rowIndex >= AppState.MaxUnitRows Then AddInfor(2, 0, UiStrings.TooManyChannelRowsMessage) : Exit For
 
 
                 If ValidateRow(rowIndex, rowData) Then Return -6
@@ -276,10 +276,10 @@ Partial Public Class frmMain
                 Dim conflict As Integer = FindConflict(n, otherRow, rowChannel, otherChannel)
                 If conflict <= 0 Then
                     If conflict = -1 Then
-                        AddInfor(2, 0, UiStrings.F1_860 & (n + 1) & UiStrings.F1_861 & rowChannel & UiStrings.F1_862 & (otherRow + 1) & UiStrings.F1_861 & otherChannel & UiStrings.F1_863)
+                        AddInfor(2, 0, UiStrings.ChannelNameConflictPrefix & (n + 1) & UiStrings.ConflictChannelMiddle & rowChannel & UiStrings.ConflictAndRowMiddle & (otherRow + 1) & UiStrings.ConflictChannelMiddle & otherChannel & UiStrings.ConflictMessageEnd)
                     End If
                     If conflict = -2 Then
-                        AddInfor(2, 0, UiStrings.F1_864 & (n + 1) & UiStrings.F1_861 & rowChannel & UiStrings.F1_862 & (otherRow + 1) & UiStrings.F1_861 & otherChannel & UiStrings.F1_863)
+                        AddInfor(2, 0, UiStrings.ChannelTypeConflictPrefix & (n + 1) & UiStrings.ConflictChannelMiddle & rowChannel & UiStrings.ConflictAndRowMiddle & (otherRow + 1) & UiStrings.ConflictChannelMiddle & otherChannel & UiStrings.ConflictMessageEnd)
                     End If
                     Return -8
                 End If
@@ -321,7 +321,7 @@ Partial Public Class frmMain
 
 
         ' Demand times over 240 are not supported.
-        If Val(My.Forms.CommSettings.txtDemandTime1.Text) > 240 Then My.Forms.CommSettings.txtDemandTime1.Text = UiStrings.F1_865
+        If Val(My.Forms.CommSettings.txtDemandTime1.Text) > 240 Then My.Forms.CommSettings.txtDemandTime1.Text = UiStrings.MaxDemandMinutesText
         ' Packs the combo index above the text value, e.g. index 2 and text 30 give 2 * 256 + 30 =
         ' 542.
         AppState.DemandTime = My.Forms.CommSettings.cmbDemandTime1.SelectedIndex * 256 + Val(My.Forms.CommSettings.txtDemandTime1.Text)

@@ -15,40 +15,40 @@ Namespace ParameterManager
             ' Only the first character is compared case-insensitively. The replacements below are
             ' binary, so they are case-sensitive, and each one sees the output of the one before
             ' it.
-            If UCase(Mid(paramText, 1, 1)) = UiStrings.cwq() Or
-                UCase(Mid(paramText, 1, 1)) = UiStrings.brq() Then
+            If UCase(Mid(paramText, 1, 1)) = UiStrings.TagOpenBracket() Or
+                UCase(Mid(paramText, 1, 1)) = UiStrings.TagOpenBracketFullWidth() Then
 
-                paramText = Replace(paramText, UiStrings.cwr(), UiStrings.cws(), Start:=1, Compare:=CompareMethod.Binary)
-                paramText = Replace(paramText, UiStrings.cwt(), UiStrings.cwu(), Start:=1, Compare:=CompareMethod.Binary)
-                paramText = Replace(paramText, UiStrings.cwv(), UiStrings.cww(), Start:=1, Compare:=CompareMethod.Binary)
-                paramText = Replace(paramText, UiStrings.cwx(), UiStrings.cqt(), Start:=1, Compare:=CompareMethod.Binary)
+                paramText = Replace(paramText, UiStrings.FullWidthOpenBracket(), UiStrings.OpenBracketText(), Start:=1, Compare:=CompareMethod.Binary)
+                paramText = Replace(paramText, UiStrings.FullWidthColon(), UiStrings.ColonText(), Start:=1, Compare:=CompareMethod.Binary)
+                paramText = Replace(paramText, UiStrings.FullWidthComma(), UiStrings.CommaText(), Start:=1, Compare:=CompareMethod.Binary)
+                paramText = Replace(paramText, UiStrings.FullWidthCloseBracket(), UiStrings.TagCloseBracket(), Start:=1, Compare:=CompareMethod.Binary)
             End If
             ' The rewritten text is stored even when no prefix below matches. The mode 6 branch
             ' reads it from here.
             record.Text = paramText
 
             If (record.Kind <> 0) And (record.Kind <> 6) Then
-                If UCase(Mid(paramText, 1, 7)) = UiStrings.cqq() Then
+                If UCase(Mid(paramText, 1, 7)) = UiStrings.EventTagPrefix() Then
                     record.Code = 51200
                     If Len(paramText) > 7 Then
                         record.Text = Mid(paramText, 8, Len(paramText) - 7).Trim
                     Else
-                        record.Text = UiStrings.big()
+                        record.Text = UiStrings.SkippedOptionText()
                     End If
                 End If
-                If UCase(Mid(paramText, 1, 7)) = UiStrings.cqr() Then
+                If UCase(Mid(paramText, 1, 7)) = UiStrings.AlarmTagPrefix() Then
                     record.Code = 51456
                     If Len(paramText) > 7 Then
                         record.Text = Mid(paramText, 8, Len(paramText) - 7).Trim
                     Else
-                        record.Text = UiStrings.big()
+                        record.Text = UiStrings.SkippedOptionText()
                     End If
                 End If
             End If
 
             If (record.Kind <> 0) And (record.Kind <> 6) And (record.Kind <> 7) Then
-                If UCase(Mid(paramText, 1, 6)) = UiStrings.cqs() _
-                    And Mid(paramText, 9, 1) = UiStrings.cqt() Then
+                If UCase(Mid(paramText, 1, 6)) = UiStrings.ModeTagPrefix() _
+                    And Mid(paramText, 9, 1) = UiStrings.TagCloseBracket() Then
 
                     ' Two single digits at positions 7 and 8 give 0 to 99. For example, "4" and
                     ' "2" give 42, and 42 * 256 is 10752.
@@ -57,7 +57,7 @@ Namespace ParameterManager
                     If Len(paramText) > 9 Then
                         record.Text = Mid(paramText, 10, Len(paramText) - 9).Trim
                     Else
-                        record.Text = UiStrings.big()
+                        record.Text = UiStrings.SkippedOptionText()
                     End If
                 End If
             End If
@@ -71,8 +71,8 @@ Namespace ParameterManager
                 ' The low byte is built from two optional prefixes that must appear in this order.
                 ' The first gives the units digit and the second, read from what the first left,
                 ' gives the tens.
-                If UCase(Mid(paramText, 1, 6)) = UiStrings.cqu() And
-                    Mid(paramText, 8, 1) = UiStrings.cqt() Then
+                If UCase(Mid(paramText, 1, 6)) = UiStrings.AddrTagPrefix() And
+                    Mid(paramText, 8, 1) = UiStrings.TagCloseBracket() Then
                     number = Val(Mid(paramText, 7, 1))
                     If number < 0 Or number > 9 Then number = 0
                     prefixLength = 8
@@ -80,12 +80,12 @@ Namespace ParameterManager
                     If Len(paramText) > prefixLength Then
                         record.Text = Mid$(paramText, prefixLength + 1, Len(paramText) - prefixLength).Trim
                     Else
-                        record.Text = UiStrings.big()
+                        record.Text = UiStrings.SkippedOptionText()
                     End If
                 End If
                 paramText = record.Text
-                If UCase(Mid(paramText, 1, 6)) = UiStrings.cqw() _
-                    And Mid(paramText, 8, 1) = UiStrings.cqt() Then
+                If UCase(Mid(paramText, 1, 6)) = UiStrings.ZoneTagPrefix() _
+                    And Mid(paramText, 8, 1) = UiStrings.TagCloseBracket() Then
                     number = Val(Mid(paramText, 7, 1)) * 10
                     ' A tens digit of 0 or a non-digit also yields 0.
                     If number < 10 Or number > 90 Then number = 0
@@ -94,7 +94,7 @@ Namespace ParameterManager
                     If Len(paramText) > prefixLength Then
                         record.Text = Mid$(paramText, prefixLength + 1, Len(paramText) - prefixLength).Trim
                     Else
-                        record.Text = UiStrings.big()
+                        record.Text = UiStrings.SkippedOptionText()
                     End If
                 End If
                 ' The remaining text fills the high byte, capped at 255. If it is not positive,
@@ -109,14 +109,14 @@ Namespace ParameterManager
             End If
 
             If record.Kind = 7 Then
-                If UCase(Mid(paramText, 1, 6)) = UiStrings.cqy() And
-                    Mid(paramText, 8, 1) = UiStrings.cqt() Then
+                If UCase(Mid(paramText, 1, 6)) = UiStrings.UnitTagPrefix() And
+                    Mid(paramText, 8, 1) = UiStrings.TagCloseBracket() Then
                     number = Val(Mid(paramText, 7, 1))
                     record.Code = number
                     If Len(paramText) > 8 Then
                         record.Text = Mid(paramText, 9, Len(paramText) - 8).Trim
                     Else
-                        record.Text = UiStrings.big()
+                        record.Text = UiStrings.SkippedOptionText()
                     End If
                 End If
                 number = AppState.HostNumber(record.Text)
@@ -130,29 +130,29 @@ Namespace ParameterManager
             ' Texts of two characters or fewer skip every check below and return 0.
             If Len(record.Text.ToString) > 2 Then
                 paramText = Mid(record.Text.ToString, 1, 2)
-                If paramText = UiStrings.cwy() _
-                    And InStr(record.Text.ToString, UiStrings.cwu()) <= 0 Then
+                If paramText = UiStrings.TextListPrefix() _
+                    And InStr(record.Text.ToString, UiStrings.ColonText()) <= 0 Then
                     ' The message shows the 1-based row number. The negative return identifies
                     ' which check failed.
-                    AddInfor(2, lineIndex, UiStrings.csy() & (lineIndex + 1) & UiStrings.cwz())
+                    AddInfor(2, lineIndex, UiStrings.ParamTextRowPrefix() & (lineIndex + 1) & UiStrings.TextListNeedsPairsMessage())
                     Return -1
                 End If
 
-                If (paramText = UiStrings.cxa() _
-                    Or paramText = UiStrings.cxb() _
-                    Or paramText = UiStrings.cxc() _
-                    Or paramText = UiStrings.cqz() _
-                    Or paramText = UiStrings.cxd() _
-                    Or paramText = UiStrings.cxe() _
-                    Or paramText = UiStrings.cxf()) Then
-                    ' The cxf prefix is accepted in any mode. The others are rejected when Kind is
+                If (paramText = UiStrings.RFormulaPrefix() _
+                    Or paramText = UiStrings.WFormulaPrefix() _
+                    Or paramText = UiStrings.AFormulaPrefix() _
+                    Or paramText = UiStrings.LFormulaPrefix() _
+                    Or paramText = UiStrings.HFormulaPrefix() _
+                    Or paramText = UiStrings.DFormulaPrefix() _
+                    Or paramText = UiStrings.YFormulaPrefix()) Then
+                    ' YFormulaPrefix is accepted in any mode. The others are rejected when Kind is
                     ' below 1 or equal to 6.
-                    If (paramText <> UiStrings.cxf()) And (record.Kind < 1 Or record.Kind = 6) Then
-                        AddInfor(2, lineIndex, UiStrings.csy() & (lineIndex + 1) & UiStrings.cxg())
+                    If (paramText <> UiStrings.YFormulaPrefix()) And (record.Kind < 1 Or record.Kind = 6) Then
+                        AddInfor(2, lineIndex, UiStrings.ParamTextRowPrefix() & (lineIndex + 1) & UiStrings.FormulaNotAllowedMessage())
                         Return -2
                     End If
-                    If InStr(record.Text.ToString, UiStrings.brr()) <= 0 Then
-                        AddInfor(2, lineIndex, UiStrings.csy() & (lineIndex + 1) & UiStrings.cxh())
+                    If InStr(record.Text.ToString, UiStrings.FormulaVariableName()) <= 0 Then
+                        AddInfor(2, lineIndex, UiStrings.ParamTextRowPrefix() & (lineIndex + 1) & UiStrings.FormulaVariableMissingMessage())
                         Return -3
                     End If
                 End If

@@ -11,23 +11,23 @@ Partial Public Class frmMain
    Inherits Form
 
    Private Sub OpenTagFile_Click(sender As Object, e As EventArgs)
-      LoadFileDialog.FileName = UiStrings.S001
+      LoadFileDialog.FileName = UiStrings.ToolEmptyText
       Try
          With LoadFileDialog
-            .Title = UiStrings.S134
-            .Filter = UiStrings.S135
-            If (AppState.PRGR_Path = UiStrings.S001) Then AppState.PRGR_Path = UiStrings.Global_Path
-            If (AppState.PRJ_Path <> UiStrings.S001) Then _
+            .Title = UiStrings.TagFileDialogTitle
+            .Filter = UiStrings.TagFileFilter
+            If (AppState.PRGR_Path = UiStrings.ToolEmptyText) Then AppState.PRGR_Path = UiStrings.Global_Path
+            If (AppState.PRJ_Path <> UiStrings.ToolEmptyText) Then _
                                                   .InitialDirectory = AppState.PRJ_Path Else _
                                                   .InitialDirectory = AppState.PRGR_Path
          End With
          If (LoadFileDialog.ShowDialog() <> DialogResult.OK) Then Return
       Catch ex As Exception
-         Console.WriteLine(UiStrings.S136, ex.Message)
+         Console.WriteLine(UiStrings.TagFileDialogErrorFormat, ex.Message)
          TagRows.Rows.Clear()
          ' A failure while preparing or showing the dialog clears the tag grid and logs the
          ' message. AddInfor gets 2 for failures and 0 for success throughout this form.
-         AddInfor(2, 0, UiStrings.S137 & ex.Message)
+         AddInfor(2, 0, UiStrings.TagFileOpenErrorPrefix & ex.Message)
          Return
       End Try
       ' LoadTagFile reads from PRJ_Path, so it must be set first. It is also offered as the
@@ -36,19 +36,19 @@ Partial Public Class frmMain
       TagRows.Rows.Clear()
       Dim r As Integer = LoadTagFile()
       If (r = -1) Then
-         AddInfor(2, 0, UiStrings.S138)
+         AddInfor(2, 0, UiStrings.TagFileReadErrorMessage)
          Return
       End If
       If (r = -2) Then
-         AddInfor(2, 0, UiStrings.S039)
+         AddInfor(2, 0, UiStrings.TagFileEmptyMessage)
          Return
       End If
       If (r = -3) Then
-         AddInfor(2, 0, UiStrings.S139)
+         AddInfor(2, 0, UiStrings.NotTagFileMessage)
          Return
       End If
       If (r = -4) Then
-         AddInfor(2, 0, UiStrings.S140)
+         AddInfor(2, 0, UiStrings.NoTagsFoundMessage)
          Return
       End If
       ' The send list is rebuilt only on success. After a -4 result TagList is empty, but
@@ -57,11 +57,11 @@ Partial Public Class frmMain
       For i As Integer = 0 To AppState.TagList.Count - 1
          My.Forms.frmEthernet.cboSendData.Items.Add(AppState.TagList(i).TagName)
       Next
-      AddInfor(0, 0, UiStrings.S141 & CStr(AppState.TagList.Count) & UiStrings.S142)
+      AddInfor(0, 0, UiStrings.TagsLoadedPrefix & CStr(AppState.TagList.Count) & UiStrings.TagsLoadedSuffix)
    End Sub
    ''' <summary>
    ''' Return codes: the number of tags loaded on success, -1 if the file could not be read, -2 if
-   ''' it has no lines, -3 if no line contains S121 or S124, and -4 if no line gave a tag.
+   ''' it has no lines, -3 if no line contains TagNameMarker or TagNameSpacedMarker, and -4 if no line gave a tag.
    ''' OpenTagFile_Click maps each code to its own message.
    ''' </summary>
    Public Function LoadTagFile() As Integer
@@ -86,10 +86,10 @@ Partial Public Class frmMain
             fileLines.Add(lineText)
             ' Any single line holding either marker accepts the whole file. filter is only ever -1
             ' or 12.
-            If InStr(lineText, UiStrings.S121) > 0 Then
+            If InStr(lineText, UiStrings.TagNameMarker) > 0 Then
                filter = 12
             End If
-            If InStr(lineText, UiStrings.S124) > 0 Then
+            If InStr(lineText, UiStrings.TagNameSpacedMarker) > 0 Then
                filter = 12
             End If
             n = n + 1
@@ -101,22 +101,22 @@ Partial Public Class frmMain
          Return -1
       End Try
       If (lineCount <= 0) Then
-         Console.WriteLine(UiStrings.S125, lineCount)
+         Console.WriteLine(UiStrings.TagFileLineCountFormat, lineCount)
          Return -2
       End If
       If (filter <= 0) Then
-         Console.WriteLine(UiStrings.S126, filter)
+         Console.WriteLine(UiStrings.TagFileTypeFormat, filter)
          Return -3
       End If
       ' TagList is emptied before parsing, so a -4 result leaves it empty.
       AppState.TagList.Clear()
       If (filter = 12) Then
          For i As Integer = 0 To lineCount - 1
-            lineText = Replace(fileLines(i), UiStrings.S051, UiStrings.S001)
+            lineText = Replace(fileLines(i), UiStrings.TagLineQuote, UiStrings.ToolEmptyText)
             fields = Split(lineText, UiStrings.FieldSeparator)
             lineText = LCase(fields(0).Trim())
-            ' Lines whose first field starts with S098 are skipped.
-            If (Mid(lineText, 1, 1) <> UiStrings.S098) Then
+            ' Lines whose first field starts with TagFileCommentMarker are skipped.
+            If (Mid(lineText, 1, 1) <> UiStrings.TagFileCommentMarker) Then
                If (lineText = UiStrings.IgnoredName1 Or lineText = UiStrings.IgnoredName2) Then GoTo nexti
                ' At least six fields are needed because indexes 0, 2, 3 and 5 are read below.
                If (UBound(fields) < 5) Then GoTo nexti
@@ -187,12 +187,12 @@ nexti:
    End Sub
    Private Sub LinkFirstGridRow_Click(sender As Object, e As EventArgs)
       Dim result As Integer
-      Dim s As String = UiStrings.S001
-      Dim linkMessage As String = UiStrings.S001
+      Dim s As String = UiStrings.ToolEmptyText
+      Dim linkMessage As String = UiStrings.ToolEmptyText
       Dim row As Integer = -1
       Dim c As Integer = -1
       Dim pointNumber As Integer = -1
-      Dim infoText As String = UiStrings.S001
+      Dim infoText As String = UiStrings.ToolEmptyText
 
       'Check Connection
       If SqlPanel.Visible Then
@@ -214,18 +214,18 @@ nexti:
                   ' On a failed link the handler returns before ClsLink. ClsLink is reached only
                   ' after TryLink returned 0.
                   If (result <> 0) Then
-                     MsgBox(UiStrings.S053 & CStr(result), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S080)
+                     MsgBox(UiStrings.ConnectionFailedPrefix & CStr(result), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.ConnectionTitle)
                      Return
                   End If
                   ' The grid value is one-based and SerLineValue_Load takes pointNumber - 1, so row value 5
                   ' reads index 4. A non-numeric cell gives pointNumber 0, and then nothing is read.
                   result = SerLineValue_Load(pointNumber - 1, 0, s, 0)
                   If (result <> 0) Then
-                     AddInfor(2, 0, UiStrings.S169 & Format(pointNumber, UiStrings.S054) & UiStrings.S148 & result.ToString)
+                     AddInfor(2, 0, UiStrings.PointReadPrefix & Format(pointNumber, UiStrings.PointNumberFormat) & UiStrings.PointReadFailedMiddle & result.ToString)
                   Else
-                     infoText = UiStrings.S169 & Format(pointNumber, UiStrings.S054) & UiStrings.S055 & SqlGrid.Rows(row).Cells(7).Value & UiStrings.S170 & s
+                     infoText = UiStrings.PointReadPrefix & Format(pointNumber, UiStrings.PointNumberFormat) & UiStrings.PointNameSeparator & SqlGrid.Rows(row).Cells(7).Value & UiStrings.NamedPointValueSeparator & s
                      ' For double-word types the log also gives the length of the returned text.
-                     If (Trim(CStr(SqlGrid.Rows(row).Cells(5).Value)) = UiStrings.genType_Double_Word) Then infoText = infoText + UiStrings.S171 & CStr(Len(s)) + UiStrings.S176
+                     If (Trim(CStr(SqlGrid.Rows(row).Cells(5).Value)) = UiStrings.genType_Double_Word) Then infoText = infoText + UiStrings.ReadLengthPrefix & CStr(Len(s)) + UiStrings.ReadLengthSuffix
                      AddInfor(0, 0, infoText)
                   End If
                   ClsLink()
@@ -236,12 +236,12 @@ nexti:
    End Sub
    Private Sub LinkSecondGridRow_Click(sender As Object, e As EventArgs)
       Dim result As Integer
-      Dim s As String = UiStrings.S001
-      Dim linkMessage As String = UiStrings.S001
+      Dim s As String = UiStrings.ToolEmptyText
+      Dim linkMessage As String = UiStrings.ToolEmptyText
       Dim row As Integer = -1
       Dim c As Integer = -1
       Dim pointNumber As Integer = -1
-      Dim infoText As String = UiStrings.S001
+      Dim infoText As String = UiStrings.ToolEmptyText
       If MqttPanel.Visible Then
          If GetMqttGrid.SelectedRows.Count >= 1 Then
             row = GetMqttGrid.SelectedRows.Item(0).Index
@@ -257,15 +257,15 @@ nexti:
                      'Check Connection
                      result = TryLink(linkMessage)
                      If (result <> 0) Then
-                        MsgBox(UiStrings.S053 & CStr(result), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S080)
+                        MsgBox(UiStrings.ConnectionFailedPrefix & CStr(result), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.ConnectionTitle)
                         Return
                      End If
                      result = SerLineValue_Load(pointNumber - 1, 0, s, 0)
                      If (result <> 0) Then
-                        AddInfor(2, 0, UiStrings.S169 & Format(pointNumber, UiStrings.S054) & UiStrings.S148 & result.ToString)
+                        AddInfor(2, 0, UiStrings.PointReadPrefix & Format(pointNumber, UiStrings.PointNumberFormat) & UiStrings.PointReadFailedMiddle & result.ToString)
                      Else
-                        infoText = UiStrings.S169 & Format(pointNumber, UiStrings.S054) & UiStrings.S055 & GetMqttGrid.Rows(row).Cells(3).Value & UiStrings.S170 & s
-                        If (Trim(CStr(GetMqttGrid.Rows(row).Cells(7).Value)) = UiStrings.genType_Double_Word) Then infoText = infoText + UiStrings.S171 & CStr(Len(s)) + UiStrings.S176
+                        infoText = UiStrings.PointReadPrefix & Format(pointNumber, UiStrings.PointNumberFormat) & UiStrings.PointNameSeparator & GetMqttGrid.Rows(row).Cells(3).Value & UiStrings.NamedPointValueSeparator & s
+                        If (Trim(CStr(GetMqttGrid.Rows(row).Cells(7).Value)) = UiStrings.genType_Double_Word) Then infoText = infoText + UiStrings.ReadLengthPrefix & CStr(Len(s)) + UiStrings.ReadLengthSuffix
                         AddInfor(0, 0, infoText)
                      End If
                      ClsLink()
@@ -277,13 +277,13 @@ nexti:
    End Sub
    Private Sub LinkThirdGridRow_Click(sender As Object, e As EventArgs)
       Dim result As Integer
-      Dim s As String = UiStrings.S001
-      Dim linkMessage As String = UiStrings.S001
+      Dim s As String = UiStrings.ToolEmptyText
+      Dim linkMessage As String = UiStrings.ToolEmptyText
       Dim row As Integer = -1
       Dim c As Integer = -1
       Dim pointNumber As Integer = -1
       Dim size As Integer = 0
-      Dim infoText As String = UiStrings.S001
+      Dim infoText As String = UiStrings.ToolEmptyText
       Dim channel As Integer = 0
       If CustomPanel.Visible Then
          If CustomGrid.SelectedRows.Count >= 1 Then
@@ -302,27 +302,27 @@ nexti:
                      'Check Connection
                      result = TryLink(linkMessage)
                      If (result <> 0) Then
-                        MsgBox(UiStrings.S053 & CStr(result), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S080)
+                        MsgBox(UiStrings.ConnectionFailedPrefix & CStr(result), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.ConnectionTitle)
                         Return
                      End If
                      'CheckByte
                      If (size > 8) Then size = 0
-                     ' channel becomes 1 only when column 5 contains S103 and column 2 or 6 contains
-                     ' S104. Otherwise the read uses 0.
-                     If InStr(CStr(CustomGrid.Rows(row).Cells(5).Value), UiStrings.S103) > 0 Then
-                        If (InStr(CStr(CustomGrid.Rows(row).Cells(2).Value), UiStrings.S104) > 0) Or (InStr(CStr(CustomGrid.Rows(row).Cells(6).Value), UiStrings.S104) > 0) Then
+                     ' channel becomes 1 only when column 5 contains ReadStringTypeMarker and column 2 or 6 contains
+                     ' ReadSwapMarker. Otherwise the read uses 0.
+                     If InStr(CStr(CustomGrid.Rows(row).Cells(5).Value), UiStrings.ReadStringTypeMarker) > 0 Then
+                        If (InStr(CStr(CustomGrid.Rows(row).Cells(2).Value), UiStrings.ReadSwapMarker) > 0) Or (InStr(CStr(CustomGrid.Rows(row).Cells(6).Value), UiStrings.ReadSwapMarker) > 0) Then
                            channel = 1
                         End If
                      End If
                      result = SerLineValue_Load(pointNumber - 1, channel, s, size)
                      If (result <> 0) Then
-                        AddInfor(2, 0, UiStrings.S169 & Format(pointNumber, UiStrings.S054) & UiStrings.S148 & result.ToString)
+                        AddInfor(2, 0, UiStrings.PointReadPrefix & Format(pointNumber, UiStrings.PointNumberFormat) & UiStrings.PointReadFailedMiddle & result.ToString)
                      Else
                         If (size <> 0) Then
-                           infoText = UiStrings.S169 & Format(pointNumber, UiStrings.S054) + UiStrings.S063 & s & UiStrings.S171 & size.ToString & UiStrings.S062
+                           infoText = UiStrings.PointReadPrefix & Format(pointNumber, UiStrings.PointNumberFormat) + UiStrings.PointValueSeparator & s & UiStrings.ReadLengthPrefix & size.ToString & UiStrings.ReadByteLengthSuffix
                         Else
-                           infoText = UiStrings.S169 & Format(pointNumber, UiStrings.S054) + UiStrings.S063 & s
-                           If (Trim(CStr(CustomGrid.Rows(row).Cells(5).Value)) = UiStrings.genType_Double_Word) Then infoText = infoText + UiStrings.S171 & CStr(Len(s)) + UiStrings.S176
+                           infoText = UiStrings.PointReadPrefix & Format(pointNumber, UiStrings.PointNumberFormat) + UiStrings.PointValueSeparator & s
+                           If (Trim(CStr(CustomGrid.Rows(row).Cells(5).Value)) = UiStrings.genType_Double_Word) Then infoText = infoText + UiStrings.ReadLengthPrefix & CStr(Len(s)) + UiStrings.ReadLengthSuffix
                         End If
                         AddInfor(0, 0, infoText)
                      End If
@@ -335,12 +335,12 @@ nexti:
    End Sub
    Private Sub LinkFourthGridRow_Click(sender As Object, e As EventArgs)
       Dim result As Integer
-      Dim s As String = UiStrings.S001
-      Dim linkMessage As String = UiStrings.S001
+      Dim s As String = UiStrings.ToolEmptyText
+      Dim linkMessage As String = UiStrings.ToolEmptyText
       Dim row As Integer = -1
       Dim c As Integer = -1
       Dim pointNumber As Integer = -1
-      Dim infoText As String = UiStrings.S001
+      Dim infoText As String = UiStrings.ToolEmptyText
       'Check Connection
       If GetUrlPanel.Visible Then
          If GetUrlGrid.SelectedRows.Count >= 1 Then
@@ -355,15 +355,15 @@ nexti:
                      'Check Connection
                      result = TryLink(linkMessage)
                      If (result <> 0) Then
-                        MsgBox(UiStrings.S053 & CStr(result), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S080)
+                        MsgBox(UiStrings.ConnectionFailedPrefix & CStr(result), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.ConnectionTitle)
                         Return
                      End If
                      result = SerLineValue_Load(pointNumber - 1, 0, s, 0)
                      If (result <> 0) Then
-                        AddInfor(2, 0, UiStrings.S169 & Format(pointNumber, UiStrings.S054) & UiStrings.S148 & result.ToString)
+                        AddInfor(2, 0, UiStrings.PointReadPrefix & Format(pointNumber, UiStrings.PointNumberFormat) & UiStrings.PointReadFailedMiddle & result.ToString)
                      Else
-                        infoText = UiStrings.S169 & Format(pointNumber, UiStrings.S054) & UiStrings.S055 & GetUrlGrid.Rows(row).Cells(2).Value & UiStrings.S170 & s
-                        If (Trim(CStr(GetUrlGrid.Rows(row).Cells(6).Value)) = UiStrings.genType_Double_Word) Then infoText = infoText + UiStrings.S171 & CStr(Len(s)) + UiStrings.S176
+                        infoText = UiStrings.PointReadPrefix & Format(pointNumber, UiStrings.PointNumberFormat) & UiStrings.PointNameSeparator & GetUrlGrid.Rows(row).Cells(2).Value & UiStrings.NamedPointValueSeparator & s
+                        If (Trim(CStr(GetUrlGrid.Rows(row).Cells(6).Value)) = UiStrings.genType_Double_Word) Then infoText = infoText + UiStrings.ReadLengthPrefix & CStr(Len(s)) + UiStrings.ReadLengthSuffix
                         AddInfor(0, 0, infoText)
                      End If
                      ClsLink()
@@ -376,7 +376,7 @@ nexti:
    Private Sub MoveSelectedRowUp_Click(sender As Object, e As EventArgs)
       ' Rows can only be moved while the write-list selector is enabled.
       If Not cboMoveWriteList.Enabled Then
-         MsgBox(UiStrings.S015, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S106)
+         MsgBox(UiStrings.SelectWriteListMessage, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.MoveRowTitle)
          Return
       End If
       Dim selectedRow As Integer = 0
@@ -387,7 +387,7 @@ nexti:
          ' reached.
          If SqlGrid.RowCount <= 1 Then Return
          If (SqlGrid.SelectedRows.Count < 1) Then
-            MsgBox(UiStrings.S102, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S005)
+            MsgBox(UiStrings.MoveRowNoSelectionMessage, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.MoveRowSelectionTitle)
             Return
          End If
          selectedRow = SqlGrid.SelectedRows.Item(0).Index
@@ -410,7 +410,7 @@ nexti:
       If MqttPanel.Visible Then
          If GetMqttGrid.RowCount <= 1 Then Return
          If (GetMqttGrid.SelectedRows.Count < 1) Then
-            MsgBox(UiStrings.S102, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S005)
+            MsgBox(UiStrings.MoveRowNoSelectionMessage, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.MoveRowSelectionTitle)
             Return
          End If
          selectedRow = GetMqttGrid.SelectedRows.Item(0).Index
@@ -428,7 +428,7 @@ nexti:
       If CustomPanel.Visible Then
          If CustomGrid.RowCount <= 1 Then Return
          If (CustomGrid.SelectedRows.Count < 1) Then
-            MsgBox(UiStrings.S102, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S005)
+            MsgBox(UiStrings.MoveRowNoSelectionMessage, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.MoveRowSelectionTitle)
             Return
          End If
          selectedRow = CustomGrid.SelectedRows.Item(0).Index
@@ -446,7 +446,7 @@ nexti:
       If GetUrlPanel.Visible Then
          If GetUrlGrid.RowCount <= 1 Then Return
          If (GetUrlGrid.SelectedRows.Count < 1) Then
-            MsgBox(UiStrings.S102, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.S005)
+            MsgBox(UiStrings.MoveRowNoSelectionMessage, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.MoveRowSelectionTitle)
             Return
          End If
          selectedRow = GetUrlGrid.SelectedRows.Item(0).Index
