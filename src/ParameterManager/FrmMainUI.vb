@@ -17,7 +17,7 @@ Partial Public Class frmMain
         Dim index As Integer
         Dim i As Integer
 
-        Me.dgvMain.ClearSelection()
+        Me.InfoGrid.ClearSelection()
 
         If eventArgs.ColumnIndex = 0 Then
             index = eventArgs.RowIndex
@@ -58,7 +58,7 @@ Partial Public Class frmMain
         Dim index As Integer
         Dim i As Integer
 
-        Me.dgvMain.ClearSelection()
+        Me.InfoGrid.ClearSelection()
 
         If eventArgs.ColumnIndex = 0 Then
             index = eventArgs.RowIndex
@@ -100,10 +100,10 @@ Partial Public Class frmMain
 
         ' Commits any pending edit so the checks read the typed text and not the last committed
         ' value.
-        Me.dgvParamRows.EndEdit()
+        Me.dtgsvparam.EndEdit()
 
         'Must contain Pos No
-        If IsNothing(Me.dgvParamRows.Rows(rowIdx).Cells(1).Value) Then
+        If IsNothing(Me.dtgsvparam.Rows(rowIdx).Cells(1).Value) Then
             AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.PosNoMissing())
             ValidateRowToRecord = -1
             Exit Function
@@ -114,7 +114,7 @@ Partial Public Class frmMain
         ' The type text must equal a TypeNames entry exactly, without trimming. The
         ' matching index becomes TypeIndex.
         For i = 0 To UBound(AppState.TypeNames)
-            If Me.dgvParamRows.Rows(rowIdx).Cells(1).Value.ToString = AppState.TypeNames(i) Then
+            If Me.dtgsvparam.Rows(rowIdx).Cells(1).Value.ToString = AppState.TypeNames(i) Then
                 parsedRow.TypeIndex = i
                 Exit For
             End If
@@ -126,17 +126,17 @@ Partial Public Class frmMain
         End If
 
         'Must contain Flags
-        If IsNothing(Me.dgvParamRows.Rows(rowIdx).Cells(3).Value) Then
+        If IsNothing(Me.dtgsvparam.Rows(rowIdx).Cells(3).Value) Then
             ' The first row gets DefaultFlags. Later rows take the previous row's numeric flags
             ' plus 100, so 200 gives 300 and non-numeric text gives 100.
             If rowIdx <= 0 Then 'First row set default value
-                Me.dgvParamRows.Rows(rowIdx).Cells(3).Value = UiStrings.DefaultFlags()
+                Me.dtgsvparam.Rows(rowIdx).Cells(3).Value = UiStrings.DefaultFlags()
             Else
-                Me.dgvParamRows.Rows(rowIdx).Cells(3).Value = (Val(dgvParamRows.Rows(rowIdx - 1).Cells(3).Value) + 100)
+                Me.dtgsvparam.Rows(rowIdx).Cells(3).Value = (Val(dtgsvparam.Rows(rowIdx - 1).Cells(3).Value) + 100)
             End If
         End If
-        flagsValue = Val(Me.dgvParamRows.Rows(rowIdx).Cells(3).Value)
-        flagsText = Trim(Me.dgvParamRows.Rows(rowIdx).Cells(3).Value.ToString)
+        flagsValue = Val(Me.dtgsvparam.Rows(rowIdx).Cells(3).Value)
+        flagsText = Trim(Me.dtgsvparam.Rows(rowIdx).Cells(3).Value.ToString)
         ' Under project 16 flags are free text that must be non-empty, and a leading number in it
         ' must lie from 0 to 65535. Other projects need a number from 1 to 65535. Either fits the
         ' UShort below.
@@ -147,10 +147,10 @@ Partial Public Class frmMain
         End If
         ' Val reads only the leading number, so under project 16 non-numeric flags text is stored
         ' as 0.
-        parsedRow.Address = CType(Val(dgvParamRows.Rows(rowIdx).Cells(3).Value), UShort)
+        parsedRow.Address = CType(Val(dtgsvparam.Rows(rowIdx).Cells(3).Value), UShort)
 
         'Must contain x value or rx value
-        If IsNothing(Me.dgvParamRows.Rows(rowIdx).Cells(4).Value) Then
+        If IsNothing(Me.dtgsvparam.Rows(rowIdx).Cells(4).Value) Then
             AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.FrameMissing())
             ValidateRowToRecord = -4
             Exit Function
@@ -161,14 +161,14 @@ Partial Public Class frmMain
         ' ModeIndex is the index in whichever list was searched.
         If AppState.DeviceInfo(AppState.DeviceType).ProtocolMode = 0 Then
             For i = 0 To UBound(AppState.DeviceModes(AppState.DeviceType).BasicModes)
-                If Me.dgvParamRows.Rows(rowIdx).Cells(4).Value.ToString = AppState.DeviceModes(AppState.DeviceType).BasicModes(i) Then
+                If Me.dtgsvparam.Rows(rowIdx).Cells(4).Value.ToString = AppState.DeviceModes(AppState.DeviceType).BasicModes(i) Then
                     parsedRow.ModeIndex = i
                     Exit For
                 End If
             Next
         Else
             For i = 0 To UBound(AppState.DeviceModes(AppState.DeviceType).ExtendedModes)
-                If Me.dgvParamRows.Rows(rowIdx).Cells(4).Value.ToString = AppState.DeviceModes(AppState.DeviceType).ExtendedModes(i) Then
+                If Me.dtgsvparam.Rows(rowIdx).Cells(4).Value.ToString = AppState.DeviceModes(AppState.DeviceType).ExtendedModes(i) Then
                     parsedRow.ModeIndex = i
                     Exit For
                 End If
@@ -180,34 +180,34 @@ Partial Public Class frmMain
             Exit Function
         End If
 
-        If IsNothing(Me.dgvParamRows.Rows(rowIdx).Cells(5).Value) Then
-            Me.dgvParamRows.Rows(rowIdx).Cells(5).Value = UiStrings.DefaultValue()
+        If IsNothing(Me.dtgsvparam.Rows(rowIdx).Cells(5).Value) Then
+            Me.dtgsvparam.Rows(rowIdx).Cells(5).Value = UiStrings.DefaultValue()
         End If
         ' The 1 to 65535 range applies only when the frame is NumericFrameName. Any other frame
         ' stores column 5 as entered.
-        If Trim(Me.dgvParamRows.Rows(rowIdx).Cells(4).Value.ToString) = UiStrings.NumericFrameName() AndAlso (Val(Me.dgvParamRows.Rows(rowIdx).Cells(5).Value) < 1 Or Val(Me.dgvParamRows.Rows(rowIdx).Cells(5).Value) > 65535) Then
+        If Trim(Me.dtgsvparam.Rows(rowIdx).Cells(4).Value.ToString) = UiStrings.NumericFrameName() AndAlso (Val(Me.dtgsvparam.Rows(rowIdx).Cells(5).Value) < 1 Or Val(Me.dtgsvparam.Rows(rowIdx).Cells(5).Value) > 65535) Then
             AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.YValueNotValid())
             ValidateRowToRecord = -6
             Exit Function
         End If
-        parsedRow.DataValue = Me.dgvParamRows.Rows(rowIdx).Cells(5).Value
+        parsedRow.DataValue = Me.dtgsvparam.Rows(rowIdx).Cells(5).Value
 
         'Read and check VarState
-        If Me.dgvParamRows.Columns(6).Visible Then
+        If Me.dtgsvparam.Columns(6).Visible Then
             ' A state text matching no FormatNames entry, or an empty cell, gives 2. When
             ' column 7 is visible its number overrides this. With both columns hidden, FormatIndex keeps
             ' the zero of the record reset above.
             parsedRow.FormatIndex = 2
             For i = 0 To UBound(AppState.FormatNames)
-                If CStr(Me.dgvParamRows.Rows(rowIdx).Cells(6).Value) = AppState.FormatNames(i) Then
+                If CStr(Me.dtgsvparam.Rows(rowIdx).Cells(6).Value) = AppState.FormatNames(i) Then
                     parsedRow.FormatIndex = i
                     Exit For
                 End If
             Next
         End If
 
-        If Me.dgvParamRows.Columns(7).Visible Then
-            parsedRow.FormatIndex = CInt(Val(Me.dgvParamRows.Rows(rowIdx).Cells(7).Value))
+        If Me.dtgsvparam.Columns(7).Visible Then
+            parsedRow.FormatIndex = CInt(Val(Me.dtgsvparam.Rows(rowIdx).Cells(7).Value))
         End If
 
         p = parsedRow

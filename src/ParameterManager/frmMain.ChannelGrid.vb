@@ -53,8 +53,8 @@ Partial Public Class frmMain
                 ' For type 2 with RowsPerSet = 20, rows 14, 34 and 54 are read. The grid must hold
                 ' at least n + 2 * RowsPerSet + 1 rows.
                 rowIndex = n + i * Catalog.RowsPerSet
-                If Not IsNothing(dtgDeviceInfo.Rows(rowIndex).Cells(2).Value) Then
-                    cellText = dtgDeviceInfo.Rows(rowIndex).Cells(2).Value.ToString()
+                If Not IsNothing(dtgparmodel.Rows(rowIndex).Cells(2).Value) Then
+                    cellText = dtgparmodel.Rows(rowIndex).Cells(2).Value.ToString()
                     If Trim(cellText) <> UiStrings.StrNull() Then
                         ' Both alternative separators are folded into FieldSeparator so one Split
                         ' handles either notation.
@@ -90,16 +90,16 @@ Partial Public Class frmMain
 
         ' Reads the grid's current cell rather than the event arguments, so a current row and cell
         ' must exist.
-        curRow = dtgShowInfo.CurrentRow.Index
-        curCol = dtgShowInfo.CurrentCell.ColumnIndex
-        dtgShowAction.ClearSelection()
+        curRow = dtgpartamodel.CurrentRow.Index
+        curCol = dtgpartamodel.CurrentCell.ColumnIndex
+        InfoGrid.ClearSelection()
 
-        If (curRow >= 0 And curRow < dtgShowInfo.Rows.Count) Then
+        If (curRow >= 0 And curRow < dtgpartamodel.Rows.Count) Then
             If curCol = 2 Then
                 ' Only column 2 of a row whose label holds ViewPartLabel refreshes the hint panel,
                 ' and column 1 must not be Nothing.
-                If (InStr(dtgShowInfo.Rows(curRow).Cells(1).Value.ToString, UiStrings.ViewPartLabel()) <> 0) Then
-                    dtgShowAction.Rows.Clear()
+                If (InStr(dtgpartamodel.Rows(curRow).Cells(1).Value.ToString, UiStrings.ViewPartLabel()) <> 0) Then
+                    InfoGrid.Rows.Clear()
                     Call AddInfor(1, 0, AppState.gInfoViewPart)
                 End If
             End If
@@ -113,10 +113,10 @@ Partial Public Class frmMain
         Dim curRow As Integer
         Dim curCol As Integer
 
-        curRow = dtgShowInfo.CurrentRow.Index
-        curCol = dtgShowInfo.CurrentCell.ColumnIndex
+        curRow = dtgpartamodel.CurrentRow.Index
+        curCol = dtgpartamodel.CurrentCell.ColumnIndex
 
-        If (curRow >= 0 And curRow < dtgShowInfo.Rows.Count) Then
+        If (curRow >= 0 And curRow < dtgpartamodel.Rows.Count) Then
             If curCol = 2 Then
                 Dim templateIndex As Integer
                 Dim optionIndex As Integer
@@ -127,17 +127,17 @@ Partial Public Class frmMain
                 optionIndex = 0
                 Call ApplyRowVisibility(curRow)
 
-                If InStr(dtgShowInfo.Rows(curRow).Cells(1).Value.ToString, UiStrings.ExtendFlagLabel()) <> 0 Then
-                    If (InStr(dtgShowInfo.Rows(curRow).Cells(2).Value.ToString, UiStrings.EnabledLabel()) <> 0) Then
+                If InStr(dtgpartamodel.Rows(curRow).Cells(1).Value.ToString, UiStrings.ExtendFlagLabel()) <> 0 Then
+                    If (InStr(dtgpartamodel.Rows(curRow).Cells(2).Value.ToString, UiStrings.EnabledLabel()) <> 0) Then
                         If AppState.DeviceType <> 0 Then
                             ' A non-zero device type selects the last option of entry 6, and type
                             ' 0 selects the first. The value goes into the row directly above, so
                             ' this row cannot be row 0.
                             Call AddInfor(0, 0, UiStrings.ExtendInfoFull()) : optionIndex = FormTemplates.Templates(templateIndex).Entries(6).Options.Count - 1
-                            dtgShowInfo.Rows(curRow - 1).Cells(curCol).Value = FormTemplates.Templates(templateIndex).Entries(6).Options(optionIndex)
+                            dtgpartamodel.Rows(curRow - 1).Cells(curCol).Value = FormTemplates.Templates(templateIndex).Entries(6).Options(optionIndex)
                         Else
                             Call AddInfor(0, 0, UiStrings.ExtendInfoBasic())
-                            dtgShowInfo.Rows(curRow - 1).Cells(curCol).Value = FormTemplates.Templates(templateIndex).Entries(6).Options(0)
+                            dtgpartamodel.Rows(curRow - 1).Cells(curCol).Value = FormTemplates.Templates(templateIndex).Entries(6).Options(0)
                         End If
                     End If
                 End If
@@ -150,7 +150,7 @@ Partial Public Class frmMain
     ''' modes 1 and 2 show them per template with identical results.
     ''' </summary>
     Private Sub ApplyRowVisibility(ByVal curRow As Integer)
-        If (InStr(dtgShowInfo.Rows(curRow).Cells(1).Value.ToString, UiStrings.ExtendGroupLabel()) <> 0) Then
+        If (InStr(dtgpartamodel.Rows(curRow).Cells(1).Value.ToString, UiStrings.ExtendGroupLabel()) <> 0) Then
             Dim k As Integer
             Dim rowOffset As Integer
 
@@ -158,27 +158,27 @@ Partial Public Class frmMain
             rowOffset = curRow Mod FormTemplates.RowCount
 
             ' Unit type 2 always forces mode 1, overwriting what the user picked.
-            If AppState.ProtocolVersion = 2 And dtgShowInfo.Rows(curRow).Cells(2).Value <> TextHelper.ExtendModes(1) Then
-                dtgShowInfo.Rows(curRow).Cells(2).Value = TextHelper.ExtendModes(1)
+            If AppState.ProtocolVersion = 2 And dtgpartamodel.Rows(curRow).Cells(2).Value <> TextHelper.ExtendModes(1) Then
+                dtgpartamodel.Rows(curRow).Cells(2).Value = TextHelper.ExtendModes(1)
             End If
 
             Dim modeText As String
-            modeText = Trim(dtgShowInfo.Rows(curRow).Cells(2).Value.ToString)
+            modeText = Trim(dtgpartamodel.Rows(curRow).Cells(2).Value.ToString)
             If modeText = TextHelper.ExtendModes(0) Then
                 Dim gridRow As Integer
 
                 ' Rows up to curRow + RowCount - 1 must exist.
                 For gridRow = curRow + 1 To (curRow + FormTemplates.RowCount - 1) Step 1
-                    dtgShowInfo.Rows(gridRow).Visible = False
+                    dtgpartamodel.Rows(gridRow).Visible = False
                 Next
 
-                dtgShowInfo.Rows(curRow).Cells(0).Value = picCollapse.Image
+                dtgpartamodel.Rows(curRow).Cells(0).Value = imgTreeRight.Image
             Else
                 If (modeText = TextHelper.ExtendModes(1)) Then
                     Dim gridRow As Integer
                     Dim entryIndex As Integer
 
-                    dtgShowInfo.Rows(curRow).Cells(0).Value = picExpand.Image
+                    dtgpartamodel.Rows(curRow).Cells(0).Value = imgTreeMinus.Image
 
                     For gridRow = curRow + 1 To (curRow + FormTemplates.RowCount - 1) Step 1
                         ' The entry index is the row's offset in its block; with RowCount 10, row
@@ -187,41 +187,41 @@ Partial Public Class frmMain
 
                         ' Unit type 2 hides offsets 6, 7 and 9 regardless of the template.
                         If AppState.ProtocolVersion = 2 And entryIndex = 6 Then
-                            dtgShowInfo.Rows(gridRow).Visible = False
+                            dtgpartamodel.Rows(gridRow).Visible = False
                         ElseIf AppState.ProtocolVersion = 2 And entryIndex = 7 Then
-                            dtgShowInfo.Rows(gridRow).Visible = False
+                            dtgpartamodel.Rows(gridRow).Visible = False
                         ElseIf AppState.ProtocolVersion = 2 And entryIndex = 9 Then
-                            dtgShowInfo.Rows(gridRow).Visible = False
+                            dtgpartamodel.Rows(gridRow).Visible = False
                         Else
-                            dtgShowInfo.Rows(gridRow).Visible = FormTemplates.Templates(k).Entries(entryIndex).Visible
+                            dtgpartamodel.Rows(gridRow).Visible = FormTemplates.Templates(k).Entries(entryIndex).Visible
                         End If
                     Next
 
                     ' The row right after the header is hidden last, overriding whatever the loop
                     ' set for it.
-                    dtgShowInfo.Rows(curRow + 1).Visible = False
+                    dtgpartamodel.Rows(curRow + 1).Visible = False
                 Else
                     If (modeText = TextHelper.ExtendModes(2)) Then
                         Dim gridRow As Integer
                         Dim entryIndex As Integer
 
-                        dtgShowInfo.Rows(curRow).Cells(0).Value = picExpand.Image
+                        dtgpartamodel.Rows(curRow).Cells(0).Value = imgTreeMinus.Image
 
                         For gridRow = curRow + 1 To (curRow + FormTemplates.RowCount - 1) Step 1
                             entryIndex = (gridRow Mod FormTemplates.RowCount)
 
                             If AppState.ProtocolVersion = 2 And entryIndex = 6 Then
-                                dtgShowInfo.Rows(gridRow).Visible = False
+                                dtgpartamodel.Rows(gridRow).Visible = False
                             ElseIf AppState.ProtocolVersion = 2 And entryIndex = 7 Then
-                                dtgShowInfo.Rows(gridRow).Visible = False
+                                dtgpartamodel.Rows(gridRow).Visible = False
                             ElseIf AppState.ProtocolVersion = 2 And entryIndex = 9 Then
-                                dtgShowInfo.Rows(gridRow).Visible = False
+                                dtgpartamodel.Rows(gridRow).Visible = False
                             Else
-                                dtgShowInfo.Rows(gridRow).Visible = FormTemplates.Templates(k).Entries(entryIndex).Visible
+                                dtgpartamodel.Rows(gridRow).Visible = FormTemplates.Templates(k).Entries(entryIndex).Visible
                             End If
                         Next
 
-                        dtgShowInfo.Rows(curRow + 1).Visible = False
+                        dtgpartamodel.Rows(curRow + 1).Visible = False
                     End If
                 End If
             End If
@@ -237,7 +237,7 @@ Partial Public Class frmMain
 
         curRow = dtgsvparam.CurrentRow.Index
         curCol = dtgsvparam.CurrentCell.ColumnIndex
-        dtgShowAction.ClearSelection()
+        InfoGrid.ClearSelection()
 
         If (curRow >= 0 And curRow < dtgsvparam.Rows.Count) Then
             dtgsvparam.Rows(curRow).Cells(curCol).Style.BackColor = Color.White
@@ -248,7 +248,7 @@ Partial Public Class frmMain
     ''' xử lý sự kiện nhấp chuột ngoài dât gridview
     ''' </summary>
     Private Sub OnCellClickClearSelection(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
-        dtgShowAction.ClearSelection()
+        InfoGrid.ClearSelection()
     End Sub
 
     ''' <summary>
@@ -285,7 +285,7 @@ Partial Public Class frmMain
 
             curRow = dtgSetAdd.CurrentRow.Index
             curCol = dtgSetAdd.CurrentCell.ColumnIndex
-            dtgShowAction.ClearSelection()
+            InfoGrid.ClearSelection()
 
             If (curRow >= 0 And curRow < dtgSetAdd.Rows.Count) Then
                 ' The 10 pt font marks the cell being edited; OnCellValueChanged sets it back to 9
@@ -295,7 +295,7 @@ Partial Public Class frmMain
 
                 ' The channel-number hint appears only for column 0 edits from the third row on.
                 If (curCol = 0 And curRow > 1) Then
-                    dtgShowAction.Rows.Clear()
+                    InfoGrid.Rows.Clear()
                     Call AddInfor(0, 0, UiStrings.ChannelNoWarning())
                 End If
 
@@ -338,7 +338,7 @@ Partial Public Class frmMain
 
     Private Sub OnCellClickShowDialog(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
         If (dtgSetAdd.Rows.Count <= 0) Then Exit Sub
-        dtgShowAction.ClearSelection()
+        InfoGrid.ClearSelection()
         If IsNothing(dtgSetAdd.CurrentRow) Then Exit Sub
         If IsNothing(dtgSetAdd.CurrentCell) Then Exit Sub
         Dim cellText As String = UiStrings.StrNull()
@@ -367,12 +367,12 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub OnCellDoubleClickAddEntry(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
-        dtgShowAction.ClearSelection()
+        InfoGrid.ClearSelection()
 
         ' A double-click on an empty grid adds a row instead of editing one.
         If dtgSetAdd.Rows.Count <= 0 Then
             Call icoAdd_Click(Nothing, Nothing)
-            dtgShowAction.Rows.Clear()
+            InfoGrid.Rows.Clear()
             Call AddInfor(0, 0, UiStrings.EmptyListMessage())
             Exit Sub
         End If
@@ -383,7 +383,7 @@ Partial Public Class frmMain
             Dim curCol As Integer = dtgSetAdd.CurrentCell.ColumnIndex
 
             If curCol >= 0 Then
-                dtgShowAction.Rows.Clear()
+                InfoGrid.Rows.Clear()
 
                 ' The header cell value must not be Nothing.
                 If InStr(dtgSetAdd.Rows(curRow).HeaderCell.Value.ToString, UiStrings.HeaderMarker()) <> 0 Then

@@ -21,32 +21,32 @@ Partial Public Class frmMain
         Dim parts() As String
         isPrimaryOption = False
         ' Commits the cell being edited so its new value is checked.
-        CurrentGrid().EndEdit()
+        dtgSetAdd.EndEdit()
         ' Clears this row's flag, which is kept at index i + 16.
         AppState.CheckHideState(i + 16) = 0
-        CurrentGrid().Rows(i).DefaultCellStyle.BackColor = Color.White
+        dtgSetAdd.Rows(i).DefaultCellStyle.BackColor = Color.White
         ' Even rows are numbered by pair, so row 4 shows 3.
         If (i Mod 2) = 0 Then
-            CurrentGrid().Rows(i).HeaderCell.Value = Format(i / 2 + 1, UiStrings.RowNumberFormat()) + TextHelper.Localize(UiStrings.EvenRowPrefix(), UiStrings.EvenRowSuffix())
+            dtgSetAdd.Rows(i).HeaderCell.Value = Format(i / 2 + 1, UiStrings.RowNumberFormat()) + TextHelper.Localize(UiStrings.EvenRowPrefix(), UiStrings.EvenRowSuffix())
             Ret.OffsetFlag = 1
         Else
-            CurrentGrid().Rows(i).HeaderCell.Value = TextHelper.Localize(UiStrings.OddRowPrefix(), UiStrings.OddRowSuffix())
+            dtgSetAdd.Rows(i).HeaderCell.Value = TextHelper.Localize(UiStrings.OddRowPrefix(), UiStrings.OddRowSuffix())
             Ret.OffsetFlag = 0
         End If
 
-        If IsNothing(CurrentGrid().Rows(i).Cells(0).Value) Then
+        If IsNothing(dtgSetAdd.Rows(i).Cells(0).Value) Then
             AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrIndexMissing())
             ValidateRow = -1 : Exit Function
         End If
         ' The index must be 1 to 255, so the Mod 256 below leaves a whole in-range value
         ' unchanged.
-        If (Val(CurrentGrid().Rows(i).Cells(0).Value) < 1) Or (Val(CurrentGrid().Rows(i).Cells(0).Value) > 255) Then
+        If (Val(dtgSetAdd.Rows(i).Cells(0).Value) < 1) Or (Val(dtgSetAdd.Rows(i).Cells(0).Value) > 255) Then
             AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrIndexRange())
             ValidateRow = -1 : Exit Function
         End If
-        Ret.Number = Val(CurrentGrid().Rows(i).Cells(0).Value) Mod 256
+        Ret.Number = Val(dtgSetAdd.Rows(i).Cells(0).Value) Mod 256
 
-        If IsNothing(CurrentGrid().Rows(i).Cells(1).Value) Then
+        If IsNothing(dtgSetAdd.Rows(i).Cells(1).Value) Then
             AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrKindMissing())
             ValidateRow = -2 : Exit Function
         Else
@@ -54,32 +54,32 @@ Partial Public Class frmMain
             ' keeps its initial value.
             Dim lastIndex As Integer = AppState.gCfgChannel.Count - 1
             For tmpInt = 0 To lastIndex
-                If CurrentGrid().Rows(i).Cells(1).Value = AppState.gCfgChannel(tmpInt).Name Then Ret.TypeIndex = tmpInt : Exit For
+                If dtgSetAdd.Rows(i).Cells(1).Value = AppState.gCfgChannel(tmpInt).Name Then Ret.TypeIndex = tmpInt : Exit For
             Next
         End If
 
-        If IsNothing(CurrentGrid().Rows(i).Cells(2).Value) Then
+        If IsNothing(dtgSetAdd.Rows(i).Cells(2).Value) Then
             AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrDurationMissing())
             ValidateRow = -6 : Exit Function
         End If
-        Ret.NameIndex = AppState.InterfaceIndex(CurrentGrid().Rows(i).Cells(2).Value)
+        Ret.NameIndex = AppState.InterfaceIndex(dtgSetAdd.Rows(i).Cells(2).Value)
 
-        If IsNothing(CurrentGrid().Rows(i).Cells(3).Value) Then
+        If IsNothing(dtgSetAdd.Rows(i).Cells(3).Value) Then
             ' With csCheckDefault = 0, a missing count is filled with the default instead of
             ' failing.
             If (AppState.csCheckDefault = 0) Then
-                CurrentGrid().Rows(i).Cells(3).Value = UiStrings.DefaultCount()
+                dtgSetAdd.Rows(i).Cells(3).Value = UiStrings.DefaultCount()
             Else
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrCountMissing())
                 ValidateRow = -4 : Exit Function
             End If
         End If
-        Ret.SubTypeIndex = Val(CurrentGrid().Rows(i).Cells(3).Value)
+        Ret.SubTypeIndex = Val(dtgSetAdd.Rows(i).Cells(3).Value)
 
-        If IsNothing(CurrentGrid().Rows(i).Cells(4).Value) Then CurrentGrid().Rows(i).Cells(4).Value = UiStrings.DefaultBlank()
+        If IsNothing(dtgSetAdd.Rows(i).Cells(4).Value) Then dtgSetAdd.Rows(i).Cells(4).Value = UiStrings.DefaultBlank()
         ' The three alternative separators are replaced case-sensitively, so later splits only
         ' need Separator.
-        TmpStr = Replace(CurrentGrid().Rows(i).Cells(4).Value.ToString, UiStrings.AltSeparator1(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
+        TmpStr = Replace(dtgSetAdd.Rows(i).Cells(4).Value.ToString, UiStrings.AltSeparator1(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
         TmpStr = Replace(TmpStr, UiStrings.AltSeparator2(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
         Ret.Channel = Replace(TmpStr, UiStrings.AltSeparator3(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
 
@@ -99,19 +99,19 @@ Partial Public Class frmMain
         If numericValue > 0 Then
             Ret.Channel += (4 - numericValue)
         End If
-        CurrentGrid().Rows(i).Cells(4).Value = Ret.Channel
+        dtgSetAdd.Rows(i).Cells(4).Value = Ret.Channel
 
-        If IsNothing(CurrentGrid().Rows(i).Cells(5).Value) Then
+        If IsNothing(dtgSetAdd.Rows(i).Cells(5).Value) Then
             AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrOptionMissing())
             ValidateRow = -7 : Exit Function
         Else
             If Ret.SubTypeIndex > 0 Then
                 TmpStr = TextHelper.Localize(UiStrings.MainOptionPrefix(), UiStrings.MainOptionSuffix())
-                If Not IsNothing(CurrentGrid().Rows(i).Cells(1).Value) Then
-                    cellTexts(0) = CurrentGrid().Rows(i).Cells(1).Value.ToString
+                If Not IsNothing(dtgSetAdd.Rows(i).Cells(1).Value) Then
+                    cellTexts(0) = dtgSetAdd.Rows(i).Cells(1).Value.ToString
                 End If
-                If Not IsNothing(CurrentGrid().Rows(i).Cells(3).Value) Then
-                    cellTexts(1) = CurrentGrid().Rows(i).Cells(3).Value.ToString
+                If Not IsNothing(dtgSetAdd.Rows(i).Cells(3).Value) Then
+                    cellTexts(1) = dtgSetAdd.Rows(i).Cells(3).Value.ToString
                 End If
 
                 ' isPrimaryOption set here decides later steps. When true, the link stays text and cell 8 must
@@ -121,7 +121,7 @@ Partial Public Class frmMain
                     ' ParamIndex is the 1-based position of the option in the chosen list, so 0
                     ' means no match.
                     For tmpInt = 0 To AppState.gCfgWrdFunc(Ret.TypeIndex).strWrdFunc.Count - 1
-                        If CurrentGrid().Rows(i).Cells(5).Value.ToString = AppState.gCfgWrdFunc(Ret.TypeIndex).strWrdFunc(tmpInt) Then
+                        If dtgSetAdd.Rows(i).Cells(5).Value.ToString = AppState.gCfgWrdFunc(Ret.TypeIndex).strWrdFunc(tmpInt) Then
                             Ret.ParamIndex = tmpInt + 1
                             Exit For
                         End If
@@ -129,7 +129,7 @@ Partial Public Class frmMain
                 Else
                     isPrimaryOption = False
                     For tmpInt = 0 To AppState.gCfgWrdFunc(Ret.TypeIndex).strWrdNone.Count - 1
-                        If CurrentGrid().Rows(i).Cells(5).Value.ToString = AppState.gCfgWrdFunc(Ret.TypeIndex).strWrdNone(tmpInt) Then
+                        If dtgSetAdd.Rows(i).Cells(5).Value.ToString = AppState.gCfgWrdFunc(Ret.TypeIndex).strWrdNone(tmpInt) Then
                             Ret.ParamIndex = tmpInt + 1
                             Exit For
                         End If
@@ -158,8 +158,8 @@ Partial Public Class frmMain
         ' The modifier applies only to a known, visible kind with a positive count. Otherwise the
         ' cell is blanked and the modifier is stored as 0.
         If Ret.TypeIndex > 0 And Ret.SubTypeIndex > 0 And ID >= 0 Then
-            If IsNothing(CurrentGrid().Rows(i).Cells(6).Value) Then CurrentGrid().Rows(i).Cells(6).Value = UiStrings.DefaultBlank()
-            TmpStr = CurrentGrid().Rows(i).Cells(6).Value.ToString.Trim
+            If IsNothing(dtgSetAdd.Rows(i).Cells(6).Value) Then dtgSetAdd.Rows(i).Cells(6).Value = UiStrings.DefaultBlank()
+            TmpStr = dtgSetAdd.Rows(i).Cells(6).Value.ToString.Trim
             TmpStr = Replace(TmpStr, UiStrings.AltSeparator1(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
             TmpStr = Replace(TmpStr, UiStrings.AltSeparator2(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
             TmpStr = Replace(TmpStr, UiStrings.AltSeparator3(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
@@ -195,26 +195,26 @@ Partial Public Class frmMain
                 Ret.BlockStart = TmpStr
             Else : Ret.BlockStart = numericValue
             End If
-            CurrentGrid().Rows(i).Cells(6).Value = TmpStr
+            dtgSetAdd.Rows(i).Cells(6).Value = TmpStr
         Else
             Ret.BlockStart = 0
-            CurrentGrid().Rows(i).Cells(6).Value = UiStrings.DefaultBlank()
+            dtgSetAdd.Rows(i).Cells(6).Value = UiStrings.DefaultBlank()
         End If
 
         ' The link is required for a known kind with a positive count, and NotDefined counts as
         ' missing.
         If Ret.TypeIndex > 0 And Ret.SubTypeIndex > 0 Then
-            If IsNothing(CurrentGrid().Rows(i).Cells(7).Value) Then
+            If IsNothing(dtgSetAdd.Rows(i).Cells(7).Value) Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLinkMissing())
                 ValidateRow = -9 : Exit Function
             End If
 
-            If (Trim(CurrentGrid().Rows(i).Cells(7).Value.ToString) = UiStrings.NotDefined()) Then
+            If (Trim(dtgSetAdd.Rows(i).Cells(7).Value.ToString) = UiStrings.NotDefined()) Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLinkMissing())
                 ValidateRow = -9 : Exit Function
             End If
 
-            TmpStr = Replace(CurrentGrid().Rows(i).Cells(7).Value.ToString, UiStrings.AltSeparator1(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
+            TmpStr = Replace(dtgSetAdd.Rows(i).Cells(7).Value.ToString, UiStrings.AltSeparator1(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
             TmpStr = Replace(TmpStr.Trim, UiStrings.AltSeparator2(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
             TmpStr = Replace(TmpStr, UiStrings.AltSeparator3(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
             ' Decodes a non-numeric link by its first letter, compared in upper case. Where the
@@ -300,21 +300,21 @@ Partial Public Class frmMain
             TmpStr = UiStrings.NotDefined()
         End If
         ' Writes back the normalised link, or NotDefined when the row takes none.
-        CurrentGrid().Rows(i).Cells(7).Value = TmpStr
+        dtgSetAdd.Rows(i).Cells(7).Value = TmpStr
 
         ' Cells 8 and 9 belong to the even row of each pair, so an odd row reads and writes them
         ' on row i - 1, and messages give that row's number.
         If Ret.OffsetFlag > 0 Then numericValue = i Else numericValue = i - 1
 
-        If IsNothing(CurrentGrid().Rows(numericValue).Cells(8).Value) Then
+        If IsNothing(dtgSetAdd.Rows(numericValue).Cells(8).Value) Then
             AddInfor(2, i, UiStrings.ErrStart() & CStr(numericValue + 1) & UiStrings.ErrValueMissing())
             ValidateRow = -10 : Exit Function
         End If
-        If Trim(CurrentGrid().Rows(numericValue).Cells(8).Value.ToString) = UiStrings.NotDefined() Then
+        If Trim(dtgSetAdd.Rows(numericValue).Cells(8).Value.ToString) = UiStrings.NotDefined() Then
             AddInfor(2, i, UiStrings.ErrStart() & CStr(numericValue + 1) & UiStrings.ErrValueInvalid())
             ValidateRow = -10 : Exit Function
         End If
-        TmpStr = Replace(CurrentGrid().Rows(numericValue).Cells(8).Value.ToString, UiStrings.AltSeparator1(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
+        TmpStr = Replace(dtgSetAdd.Rows(numericValue).Cells(8).Value.ToString, UiStrings.AltSeparator1(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
         TmpStr = Replace(TmpStr.Trim, UiStrings.AltSeparator2(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
         Ret.Offset = Replace(TmpStr, UiStrings.AltSeparator3(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
         parts = Split(Ret.Offset, UiStrings.Separator())
@@ -361,36 +361,36 @@ Partial Public Class frmMain
             Ret.Offset = parts(0) + UiStrings.Separator() + parts(1)
         Else : Ret.Offset = parts(0)
         End If
-        CurrentGrid().Rows(numericValue).Cells(8).Value = Ret.Offset
+        dtgSetAdd.Rows(numericValue).Cells(8).Value = Ret.Offset
 
         ' For kind 16 with option 2 or lower, the name value is raised to the whole part of the
         ' stored value when that is larger.
         If (Ret.TypeIndex = 16) And (Ret.ParamIndex <= 2) AndAlso Fix(Val(Ret.Offset)) > Ret.Channel Then
             Ret.Channel = Fix(Val(Ret.Offset))
-            CurrentGrid().Rows(i).Cells(4).Value = Ret.Channel
+            dtgSetAdd.Rows(i).Cells(4).Value = Ret.Channel
         End If
 
         ' Like cell 8, the minimum level comes from the even row of the pair. An empty cell is set
         ' to 0.
         If Ret.OffsetFlag > 0 Then
-            If IsNothing(CurrentGrid().Rows(i).Cells(9).Value) Then CurrentGrid().Rows(i).Cells(9).Value = 0
-            TmpStr = CurrentGrid().Rows(i).Cells(9).Value.ToString
+            If IsNothing(dtgSetAdd.Rows(i).Cells(9).Value) Then dtgSetAdd.Rows(i).Cells(9).Value = 0
+            TmpStr = dtgSetAdd.Rows(i).Cells(9).Value.ToString
         Else
-            If IsNothing(CurrentGrid().Rows(i - 1).Cells(9).Value) Then CurrentGrid().Rows(i - 1).Cells(9).Value = 0
-            TmpStr = CurrentGrid().Rows(i - 1).Cells(9).Value.ToString
+            If IsNothing(dtgSetAdd.Rows(i - 1).Cells(9).Value) Then dtgSetAdd.Rows(i - 1).Cells(9).Value = 0
+            TmpStr = dtgSetAdd.Rows(i - 1).Cells(9).Value.ToString
         End If
         Ret.OffsetLength = Val(TmpStr.Trim)
 
         ' The level list and minutes apply only up to MaxEntryNameIndex. Longer durations store
         ' NotDefined in both cells.
         If Ret.NameIndex <= AppState.MaxEntryNameIndex Then
-            If IsNothing(CurrentGrid().Rows(i).Cells(10).Value) Then
+            If IsNothing(dtgSetAdd.Rows(i).Cells(10).Value) Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelInvalid())
                 ValidateRow = -17 : Exit Function
             End If
             ' GetLevel returns 0 for a valid list, -1 for an invalid list and -2 for a bad
             ' separator. Any other result is let through.
-            numericValue = AppState.GetLevel(CurrentGrid().Rows(i).Cells(10).Value.ToString, Ret.EntryAddress)
+            numericValue = AppState.GetLevel(dtgSetAdd.Rows(i).Cells(10).Value.ToString, Ret.EntryAddress)
             If numericValue <> 0 Then
                 If numericValue = -1 Then
                     AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelInvalid())
@@ -400,7 +400,7 @@ Partial Public Class frmMain
                     ValidateRow = -17 : Exit Function
                 End If
             End If
-            CurrentGrid().Rows(i).Cells(10).Value = Ret.EntryAddress
+            dtgSetAdd.Rows(i).Cells(10).Value = Ret.EntryAddress
             ' The level list may never equal level 2 or 4 of group 0. The same levels of groups 1
             ' and 2 are refused only while level 0 of that group is above zero.
             If Ret.EntryAddress = Catalog.Groups(0).Entries(2).Value.ToString Then
@@ -427,45 +427,45 @@ Partial Public Class frmMain
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict6())
                 ValidateRow = -17 : Exit Function
             End If
-            CurrentGrid().Rows(i).Cells(10).Value = Ret.EntryAddress
+            dtgSetAdd.Rows(i).Cells(10).Value = Ret.EntryAddress
 
-            If IsNothing(CurrentGrid().Rows(i).Cells(11).Value) Then
-                CurrentGrid().Rows(i).Cells(11).Value = UiStrings.DefaultMinutes()
+            If IsNothing(dtgSetAdd.Rows(i).Cells(11).Value) Then
+                dtgSetAdd.Rows(i).Cells(11).Value = UiStrings.DefaultMinutes()
             End If
-            If Val(CurrentGrid().Rows(i).Cells(11).Value) <= 0 Then
+            If Val(dtgSetAdd.Rows(i).Cells(11).Value) <= 0 Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrMinutesInvalid())
                 ValidateRow = -18 : Exit Function
             End If
         Else
-            CurrentGrid().Rows(i).Cells(10).Value = UiStrings.NotDefined()
-            CurrentGrid().Rows(i).Cells(11).Value = UiStrings.NotDefined()
+            dtgSetAdd.Rows(i).Cells(10).Value = UiStrings.NotDefined()
+            dtgSetAdd.Rows(i).Cells(11).Value = UiStrings.NotDefined()
         End If
 
         ' Read back from the cell, so both branches above, including NotDefined, end in the same
         ' stored text.
-        Ret.EntryAddress = Trim(CurrentGrid().Rows(i).Cells(10).Value.ToString)
+        Ret.EntryAddress = Trim(dtgSetAdd.Rows(i).Cells(10).Value.ToString)
 
-        Ret.EntryType = Val(CurrentGrid().Rows(i).Cells(11).Value.ToString.Trim)
+        Ret.EntryType = Val(dtgSetAdd.Rows(i).Cells(11).Value.ToString.Trim)
 
-        If IsNothing(CurrentGrid().Rows(i).Cells(12).Value) Then
-            CurrentGrid().Rows(i).Cells(12).Value = UiStrings.DefaultBlank()
+        If IsNothing(dtgSetAdd.Rows(i).Cells(12).Value) Then
+            dtgSetAdd.Rows(i).Cells(12).Value = UiStrings.DefaultBlank()
         End If
         ' A NotDefined cell is reset to 0, and the row fails with -19 without a message being
         ' added.
-        If (Trim(CStr(CurrentGrid().Rows(i).Cells(12).Value)) = UiStrings.NotDefined()) Then
-            CurrentGrid().Rows(i).Cells(12).Value = 0
+        If (Trim(CStr(dtgSetAdd.Rows(i).Cells(12).Value)) = UiStrings.NotDefined()) Then
+            dtgSetAdd.Rows(i).Cells(12).Value = 0
             ValidateRow = -19 : Exit Function
         End If
-        Ret.DisplayFlag = Val(CurrentGrid().Rows(i).Cells(12).Value)
+        Ret.DisplayFlag = Val(dtgSetAdd.Rows(i).Cells(12).Value)
 
-        If IsNothing(CurrentGrid().Rows(i).Cells(13).Value) Then
-            CurrentGrid().Rows(i).Cells(13).Value = UiStrings.DefaultBlank()
+        If IsNothing(dtgSetAdd.Rows(i).Cells(13).Value) Then
+            dtgSetAdd.Rows(i).Cells(13).Value = UiStrings.DefaultBlank()
         End If
 
         ' Kinds 4, 5 and 7 reject NotDefined as the left value. Kind 4 with count 1 gets the
         ' message for a missing code.
         If (Ret.TypeIndex = 4 Or Ret.TypeIndex = 5 Or Ret.TypeIndex = 7) AndAlso _
-           (Trim(CStr(CurrentGrid().Rows(i).Cells(13).Value)) = UiStrings.NotDefined()) Then
+           (Trim(CStr(dtgSetAdd.Rows(i).Cells(13).Value)) = UiStrings.NotDefined()) Then
             If Not (Ret.TypeIndex = 4) Or Not (Ret.SubTypeIndex = 1) Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLeftMissing())
             Else : AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLeftCodeMissing())
@@ -476,23 +476,23 @@ Partial Public Class frmMain
         ' becomes 1200. That is split into the halves "12" and "00", which are parsed separately
         ' and rejoined as high * 100 + low. Text starting with RawCodePrefix is taken whole.
         If Not (Ret.TypeIndex = 4) Or Not (Ret.SubTypeIndex = 1) Then
-            Ret.HighValue = Val(CurrentGrid().Rows(i).Cells(13).Value)
+            Ret.HighValue = Val(dtgSetAdd.Rows(i).Cells(13).Value)
         Else
-            codeValue = Val(CurrentGrid().Rows(i).Cells(13).Value)
+            codeValue = Val(dtgSetAdd.Rows(i).Cells(13).Value)
             If codeValue < 9999 Then codeValue *= 100
             TmpStr = Mid(codeValue.ToString + UiStrings.PadText(), 1, 4)
             If (Mid(TmpStr, 1, 2)) <> UiStrings.RawCodePrefix() Then numericValue = ValueConverter.ParseUInt(Mid(TmpStr, 1, 2)) * 100 + ValueConverter.ParseUInt(CDbl(Mid(TmpStr, 3, 2))) Else numericValue = Val(TmpStr)
             Ret.HighValue = numericValue
         End If
-        CurrentGrid().Rows(i).Cells(13).Value = Ret.HighValue.ToString
+        dtgSetAdd.Rows(i).Cells(13).Value = Ret.HighValue.ToString
 
-        If IsNothing(CurrentGrid().Rows(i).Cells(14).Value) Then
-            CurrentGrid().Rows(i).Cells(14).Value = UiStrings.DefaultBlank()
+        If IsNothing(dtgSetAdd.Rows(i).Cells(14).Value) Then
+            dtgSetAdd.Rows(i).Cells(14).Value = UiStrings.DefaultBlank()
         End If
 
         ' The double negation means kind 4, 5 or 7, the same rule as for the left value.
         If Not (Not (Ret.TypeIndex = 4) And Not (Ret.TypeIndex = 5) And Not (Ret.TypeIndex = 7)) AndAlso _
-           (Trim(CStr(CurrentGrid().Rows(i).Cells(14).Value)) = UiStrings.NotDefined()) Then
+           (Trim(CStr(dtgSetAdd.Rows(i).Cells(14).Value)) = UiStrings.NotDefined()) Then
             If Not (Ret.TypeIndex = 4) Or Not (Ret.SubTypeIndex = 1) Then
                 AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrRightMissing())
             Else : AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrRightCodeMissing())
@@ -500,19 +500,19 @@ Partial Public Class frmMain
             ValidateRow = -21 : Exit Function
         End If
         If Not (Ret.TypeIndex = 4) Or Not (Ret.SubTypeIndex = 1) Then
-            Ret.LowValue = Val(CurrentGrid().Rows(i).Cells(14).Value)
+            Ret.LowValue = Val(dtgSetAdd.Rows(i).Cells(14).Value)
         Else
-            codeValue = Val(CurrentGrid().Rows(i).Cells(14).Value)
+            codeValue = Val(dtgSetAdd.Rows(i).Cells(14).Value)
             If codeValue < 9999 Then codeValue *= 100
             TmpStr = Mid(codeValue.ToString + UiStrings.PadText(), 1, 4)
             If (Mid(TmpStr, 1, 2)) <> UiStrings.RawCodePrefix() Then numericValue = ValueConverter.ParseUInt(Mid(TmpStr, 1, 2)) * 100 + ValueConverter.ParseUInt(Mid(TmpStr, 3, 2)) Else numericValue = Val(TmpStr)
             Ret.LowValue = numericValue
         End If
-        CurrentGrid().Rows(i).Cells(14).Value = Ret.LowValue.ToString
+        dtgSetAdd.Rows(i).Cells(14).Value = Ret.LowValue.ToString
 
-        Ret.Comment = Trim(CurrentGrid().Rows(i).Cells(15).Value)
+        Ret.Comment = Trim(dtgSetAdd.Rows(i).Cells(15).Value)
         If Trim(Ret.Comment).Length > 0 Then
-            CurrentGrid().Rows(i).Cells(15).Value = Space(2) + Ret.Comment
+            dtgSetAdd.Rows(i).Cells(15).Value = Space(2) + Ret.Comment
         End If
 
         Result = Ret

@@ -4,7 +4,6 @@ Partial Public Class frmMain
 
     Public Sub New()
         InitializeComponent()
-        AddMenuOwner = Me
         _baseTitle = Resources.UiStrings.AppTitle
 
         ' Form

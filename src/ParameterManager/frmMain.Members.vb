@@ -53,7 +53,7 @@ Partial Public Class frmMain
 
     ''' <summary>Level 1 keeps the user on the first panel: switching panels is refused.</summary>
     Private Sub ApplyAccessLevel(ByVal level As Integer)
-        NavigationPanel.Enabled = (level = 0)
+        mainSplit.Enabled = (level = 0)
     End Sub
 
     ''' <summary>Makes the saved selection the current device type.</summary>
@@ -111,15 +111,15 @@ Partial Public Class frmMain
     ''' <summary>Adds a row (a pair of rows in the channel grid) to the grid of the visible panel.</summary>
     Private Sub icoAdd_Click(ByVal sender As Object, ByVal e As EventArgs)
         Dim grid As DataGridView = Nothing
-        If IoInPanel.Visible Then grid = IoInGrid
-        If UserOutputPanel.Visible Then grid = UserOutputGrid
+        If IoInPanel.Visible Then grid = dtgsvparam
+        If DetailsPanel.Visible Then grid = dtgSetAdd
         If UploadPanel.Visible And SqlPanel.Visible Then grid = SqlGrid
         If UploadPanel.Visible And MqttPanel.Visible Then grid = GetMqttGrid()
         If UploadPanel.Visible And CustomPanel.Visible Then grid = CustomGrid
         If UploadPanel.Visible And GetUrlPanel.Visible Then grid = GetUrlGrid()
         If grid Is Nothing Then Exit Sub
-        grid.Rows.Add(If(grid Is UserOutputGrid, 2, 1))
-        If grid Is UserOutputGrid Then
+        grid.Rows.Add(If(grid Is dtgSetAdd, 2, 1))
+        If grid Is dtgSetAdd Then
             ' A channel pair as PopulateGrid shows it: a numbered main row, then a sub row whose
             ' offset cells belong to the main row.
             Dim n As Integer = grid.Rows.Count - 2
@@ -129,7 +129,7 @@ Partial Public Class frmMain
             grid.Rows(n + 1).Cells(8).ReadOnly = True : grid.Rows(n + 1).Cells(9).ReadOnly = True
         End If
         SaveButton.Enabled = True
-        get_AddMenuItem.Enabled = True
+        AddMenuItem.Enabled = True
     End Sub
 
     ''' <summary>IP address and device name of network groups 0 to 2, from their IP and Ethernet-name parameters.</summary>

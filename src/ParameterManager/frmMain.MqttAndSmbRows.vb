@@ -402,7 +402,7 @@ Namespace ParameterManager
             If IsNothing(grid) Then
                 '--- chua ton tai gridview
                 dgv = New DataGridView
-                dgv = GetDetailGrid()
+                dgv = CustomGrid
                 dgv.EndEdit()
             Else
                 '--- co ton tai gridview
@@ -548,7 +548,7 @@ Namespace ParameterManager
         Private Sub HandleDetailCellClick(ByVal sender As Object, _
                             ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
 
-            Dim dgv As DataGridView = GetDetailGrid()
+            Dim dgv As DataGridView = CustomGrid
 
             If dgv.Rows.Count < 1 Then Exit Sub
             Dim k As Integer, row As Integer
@@ -577,13 +577,13 @@ Namespace ParameterManager
         '------------------------------------------------------------------------------
         Private Sub SetDetailCellFontLarge(ByVal sender As Object, ByVal e As DataGridViewCellCancelEventArgs)
 
-            If GetDetailGrid().Rows.Count < 1 Then Exit Sub
+            If CustomGrid.Rows.Count < 1 Then Exit Sub
             Dim i As Integer, row As Integer
-            row = GetDetailGrid().CurrentCell.RowIndex
-            i = GetDetailGrid().CurrentCell.ColumnIndex
+            row = CustomGrid.CurrentCell.RowIndex
+            i = CustomGrid.CurrentCell.ColumnIndex
             If row < 0 Or i < 0 Then Exit Sub
 
-            GetDetailGrid().Rows(row).Cells(i).Style.Font = New Font(UiStrings.GridFontName(), 10)
+            CustomGrid.Rows(row).Cells(i).Style.Font = New Font(UiStrings.GridFontName(), 10)
         End Sub
 
         '-------------------------------------------------------------------------------
@@ -591,18 +591,18 @@ Namespace ParameterManager
         '------------------------------------------------------------------------------
         Private Sub RefreshDetailAfterEdit(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
 
-            If GetDetailGrid().Rows.Count < 1 Then Exit Sub
+            If CustomGrid.Rows.Count < 1 Then Exit Sub
             Dim i, row As Integer
-            Dim dgv As DataGridView = GetDetailGrid()
+            Dim dgv As DataGridView = CustomGrid
             ' The detail grid is normalized with column 2, while the main grid uses column 4.
             NormalizeRowCells(dgv, 2)
             SetDetailGrid(dgv)
 
-            row = GetDetailGrid().CurrentCell.RowIndex
-            i = GetDetailGrid().CurrentCell.ColumnIndex
+            row = CustomGrid.CurrentCell.RowIndex
+            i = CustomGrid.CurrentCell.ColumnIndex
             If row < 0 Or i < 0 Then Exit Sub
 
-            GetDetailGrid().Rows(row).Cells(i).Style.Font = New Font(UiStrings.GridFontName(), 9)
+            CustomGrid.Rows(row).Cells(i).Style.Font = New Font(UiStrings.GridFontName(), 9)
         End Sub
 
     End Class

@@ -131,7 +131,7 @@ Partial Public Class frmMain
         If startIndex < 0 Then
             firstRow = 0
             lastRow = ScanRows.Count - 1
-            DetailsGrid.Rows.Clear()
+            dtgSetAdd.Rows.Clear()
         Else
             firstRow = startIndex
             lastRow = startIndex + 1
@@ -143,16 +143,16 @@ Partial Public Class frmMain
             If ScanRows(index).Number <= 0 Then Exit For
             ' Only one row is added per pass, so for a partial refresh startIndex must be no
             ' greater than the current row count.
-            If index >= DetailsGrid.Rows.Count Then DetailsGrid.Rows.Add(1)
+            If index >= dtgSetAdd.Rows.Count Then dtgSetAdd.Rows.Add(1)
 
-            DetailsGrid.Rows(index).DefaultCellStyle.BackColor = Color.White
+            dtgSetAdd.Rows(index).DefaultCellStyle.BackColor = Color.White
 
             'Header
-            If ScanRows(index).OffsetFlag > 0 Then DetailsGrid.Rows(index).HeaderCell.Value = Format(index \ 2 + 1, IntegerFormat()) & Core.TextHelper.Localize(RowLabelText(), RowLabelAltText()) Else DetailsGrid.Rows(index).HeaderCell.Value = Core.TextHelper.Localize(HeaderLabelText(), HeaderLabelAltText())
-            DetailsGrid.Rows(index).HeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleRight
+            If ScanRows(index).OffsetFlag > 0 Then dtgSetAdd.Rows(index).HeaderCell.Value = Format(index \ 2 + 1, IntegerFormat()) & Core.TextHelper.Localize(RowLabelText(), RowLabelAltText()) Else dtgSetAdd.Rows(index).HeaderCell.Value = Core.TextHelper.Localize(HeaderLabelText(), HeaderLabelAltText())
+            dtgSetAdd.Rows(index).HeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleRight
 
             'Cells 0
-            DetailsGrid.Rows(index).Cells(0).Value = ScanRows(index).Number.ToString
+            dtgSetAdd.Rows(index).Cells(0).Value = ScanRows(index).Number.ToString
 
             'Cells 1
             Dim typeCell As New DataGridViewComboBoxCell
@@ -164,7 +164,7 @@ Partial Public Class frmMain
 
                 .Value = gCfgChannel(ScanRows(index).TypeIndex).Name
             End With
-            DetailsGrid.Rows(index).Cells(1) = typeCell
+            dtgSetAdd.Rows(index).Cells(1) = typeCell
 
             'Cells 2 'name
             If ScanRows(index).NameIndex <= 0 Then ScanRows(index).NameIndex = 1
@@ -177,7 +177,7 @@ Partial Public Class frmMain
 
                 .Value = Localize(ScanRows(index).NameIndex)
             End With
-            DetailsGrid.Rows(index).Cells(2) = nameCell
+            dtgSetAdd.Rows(index).Cells(2) = nameCell
 
             'Cells 3 'type
             Dim subTypeCell As New DataGridViewComboBoxCell
@@ -208,10 +208,10 @@ Partial Public Class frmMain
                     End If
                 End If
             End With
-            DetailsGrid.Rows(index).Cells(3) = subTypeCell
+            dtgSetAdd.Rows(index).Cells(3) = subTypeCell
 
             'Cells 4 'c/d/s
-            DetailsGrid.Rows(index).Cells(4).Value = ScanRows(index).Channel.ToString
+            dtgSetAdd.Rows(index).Cells(4).Value = ScanRows(index).Channel.ToString
 
             'Cells 5 'paramter
             Dim paramCell As New DataGridViewComboBoxCell
@@ -224,8 +224,8 @@ Partial Public Class frmMain
                     keyword = Core.TextHelper.Localize(ExtendedKeyText(), ExtendedKeyAltText())
                     ' These read cells 1 and 3 as assigned earlier in this pass, so this block
                     ' must stay after them.
-                    If Not IsNothing(DetailsGrid.Rows(index).Cells(1).Value) Then cellTexts(0) = DetailsGrid.Rows(index).Cells(1).Value.ToString
-                    If Not IsNothing(DetailsGrid.Rows(index).Cells(3).Value) Then cellTexts(1) = DetailsGrid.Rows(index).Cells(3).Value.ToString Else cellTexts(1) = EmptyText()
+                    If Not IsNothing(dtgSetAdd.Rows(index).Cells(1).Value) Then cellTexts(0) = dtgSetAdd.Rows(index).Cells(1).Value.ToString
+                    If Not IsNothing(dtgSetAdd.Rows(index).Cells(3).Value) Then cellTexts(1) = dtgSetAdd.Rows(index).Cells(3).Value.ToString Else cellTexts(1) = EmptyText()
                     If InStr(cellTexts(0), keyword) > 0 Or InStr(cellTexts(1), keyword) > 0 Then
                         .Items.AddRange(gCfgWrdFunc(ScanRows(index).TypeIndex).strWrdFunc)
                         ' ParamIndex is 1-based. A value of 0 or one past the list selects the
@@ -249,7 +249,7 @@ Partial Public Class frmMain
                     .Value = NoneText()
                 End If
             End With
-            DetailsGrid.Rows(index).Cells(5) = paramCell
+            dtgSetAdd.Rows(index).Cells(5) = paramCell
 
             'Cells 6 and 7 'Block
             If ScanRows(index).TypeIndex > 0 Then
@@ -257,62 +257,62 @@ Partial Public Class frmMain
                 ' 7. The block end below uses subtype 1, parameter 6 instead.
                 If ScanRows(index).TypeIndex = 12 And ScanRows(index).SubTypeIndex = 2 And ScanRows(index).ParamIndex = 7 Then
                     numberValue = Val(ScanRows(index).BlockStart)
-                    DetailsGrid.Rows(index).Cells(6).Value = numberValue.ToString(IdFormat())
+                    dtgSetAdd.Rows(index).Cells(6).Value = numberValue.ToString(IdFormat())
                 Else
-                    DetailsGrid.Rows(index).Cells(6).Value = ScanRows(index).BlockStart
+                    dtgSetAdd.Rows(index).Cells(6).Value = ScanRows(index).BlockStart
                 End If
                 If ScanRows(index).TypeIndex = 12 And ScanRows(index).SubTypeIndex = 1 And ScanRows(index).ParamIndex = 6 Then
                     numberValue = Val(ScanRows(index).BlockEnd)
-                    DetailsGrid.Rows(index).Cells(7).Value = numberValue.ToString(IdFormat())
+                    dtgSetAdd.Rows(index).Cells(7).Value = numberValue.ToString(IdFormat())
                 Else
-                    DetailsGrid.Rows(index).Cells(7).Value = ScanRows(index).BlockEnd
+                    dtgSetAdd.Rows(index).Cells(7).Value = ScanRows(index).BlockEnd
                 End If
             Else
-                DetailsGrid.Rows(index).Cells(6).Value = EmptyText()
-                DetailsGrid.Rows(index).Cells(7).Value = EmptyText()
+                dtgSetAdd.Rows(index).Cells(6).Value = EmptyText()
+                dtgSetAdd.Rows(index).Cells(7).Value = EmptyText()
             End If
 
             'Cells 8 and 9 'offset
             If ScanRows(index).OffsetFlag > 0 Then
-                DetailsGrid.Rows(index).Cells(8).ReadOnly = False
-                DetailsGrid.Rows(index).Cells(9).ReadOnly = False
-                DetailsGrid.Rows(index).Cells(8).Value = ScanRows(index).Offset
-                DetailsGrid.Rows(index).Cells(9).Value = ScanRows(index).OffsetLength.ToString
+                dtgSetAdd.Rows(index).Cells(8).ReadOnly = False
+                dtgSetAdd.Rows(index).Cells(9).ReadOnly = False
+                dtgSetAdd.Rows(index).Cells(8).Value = ScanRows(index).Offset
+                dtgSetAdd.Rows(index).Cells(9).Value = ScanRows(index).OffsetLength.ToString
             Else
-                DetailsGrid.Rows(index).Cells(8).ReadOnly = True
-                DetailsGrid.Rows(index).Cells(9).ReadOnly = True
-                DetailsGrid.Rows(index).Cells(8).Value = EmptyText()
-                DetailsGrid.Rows(index).Cells(9).Value = EmptyText()
+                dtgSetAdd.Rows(index).Cells(8).ReadOnly = True
+                dtgSetAdd.Rows(index).Cells(9).ReadOnly = True
+                dtgSetAdd.Rows(index).Cells(8).Value = EmptyText()
+                dtgSetAdd.Rows(index).Cells(9).Value = EmptyText()
             End If
 
             'Cells 10 and 11 'enter address and type
             If ScanRows(index).NameIndex <= MaxEntryNameIndex Then
-                DetailsGrid.Rows(index).Cells(10).Value = ScanRows(index).EntryAddress
-                DetailsGrid.Rows(index).Cells(11).Value = ScanRows(index).EntryType.ToString
+                dtgSetAdd.Rows(index).Cells(10).Value = ScanRows(index).EntryAddress
+                dtgSetAdd.Rows(index).Cells(11).Value = ScanRows(index).EntryType.ToString
             Else
-                DetailsGrid.Rows(index).Cells(10).Value = EmptyText()
-                DetailsGrid.Rows(index).Cells(11).Value = EmptyText()
+                dtgSetAdd.Rows(index).Cells(10).Value = EmptyText()
+                dtgSetAdd.Rows(index).Cells(11).Value = EmptyText()
             End If
 
             'Cells 12 'disp
-            DetailsGrid.Rows(index).Cells(12).Value = ScanRows(index).DisplayFlag.ToString
+            dtgSetAdd.Rows(index).Cells(12).Value = ScanRows(index).DisplayFlag.ToString
 
             'Cells 13 and 14 'Value High Low
             If ScanRows(index).TypeIndex <> 4 Or ScanRows(index).SubTypeIndex <> 1 Then
-                DetailsGrid.Rows(index).Cells(13).Value = ScanRows(index).HighValue.ToString
-                DetailsGrid.Rows(index).Cells(14).Value = ScanRows(index).LowValue.ToString
+                dtgSetAdd.Rows(index).Cells(13).Value = ScanRows(index).HighValue.ToString
+                dtgSetAdd.Rows(index).Cells(14).Value = ScanRows(index).LowValue.ToString
             Else
-                DetailsGrid.Rows(index).Cells(13).Value = (ScanRows(index).HighValue \ 100).ToString(TwoDigitFormat()) & (ScanRows(index).HighValue Mod 100).ToString(TwoDigitFormat())
-                DetailsGrid.Rows(index).Cells(14).Value = (ScanRows(index).LowValue \ 100).ToString(TwoDigitFormat()) & (ScanRows(index).LowValue Mod 100).ToString(TwoDigitFormat())
+                dtgSetAdd.Rows(index).Cells(13).Value = (ScanRows(index).HighValue \ 100).ToString(TwoDigitFormat()) & (ScanRows(index).HighValue Mod 100).ToString(TwoDigitFormat())
+                dtgSetAdd.Rows(index).Cells(14).Value = (ScanRows(index).LowValue \ 100).ToString(TwoDigitFormat()) & (ScanRows(index).LowValue Mod 100).ToString(TwoDigitFormat())
             End If
 
             'Cells 15 'comment
             If IsNothing(ScanRows(index).Comment) Then ScanRows(index).Comment = EmptyText()
-            DetailsGrid.Rows(index).Cells(15).Value = Space(2) & ScanRows(index).Comment.ToString
-            DetailsGrid.Rows(index).Cells(15).Style.Alignment = DataGridViewContentAlignment.MiddleLeft
+            dtgSetAdd.Rows(index).Cells(15).Value = Space(2) & ScanRows(index).Comment.ToString
+            dtgSetAdd.Rows(index).Cells(15).Style.Alignment = DataGridViewContentAlignment.MiddleLeft
         Next
 
-        DetailsGrid.ClearSelection()
+        dtgSetAdd.ClearSelection()
 
         ' The result is always 0.
         Return 0
@@ -327,8 +327,8 @@ Partial Public Class frmMain
     '------------------------------------------------------------------------------
     Private Sub ShowHomePanel(ByVal sender As Object, ByVal e As EventArgs)
         '点击菜单
-        If Not NavigationPanel.Enabled Then
-            ' While NavigationPanel is disabled, panel switching is refused and the current panel
+        If Not mainSplit.Enabled Then
+            ' While mainSplit is disabled, panel switching is refused and the current panel
             ' stays visible.
             MsgBox(NavigationBlockedMessage(), MsgBoxStyle.Exclamation, AppTitle())
             Exit Sub
@@ -343,10 +343,10 @@ Partial Public Class frmMain
         ImportCsvMenuItem.Enabled = False
         HomePanel.Visible = True
 
-        OverviewPanel.Visible = False
+        UploadPanel.Visible = False
         EditPanel.Visible = False
         ReportPanel.Visible = False
-        SummaryPanel.Visible = False
+        IoInPanel.Visible = False
         DetailsPanel.Visible = False
         ' InfoGrid is cleared so messages from the previous panel do not carry over.
         InfoGrid.Rows.Clear()
@@ -360,7 +360,7 @@ Partial Public Class frmMain
     '------------------------------------------------------------------------------
     Private Sub ShowEditPanel(ByVal sender As Object, ByVal e As EventArgs)
         '点击菜单
-        If Not NavigationPanel.Enabled Then
+        If Not mainSplit.Enabled Then
             MsgBox(NavigationBlockedMessage(), MsgBoxStyle.Exclamation, AppTitle())
             Exit Sub
         End If
@@ -372,13 +372,13 @@ Partial Public Class frmMain
         ImportCsvMenuItem.Enabled = False
         EditPanel.Visible = True
 
-        OverviewPanel.Visible = False
+        UploadPanel.Visible = False
         HomePanel.Visible = False
         ReportPanel.Visible = False
-        SummaryPanel.Visible = False
+        IoInPanel.Visible = False
         DetailsPanel.Visible = False
         InfoGrid.Rows.Clear()
-        EditGrid.ClearSelection()
+        dtgparmodel.ClearSelection()
     End Sub
 
     '------------------------------------------------------------------------------
@@ -389,7 +389,7 @@ Partial Public Class frmMain
     '------------------------------------------------------------------------------
     Private Sub ShowReportPanel(ByVal sender As Object, ByVal e As EventArgs)
         '点击菜单
-        If Not NavigationPanel.Enabled Then
+        If Not mainSplit.Enabled Then
             MsgBox(NavigationBlockedMessage(), MsgBoxStyle.Exclamation, AppTitle())
             Exit Sub
         End If
@@ -401,13 +401,13 @@ Partial Public Class frmMain
         ImportCsvMenuItem.Enabled = False
         ReportPanel.Visible = True
 
-        OverviewPanel.Visible = False
+        UploadPanel.Visible = False
         HomePanel.Visible = False
         EditPanel.Visible = False
-        SummaryPanel.Visible = False
+        IoInPanel.Visible = False
         DetailsPanel.Visible = False
         InfoGrid.Rows.Clear()
-        ReportGrid.ClearSelection()
+        dtgpartamodel.ClearSelection()
     End Sub
 
     '------------------------------------------------------------------------------
@@ -418,17 +418,17 @@ Partial Public Class frmMain
     '------------------------------------------------------------------------------
     Private Sub ShowSummaryPanel(ByVal sender As Object, ByVal e As EventArgs)
         '点击菜单
-        If Not SummaryPanel.Visible Then
+        If Not IoInPanel.Visible Then
             ' This acts only when the panel is not already visible, so a repeated click does not
             ' run ResolveTypeFlag again.
-            If Not NavigationPanel.Enabled Then
+            If Not mainSplit.Enabled Then
                 MsgBox(NavigationBlockedMessage(), MsgBoxStyle.Exclamation, AppTitle())
                 Exit Sub
             End If
 
-            ' This commits a pending EditGrid edit before ResolveTypeFlag runs and before the edit
+            ' This commits a pending dtgparmodel edit before ResolveTypeFlag runs and before the edit
             ' panel is hidden below.
-            If EditPanel.Visible Then EditGrid.EndEdit()
+            If EditPanel.Visible Then dtgparmodel.EndEdit()
 
             Call ResolveTypeFlag()
 
@@ -437,15 +437,15 @@ Partial Public Class frmMain
             MoveToolSeparator.Visible = False
             ExportCsvMenuItem.Enabled = False
             ImportCsvMenuItem.Enabled = False
-            SummaryPanel.Visible = True
+            IoInPanel.Visible = True
 
-            OverviewPanel.Visible = False
+            UploadPanel.Visible = False
             HomePanel.Visible = False
             EditPanel.Visible = False
             ReportPanel.Visible = False
             DetailsPanel.Visible = False
             InfoGrid.Rows.Clear()
-            SummaryGrid.ClearSelection()
+            dtgsvparam.ClearSelection()
         End If
     End Sub
 
@@ -458,7 +458,7 @@ Partial Public Class frmMain
     Private Sub ShowDetailsPanel(ByVal sender As Object, ByVal e As EventArgs)
         '点击菜单
         If Not DetailsPanel.Visible Then
-            If Not NavigationPanel.Enabled Then
+            If Not mainSplit.Enabled Then
                 MsgBox(NavigationBlockedMessage(), MsgBoxStyle.Exclamation, AppTitle())
                 Exit Sub
             End If
@@ -470,16 +470,16 @@ Partial Public Class frmMain
             ImportCsvMenuItem.Enabled = False
             DetailsPanel.Visible = True
 
-            OverviewPanel.Visible = False
-            SummaryPanel.Visible = False
+            UploadPanel.Visible = False
+            IoInPanel.Visible = False
             HomePanel.Visible = False
             EditPanel.Visible = False
             ReportPanel.Visible = False
-            DetailsGrid.ClearSelection()
+            dtgSetAdd.ClearSelection()
 
             ' Unlike the other panels, InfoGrid keeps its rows here unless the details grid is
             ' empty.
-            If DetailsGrid.Rows.Count <= 0 Then
+            If dtgSetAdd.Rows.Count <= 0 Then
                 InfoGrid.Rows.Clear()
                 Call AddInfor(0, 0, DetailsHint())
             End If
@@ -494,13 +494,13 @@ Partial Public Class frmMain
     '------------------------------------------------------------------------------
     Private Sub ShowOverviewPanel(ByVal sender As Object, ByVal e As EventArgs)
         '点击菜单
-        If Not OverviewPanel.Visible Then
-            If Not NavigationPanel.Enabled Then
+        If Not UploadPanel.Visible Then
+            If Not mainSplit.Enabled Then
                 MsgBox(NavigationBlockedMessage(), MsgBoxStyle.Exclamation, AppTitle())
                 Exit Sub
             End If
 
-            If EditPanel.Visible Then EditGrid.EndEdit()
+            If EditPanel.Visible Then dtgparmodel.EndEdit()
 
             Call ResolveTypeFlag()
 
@@ -509,10 +509,10 @@ Partial Public Class frmMain
             MoveToolSeparator.Visible = True
             ExportCsvMenuItem.Enabled = True
             ImportCsvMenuItem.Enabled = True
-            OverviewPanel.Visible = True
+            UploadPanel.Visible = True
 
             DetailsPanel.Visible = False
-            SummaryPanel.Visible = False
+            IoInPanel.Visible = False
             HomePanel.Visible = False
             EditPanel.Visible = False
             ReportPanel.Visible = False
@@ -524,7 +524,7 @@ Partial Public Class frmMain
                 Call ShowDeviceView(Nothing, Nothing)
                 ' This is a single-line If, so both the clear and AddInfor run only when the grid
                 ' has no rows.
-                If DeviceGrid.Rows.Count <= 0 Then InfoGrid.Rows.Clear() : Call AddInfor(0, 0, OverviewHint())
+                If CustomGrid.Rows.Count <= 0 Then InfoGrid.Rows.Clear() : Call AddInfor(0, 0, OverviewHint())
             End If
 
             If ViewMode = 2 Then
@@ -542,7 +542,7 @@ Partial Public Class frmMain
                 If UrlGrid.Rows.Count <= 0 Then InfoGrid.Rows.Clear() : Call AddInfor(0, 0, OverviewHint())
             End If
 
-            DetailsGrid.ClearSelection()
+            dtgSetAdd.ClearSelection()
         End If
     End Sub
 
@@ -550,19 +550,19 @@ Partial Public Class frmMain
     Private Sub ValidateCellEdit(ByVal sender As Object, ByVal e As DataGridViewCellCancelEventArgs)
         ' These use the current row and cell rather than e, so both must be set when editing
         ' begins.
-        Dim rowIndex As Integer = EditGrid.CurrentRow.Index
-        Dim columnIndex As Integer = EditGrid.CurrentCell.ColumnIndex
+        Dim rowIndex As Integer = dtgparmodel.CurrentRow.Index
+        Dim columnIndex As Integer = dtgparmodel.CurrentCell.ColumnIndex
 
         InfoGrid.ClearSelection()
-        If Not (rowIndex < 0 Or rowIndex >= EditGrid.Rows.Count) Then
+        If Not (rowIndex < 0 Or rowIndex >= dtgparmodel.Rows.Count) Then
             If columnIndex = 2 Then
                 ' Both keyword tests run. If the type text holds both keywords, the B info
                 ' replaces the A info because the grid is cleared each time.
-                If InStr(EditGrid.Rows(rowIndex).Cells(1).Value.ToString, TypeKeywordA()) <> 0 Then
+                If InStr(dtgparmodel.Rows(rowIndex).Cells(1).Value.ToString, TypeKeywordA()) <> 0 Then
                     InfoGrid.Rows.Clear()
                     Call AddInfor(1, 0, TypeAInfo)
                 End If
-                If InStr(EditGrid.Rows(rowIndex).Cells(1).Value.ToString, TypeKeywordB()) <> 0 Then
+                If InStr(dtgparmodel.Rows(rowIndex).Cells(1).Value.ToString, TypeKeywordB()) <> 0 Then
                     InfoGrid.Rows.Clear()
                     Call AddInfor(1, 0, TypeBInfo)
                 End If
@@ -578,16 +578,16 @@ Partial Public Class frmMain
         ' Rows 2 and 19 are read on every content click, whichever cell was clicked, so the grid
         ' needs at least 20 rows. An empty value is stored first so ToString has something to act
         ' on.
-        If IsNothing(EditGrid.Rows(2).Cells(2).Value) Then EditGrid.Rows(2).Cells(2).Value = EmptyText()
-        ModelRow2Value = Trim(EditGrid.Rows(2).Cells(2).Value.ToString)
+        If IsNothing(dtgparmodel.Rows(2).Cells(2).Value) Then dtgparmodel.Rows(2).Cells(2).Value = EmptyText()
+        ModelRow2Value = Trim(dtgparmodel.Rows(2).Cells(2).Value.ToString)
 
-        If IsNothing(EditGrid.Rows(19).Cells(2).Value) Then EditGrid.Rows(19).Cells(2).Value = EmptyText()
-        ModelRow19Value = Trim(EditGrid.Rows(19).Cells(2).Value.ToString)
+        If IsNothing(dtgparmodel.Rows(19).Cells(2).Value) Then dtgparmodel.Rows(19).Cells(2).Value = EmptyText()
+        ModelRow19Value = Trim(dtgparmodel.Rows(19).Cells(2).Value.ToString)
 
-        rowIndex = EditGrid.CurrentRow.Index
-        columnIndex = EditGrid.CurrentCell.ColumnIndex
+        rowIndex = dtgparmodel.CurrentRow.Index
+        columnIndex = dtgparmodel.CurrentCell.ColumnIndex
 
-        If Not (rowIndex < 0 Or rowIndex >= EditGrid.Rows.Count) Then
+        If Not (rowIndex < 0 Or rowIndex >= dtgparmodel.Rows.Count) Then
             If columnIndex = 2 Then
                 RefreshRowGroup(rowIndex)
             End If
@@ -596,7 +596,7 @@ Partial Public Class frmMain
 
     '------------------------------------------------------------------------------
     Private Sub RefreshRowGroup(ByVal rowIndex As Integer)
-        Dim typeText As String = EditGrid.Rows(rowIndex).Cells(1).Value.ToString
+        Dim typeText As String = dtgparmodel.Rows(rowIndex).Cells(1).Value.ToString
         ' Rows whose type text lacks the keywords for the current GroupMode are left unchanged. A
         ' GroupMode other than 0 or 1 passes both tests.
         If GroupMode = 0 And InStr(typeText, GroupKeywordA()) = 0 And InStr(typeText, GroupKeywordB()) = 0 Then GoTo under01
@@ -609,80 +609,80 @@ Partial Public Class frmMain
         ' maps to item k of Groups(groupIndex).
         Dim groupIndex As Integer = rowIndex \ GroupSize
         Dim showAll As String = Core.TextHelper.Localize(ShowAllText(), ShowAllAltText())
-        Dim selection As String = Trim(EditGrid.Rows(rowIndex).Cells(2).Value.ToString)
+        Dim selection As String = Trim(dtgparmodel.Rows(rowIndex).Cells(2).Value.ToString)
 
         ' The states are tested in order and the first match wins.
         If selection = GroupStates(0) Then
             For row = rowIndex + 1 To rowIndex + GroupSize - 1
-                EditGrid.Rows(row).Visible = False
+                dtgparmodel.Rows(row).Visible = False
             Next
-            EditGrid.Rows(rowIndex).Cells(0).Value = CollapsedIcon.Image
+            dtgparmodel.Rows(rowIndex).Cells(0).Value = imgTreeRight.Image
         ElseIf selection = GroupStates(1) Then
-            EditGrid.Rows(rowIndex).Cells(0).Value = ExpandedIcon.Image
+            dtgparmodel.Rows(rowIndex).Cells(0).Value = imgTreeMinus.Image
             For row = rowIndex + 1 To rowIndex + GroupSize - 1
-                EditGrid.Rows(row).Visible = Groups(groupIndex).Entries(row Mod GroupSize).Visible
+                dtgparmodel.Rows(row).Visible = Groups(groupIndex).Entries(row Mod GroupSize).Visible
             Next
             ' These forced states come after the loop so they override the per-item visibility.
-            EditGrid.Rows(rowIndex + 15).Visible = False
-            EditGrid.Rows(rowIndex + 16).Visible = False
+            dtgparmodel.Rows(rowIndex + 15).Visible = False
+            dtgparmodel.Rows(rowIndex + 16).Visible = False
 
             If ProtocolVersion = 2 Then
-                EditGrid.Rows(rowIndex + 8).Visible = True
-                EditGrid.Rows(rowIndex + 13).Visible = False
-                EditGrid.Rows(rowIndex + 14).Visible = False
+                dtgparmodel.Rows(rowIndex + 8).Visible = True
+                dtgparmodel.Rows(rowIndex + 13).Visible = False
+                dtgparmodel.Rows(rowIndex + 14).Visible = False
             End If
         ElseIf selection = GroupStates(2) Then
-            EditGrid.Rows(rowIndex).Cells(0).Value = ExpandedIcon.Image
+            dtgparmodel.Rows(rowIndex).Cells(0).Value = imgTreeMinus.Image
             ' The loop starts at +2 because row +1 is forced visible afterwards, along with rows
             ' +15 and +16.
             For row = rowIndex + 2 To rowIndex + GroupSize - 1
-                EditGrid.Rows(row).Visible = Groups(groupIndex).Entries(row Mod GroupSize).Visible
+                dtgparmodel.Rows(row).Visible = Groups(groupIndex).Entries(row Mod GroupSize).Visible
             Next
-            EditGrid.Rows(rowIndex + 1).Visible = True
-            EditGrid.Rows(rowIndex + 15).Visible = True
-            EditGrid.Rows(rowIndex + 16).Visible = True
+            dtgparmodel.Rows(rowIndex + 1).Visible = True
+            dtgparmodel.Rows(rowIndex + 15).Visible = True
+            dtgparmodel.Rows(rowIndex + 16).Visible = True
 
             If ProtocolVersion = 2 Then
-                EditGrid.Rows(rowIndex + 8).Visible = True
-                EditGrid.Rows(rowIndex + 13).Visible = False
-                EditGrid.Rows(rowIndex + 14).Visible = False
+                dtgparmodel.Rows(rowIndex + 8).Visible = True
+                dtgparmodel.Rows(rowIndex + 13).Visible = False
+                dtgparmodel.Rows(rowIndex + 14).Visible = False
             End If
         ElseIf selection = SwitchStates(0) Then
-            EditGrid.Rows(rowIndex + 3).Visible = True
+            dtgparmodel.Rows(rowIndex + 3).Visible = True
         ElseIf selection = SwitchStates(1) Then
-            EditGrid.Rows(rowIndex + 3).Visible = False
-            EditGrid.Rows(rowIndex + 3).Cells(2).Value = DefaultSwitchText()
+            dtgparmodel.Rows(rowIndex + 3).Visible = False
+            dtgparmodel.Rows(rowIndex + 3).Cells(2).Value = DefaultSwitchText()
 
             ' The Nothing checks must come before the ToString tests below, which need a value.
-            If IsNothing(EditGrid.Rows(rowIndex + 14).Cells(2).Value) Then
-                EditGrid.Rows(rowIndex + 14).Cells(2).Value = DefaultLowerText()
+            If IsNothing(dtgparmodel.Rows(rowIndex + 14).Cells(2).Value) Then
+                dtgparmodel.Rows(rowIndex + 14).Cells(2).Value = DefaultLowerText()
             End If
-            If IsNothing(EditGrid.Rows(rowIndex + 15).Cells(2).Value) Then
-                EditGrid.Rows(rowIndex + 15).Cells(2).Value = DefaultUpperText()
+            If IsNothing(dtgparmodel.Rows(rowIndex + 15).Cells(2).Value) Then
+                dtgparmodel.Rows(rowIndex + 15).Cells(2).Value = DefaultUpperText()
             End If
-            If EditGrid.Rows(rowIndex + 14).Cells(2).Value.ToString = EmptyText() Then
-                EditGrid.Rows(rowIndex + 14).Cells(2).Value = DefaultLowerText()
+            If dtgparmodel.Rows(rowIndex + 14).Cells(2).Value.ToString = EmptyText() Then
+                dtgparmodel.Rows(rowIndex + 14).Cells(2).Value = DefaultLowerText()
             End If
-            If EditGrid.Rows(rowIndex + 15).Cells(2).Value.ToString = EmptyText() Then
-                EditGrid.Rows(rowIndex + 15).Cells(2).Value = DefaultUpperText()
+            If dtgparmodel.Rows(rowIndex + 15).Cells(2).Value.ToString = EmptyText() Then
+                dtgparmodel.Rows(rowIndex + 15).Cells(2).Value = DefaultUpperText()
             End If
         ElseIf selection = GroupStates(3) Then
             ' The group collapses to row +2 alone, which gets a title built from the group title
             ' and the caption of item 2.
             For row = rowIndex + 3 To rowIndex + GroupSize - 1
-                EditGrid.Rows(row).Visible = False
+                dtgparmodel.Rows(row).Visible = False
             Next
-            EditGrid.Rows(rowIndex + 1).Visible = False
-            EditGrid.Rows(rowIndex + 2).Visible = True
-            EditGrid.Rows(rowIndex + 2).Cells(1).Value = Groups(groupIndex).Title + TitleSeparator() + Groups(groupIndex).Entries(2).Name + TitleSuffix()
-            EditGrid.Rows(rowIndex).Cells(0).Value = CollapsedIcon.Image
+            dtgparmodel.Rows(rowIndex + 1).Visible = False
+            dtgparmodel.Rows(rowIndex + 2).Visible = True
+            dtgparmodel.Rows(rowIndex + 2).Cells(1).Value = Groups(groupIndex).Title + TitleSeparator() + Groups(groupIndex).Entries(2).Name + TitleSuffix()
+            dtgparmodel.Rows(rowIndex).Cells(0).Value = imgTreeRight.Image
         ElseIf selection = showAll Then
             ' This restores per-item visibility without the row 15/16 and protocol overrides
             ' applied in the other expanded states.
             For row = rowIndex + 1 To rowIndex + GroupSize - 1
-                EditGrid.Rows(row).Visible = Groups(groupIndex).Entries(row Mod GroupSize).Visible
+                dtgparmodel.Rows(row).Visible = Groups(groupIndex).Entries(row Mod GroupSize).Visible
             Next
-            EditGrid.Rows(rowIndex).Cells(0).Value = ExpandedIcon.Image
+            dtgparmodel.Rows(rowIndex).Cells(0).Value = imgTreeMinus.Image
         End If
 under01:
     End Sub

@@ -31,14 +31,14 @@ Partial Public Class frmMain
         Dim GroupIndex As Integer
 
         ' Commits the cell being edited so its value is included in the check.
-        GetParameterGrid().EndEdit()
-        For m = 0 To GetParameterGrid().RowCount - 1
+        dtgparmodel.EndEdit()
+        For m = 0 To dtgparmodel.RowCount - 1
 
             GroupIndex = -1
 
             ' Column 1 holds the group name, then the parameter name, and sometimes a third part
             ' that is joined back onto the name.
-            parts = Split(GetParameterGrid().Rows(m).Cells(1).Value, UiStrings.Separator())
+            parts = Split(dtgparmodel.Rows(m).Cells(1).Value, UiStrings.Separator())
             'parts(0) -> Groups에서 검색
             For n = 0 To AppState.GroupCount - 1
                 If parts(0).Trim = Catalog.Groups(n).Name Then GroupIndex = n 'Index Save
@@ -53,17 +53,17 @@ Partial Public Class frmMain
                 For n = 0 To UBound(Catalog.Groups(GroupIndex).Entries)
                     ' Alternate separators are normalised before any splitting below, so the value
                     ' parsing sees only the standard separators.
-                    GetParameterGrid().Rows(m).Cells(2).Value = Replace(GetParameterGrid().Rows(m).Cells(2).Value, UiStrings.AltSeparator(), UiStrings.Separator(), 1, -1, CompareMethod.Binary)
-                    GetParameterGrid().Rows(m).Cells(2).Value = Replace(GetParameterGrid().Rows(m).Cells(2).Value, UiStrings.AltSubSeparator(), UiStrings.SubSeparator(), 1, -1, CompareMethod.Binary)
+                    dtgparmodel.Rows(m).Cells(2).Value = Replace(dtgparmodel.Rows(m).Cells(2).Value, UiStrings.AltSeparator(), UiStrings.Separator(), 1, -1, CompareMethod.Binary)
+                    dtgparmodel.Rows(m).Cells(2).Value = Replace(dtgparmodel.Rows(m).Cells(2).Value, UiStrings.AltSubSeparator(), UiStrings.SubSeparator(), 1, -1, CompareMethod.Binary)
 
-                    If InStr(GetParameterGrid().Rows(m).Cells(1).Value.ToString, UiStrings.ComputerNameKey(), CompareMethod.Binary) > 0 Then
-                        If IsNothing(GetParameterGrid().Rows(m).Cells(2).Value) Then GetParameterGrid().Rows(m).Cells(2).Value = UiStrings.DefaultText()
+                    If InStr(dtgparmodel.Rows(m).Cells(1).Value.ToString, UiStrings.ComputerNameKey(), CompareMethod.Binary) > 0 Then
+                        If IsNothing(dtgparmodel.Rows(m).Cells(2).Value) Then dtgparmodel.Rows(m).Cells(2).Value = UiStrings.DefaultText()
 
                         ' Except for DeviceType 18, only the text after the last separator is kept as
                         ' the computer name.
                         If AppState.DeviceType <> 18 Then
-                            parts = Split(GetParameterGrid().Rows(m).Cells(2).Value.ToString, UiStrings.Separator())
-                            If UBound(parts) >= 0 Then GetParameterGrid().Rows(m).Cells(2).Value = parts(UBound(parts))
+                            parts = Split(dtgparmodel.Rows(m).Cells(2).Value.ToString, UiStrings.Separator())
+                            If UBound(parts) >= 0 Then dtgparmodel.Rows(m).Cells(2).Value = parts(UBound(parts))
 
                         End If
                     End If
@@ -77,12 +77,12 @@ Partial Public Class frmMain
 
                             If InStr(paramName, UiStrings.ChannelKey(), CompareMethod.Binary) > 0 Then
                                 ' Channel values below 50 are raised to 50.
-                                If Val(GetParameterGrid().Rows(m).Cells(2).Value) < 50 Then GetParameterGrid().Rows(m).Cells(2).Value = 50
+                                If Val(dtgparmodel.Rows(m).Cells(2).Value) < 50 Then dtgparmodel.Rows(m).Cells(2).Value = 50
                             End If
-                            Catalog.Groups(GroupIndex).Entries(n).Value = GetParameterGrid().Rows(m).Cells(2).Value
+                            Catalog.Groups(GroupIndex).Entries(n).Value = dtgparmodel.Rows(m).Cells(2).Value
                         Else
                             For Index = 0 To UBound(Catalog.Groups(GroupIndex).Entries(n).Options)
-                                If Trim(GetParameterGrid().Rows(m).Cells(2).Value) = Catalog.Groups(GroupIndex).Entries(n).Options(Index) Then
+                                If Trim(dtgparmodel.Rows(m).Cells(2).Value) = Catalog.Groups(GroupIndex).Entries(n).Options(Index) Then
                                     Catalog.Groups(GroupIndex).Entries(n).Value = Index : Exit For
                                 End If
                             Next
@@ -318,10 +318,10 @@ Exit_Func:
 
         MailSet(0) = False : MailSet(1) = False
 
-        GetTemplateGrid().EndEdit()
-        For m = 0 To GetTemplateGrid().RowCount - 1
+        dtgpartamodel.EndEdit()
+        For m = 0 To dtgpartamodel.RowCount - 1
             GroupIndex = -1
-            parts = Split(GetTemplateGrid().Rows(m).Cells(1).Value, UiStrings.Separator())
+            parts = Split(dtgpartamodel.Rows(m).Cells(1).Value, UiStrings.Separator())
             'parts(0) -> Templates에서 검색
             For n = 0 To TextHelper.TemplateLimit - 11
                 If parts(0).Trim = FormTemplates.Templates(n).Name Then GroupIndex = n 'Index Save
@@ -333,14 +333,14 @@ Exit_Func:
                 For k = 0 To UBound(FormTemplates.Templates(GroupIndex).Entries)
                     If paramName = FormTemplates.Templates(GroupIndex).Entries(k).Name Then
                         If IsNothing(FormTemplates.Templates(GroupIndex).Entries(k).Options) Then
-                            FormTemplates.Templates(GroupIndex).Entries(k).Value = GetTemplateGrid().Rows(m).Cells(2).Value
+                            FormTemplates.Templates(GroupIndex).Entries(k).Value = dtgpartamodel.Rows(m).Cells(2).Value
                             Exit For
                         End If
 
                         ' Every matching entry is applied, so the last match wins. AlarmIpUse
                         ' stores the entry text instead of its index.
                         For Index = 0 To UBound(FormTemplates.Templates(GroupIndex).Entries(k).Options)
-                            If Trim(GetTemplateGrid().Rows(m).Cells(2).Value) = FormTemplates.Templates(GroupIndex).Entries(k).Options(Index) Then
+                            If Trim(dtgpartamodel.Rows(m).Cells(2).Value) = FormTemplates.Templates(GroupIndex).Entries(k).Options(Index) Then
 
                                 FormTemplates.Templates(GroupIndex).Entries(k).Value = Index
                                 If FormTemplates.Templates(GroupIndex).Entries(k).Kind = UiStrings.AlarmIpUse() Then
@@ -438,8 +438,8 @@ Exit_Func:
     Private Sub RunValidation(ByVal o As System.Object, ByVal e As System.EventArgs)
         ReloadAllGrids(Nothing, Nothing)
         _validationFailures = 0
-        GetSystemGrid().ClearSelection() : GetParameterGrid().ClearSelection() : GetTemplateGrid().ClearSelection() : GetAlarmGrid().ClearSelection()
-        SqlGrid.ClearSelection() : CustomGrid.ClearSelection() : GetMqttGrid().ClearSelection() : GetSlGrid().ClearSelection() : GetUrlGrid().ClearSelection()
+        GetSystemGrid().ClearSelection() : dtgparmodel.ClearSelection() : dtgpartamodel.ClearSelection() : GetAlarmGrid().ClearSelection()
+        SqlGrid.ClearSelection() : CustomGrid.ClearSelection() : GetMqttGrid().ClearSelection() : dtgSetAdd.ClearSelection() : GetUrlGrid().ClearSelection()
         If ValidateAndCollect(0) = 0 Then
             If _validationFailures = 0 Then
                 ' Exactly one final message is shown. The identify and print-port warnings still
@@ -454,7 +454,7 @@ Exit_Func:
 
 
                 GetPlusButton().Enabled = True
-                get_AddMenuItem().Enabled = True
+                AddMenuItem.Enabled = True
             End If
         End If
 

@@ -61,8 +61,8 @@ Partial Public Class frmMain
                     groupState = Val(Catalog.Groups(kk).Entries(entryIndex).Value)
                     ' Group 0 never shows the off icon, whatever its state.
                     If (groupState = 0 Or groupState = 3) And kk > 0 Then
-                        dtgparmodel.Rows(rowIndex).Cells(0).Value = picStateOff.Image
-                    Else : dtgparmodel.Rows(rowIndex).Cells(0).Value = picStateOn.Image
+                        dtgparmodel.Rows(rowIndex).Cells(0).Value = imgTreeRight.Image
+                    Else : dtgparmodel.Rows(rowIndex).Cells(0).Value = imgTreeMinus.Image
                     End If
                 Else : dtgparmodel.Rows(rowIndex).Cells(0).Value = picStateNone.Image
                 End If
@@ -185,9 +185,9 @@ Partial Public Class frmMain
                     ' Unlike the parameter grid, only state 0 counts as off here, and group 0 can
                     ' show the off icon.
                     If groupState = 0 Then
-                        dtgpartamodel.Rows(rowIndex).Cells(0).Value = picStateOff.Image
+                        dtgpartamodel.Rows(rowIndex).Cells(0).Value = imgTreeRight.Image
                     Else
-                        dtgpartamodel.Rows(rowIndex).Cells(0).Value = picStateOn.Image
+                        dtgpartamodel.Rows(rowIndex).Cells(0).Value = imgTreeMinus.Image
                     End If
                 Else : dtgpartamodel.Rows(rowIndex).Cells(0).Value = picStateNone.Image
                 End If

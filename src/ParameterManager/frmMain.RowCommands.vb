@@ -89,68 +89,68 @@ Partial Public Class frmMain
     Private Sub DeleteSelectedRows(ByVal sender As Object, ByVal e As System.EventArgs) 'For removing single items
         Dim rowIndex As Integer
 
-        Call ResultGrid.ClearSelection()
+        Call InfoGrid.ClearSelection()
         ' Search hits are dropped on every call, even when no row ends up deleted.
         Core.AppState.SearchHits.Clear()
         ' Each visible panel has its own block. An Exit Sub in one block also skips all the blocks
         ' after it.
         If IoInPanel.Visible Then '_IOin_ item output
-            If IoInGrid.Rows.Count <= 0 Then Exit Sub
+            If dtgsvparam.Rows.Count <= 0 Then Exit Sub
             ' With a single row, that row is the target even when nothing is selected.
-            If IoInGrid.Rows.Count <= 1 Then
+            If dtgsvparam.Rows.Count <= 1 Then
                 rowIndex = 0
             Else
-                If IoInGrid.SelectedRows.Count < 1 Then
+                If dtgsvparam.SelectedRows.Count < 1 Then
                     Call MsgBox(Resources.UiStrings.NoRowSelectedMessage(), MsgBoxStyle.Exclamation, Resources.UiStrings.DeleteItemTitle())
                     Exit Sub
                 Else
-                    rowIndex = IoInGrid.SelectedRows.Item(0).Index
+                    rowIndex = dtgsvparam.SelectedRows.Item(0).Index
                 End If
             End If
-            If rowIndex < 0 Or rowIndex >= IoInGrid.Rows.Count Then Exit Sub
+            If rowIndex < 0 Or rowIndex >= dtgsvparam.Rows.Count Then Exit Sub
             ' The prompt shows the 1-based row number: index 2 is shown as 3.
             If MsgBox(Resources.UiStrings.DeleteRowPrefix() & rowIndex + 1 & Resources.UiStrings.DeleteRowSuffix(), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Resources.UiStrings.DeleteItemTitle()) <> MsgBoxResult.Yes Then Exit Sub
-            IoInGrid.Rows.RemoveAt(rowIndex)
+            dtgsvparam.Rows.RemoveAt(rowIndex)
             ' Shift the stored records down by one so that record i still belongs to grid row i.
             ' Example: 5 rows, row 1 deleted, grid now has 4 rows; the loop copies 2 to 1, 3 to 2
             ' and 4 to 3, and slot 4 gets Address 0.
-            If rowIndex <= IoInGrid.Rows.Count Then
-                For i As Integer = rowIndex To IoInGrid.Rows.Count - 1
+            If rowIndex <= dtgsvparam.Rows.Count Then
+                For i As Integer = rowIndex To dtgsvparam.Rows.Count - 1
                     Core.AppState.IoInRows(i) = Core.AppState.IoInRows(i + 1)
                 Next
-                Core.AppState.IoInRows(IoInGrid.Rows.Count).Address = 0
+                Core.AppState.IoInRows(dtgsvparam.Rows.Count).Address = 0
                 Call FillIndexedRows()
             End If
             ' Save and Add are enabled together, and only after a row was removed.
             SaveButton.Enabled = True
-            get_AddMenuItem.Enabled = SaveButton.Enabled
+            AddMenuItem.Enabled = SaveButton.Enabled
         End If
-        If UserOutputPanel.Visible Then '_user_ output combo
-            If UserOutputGrid.Rows.Count <= 0 Then Exit Sub
+        If DetailsPanel.Visible Then '_user_ output combo
+            If dtgSetAdd.Rows.Count <= 0 Then Exit Sub
             ' With at most one channel, that channel is removed without asking for a selection.
-            If UserOutputGrid.Rows.Count <= 2 Then
+            If dtgSetAdd.Rows.Count <= 2 Then
                 rowIndex = 0
             Else
-                If UserOutputGrid.SelectedRows.Count < 1 Then
+                If dtgSetAdd.SelectedRows.Count < 1 Then
                     Call MsgBox(Resources.UiStrings.SelectUserRowMessage(), MsgBoxStyle.Exclamation, Resources.UiStrings.UserOutputTitle())
                     Exit Sub
                 Else
-                    rowIndex = UserOutputGrid.SelectedRows.Item(0).Index
+                    rowIndex = dtgSetAdd.SelectedRows.Item(0).Index
                 End If
             End If
             ' User outputs use two grid rows per channel, and a channel starts on an even row. Row
             ' 5 becomes 4, which is channel 3.
             If rowIndex Mod 2 <> 0 Then rowIndex = rowIndex - 1 'Sometimes user clicks on Index cell instead of NumCh, fix it
-            If rowIndex < 0 Or rowIndex >= UserOutputGrid.Rows.Count Then Exit Sub
+            If rowIndex < 0 Or rowIndex >= dtgSetAdd.Rows.Count Then Exit Sub
             ' The channel number is rowIndex / 2 + 1. rowIndex is even here, so the division is
             ' exact.
             If MsgBox(Resources.UiStrings.DeleteChannelPrefix() & Format(rowIndex / 2 + 1, Resources.UiStrings.ChannelNumberFormat()) & Resources.UiStrings.DeleteChannelSuffix(), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Resources.UiStrings.UserOutputTitle()) <> MsgBoxResult.Yes Then Exit Sub
-            UserOutputGrid.Rows.RemoveAt(rowIndex)
+            dtgSetAdd.Rows.RemoveAt(rowIndex)
             ' The pair's second row now sits at the same index. The guard skips it when the
             ' removed row was the last one left.
-            If rowIndex < UserOutputGrid.Rows.Count Then UserOutputGrid.Rows.RemoveAt(rowIndex)
+            If rowIndex < dtgSetAdd.Rows.Count Then dtgSetAdd.Rows.RemoveAt(rowIndex)
             SaveButton.Enabled = True
-            get_AddMenuItem.Enabled = SaveButton.Enabled
+            AddMenuItem.Enabled = SaveButton.Enabled
         End If
         ' SQL, MQTT, custom and URL rows are removed from the grid only. No record array is
         ' shifted for them here.
@@ -170,7 +170,7 @@ Partial Public Class frmMain
             If MsgBox(Resources.UiStrings.DeleteRowPrefix() & rowIndex + 1 & Resources.UiStrings.DeleteRowSuffix(), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Resources.UiStrings.SqlTitle()) <> MsgBoxResult.Yes Then Exit Sub
             SqlGrid.Rows.RemoveAt(rowIndex)
             SaveButton.Enabled = True
-            get_AddMenuItem.Enabled = SaveButton.Enabled
+            AddMenuItem.Enabled = SaveButton.Enabled
         End If
         If UploadPanel.Visible And MqttPanel.Visible Then
             If GetMqttGrid.Rows.Count <= 0 Then Exit Sub
@@ -188,7 +188,7 @@ Partial Public Class frmMain
             If MsgBox(Resources.UiStrings.DeleteRowPrefix() & rowIndex + 1 & Resources.UiStrings.DeleteRowSuffix(), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Resources.UiStrings.MqttTitle()) <> MsgBoxResult.Yes Then Exit Sub
             GetMqttGrid.Rows.RemoveAt(rowIndex)
             SaveButton.Enabled = True
-            get_AddMenuItem.Enabled = SaveButton.Enabled
+            AddMenuItem.Enabled = SaveButton.Enabled
         End If
         If UploadPanel.Visible And CustomPanel.Visible Then
             If CustomGrid.Rows.Count <= 0 Then Exit Sub
@@ -206,7 +206,7 @@ Partial Public Class frmMain
             If MsgBox(Resources.UiStrings.DeleteRowPrefix() & rowIndex + 1 & Resources.UiStrings.DeleteRowSuffix(), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Resources.UiStrings.CustomTitle()) <> MsgBoxResult.Yes Then Exit Sub
             CustomGrid.Rows.RemoveAt(rowIndex)
             SaveButton.Enabled = True
-            get_AddMenuItem.Enabled = SaveButton.Enabled
+            AddMenuItem.Enabled = SaveButton.Enabled
         End If
         If UploadPanel.Visible And GetUrlPanel.Visible Then
             If GetUrlGrid.Rows.Count <= 0 Then Exit Sub
@@ -224,7 +224,7 @@ Partial Public Class frmMain
             If MsgBox(Resources.UiStrings.DeleteRowPrefix() & rowIndex + 1 & Resources.UiStrings.DeleteRowSuffix(), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Resources.UiStrings.UrlTitle()) <> MsgBoxResult.Yes Then Exit Sub
             GetUrlGrid.Rows.RemoveAt(rowIndex)
             SaveButton.Enabled = True
-            get_AddMenuItem.Enabled = SaveButton.Enabled
+            AddMenuItem.Enabled = SaveButton.Enabled
         End If
     End Sub
 
@@ -236,29 +236,29 @@ Partial Public Class frmMain
         Dim rowIndex As Integer
 
         ' Reload empties the result grid, while delete only clears its selection.
-        Call ResultGrid.Rows.Clear()
-        Call ResultGrid.ClearSelection()
+        Call InfoGrid.Rows.Clear()
+        Call InfoGrid.ClearSelection()
         Core.AppState.SearchHits.Clear()
         If IoInPanel.Visible Then '_IOin_ item output
             Dim paramRow As Core.AppState.ParamRow = Nothing
             ' Each row is validated and stored in order. The first negative result stops the whole
             ' reload, and rows stored before it keep their new values.
-            For rowIndex = 0 To IoInGrid.Rows.Count - 1
+            For rowIndex = 0 To dtgsvparam.Rows.Count - 1
                 If ValidateRowToRecord(rowIndex, paramRow) < 0 Then Exit Sub
                 Core.AppState.IoInRows(rowIndex) = paramRow
             Next
             SaveButton.Enabled = True
-            get_AddMenuItem.Enabled = True
+            AddMenuItem.Enabled = True
         End If
-        If UserOutputPanel.Visible Then '_user_ output combo
+        If DetailsPanel.Visible Then '_user_ output combo
             Dim rowData As Core.AppState.RowData = Nothing
-            For rowIndex = 0 To UserOutputGrid.Rows.Count - 1
+            For rowIndex = 0 To dtgSetAdd.Rows.Count - 1
                 If ValidateRow(rowIndex, rowData) < 0 Then Exit Sub
                 Core.AppState.ScanRows(rowIndex) = rowData
             Next
             SaveButton.Enabled = True
-            get_AddMenuItem.Enabled = True
-            Call UserOutputGrid.ClearSelection()
+            AddMenuItem.Enabled = True
+            Call dtgSetAdd.ClearSelection()
         End If
         If UploadPanel.Visible And SqlPanel.Visible Then
             ' The target's radio button is checked before its settings are saved. A nonzero result
@@ -274,7 +274,7 @@ Partial Public Class frmMain
             Next
             Call SqlGrid.ClearSelection()
             SaveButton.Enabled = True
-            get_AddMenuItem.Enabled = True
+            AddMenuItem.Enabled = True
             ' The tooltip is the prefix followed by the row count, e.g. 12 rows gives prefix & 12.
             SqlGrid.Columns(0).ToolTipText = Resources.UiStrings.RowCountTooltip() & SqlGrid.RowCount
         End If
@@ -288,7 +288,7 @@ Partial Public Class frmMain
             Next
             Call GetMqttGrid.ClearSelection()
             SaveButton.Enabled = True
-            get_AddMenuItem.Enabled = True
+            AddMenuItem.Enabled = True
             GetMqttGrid.Columns(0).ToolTipText = Resources.UiStrings.RowCountTooltip() & GetMqttGrid.RowCount
         End If
         If UploadPanel.Visible And CustomPanel.Visible Then
@@ -301,7 +301,7 @@ Partial Public Class frmMain
             Next
             Call CustomGrid.ClearSelection()
             SaveButton.Enabled = True
-            get_AddMenuItem.Enabled = True
+            AddMenuItem.Enabled = True
             CustomGrid.Columns(0).ToolTipText = Resources.UiStrings.RowCountTooltip() & CustomGrid.RowCount
         End If
         If UploadPanel.Visible And GetUrlPanel.Visible Then
@@ -314,7 +314,7 @@ Partial Public Class frmMain
             Next
             Call GetUrlGrid.ClearSelection()
             SaveButton.Enabled = True
-            get_AddMenuItem.Enabled = True
+            AddMenuItem.Enabled = True
             GetUrlGrid.Columns(0).ToolTipText = Resources.UiStrings.RowCountTooltip() & GetUrlGrid.RowCount
         End If
 
@@ -403,41 +403,41 @@ Partial Public Class frmMain
         Core.AppState.SearchHits.Clear()
 
         If IoInPanel.Visible Then '_IOin_ item output
-            If IoInGrid.RowCount <= 0 Then Exit Sub
+            If dtgsvparam.RowCount <= 0 Then Exit Sub
             ' Same Yes/No/Cancel dialog as in DeleteRowsByKey; only Yes clears.
             If MsgBox(Resources.UiStrings.ClearAllMessage(), MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Question, Resources.UiStrings.ConfirmTitle()) <> MsgBoxResult.Yes Then Exit Sub
-            IoInGrid.Rows.Clear()
+            dtgsvparam.Rows.Clear()
             ' Array.Clear resets every slot to its default, not just the rows that were shown in
             ' the grid.
-            Call Array.Clear(Core.AppState.IoInRows, 0, Core.AppState.IoInRows.Length) : SaveButton.Enabled = True : get_AddMenuItem.Enabled = True
+            Call Array.Clear(Core.AppState.IoInRows, 0, Core.AppState.IoInRows.Length) : SaveButton.Enabled = True : AddMenuItem.Enabled = True
         End If
-        If UserOutputPanel.Visible Then '_user_ output combo
-            If UserOutputGrid.RowCount <= 0 Then Exit Sub
+        If DetailsPanel.Visible Then '_user_ output combo
+            If dtgSetAdd.RowCount <= 0 Then Exit Sub
             If MsgBox(Resources.UiStrings.ClearAllMessage(), MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Question, Resources.UiStrings.ConfirmTitle()) <> MsgBoxResult.Yes Then Exit Sub
-            UserOutputGrid.Rows.Clear()
-            Call Array.Clear(Core.AppState.ScanRows, 0, Core.AppState.ScanRows.Length) : SaveButton.Enabled = True : get_AddMenuItem.Enabled = True
+            dtgSetAdd.Rows.Clear()
+            Call Array.Clear(Core.AppState.ScanRows, 0, Core.AppState.ScanRows.Length) : SaveButton.Enabled = True : AddMenuItem.Enabled = True
         End If
         If UploadPanel.Visible And SqlPanel.Visible Then
             If SqlGrid.RowCount <= 0 Then Exit Sub
             If MsgBox(Resources.UiStrings.ClearAllMessage(), MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Question, Resources.UiStrings.ConfirmTitle()) <> MsgBoxResult.Yes Then Exit Sub
             ' PLCAddr is shared by all upload grids, so clearing any one of them empties the
             ' stored records for all of them.
-            SqlGrid.Rows.Clear() : Call Array.Clear(Core.AppState.PLCAddr, 0, Core.AppState.PLCAddr.Length) : SaveButton.Enabled = True : get_AddMenuItem.Enabled = True
+            SqlGrid.Rows.Clear() : Call Array.Clear(Core.AppState.PLCAddr, 0, Core.AppState.PLCAddr.Length) : SaveButton.Enabled = True : AddMenuItem.Enabled = True
         End If
         If UploadPanel.Visible And MqttPanel.Visible Then
             If GetMqttGrid.RowCount <= 0 Then Exit Sub
             If MsgBox(Resources.UiStrings.ClearAllMessage(), MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Question, Resources.UiStrings.ConfirmTitle()) <> MsgBoxResult.Yes Then Exit Sub
-            GetMqttGrid.Rows.Clear() : Call Array.Clear(Core.AppState.PLCAddr, 0, Core.AppState.PLCAddr.Length) : SaveButton.Enabled = True : get_AddMenuItem.Enabled = True
+            GetMqttGrid.Rows.Clear() : Call Array.Clear(Core.AppState.PLCAddr, 0, Core.AppState.PLCAddr.Length) : SaveButton.Enabled = True : AddMenuItem.Enabled = True
         End If
         If UploadPanel.Visible And CustomPanel.Visible Then
             If CustomGrid.RowCount <= 0 Then Exit Sub
             If MsgBox(Resources.UiStrings.ClearAllMessage(), MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Question, Resources.UiStrings.ConfirmTitle()) <> MsgBoxResult.Yes Then Exit Sub
-            CustomGrid.Rows.Clear() : Call Array.Clear(Core.AppState.PLCAddr, 0, Core.AppState.PLCAddr.Length) : SaveButton.Enabled = True : get_AddMenuItem.Enabled = True
+            CustomGrid.Rows.Clear() : Call Array.Clear(Core.AppState.PLCAddr, 0, Core.AppState.PLCAddr.Length) : SaveButton.Enabled = True : AddMenuItem.Enabled = True
         End If
         If UploadPanel.Visible And GetUrlPanel.Visible Then
             If GetUrlGrid.RowCount <= 0 Then Exit Sub
             ' On this single-line If, everything after Then runs only when Yes is chosen.
-            If MsgBox(Resources.UiStrings.ClearAllMessage(), MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Question, Resources.UiStrings.ConfirmTitle()) = MsgBoxResult.Yes Then GetUrlGrid.Rows.Clear() : Call Array.Clear(Core.AppState.PLCAddr, 0, Core.AppState.PLCAddr.Length) : SaveButton.Enabled = True : get_AddMenuItem.Enabled = True
+            If MsgBox(Resources.UiStrings.ClearAllMessage(), MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Question, Resources.UiStrings.ConfirmTitle()) = MsgBoxResult.Yes Then GetUrlGrid.Rows.Clear() : Call Array.Clear(Core.AppState.PLCAddr, 0, Core.AppState.PLCAddr.Length) : SaveButton.Enabled = True : AddMenuItem.Enabled = True
         End If
     End Sub
 

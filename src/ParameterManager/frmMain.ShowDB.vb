@@ -16,17 +16,17 @@ Partial Public Class frmMain
     Sub SqlShowDB()
         ' The column shows only when DeviceType is listed in _visibleColumnIds, and never when DeviceType is 12,
         ' even if 12 is listed.
-        GetActiveDirGrid().Columns.Item(3).Visible = (Array.IndexOf(_visibleColumnIds, DeviceType) >= 0) And (Not (DeviceType = 12))
+        SqlGrid.Columns.Item(3).Visible = (Array.IndexOf(_visibleColumnIds, DeviceType) >= 0) And (Not (DeviceType = 12))
         ' Column 10 is hidden only when AgencyView is 1.
-        GetActiveDirGrid().Columns.Item(10).Visible = (Not (AgencyView = 1))
+        SqlGrid.Columns.Item(10).Visible = (Not (AgencyView = 1))
         ' Header and tooltip are set even when the column stays hidden, so they are already
         ' correct once it becomes visible.
         If GetAddressColumn(DeviceType).visible = 0 Then
-            GetActiveDirGrid().Columns.Item(3).HeaderCell.Value = GetAddressColumn(DeviceType).HeadingCol
-            GetActiveDirGrid().Columns.Item(3).ToolTipText = GetAddressColumn(DeviceType).ToolTip
+            SqlGrid.Columns.Item(3).HeaderCell.Value = GetAddressColumn(DeviceType).HeadingCol
+            SqlGrid.Columns.Item(3).ToolTipText = GetAddressColumn(DeviceType).ToolTip
         Else
-            GetActiveDirGrid().Columns.Item(3).HeaderCell.Value = GetAddressColumn(DeviceType).HeadingDis
-            GetActiveDirGrid().Columns.Item(3).ToolTipText = GetAddressColumn(DeviceType).Tip
+            SqlGrid.Columns.Item(3).HeaderCell.Value = GetAddressColumn(DeviceType).HeadingDis
+            SqlGrid.Columns.Item(3).ToolTipText = GetAddressColumn(DeviceType).Tip
         End If
     End Sub
 
@@ -42,13 +42,13 @@ Partial Public Class frmMain
     End Sub
 
     Sub SmbShowDB()
-        GetSmbGrid().Columns.Item(3).Visible = (Array.IndexOf(_visibleColumnIds, DeviceType) >= 0) And (Not (DeviceType = 12))
+        CustomGrid.Columns.Item(3).Visible = (Array.IndexOf(_visibleColumnIds, DeviceType) >= 0) And (Not (DeviceType = 12))
         If GetAddressColumn(DeviceType).visible = 0 Then
-            GetSmbGrid().Columns.Item(3).HeaderCell.Value = GetAddressColumn(DeviceType).HeadingCol
-            GetSmbGrid().Columns.Item(3).ToolTipText = GetAddressColumn(DeviceType).ToolTip
+            CustomGrid.Columns.Item(3).HeaderCell.Value = GetAddressColumn(DeviceType).HeadingCol
+            CustomGrid.Columns.Item(3).ToolTipText = GetAddressColumn(DeviceType).ToolTip
         Else
-            GetSmbGrid().Columns.Item(3).HeaderCell.Value = GetAddressColumn(DeviceType).HeadingDis
-            GetSmbGrid().Columns.Item(3).ToolTipText = GetAddressColumn(DeviceType).Tip
+            CustomGrid.Columns.Item(3).HeaderCell.Value = GetAddressColumn(DeviceType).HeadingDis
+            CustomGrid.Columns.Item(3).ToolTipText = GetAddressColumn(DeviceType).Tip
         End If
     End Sub
 

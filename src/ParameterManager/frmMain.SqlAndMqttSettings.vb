@@ -439,7 +439,7 @@ Partial Public Class frmMain
                 targetFolder = UiStrings.UploadFolderDefault()
             End If
 
-            FtpFileGrid.Rows.Clear()
+            InfoGrid.Rows.Clear()
             result = FileFtpToBox(AppState.LastFilePath, targetFolder, UiStrings.EmptyText(), False)
             ' Only an exact ResultOk counts as success; any other text is shown as the failure
             ' detail.

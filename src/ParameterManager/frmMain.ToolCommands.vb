@@ -24,7 +24,7 @@ Partial Public Class frmMain
          If (LoadFileDialog.ShowDialog() <> DialogResult.OK) Then Return
       Catch ex As Exception
          Console.WriteLine(UiStrings.TagFileDialogErrorFormat, ex.Message)
-         TagRows.Rows.Clear()
+         InfoGrid.Rows.Clear()
          ' A failure while preparing or showing the dialog clears the tag grid and logs the
          ' message. AddInfor gets 2 for failures and 0 for success throughout this form.
          AddInfor(2, 0, UiStrings.TagFileOpenErrorPrefix & ex.Message)
@@ -33,7 +33,7 @@ Partial Public Class frmMain
       ' LoadTagFile reads from PRJ_Path, so it must be set first. It is also offered as the
       ' initial directory next time.
       AppState.PRJ_Path = LoadFileDialog.FileName
-      TagRows.Rows.Clear()
+      InfoGrid.Rows.Clear()
       Dim r As Integer = LoadTagFile()
       If (r = -1) Then
          AddInfor(2, 0, UiStrings.TagFileReadErrorMessage)
@@ -166,7 +166,7 @@ Partial Public Class frmMain
 nexti:
          Next i
       End If
-      TagRows.Rows.Clear()
+      InfoGrid.Rows.Clear()
       If (AppState.TagList.Count <= 0) Then
          Return -4
       Else

@@ -17,7 +17,7 @@ Partial Public Class frmMain
         Dim rowResult As Int16 = 0
         SqlShowDB()
 
-        SQL_grd.Rows.Clear()
+        SqlGrid.Rows.Clear()
         ' The database view is cleared and shown first, so for any ModbusType other than 1 the
         ' grid is left empty.
         If AppState.ModbusType <> 1 Then Return 0
@@ -31,14 +31,14 @@ Partial Public Class frmMain
                 Exit For
             End If
 
-            If I >= SQL_grd.Rows.Count Then
-                SQL_grd.Rows.Add()
+            If I >= SqlGrid.Rows.Count Then
+                SqlGrid.Rows.Add()
             End If
 
-            SQL_grd.Rows(I).DefaultCellStyle.BackColor = Color.White
+            SqlGrid.Rows(I).DefaultCellStyle.BackColor = Color.White
 
             '*********************************************************************************************
-            SQL_grd.Rows(I).Cells(0).Value = Format(I + 1, UiStrings.Msg_StringFmt)
+            SqlGrid.Rows(I).Cells(0).Value = Format(I + 1, UiStrings.Msg_StringFmt)
 
             'Cell's Comobox
             Dim modeCell As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
@@ -77,9 +77,9 @@ Partial Public Class frmMain
                         .Value = .Items(0)
                 End Select
             End With
-            SQL_grd.Rows(I).Cells(1) = modeCell
+            SqlGrid.Rows(I).Cells(1) = modeCell
 
-            rowResult = FillParameterRow(SQL_grd, 1, I, 2)
+            rowResult = FillParameterRow(SqlGrid, 1, I, 2)
 
             'criNum selectindex to ComboNum
             If AppState.PLCAddr(I).AddrType = 6 And SqlStrModeComboBox.Tag < 0 Then
@@ -88,8 +88,8 @@ Partial Public Class frmMain
                 SqlStrModeComboBox.Tag = SqlStrModeComboBox.SelectedIndex
             End If
 
-            SQL_grd.Rows(I).Cells(6).Value = AppState.PLCAddr(I).Src_Addr
-            SQL_grd.Rows(I).Cells(7).Value = Replace(AppState.PLCAddr(I).Name, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
+            SqlGrid.Rows(I).Cells(6).Value = AppState.PLCAddr(I).Src_Addr
+            SqlGrid.Rows(I).Cells(7).Value = Replace(AppState.PLCAddr(I).Name, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
 
             Dim statusCell As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
             With statusCell
@@ -99,23 +99,23 @@ Partial Public Class frmMain
                 .Items.AddRange(AppState.statusstr)
                 .Value = AppState.StatusTostr(AppState.PLCAddr(I).Enable)
             End With
-            SQL_grd.Rows(I).Cells(8) = statusCell
+            SqlGrid.Rows(I).Cells(8) = statusCell
 
             ' Addresses from &H800 (2048) up are shown less that offset, e.g. 2100 shows as 52.
             ' Lower addresses show LocalAddr instead. Column 10 always shows LocalAddr.
             If AppState.PLCAddr(I).Addr < 2048 Then
-                SQL_grd.Rows(I).Cells(9).Value = AppState.PLCAddr(I).LocalAddr
-                SQL_grd.Rows(I).Cells(10).Value = AppState.PLCAddr(I).LocalAddr
+                SqlGrid.Rows(I).Cells(9).Value = AppState.PLCAddr(I).LocalAddr
+                SqlGrid.Rows(I).Cells(10).Value = AppState.PLCAddr(I).LocalAddr
             Else
-                SQL_grd.Rows(I).Cells(9).Value = AppState.PLCAddr(I).Addr - &H800
-                SQL_grd.Rows(I).Cells(10).Value = AppState.PLCAddr(I).LocalAddr
+                SqlGrid.Rows(I).Cells(9).Value = AppState.PLCAddr(I).Addr - &H800
+                SqlGrid.Rows(I).Cells(10).Value = AppState.PLCAddr(I).LocalAddr
             End If
-            SQL_grd.Rows(I).Cells(11).Value = AppState.PLCAddr(I).Enabled
-            SQL_grd.Rows(I).Cells(12).Value = FormatRecordText(AppState.PLCAddr(I), SqlStrModeComboBox.Tag)
+            SqlGrid.Rows(I).Cells(11).Value = AppState.PLCAddr(I).Enabled
+            SqlGrid.Rows(I).Cells(12).Value = FormatRecordText(AppState.PLCAddr(I), SqlStrModeComboBox.Tag)
 
         Next
 
-        SQL_grd.Columns(0).ToolTipText = UiStrings.Msg_NumberOfItem & CStr(SQL_grd.RowCount)
+        SqlGrid.Columns(0).ToolTipText = UiStrings.Msg_NumberOfItem & CStr(SqlGrid.RowCount)
 
         Return rowResult
     End Function
@@ -130,7 +130,7 @@ Partial Public Class frmMain
         End Select
 
         MqttPortBox.Text = AppState.MqttConfig.Port.ToString
-        MQTT_txt_sub.Text = Replace(AppState.MqttConfig.ClientId, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
+        mqttClientIdBox.Text = Replace(AppState.MqttConfig.ClientId, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
         MqttUserNameBox.Text = Replace(AppState.MqttConfig.UserName, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
         MqttPasswordBox.Text = Replace(AppState.MqttConfig.Password, UiStrings.Msg_BlankFlg, UiStrings.Msg_BlankReplace)
         ' Qos outside 0 to 2 leaves the first entry selected.
@@ -142,7 +142,7 @@ Partial Public Class frmMain
         MqttRetainComboBox.SelectedIndex = 0
         ' Any nonzero Retain shows as the second entry.
         If AppState.MqttConfig.Retain <> 0 Then MqttRetainComboBox.SelectedIndex = 1
-        MQTT_txt_timeout.Text = CStr(AppState.MqttConfig.KeepAlive)
+        MqttKeepAliveBox.Text = CStr(AppState.MqttConfig.KeepAlive)
         MqttPingBrokerCheckBox.Checked = AppState.MqttConfig.PingBroker > 0
         MqttClearSessionComboBox.SelectedIndex = 0
         Select Case AppState.MqttConfig.ClearSession
@@ -312,7 +312,7 @@ Partial Public Class frmMain
         Dim rowResult As Int16 = 0
         SmbShowDB()
 
-        SMB_grd.Rows.Clear()
+        CustomGrid.Rows.Clear()
         If AppState.ModbusType <> 1 Then Return 0
 
         For I = 0 To AppState.AnalogEntryCount - 1
@@ -322,14 +322,14 @@ Partial Public Class frmMain
                 Exit For
             End If
 
-            If I >= SMB_grd.Rows.Count Then
-                SMB_grd.Rows.Add()
+            If I >= CustomGrid.Rows.Count Then
+                CustomGrid.Rows.Add()
             End If
 
-            SMB_grd.Rows(I).DefaultCellStyle.BackColor = Color.White
+            CustomGrid.Rows(I).DefaultCellStyle.BackColor = Color.White
 
             '*********************************************************************************************
-            SMB_grd.Rows(I).Cells(0).Value = Format(I + 1, UiStrings.Msg_StringFmt)
+            CustomGrid.Rows(I).Cells(0).Value = Format(I + 1, UiStrings.Msg_StringFmt)
 
             'Cell's Comobox
             Dim modeCell As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
@@ -358,9 +358,9 @@ Partial Public Class frmMain
                         .Value = .Items(0)
                 End Select
             End With
-            SMB_grd.Rows(I).Cells(1) = modeCell
+            CustomGrid.Rows(I).Cells(1) = modeCell
 
-            rowResult = FillParameterRow(SMB_grd, 3, I, 2)
+            rowResult = FillParameterRow(CustomGrid, 3, I, 2)
 
             Dim dataTypeCell As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
             With dataTypeCell
@@ -373,9 +373,9 @@ Partial Public Class frmMain
                 .Items.AddRange(AppState.OptionNames)
                 .Value = AppState.OptionNames(Val(AppState.PLCAddr(I).Src_Addr))
             End With
-            SMB_grd.Rows(I).Cells(6) = dataTypeCell
+            CustomGrid.Rows(I).Cells(6) = dataTypeCell
 
-            SMB_grd.Rows(I).Cells(7).Value = AppState.PLCAddr(I).Name
+            CustomGrid.Rows(I).Cells(7).Value = AppState.PLCAddr(I).Name
 
             Dim statusCell As DataGridViewComboBoxCell = New DataGridViewComboBoxCell()
             With statusCell
@@ -385,21 +385,21 @@ Partial Public Class frmMain
                 .Items.AddRange(AppState.statusstr)
                 .Value = AppState.StatusTostr(AppState.PLCAddr(I).Enable)
             End With
-            SMB_grd.Rows(I).Cells(8) = statusCell
+            CustomGrid.Rows(I).Cells(8) = statusCell
 
             If AppState.PLCAddr(I).Addr < 2048 Then
-                SMB_grd.Rows(I).Cells(9).Value = AppState.PLCAddr(I).LocalAddr
+                CustomGrid.Rows(I).Cells(9).Value = AppState.PLCAddr(I).LocalAddr
             Else
-                SMB_grd.Rows(I).Cells(9).Value = AppState.PLCAddr(I).Addr - &H800
+                CustomGrid.Rows(I).Cells(9).Value = AppState.PLCAddr(I).Addr - &H800
             End If
-            SMB_grd.Rows(I).Cells(10).Value = AppState.PLCAddr(I).Enabled
+            CustomGrid.Rows(I).Cells(10).Value = AppState.PLCAddr(I).Enabled
             ' This grid always formats with a fixed data-acquisition text instead of a string-mode
             ' box Tag.
-            SMB_grd.Rows(I).Cells(11).Value = FormatRecordText(AppState.PLCAddr(I), UiStrings.Msg_SAE_DataAcq)
+            CustomGrid.Rows(I).Cells(11).Value = FormatRecordText(AppState.PLCAddr(I), UiStrings.Msg_SAE_DataAcq)
 
         Next
 
-        SMB_grd.Columns(0).ToolTipText = UiStrings.Msg_NumberOfItem & CStr(SMB_grd.RowCount)
+        CustomGrid.Columns(0).ToolTipText = UiStrings.Msg_NumberOfItem & CStr(CustomGrid.RowCount)
 
         Return rowResult
     End Function
@@ -410,22 +410,22 @@ Partial Public Class frmMain
         ' gets the other header.
         Select Case SmbModeComboBox.SelectedIndex
             Case 4
-                SMB_grd.Columns(6).Visible = False
+                CustomGrid.Columns(6).Visible = False
                 SendExByteCheckBox.Enabled = False
                 SendExWordCheckBox.Enabled = False
                 ReadExByteCheckBox.Enabled = False
                 ReadExWordCheckBox.Enabled = False
-                SMB_grd.Columns(7).HeaderText = TextHelper.Localize(UiStrings.Msg_SmbAltHeaderKey, UiStrings.Msg_SmbAltHeader)
-                SMB_grd.Columns(7).ToolTipText = TextHelper.Localize(UiStrings.Msg_SmbAltTipKey, UiStrings.Msg_SmbAltTip)
+                CustomGrid.Columns(7).HeaderText = TextHelper.Localize(UiStrings.Msg_SmbAltHeaderKey, UiStrings.Msg_SmbAltHeader)
+                CustomGrid.Columns(7).ToolTipText = TextHelper.Localize(UiStrings.Msg_SmbAltTipKey, UiStrings.Msg_SmbAltTip)
 
             Case Else
-                SMB_grd.Columns(6).Visible = True
+                CustomGrid.Columns(6).Visible = True
                 SendExByteCheckBox.Enabled = True
                 SendExWordCheckBox.Enabled = True
                 ReadExByteCheckBox.Enabled = True
                 ReadExWordCheckBox.Enabled = True
-                SMB_grd.Columns(7).HeaderText = TextHelper.Localize(UiStrings.Msg_SmbNameHeaderKey, UiStrings.Msg_SmbNameHeader)
-                SMB_grd.Columns(7).ToolTipText = TextHelper.Localize(UiStrings.Msg_SmbNameTipKey, UiStrings.Msg_SmbNameTip)
+                CustomGrid.Columns(7).HeaderText = TextHelper.Localize(UiStrings.Msg_SmbNameHeaderKey, UiStrings.Msg_SmbNameHeader)
+                CustomGrid.Columns(7).ToolTipText = TextHelper.Localize(UiStrings.Msg_SmbNameTipKey, UiStrings.Msg_SmbNameTip)
 
         End Select
         ' The panel is enabled only for indexes 0 to 2, i.e. Modes 2, 5 and 7. With no selection

@@ -55,7 +55,7 @@ Partial Public Class frmMain
 
                 ' The grid is cleared before the transfer, so it stays empty if the transfer
                 ' fails.
-                GetImportGrid().Rows.Clear()
+                InfoGrid.Rows.Clear()
 
                 Dim rtn As String = FileFtpToBox(AppState.UploadFilePath, targetFolder, UiStrings.EmptyText, False)
                 If rtn = UiStrings.SuccessResult Then
@@ -118,7 +118,7 @@ Partial Public Class frmMain
                     targetFolder = UiStrings.ImportFolderC
                 End If
 
-                GetImportGrid().Rows.Clear()
+                InfoGrid.Rows.Clear()
 
                 Dim rtn As String = FileFtpToBox(AppState.UploadFilePath, targetFolder, UiStrings.EmptyText, False)
                 If rtn = UiStrings.SuccessResult Then
