@@ -179,7 +179,7 @@ Public Class UploadTargetTests
             (Targets(1), {(CType(f.mqttBrokerComboBox, Control), "broker.local"), (f.mqttUserNameBox, "u"), (f.mqttPasswordBox, "p"), (f.mqttClientIdBox, "c")},
              {New Object() {Nothing, AppState.ItemTypeNames(2), "temp", "key1", "Word", "", "7", "Word", AppState.statusstr(1), "3", True, ""},
               New Object() {Nothing, AppState.ItemTypeNames(7), "hum", "key2", "Float", "", "8", "Float", AppState.statusstr(0), "4", False, ""}}, "LoadPrimaryDetails"),
-            (Targets(2), {(CType(f.txt_UrlType, Control), "10.0.0.5")},
+            (Targets(2), {(CType(f.smbListBox, Control), "10.0.0.5")},
              {New Object() {Nothing, AppState.DetailTypeNames(0), "Word", "", "7", "Word", AppState.OptionNames(2), "temp", AppState.statusstr(1), "3", True, ""},
               New Object() {Nothing, AppState.DetailTypeNames(1), "Byte", "", "8", "Byte", AppState.OptionNames(0), "hum", AppState.statusstr(1), "4", False, ""}}, "LoadGeneralDetails"),
             (Targets(3), {(CType(f.urlAddrNameComboBox, Control), "http://box/in")},

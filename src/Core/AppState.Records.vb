@@ -80,10 +80,10 @@ Partial Module AppState
         Public LowValue As Integer
         Public Comment As String
         ''' <summary>Start offset of the pair in the scan buffer.</summary>
-        Public sUseSeq As Integer
+        Public BufferOffset As Integer
         ''' <summary>0 not paired, 1 paired, 2 grouped into a buffer.</summary>
-        Public sBack As Integer
-        Public sbuf_n As Integer
+        Public PairState As Integer
+        Public BufferNumber As Integer
     End Structure
 
     ''' <summary>A channel (device driver) type of the box.</summary>

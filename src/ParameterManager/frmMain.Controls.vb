@@ -35,9 +35,9 @@ Partial Public Class frmMain
     Friend WithEvents MqttKeepAliveBox As TextBox
     Friend WithEvents CustomPanel As Panel
     Friend WithEvents CustomGrid As DataGridView
-    Friend WithEvents txt_UrlType As TextBox
-    Friend WithEvents txt_UrlHostname As TextBox
-    Friend WithEvents txt_Urldomain As TextBox
+    Friend WithEvents smbListBox As TextBox
+    Friend WithEvents smbDefaultValueBox As TextBox
+    Friend WithEvents smbUnitBox As TextBox
     Friend WithEvents errLogCheckBox As CheckBox
     Friend WithEvents lowerPanel As Panel
     Friend WithEvents InfoGrid As DataGridView
@@ -164,13 +164,13 @@ Partial Public Class frmMain
         Return errLogCheckBox
     End Function
     Private Function GetListTextBox() As TextBox
-        Return txt_UrlType
+        Return smbListBox
     End Function
     Private Function GetDefaultValueBox() As TextBox
-        Return txt_UrlHostname
+        Return smbDefaultValueBox
     End Function
     Private Function GetUnitTextBox() As TextBox
-        Return txt_Urldomain
+        Return smbUnitBox
     End Function
     Private Function GetSmbPeriodBox() As TextBox
         Return smbPeriodBox

@@ -266,51 +266,51 @@ Partial Public Class frmMain
                 blockEndText = CStr(rowData.BlockEnd)
                 rowData.BlockEnd = blockEndText
             End If
-            ' sBack = 0 marks the row as not yet paired.
-            rowData.sBack = 0
+            ' PairState = 0 marks the row as not yet paired.
+            rowData.PairState = 0
             AppState.ScanRows(i) = rowData
             storedCount += 1
         Next
         ' With no valid rows, pairing and grouping are skipped.
         If (storedCount < 1) Then Return 0
 
-        ' Rows are taken in pairs (i, i + 1), and both rows of a pair share one sUseSeq. The bound
+        ' Rows are taken in pairs (i, i + 1), and both rows of a pair share one BufferOffset. The bound
         ' is the grid row count, not storedCount, so ScanRows must hold index i + 1 for every even i
         ' below that count.
         For i = 0 To dtgSetAdd.Rows.Count - 1 Step 2
-            If AppState.ScanRows(i).sBack = 1 Then Continue For
+            If AppState.ScanRows(i).PairState = 1 Then Continue For
             If i = 0 Then
-                AppState.ScanRows(i).sUseSeq = 0
-                AppState.ScanRows(i + 1).sUseSeq = 0
+                AppState.ScanRows(i).BufferOffset = 0
+                AppState.ScanRows(i + 1).BufferOffset = 0
             Else
                 ' Each pair starts where the previous pair started plus the whole part of that
                 ' pair's first delay, rounded up to a multiple of 4. For example, a previous start
                 ' of 8 and a delay of 6.7 give 8 + 6 = 14, which rounds up to 16.
-                AppState.ScanRows(i).sUseSeq = AppState.ScanRows(i - 2).sUseSeq + Fix(Val(AppState.ScanRows(i - 2).Channel))
-                Dim d = AppState.ScanRows(i).sUseSeq Mod 4
-                If d <> 0 Then AppState.ScanRows(i).sUseSeq += (4 - d)
-                AppState.ScanRows(i + 1).sUseSeq = AppState.ScanRows(i).sUseSeq
+                AppState.ScanRows(i).BufferOffset = AppState.ScanRows(i - 2).BufferOffset + Fix(Val(AppState.ScanRows(i - 2).Channel))
+                Dim d = AppState.ScanRows(i).BufferOffset Mod 4
+                If d <> 0 Then AppState.ScanRows(i).BufferOffset += (4 - d)
+                AppState.ScanRows(i + 1).BufferOffset = AppState.ScanRows(i).BufferOffset
             End If
-            AppState.ScanRows(i).sBack = 1
-            AppState.ScanRows(i + 1).sBack = 1
+            AppState.ScanRows(i).PairState = 1
+            AppState.ScanRows(i + 1).PairState = 1
         Next
         ' This pass gives buffer numbers starting from 1. Rows with the same TypeIndex share a number
         ' when TypeIndex is 10 or more, or when Number, EntryAddress and EntryType all match. For example, two
-        ' label-12 rows with different Number still share one number. sBack = 2 marks a row as
+        ' label-12 rows with different Number still share one number. PairState = 2 marks a row as
         ' grouped, and the inner loop also marks row i itself.
         For i = 0 To storedCount - 1
-            If AppState.ScanRows(i).sBack = 2 Then Continue For
+            If AppState.ScanRows(i).PairState = 2 Then Continue For
             bufferNumber += 1
-            AppState.ScanRows(i).sbuf_n = bufferNumber
+            AppState.ScanRows(i).BufferNumber = bufferNumber
             For j = 0 To storedCount - 1
-                If AppState.ScanRows(j).sBack = 2 Then Continue For
+                If AppState.ScanRows(j).PairState = 2 Then Continue For
                 If (AppState.ScanRows(j).TypeIndex <> AppState.ScanRows(i).TypeIndex) Then Continue For
                 If (AppState.ScanRows(i).TypeIndex >= 10 OrElse
                     (AppState.ScanRows(j).Number = AppState.ScanRows(i).Number AndAlso
                     AppState.ScanRows(j).EntryAddress = AppState.ScanRows(i).EntryAddress AndAlso
                     AppState.ScanRows(j).EntryType = AppState.ScanRows(i).EntryType)) Then
-                    AppState.ScanRows(j).sbuf_n = AppState.ScanRows(i).sbuf_n
-                    AppState.ScanRows(j).sBack = 2
+                    AppState.ScanRows(j).BufferNumber = AppState.ScanRows(i).BufferNumber
+                    AppState.ScanRows(j).PairState = 2
                 End If
             Next
         Next

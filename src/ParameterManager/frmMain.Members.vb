@@ -153,7 +153,7 @@ Partial Public Class frmMain
         With AppState.ScanRows(i)
             Return String.Join(UiStrings.clsValueSplit, New Object() {.OffsetFlag, .Number, .TypeIndex, .NameIndex,
                 .SubTypeIndex, .Channel, .ParamIndex, .BlockStart, .BlockEnd, .Offset, .OffsetLength, .EntryAddress,
-                .EntryType, .DisplayFlag, .HighValue, .LowValue, .sUseSeq, .sbuf_n, .Comment})
+                .EntryType, .DisplayFlag, .HighValue, .LowValue, .BufferOffset, .BufferNumber, .Comment})
         End With
     End Function
 

@@ -270,9 +270,9 @@ Partial Public Class frmMain
 
     'SMB
     Private Function LoadGeneralDetails() As Integer
-        txt_UrlType.Text = AppState.SmbConfig.ListText
-        txt_UrlHostname.Text = AppState.SmbConfig.DefaultValue.ToString
-        txt_Urldomain.Text = AppState.SmbConfig.UnitText
+        smbListBox.Text = AppState.SmbConfig.ListText
+        smbDefaultValueBox.Text = AppState.SmbConfig.DefaultValue.ToString
+        smbUnitBox.Text = AppState.SmbConfig.UnitText
         SmbPeriodBox.Text = AppState.SmbConfig.Period.ToString
         ' Only a stored value of exactly 1 checks these boxes. Any other value leaves them
         ' unchecked.
