@@ -30,7 +30,7 @@ Partial Module AppState
     Public SaveAsRequested As Boolean
     ''' <summary>0 plain, 1 with relations and sequences, 2 with a scan list.</summary>
     Public FileType As Integer = 2
-    Public PRO_Status As Integer
+    Public UploadStatus As Integer
     Public RepIdentifer As String = ""
 
     Public DefaultFolder As String = ""

@@ -113,15 +113,15 @@ Partial Public Class frmMain
     End Sub
 #End Region
 
-    ''' <summary>Checks the parameters and writes the parameter file; AppState.PRO_Status is 0 when
+    ''' <summary>Checks the parameters and writes the parameter file; AppState.UploadStatus is 0 when
     ''' the file is ready for the upload window, otherwise the failing step's code.</summary>
     Private Sub icoUpload_Click(ByVal sender As Object, ByVal e As EventArgs)
         InfoGrid.Rows.Clear()
-        AppState.PRO_Status = ValidateAndCollect(0)
-        If AppState.PRO_Status <> 0 Then Exit Sub
+        AppState.UploadStatus = ValidateAndCollect(0)
+        If AppState.UploadStatus <> 0 Then Exit Sub
         If AppState.FileType = &H2 Then AssignOffsets(False)
         Dim lines As List(Of String) = BuildExportLines(False)
-        AppState.PRO_Status = If(lines Is Nothing, -1, WriteExportFile(lines, False))
+        AppState.UploadStatus = If(lines Is Nothing, -1, WriteExportFile(lines, False))
     End Sub
 End Class
 End Namespace

@@ -17,7 +17,6 @@ Partial Public Class frmMain
         Dim catalogNumber As Integer
         Dim groupNumber As Integer
         Dim entryIndex As Integer
-        Dim WF(3) As Integer
         Dim fields() As String
         Dim parts() As String
         Dim rowDefinition As AppState.ParamRow

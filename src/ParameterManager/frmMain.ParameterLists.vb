@@ -454,7 +454,7 @@ Partial Public Class frmMain
         SqlStrModeComboBox.Tag = -1
 
         ' FILL THE SQL DATAGRID
-        Fill_SqlGrd()   ' FILL THE SQL DATAGRID
+        FillSqlGrid()   ' FILL THE SQL DATAGRID
 
         Return 0
     End Function

@@ -174,10 +174,10 @@ nexti:
       End If
    End Function
    Private Sub ShowUpload_Click(sender As Object, e As EventArgs)
-      ' icoUpload_Click runs first. The upload form opens only if PRO_Status is 0 afterwards, and
+      ' icoUpload_Click runs first. The upload form opens only if UploadStatus is 0 afterwards, and
       ' an already visible form is brought to the front instead.
       icoUpload_Click(Nothing, Nothing)
-      If (AppState.PRO_Status = 0) Then
+      If (AppState.UploadStatus = 0) Then
          If Not My.Forms.frmUpload.Visible Then
             My.Forms.frmUpload.Show()
          Else

@@ -11,7 +11,7 @@ Partial Public Class frmMain
     ''' stop the load. The return value comes from the last FillParameterRow call, or 0 when no row
     ''' is filled.
     ''' </summary>
-    Function Fill_SqlGrd() As Integer
+    Function FillSqlGrid() As Integer
         On Error Resume Next
         Dim I As Integer
         Dim rowResult As Int16 = 0
