@@ -1,8 +1,8 @@
 Imports Core
 Imports ParameterManager
 
-''' <summary>Panels, parameter and template grids, IO grid and channel list (issue 3).</summary>
-Public Class Issue3Tests
+''' <summary>Panels, parameter and template grids, IO grid and channel list.</summary>
+Public Class PanelTests
     Private Shared Function Inv(ByVal f As frmMain, ByVal name As String, ParamArray args() As Object) As Object
         Return GetType(frmMain).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).Invoke(f, args)
     End Function
@@ -374,7 +374,7 @@ Public Class Issue3Tests
         g.Focus()
         ' Clicked while its editor is open, the block end takes the dialog's value and keeps it when left.
         g.BeginEdit(True)
-        Issue5Ui.WhileWindow(Sub(w)
+        ParameterFileUi.WhileWindow(Sub(w)
                                  w.Controls.OfType(Of TextBox).First().Text = "64"
                                  CType(w.AcceptButton, Button).PerformClick()
                              End Sub, Sub() Click(g, 0, 7))

@@ -13,16 +13,16 @@ Public Class BoxFtpServer
         For Each d In {"mqtt/cert", "mqtt/key", "url/cert", "url/key", "urlser/cert"}
             Directory.CreateDirectory(Path.Combine(Root, d))
         Next
-        _server = Issue6.Start("/usr/bin/python3", "-m pyftpdlib -w -i 127.0.0.1 -p " & Issue6.FtpPort & " -d " & Root, Issue6.FtpPort)
+        _server = BoxTest.Start("/usr/bin/python3", "-m pyftpdlib -w -i 127.0.0.1 -p " & BoxTest.FtpPort & " -d " & Root, BoxTest.FtpPort)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Issue6.StopProcess(_server)
+        BoxTest.StopProcess(_server)
         Directory.Delete(Root, True)
     End Sub
 End Class
 
-Module Issue6
+Module BoxTest
     ''' <summary>The box's ports that tests/App.config gives the program's settings.</summary>
     Public Const FtpPort As Integer = 2184, ValuePort As Integer = 5084
 
@@ -118,7 +118,7 @@ Module Issue6
     End Function
 End Module
 
-Public Class Issue6BoxFileTests
+Public Class BoxFileTests
     Implements IClassFixture(Of BoxFtpServer)
     Private ReadOnly _box As BoxFtpServer
 
@@ -132,49 +132,49 @@ Public Class Issue6BoxFileTests
 
     ''' <summary>Browses a file for one upload button and returns the message shown.</summary>
     Private Function Send(ByVal button As Button, ByVal dialog As FileDialog, ByVal file As String) As String
-        Issue6.AnswerFile(dialog, file)
+        BoxTest.AnswerFile(dialog, file)
         button.PerformClick()
-        Return Issue6.LastMessage(My.MyProject.Forms.frmMain)
+        Return BoxTest.LastMessage(My.MyProject.Forms.frmMain)
     End Function
 
     <Fact>
     Public Sub EachButtonPairSendsToItsFolderAndClearsIt()
         Dim f = UiTest.StartMain()
-        Issue6.ShowTarget(f, "ShowMqttView")
-        Send(f.mqttCaFileButton, f.BrowseFileDialog, Issue6.TempFile("ca.crt", "mqtt ca"))
+        BoxTest.ShowTarget(f, "ShowMqttView")
+        Send(f.mqttCaFileButton, f.BrowseFileDialog, BoxTest.TempFile("ca.crt", "mqtt ca"))
         Assert.True(OnBox("mqtt/cert/ca.crt"))
         f.mqttCaClearButton.PerformClick()
         Assert.False(OnBox("mqtt/cert/ca.crt"))
-        Assert.Equal(UiStrings.MsgFolderCleared, Issue6.LastMessage(f))
+        Assert.Equal(UiStrings.MsgFolderCleared, BoxTest.LastMessage(f))
 
-        Issue6.ShowTarget(f, "ShowUrlView")
-        Send(f.UrlDownCaButton, f.importFileDialog, Issue6.TempFile("url.crt", "url ca"))
+        BoxTest.ShowTarget(f, "ShowUrlView")
+        Send(f.UrlDownCaButton, f.importFileDialog, BoxTest.TempFile("url.crt", "url ca"))
         Assert.True(OnBox("url/cert/url.crt"))
         f.UrlClearCaButton.PerformClick()
         Assert.False(OnBox("url/cert/url.crt"))
-        Send(f.UrlSerDownCaButton, f.importFileDialog, Issue6.TempFile("ser.pem", "server cert"))
+        Send(f.UrlSerDownCaButton, f.importFileDialog, BoxTest.TempFile("ser.pem", "server cert"))
         Assert.True(OnBox("urlser/cert/ser.pem"))
         f.UrlSerClearCaButton.PerformClick()
         Assert.False(OnBox("urlser/cert/ser.pem"))
-        Assert.Equal(UiStrings.AltFolderClearedMessage, Issue6.LastMessage(f))
+        Assert.Equal(UiStrings.AltFolderClearedMessage, BoxTest.LastMessage(f))
     End Sub
 
     <Fact>
     Public Sub FolderFollowsTheFileNameAndBigFilesAreRefused()
         Dim f = UiTest.StartMain()
-        Issue6.ShowTarget(f, "ShowMqttView")
-        Send(f.mqttCaFileButton, f.BrowseFileDialog, Issue6.TempFile("client.key", "k"))
-        Send(f.mqttCaFileButton, f.BrowseFileDialog, Issue6.TempFile("notes.txt", "n"))
+        BoxTest.ShowTarget(f, "ShowMqttView")
+        Send(f.mqttCaFileButton, f.BrowseFileDialog, BoxTest.TempFile("client.key", "k"))
+        Send(f.mqttCaFileButton, f.BrowseFileDialog, BoxTest.TempFile("notes.txt", "n"))
         Assert.True(OnBox("mqtt/key/client.key") And OnBox("mqtt/notes.txt"))
-        Dim big As String = Issue6.TempFile("big.crt", New String("x"c, 1049600))
+        Dim big As String = BoxTest.TempFile("big.crt", New String("x"c, 1049600))
         Assert.Equal(UiStrings.MsgFileTooLarge & big, Send(f.mqttCaFileButton, f.BrowseFileDialog, big))
         Assert.False(OnBox("mqtt/cert/big.crt"))
 
-        Issue6.ShowTarget(f, "ShowUrlView")
-        Send(f.UrlDownCaButton, f.importFileDialog, Issue6.TempFile("url.key", "k"))
-        Send(f.UrlDownCaButton, f.importFileDialog, Issue6.TempFile("plain.txt", "p"))
+        BoxTest.ShowTarget(f, "ShowUrlView")
+        Send(f.UrlDownCaButton, f.importFileDialog, BoxTest.TempFile("url.key", "k"))
+        Send(f.UrlDownCaButton, f.importFileDialog, BoxTest.TempFile("plain.txt", "p"))
         Assert.True(OnBox("url/key/url.key") And OnBox("plain.txt"))
-        Send(f.UrlSerDownCaButton, f.importFileDialog, Issue6.TempFile("ser.crt", "c"))
+        Send(f.UrlSerDownCaButton, f.importFileDialog, BoxTest.TempFile("ser.crt", "c"))
         Assert.True(OnBox("urlser/cert/ser.crt"))
     End Sub
 
@@ -182,7 +182,7 @@ Public Class Issue6BoxFileTests
     Public Sub UploadWindowSendsTheParameterFile()
         Dim f = UiTest.StartMain()
         Dim saved As String = Core.AppState.FilePath
-        Core.AppState.FilePath = Issue6.TempFile("upload.par", "")
+        Core.AppState.FilePath = BoxTest.TempFile("upload.par", "")
         ' Mail notify on one extension only and no upload target checked, so the parameter check passes.
         Dim notify As Object = f.dtgpartamodel.Rows(18).Cells(2).Value
         f.dtgpartamodel.Rows(18).Cells(2).Value = Core.FormTemplates.SecondaryValues(0)
@@ -200,7 +200,7 @@ Public Class Issue6BoxFileTests
     End Sub
 End Class
 
-Public Class Issue6ValueTests
+Public Class ValueReadTests
     ''' <summary>Picks point n in the SQL target's grid and presses Read value while the stand-in answers with values (none: not running).</summary>
     Private Sub Read(ByVal f As ParameterManager.frmMain, ByVal n As String, ParamArray values() As String)
         ReadIn(f, f.SqlGrid, n, values)
@@ -208,16 +208,16 @@ Public Class Issue6ValueTests
 
     ''' <summary>As Read, in the SQL grid or in the SMB grid (its other cells left empty).</summary>
     Private Sub ReadIn(ByVal f As ParameterManager.frmMain, ByVal grid As DataGridView, ByVal n As String, ByVal values() As String)
-        Issue6.ShowTarget(f, If(grid Is f.SqlGrid, "ShowSqlView", "ShowDeviceView"))
+        BoxTest.ShowTarget(f, If(grid Is f.SqlGrid, "ShowSqlView", "ShowDeviceView"))
         grid.Rows.Clear()
         grid.Rows.Add(1)
         grid.Rows(0).Cells(0).Value = n
         grid.CurrentCell = grid.Rows(0).Cells(0)
-        Dim stub As Process = If(values.Length > 0, Issue6.StartStub(values), Nothing)
+        Dim stub As Process = If(values.Length > 0, BoxTest.StartStub(values), Nothing)
         Try
             f.IconDataCheck.PerformClick()
         Finally
-            If stub IsNot Nothing Then Issue6.StopProcess(stub)
+            If stub IsNot Nothing Then BoxTest.StopProcess(stub)
             grid.Rows.Clear()
         End Try
     End Sub
@@ -226,31 +226,31 @@ Public Class Issue6ValueTests
     Public Sub ReadValueShowsThePointsValue()
         Dim f = UiTest.StartMain()
         Read(f, "2", "7", "21.5")
-        Assert.Equal(UiStrings.PointReadPrefix & "02" & UiStrings.PointNameSeparator & UiStrings.NamedPointValueSeparator & "21.5", Issue6.LastMessage(f))
+        Assert.Equal(UiStrings.PointReadPrefix & "02" & UiStrings.PointNameSeparator & UiStrings.NamedPointValueSeparator & "21.5", BoxTest.LastMessage(f))
         ReadIn(f, f.CustomGrid, "2", {"7", "21.5"})
-        Assert.Equal(UiStrings.PointReadPrefix & "02" & UiStrings.PointValueSeparator & "21.5", Issue6.LastMessage(f))
+        Assert.Equal(UiStrings.PointReadPrefix & "02" & UiStrings.PointValueSeparator & "21.5", BoxTest.LastMessage(f))
     End Sub
 
     <Fact>
     Public Sub RefusedLinkAndUnansweredReadShowTheirCodes()
         Dim f = UiTest.StartMain()
-        Assert.Equal(UiStrings.ConnectionFailedPrefix & "10061", Issue6.MessageOf(Sub() Read(f, "5")))
+        Assert.Equal(UiStrings.ConnectionFailedPrefix & "10061", BoxTest.MessageOf(Sub() Read(f, "5")))
         Read(f, "5", "7")
-        Assert.Equal(UiStrings.PointReadPrefix & "05" & UiStrings.PointReadFailedMiddle & "-1", Issue6.LastMessage(f))
+        Assert.Equal(UiStrings.PointReadPrefix & "05" & UiStrings.PointReadFailedMiddle & "-1", BoxTest.LastMessage(f))
     End Sub
 End Class
 
-Public Class Issue6TagFileTests
+Public Class TagFileTests
     Private Function Open(ByVal file As String) As String
         Dim f = UiTest.StartMain()
-        Issue6.AnswerFile(f.LoadFileDialog, file)
+        BoxTest.AnswerFile(f.LoadFileDialog, file)
         f.OpenTagFileMenu.PerformClick()
-        Return Issue6.LastMessage(f)
+        Return BoxTest.LastMessage(f)
     End Function
 
     <Fact>
     Public Sub TagFileListsItsTagsForSending()
-        Dim msg As String = Open(Issue6.TempFile("tags.csv", "Tag Name=Address=Type=Length=Scan=Comment" & vbLf & "Speed=1=int=2=1=// motor speed" & vbLf & "Label=2=string=200=1=// text" &
+        Dim msg As String = Open(BoxTest.TempFile("tags.csv", "Tag Name=Address=Type=Length=Scan=Comment" & vbLf & "Speed=1=int=2=1=// motor speed" & vbLf & "Label=2=string=200=1=// text" &
                                                  vbLf & "Long=3=string=300=1=// long" & vbLf & "Odd=4=int=-1=1=// odd"))
         Assert.Equal(UiStrings.TagsLoadedPrefix & "4" & UiStrings.TagsLoadedSuffix, msg)
         Assert.Equal({"Speed", "Label", "Long", "Odd"}, My.MyProject.Forms.frmEthernet.cboSendData.Items.Cast(Of String)())
@@ -263,8 +263,8 @@ Public Class Issue6TagFileTests
         f.LoadFileDialog.CheckFileExists = False
         Assert.Equal(UiStrings.TagFileReadErrorMessage, Open(Path.Combine(Path.GetTempPath(), "missing.csv")))
         f.LoadFileDialog.CheckFileExists = True
-        Assert.Equal(UiStrings.TagFileEmptyMessage, Open(Issue6.TempFile("empty.csv", "")))
-        Assert.Equal(UiStrings.NotTagFileMessage, Open(Issue6.TempFile("nomarker.csv", "Speed=1=int=2=1=// motor speed")))
-        Assert.Equal(UiStrings.NoTagsFoundMessage, Open(Issue6.TempFile("notags.csv", "Tag Name=Address=Type=Length=Scan=Comment" & vbLf & "# none")))
+        Assert.Equal(UiStrings.TagFileEmptyMessage, Open(BoxTest.TempFile("empty.csv", "")))
+        Assert.Equal(UiStrings.NotTagFileMessage, Open(BoxTest.TempFile("nomarker.csv", "Speed=1=int=2=1=// motor speed")))
+        Assert.Equal(UiStrings.NoTagsFoundMessage, Open(BoxTest.TempFile("notags.csv", "Tag Name=Address=Type=Length=Scan=Comment" & vbLf & "# none")))
     End Sub
 End Class

@@ -1,8 +1,8 @@
 Imports Core
 Imports ParameterManager
 
-''' <summary>A string row's byte order and the COM port option (issue 11).</summary>
-Public Class Issue11Tests
+''' <summary>A string row's byte order and the COM port option.</summary>
+Public Class ByteOrderAndComPortTests
     <Fact>
     Public Sub StringRowKeepsItsByteOrder()
         Dim f = UiTest.StartMain()
@@ -17,7 +17,7 @@ Public Class Issue11Tests
         f.InfoGrid.Rows.Clear()
         f.AckMenuItem.PerformClick()
         Try
-            Assert.Equal("", Issue5Ui.Messages(f))
+            Assert.Equal("", ParameterFileUi.Messages(f))
             AppState.AnalogEntryCount = 1
             GetType(frmMain).GetMethod("LoadSettingsToControls", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, Nothing)
             Assert.Equal({"String", "CDAB"}, {CStr(f.SqlGrid.Rows(0).Cells(2).Value), f.SqlStrModeComboBox.Text})
@@ -31,12 +31,12 @@ Public Class Issue11Tests
     Public Sub ComPortOptionShowsAndSavesItsPort()
         ' A fresh start holds the stored 11.
         Dim f = UiTest.StartMain()
-        Issue5Ui.FreshStart(f)
-        Issue5Ui.Ready()
-        Dim path = Issue5Ui.NewFile("comport.txt")
+        ParameterFileUi.FreshStart(f)
+        ParameterFileUi.Ready()
+        Dim path = ParameterFileUi.NewFile("comport.txt")
         Assert.Equal(11, Catalog.Groups(0).Entries(19).Value)
         Assert.Equal("COM1", f.dtgparmodel.Rows(19).Cells(2).Value)
-        Issue5Ui.WithFile(path, Sub() f.ExportCsvMenuItem.PerformClick())
+        ParameterFileUi.WithFile(path, Sub() f.ExportCsvMenuItem.PerformClick())
         Assert.Contains("net1.comport=11", IO.File.ReadAllLines(path))
     End Sub
 End Class

@@ -1,9 +1,9 @@
 Imports ParameterManager
 Imports Resources
 
-''' <summary>Helpers of the issue 5 tests: a state that passes the check, messages, and answers for modal windows.</summary>
-Module Issue5Ui
-    Public ReadOnly Dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "issue5")
+''' <summary>Helpers of the parameter check and file tests: a state that passes the check, messages, and answers for modal windows.</summary>
+Module ParameterFileUi
+    Public ReadOnly Dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "parameterfiles")
 
     ''' <summary>Second extension without mail, error log on, data upload view (Export/Import enabled, no upload target).</summary>
     Public Function Ready() As frmMain
@@ -69,19 +69,19 @@ Module Issue5Ui
     End Sub
 End Module
 
-Public Class Issue5Tests
+Public Class ParameterFileTests
     <Fact>
     Public Sub CheckShowsPassAndEnablesAddWithCommSettings()
-        Dim f = Issue5Ui.Ready()
+        Dim f = ParameterFileUi.Ready()
         f.AddMenuItem.Enabled = False
-        Issue5Ui.WhileWindow(Sub(w)
+        ParameterFileUi.WhileWindow(Sub(w)
                                  Dim c = CType(w, CommSettings)
                                  c.cmbBaudrate1.SelectedIndex = 3
                                  c.txtDelayPort0.Text = "99999"
                                  c.AcceptButton.PerformClick()
                              End Sub, Sub() f.OtherParameterMenu.PerformClick())
         f.ParameterCheckMenu.PerformClick()
-        Assert.EndsWith(UiStrings.BoardOk, Issue5Ui.Messages(f))
+        Assert.EndsWith(UiStrings.BoardOk, ParameterFileUi.Messages(f))
         Assert.True(f.AddMenuItem.Enabled)
         Assert.Equal(3, Core.AppState.BaudRate)
         Assert.Equal(28800, Core.AppState.DelayPort)
@@ -89,37 +89,37 @@ Public Class Issue5Tests
 
     <Fact>
     Public Sub CheckRefusesDuplicateNetworkBadPortAndMailTwice()
-        Dim f = Issue5Ui.Ready()
+        Dim f = ParameterFileUi.Ready()
         Dim g = f.dtgparmodel
         Dim n = Core.Catalog.RowCount
         f.AddMenuItem.Enabled = False
         g.Rows(n).Cells(2).Value = Core.Catalog.GroupStates(1)
         g.Rows(n + 2).Cells(2).Value = "192.168.0.20"
         f.ParameterCheckMenu.PerformClick()
-        Assert.Contains(UiStrings.DuplicateIpError, Issue5Ui.Messages(f))
+        Assert.Contains(UiStrings.DuplicateIpError, ParameterFileUi.Messages(f))
         g.Rows(n).Cells(2).Value = Core.Catalog.GroupStates(0) : g.Rows(n + 2).Cells(2).Value = "192.168.1.10"
         g.Rows(7).Cells(2).Value = "70000"
         f.ParameterCheckMenu.PerformClick()
-        Assert.Contains(UiStrings.PrinterPortError, Issue5Ui.Messages(f))
+        Assert.Contains(UiStrings.PrinterPortError, ParameterFileUi.Messages(f))
         g.Rows(7).Cells(2).Value = "102"
         f.dtgpartamodel.Rows(Core.FormTemplates.RowCount + 5).Cells(2).Value = UiStrings.NotifyMailOption
         f.ParameterCheckMenu.PerformClick()
-        Assert.Contains(UiStrings.MailBothWarn, Issue5Ui.Messages(f))
-        Assert.DoesNotContain(UiStrings.BoardOk, Issue5Ui.Messages(f))
+        Assert.Contains(UiStrings.MailBothWarn, ParameterFileUi.Messages(f))
+        Assert.DoesNotContain(UiStrings.BoardOk, ParameterFileUi.Messages(f))
     End Sub
 
     <Fact>
     Public Sub ExportWritesChannelsAndSaveOverwrites()
-        Dim f = Issue5Ui.Ready()
-        Dim path = Issue5Ui.NewFile("export.txt")
-        Issue5Ui.SetChannel(f, "7", "pump")
-        Issue5Ui.WithFile(path, Sub() f.ExportCsvMenuItem.PerformClick())
+        Dim f = ParameterFileUi.Ready()
+        Dim path = ParameterFileUi.NewFile("export.txt")
+        ParameterFileUi.SetChannel(f, "7", "pump")
+        ParameterFileUi.WithFile(path, Sub() f.ExportCsvMenuItem.PerformClick())
         Dim lines = IO.File.ReadAllLines(path)
         Assert.StartsWith("1,7,6,1,1,8,1,", lines.First(Function(l) l.EndsWith(",pump")))
         f.dtgparmodel.Rows(2).Cells(2).Value = "192.168.0.11"
-        Issue5Ui.WhileWindow(Sub(w) w.Close(), Sub() f.SaveMenuItem.PerformClick())
+        ParameterFileUi.WhileWindow(Sub(w) w.Close(), Sub() f.SaveMenuItem.PerformClick())
         Assert.Contains("net1.ip=192.168.0.11", IO.File.ReadAllLines(path))
-        Assert.EndsWith(UiStrings.clsExpFinl & "export.txt", Issue5Ui.Messages(f))
+        Assert.EndsWith(UiStrings.clsExpFinl & "export.txt", ParameterFileUi.Messages(f))
         f.dtgSetAdd.Rows.Clear()
     End Sub
 
@@ -135,17 +135,17 @@ Public Class Issue5Tests
 
     <Fact>
     Public Sub ImportAfterFreshStartShowsSavedValues()
-        Dim f = Issue5Ui.Ready()
-        Dim path = Issue5Ui.NewFile("saved.txt")
+        Dim f = ParameterFileUi.Ready()
+        Dim path = ParameterFileUi.NewFile("saved.txt")
         f.dtgparmodel.Rows(2).Cells(2).Value = "192.168.0.77"
         f.dtgparmodel.Rows(3 * Core.Catalog.RowCount + 9).Cells(2).Value = "602"
-        Issue5Ui.SetChannel(f, "9", "fan")
+        ParameterFileUi.SetChannel(f, "9", "fan")
         Dim g = f.dtgSetAdd
-        Issue5Ui.WithFile(path, Sub() f.ExportCsvMenuItem.PerformClick())
-        Issue5Ui.FreshStart(f)
+        ParameterFileUi.WithFile(path, Sub() f.ExportCsvMenuItem.PerformClick())
+        ParameterFileUi.FreshStart(f)
         g.Rows.Clear()
         Assert.Equal("192.168.0.10", f.dtgparmodel.Rows(2).Cells(2).Value)
-        Issue5Ui.Import(f, path)
+        ParameterFileUi.Import(f, path)
         Assert.Equal("192.168.0.77", f.dtgparmodel.Rows(2).Cells(2).Value)
         Assert.Equal("602", CStr(f.dtgparmodel.Rows(3 * Core.Catalog.RowCount + 9).Cells(2).Value))
         Assert.Equal(Core.TextHelper.ExtendModes(1), f.dtgpartamodel.Rows(0).Cells(2).Value)
@@ -156,22 +156,22 @@ Public Class Issue5Tests
 
     <Fact>
     Public Sub HeaderLineAndFileWithoutHeaderKey()
-        Dim f = Issue5Ui.Ready()
-        Dim path = IO.Path.Combine(Issue5Ui.Dir, "gate7.txt")
+        Dim f = ParameterFileUi.Ready()
+        Dim path = IO.Path.Combine(ParameterFileUi.Dir, "gate7.txt")
         ' More row definitions than the row list holds fill the list, and the import goes on.
         Dim rows = Enumerable.Range(1, Core.AppState.ParamRows.Length + 1).SelectMany(Function(i) {"input." & i & ".index=1", "input." & i & ".option=2", "input." & i & ".param=3", "input." & i & ".value=v" & i})
         IO.File.WriteAllLines(path, rows.Concat({"net1.ip=192.168.0.10", "SEQUENCE=,5,6"}))
         Core.AppState.Sequences(0).Field2 = 42
         Core.AppState.GateName = ""
-        Issue5Ui.Import(f, path)
+        ParameterFileUi.Import(f, path)
         Assert.Equal(42, Core.AppState.Sequences(0).Field2)
         Assert.Equal("v" & Core.AppState.ParamRows.Length, Core.AppState.ParamRows.Last().Text)
         ' The empty pack name box has room to click and type in once the tool strip is laid out.
-        Issue5Ui.Ready().mainToolStrip.PerformLayout()
+        ParameterFileUi.Ready().mainToolStrip.PerformLayout()
         Assert.True(f.ToolStripTextBox.TextBox.Width > 0)
         f.ToolStripTextBox.Text = "pk"
-        Dim saved = Issue5Ui.NewFile("header.txt")
-        Issue5Ui.WithFile(saved, Sub() f.ExportCsvMenuItem.PerformClick())
+        Dim saved = ParameterFileUi.NewFile("header.txt")
+        ParameterFileUi.WithFile(saved, Sub() f.ExportCsvMenuItem.PerformClick())
         Assert.StartsWith("VERSION=2,0,pk,,gate7,V", IO.File.ReadAllLines(saved)(0))
         f.ToolStripTextBox.Text = ""
     End Sub
