@@ -4,7 +4,7 @@ Partial Public Class frmMain
 
     Private components As System.ComponentModel.IContainer
 
-    ' Controls no first-commit file declares. Panel1 of mainSplit holds the six view panels, Panel2
+    ' Controls no Designer file declares. Panel1 of mainSplit holds the six view panels, Panel2
     ' the message grid (lowerPanel) above the alarms panel.
     Friend WithEvents mainSplit As SplitContainer
     Friend WithEvents HomePanel As Panel
