@@ -4,7 +4,7 @@ Namespace Core
 ''' <summary>
 ''' The program's shared state: the settings of the upload targets, the data-point and channel
 ''' arrays, the name tables of the grids and the helpers that turn grid texts into stored values
-''' and back. Where the forms use several names for one value, the extra names are aliases.
+''' and back.
 ''' </summary>
 Partial Module AppState
 
@@ -46,7 +46,6 @@ Partial Module AppState
     Public GroupMode As Integer
     Public ModelRow2Value As String = ""
     Public ModelRow19Value As String = ""
-
 #End Region
 
 #Region "Device type"
@@ -59,10 +58,9 @@ Partial Module AppState
     Public ServerOs As Integer = 1
     Public ModbusType As Integer = 1
     Public CompactMode As Integer
-
 #End Region
 
-#Region "Catalog and template counts"
+#Region "Catalog counts"
     ''' <summary>
     ''' Number of catalog groups. Option values are stored with the groups first, so this is also
     ''' the base of the offset options that a file writes as 11 and up.
@@ -73,19 +71,10 @@ Partial Module AppState
             Return UBound(Catalog.Groups) + 1
         End Get
     End Property
-    Public ReadOnly Property CatalogCount As Integer
-        Get
-            Return GroupCount : End Get
-    End Property
     Public ReadOnly Property OffsetBase As Integer
         Get
             Return GroupCount : End Get
     End Property
-    Public ReadOnly Property IndexOffset As Integer
-        Get
-            Return GroupCount : End Get
-    End Property
-    ''' <summary>Template count plus 10, as FormTemplates sizes its sections.</summary>
 #End Region
 
 #Region "Upload targets and data points"
@@ -108,12 +97,10 @@ Partial Module AppState
     Public IdentifyCount As Integer
     Public PrintPortCount As Integer
 
-
     ''' <summary>Rows of the IO grid.</summary>
     Public IoInRows(IoRowCapacity - 1) As ParamRow
     ''' <summary>Row definitions read from a parameter file.</summary>
     Public ParamRows(IoRowCapacity - 1) As ParamRow
-
 #End Region
 
 #Region "Channel grid"
@@ -131,14 +118,11 @@ Partial Module AppState
     Public gViewInforNotice As Integer
     Public gInfoViewPart As String = "The view part sets which values the box shows on its display."
 
-
     Public gCfgChannel() As ChannelDef = MakeChannels()
     Public gCfgWrdFunc() As ChannelFunctions = MakeChannelFunctions()
 
-
     ''' <summary>Interfaces of the box: 1 to 9 network, from 10 serial; entry 0 is unused.</summary>
     Public NameOptions() As String = {"None", "LAN1", "LAN2", "LAN3", "LAN4", "WAN1", "WAN2", "WLAN", "LTE", "VPN", "COM1", "COM2", "COM3", "COM4"}
-    ''' <summary>The IO grid's type column and the description it sets (MapCellValueFromLookup).</summary>
 #End Region
 
 #Region "Parameter file records"
@@ -150,7 +134,6 @@ Partial Module AppState
     Public Sequences(99) As SequenceRec
     Public SequenceCount As Integer
     Public Relations(UnitRowCapacity) As RelationRec
-
 
     ' The trailer values of a parameter file, in the order the export writes them.
     Public TotalTime As Integer
@@ -167,7 +150,6 @@ Partial Module AppState
     Public PwmChannelCount As Integer
     ''' <summary>1 to 4 selects the row set written; above 0 the sequences are written too.</summary>
     Public SwitchMode As Integer
-
 
     ''' <summary>File prefixes of the four relation kinds.</summary>
     Public KindNames() As String = {"led", "relay", "pwm", "switch"}
@@ -193,7 +175,6 @@ Partial Module AppState
     Public DelayPort As Integer
     ''' <summary>This box's own host number; a host tag equal to it is not shown.</summary>
     Public LocalLinkCode As Integer = 1
-
 #End Region
 
 #Region "Name tables"
@@ -210,7 +191,6 @@ Partial Module AppState
     Public DetailTypeNames() As String = KindList(0, 1, 6, 8, 9, 10)
     ''' <summary>URL row types, by position: kinds 7, 3, 4, 12, 0, 5, 11, 6, 2, 13, 1, 8, 9, 10.</summary>
     Public UrlTypeNames() As String = KindList(7, 3, 4, 12, 0, 5, 11, 6, 2, 13, 1, 8, 9, 10)
-
 
     ''' <summary>Status of a data point; StatusTostr and ParseDataType convert it.</summary>
     Public statusstr() As String = {"Disabled", "Enabled", "On change"}
@@ -242,7 +222,6 @@ Partial Module AppState
     Public DeviceInfo(DeviceTypeCount - 1) As DeviceInfoRec
     Public DeviceModes() As DeviceModeLists = MakeModeLists()
     Public DeviceLibs() As DeviceLib = MakeLibs()
-
 
     Private Function KindList(ByVal ParamArray kinds() As Integer) As String()
         Return Array.ConvertAll(kinds, Function(k) KindTexts(k))

@@ -27,13 +27,11 @@ Partial Public Class frmMain
         End Get
     End Property
 
-
     ''' <summary>Header and tooltip of the address column for a device type, by its address mode.</summary>
     Private Function GetAddressColumn(ByVal type As Integer) As AddressColumn
         Return New AddressColumn With {.HeadingCol = UiStrings.AddressHeading(), .ToolTip = UiStrings.AddressTip(),
             .HeadingDis = UiStrings.AddressHeadingAlt(), .Tip = UiStrings.AddressTipAlt(), .visible = AppState.DeviceInfo(type).ProtocolMode}
     End Function
-
 
     ''' <summary>Fills TypeLabels(typeIndex): the input list that CreateDevicePrecise gives the type.</summary>
     Private Function PopulateTypeLabels(ByVal mode As Integer, ByVal typeIndex As Integer) As Integer

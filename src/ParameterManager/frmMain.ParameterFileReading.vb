@@ -101,7 +101,7 @@ Partial Public Class frmMain
                                 groupNumber = 0
                                 ' groupNumber stays 0 when the first part names no catalogue entry. A match
                                 ' gives a one-based group number.
-                                For catalogNumber = 1 To AppState.CatalogCount
+                                For catalogNumber = 1 To AppState.GroupCount
                                     If LCase(parts(0)).Trim = UiStrings.CatalogPrefix() & catalogNumber Then groupNumber = catalogNumber
                                 Next
                                 If Not groupNumber = 0 Then
@@ -111,12 +111,12 @@ Partial Public Class frmMain
                                         ' only the first item with that name gets the value.
                                         If Catalog.Groups(groupNumber - 1).Entries(entryIndex).Name = LCase(itemName).Trim Then
                                             Catalog.Groups(groupNumber - 1).Entries(entryIndex).Value = fields(1).Trim
-                                            ' Offset items above CatalogCount are shifted down.
-                                            ' With CatalogCount 8, a value of 15 is stored as 15 -
-                                            ' 11 + 8 = 12. Values at or below CatalogCount are
+                                            ' Offset items above GroupCount are shifted down.
+                                            ' With GroupCount 8, a value of 15 is stored as 15 -
+                                            ' 11 + 8 = 12. Values at or below GroupCount are
                                             ' kept as read.
-                                            If InStr(Catalog.Groups(groupNumber - 1).Entries(entryIndex).Name, UiStrings.OffsetMarker()) <> 0 And Val(fields(1)) > AppState.CatalogCount Then
-                                                Catalog.Groups(groupNumber - 1).Entries(entryIndex).Value = Val(fields(1)) - 11 + AppState.CatalogCount
+                                            If InStr(Catalog.Groups(groupNumber - 1).Entries(entryIndex).Name, UiStrings.OffsetMarker()) <> 0 And Val(fields(1)) > AppState.GroupCount Then
+                                                Catalog.Groups(groupNumber - 1).Entries(entryIndex).Value = Val(fields(1)) - 11 + AppState.GroupCount
                                             End If
                                             Exit For
                                         End If
@@ -137,8 +137,8 @@ Partial Public Class frmMain
                                             If FormTemplates.Templates(groupNumber - 1).Entries(entryIndex).Name = LCase(itemName).Trim Then
                                                 FormTemplates.Templates(groupNumber - 1).Entries(entryIndex).Value = fields(1).Trim
                                                 If InStr(FormTemplates.Templates(groupNumber - 1).Entries(entryIndex).Name, UiStrings.TemplateMarker()) <> 0 Then FormTemplates.Templates(groupNumber - 1).Entries(entryIndex).Value = fields(1).Trim
-                                                If InStr(FormTemplates.Templates(groupNumber - 1).Entries(entryIndex).Name, UiStrings.OffsetMarker()) <> 0 And Val(fields(1)) > AppState.CatalogCount Then
-                                                    FormTemplates.Templates(groupNumber - 1).Entries(entryIndex).Value = Val(fields(1)) - 11 + AppState.CatalogCount
+                                                If InStr(FormTemplates.Templates(groupNumber - 1).Entries(entryIndex).Name, UiStrings.OffsetMarker()) <> 0 And Val(fields(1)) > AppState.GroupCount Then
+                                                    FormTemplates.Templates(groupNumber - 1).Entries(entryIndex).Value = Val(fields(1)) - 11 + AppState.GroupCount
                                                 End If
                                                 Exit For
                                             End If

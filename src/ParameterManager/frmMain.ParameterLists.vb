@@ -131,11 +131,11 @@ Partial Public Class frmMain
                     End If
 
                     ' Offset kinds map stored values 11 to 19 onto value minus 11 plus
-                    ' IndexOffset, e.g. 13 with offset 2 selects item 4. Other values are used as
+                    ' OffsetBase, e.g. 13 with offset 2 selects item 4. Other values are used as
                     ' given. An index past the list keeps the earlier selection.
                     If InStr(Catalog.Groups(kk).Entries(entryIndex).Kind, UiStrings.OffsetKind()) Then        ' version V 2.0.9.2
                         If Val(Catalog.Groups(kk).Entries(entryIndex).Value) > 10 And Val(Catalog.Groups(kk).Entries(entryIndex).Value) < 20 Then
-                            optionIndex = Val(Catalog.Groups(kk).Entries(entryIndex).Value) - 11 + AppState.IndexOffset
+                            optionIndex = Val(Catalog.Groups(kk).Entries(entryIndex).Value) - 11 + AppState.OffsetBase
                         Else : optionIndex = Val(Catalog.Groups(kk).Entries(entryIndex).Value)
                         End If
                         If optionIndex < _comboCells(comboSlot).Items.Count Then
@@ -225,7 +225,7 @@ Partial Public Class frmMain
 
                     If InStr(FormTemplates.Templates(kk).Entries(entryIndex).Kind, UiStrings.OffsetKind()) Then        ' version V 2.0.9.2
                         If Val(FormTemplates.Templates(kk).Entries(entryIndex).Value) > 10 And Val(FormTemplates.Templates(kk).Entries(entryIndex).Value) < 20 Then
-                            optionIndex = Val(FormTemplates.Templates(kk).Entries(entryIndex).Value) - 11 + AppState.IndexOffset
+                            optionIndex = Val(FormTemplates.Templates(kk).Entries(entryIndex).Value) - 11 + AppState.OffsetBase
                         Else : optionIndex = Val(FormTemplates.Templates(kk).Entries(entryIndex).Value)
                         End If
                         If optionIndex < _comboCells(comboSlot).Items.Count Then
