@@ -300,7 +300,7 @@ Partial Public Class frmMain
 
         'Must contain type
         If IsNothing(dgv.Rows(rowIdx).Cells(col).Value) Then
-            AddInfor(2, rowIdx, UiStrings.LinePrefix() & CStr(rowIdx + 1) & UiStrings.TypeMissing())
+            AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.TypeMissing())
             ValidateAndParseRow = -1
             Exit Function
         End If
@@ -308,11 +308,11 @@ Partial Public Class frmMain
         tmpIdx = FindComboIndex(dgv.Rows(rowIdx).Cells(col).Value.ToString)
         If tmpIdx < 0 Then
             If Not repair Then
-                AddInfor(2, rowIdx, UiStrings.LinePrefix() & CStr(rowIdx + 1) & UiStrings.TypeNotValid())
+                AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.TypeNotValid())
                 ValidateAndParseRow = -1
                 Exit Function
             End If
-            AddInfor(1, rowIdx, UiStrings.LinePrefix() & CStr(rowIdx + 1) & UiStrings.TypeReplaced())
+            AddInfor(1, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.TypeReplaced())
             tmpIdx = 101
         End If
         rec.AddrType = CByte(tmpIdx)
@@ -350,7 +350,7 @@ Partial Public Class frmMain
             ' Under project 12 only type 6 needs an address. Every other type is forced to
             ' DefaultValue.
             If addressText = UiStrings.EmptyText() And rec.AddrType = 6 Then
-                AddInfor(2, rowIdx, UiStrings.LinePrefix() & CStr(rowIdx + 1) & UiStrings.AddressMissing())
+                AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.AddressMissing())
                 ValidateAndParseRow = -3
                 Exit Function
             End If
@@ -402,7 +402,7 @@ Partial Public Class frmMain
 
         'Must contain state
         If IsNothing(dgv.Rows(rowIdx).Cells(dataCol + 1).Value) Then
-            AddInfor(2, rowIdx, UiStrings.LinePrefix() & CStr(rowIdx + 1) & UiStrings.StateMissing())
+            AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.StateMissing())
             ValidateAndParseRow = -4
             Exit Function
         End If
@@ -417,7 +417,7 @@ Partial Public Class frmMain
         Next
         If rec.StateIndex = 9 Then
             If Not repair Then
-                AddInfor(2, rowIdx, UiStrings.LinePrefix() & CStr(rowIdx + 1) & UiStrings.StateNotValid())
+                AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.StateNotValid())
                 ValidateAndParseRow = -4
                 Exit Function
             End If
@@ -444,7 +444,7 @@ Partial Public Class frmMain
             If AppState.DeviceType = 18 Then tmpIdx = 18
         End If
         If tmpIdx < 0 Then
-            AddInfor(2, rowIdx, UiStrings.LinePrefix() & CStr(rowIdx + 1) & UiStrings.StateNotAllowed())
+            AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.StateNotAllowed())
             ValidateAndParseRow = -4
             Exit Function
         End If
@@ -490,7 +490,7 @@ Partial Public Class frmMain
                 ' The time text is only checked here; the parsed value is not stored.
                 tmpIdx = ValueConverter.ParseTimeText(dgv.Rows(rowIdx).Cells(dataCol).Value.ToString)
                 If tmpIdx < 0 Then
-                    AddInfor(2, rowIdx, UiStrings.LinePrefix() & CStr(rowIdx + 1) & UiStrings.TimeNotValid())
+                    AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.TimeNotValid())
                     ValidateAndParseRow = -3
                     Exit Function
                 End If
@@ -517,7 +517,7 @@ Partial Public Class frmMain
 
         ' Checked last, so the cells are already rewritten when a value over 64 characters fails.
         If Len(rec.DataValue.ToString) > 64 Then
-            AddInfor(2, rowIdx, UiStrings.LinePrefix() & CStr(rowIdx + 1) & UiStrings.ValueTooLong())
+            AddInfor(2, rowIdx, UiStrings.RowPrefix() & CStr(rowIdx + 1) & UiStrings.ValueTooLong())
             ValidateAndParseRow = -3
         Else
             ValidateAndParseRow = 0

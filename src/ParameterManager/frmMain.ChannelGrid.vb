@@ -55,7 +55,7 @@ Partial Public Class frmMain
                 rowIndex = n + i * Catalog.RowsPerSet
                 If Not IsNothing(dtgparmodel.Rows(rowIndex).Cells(2).Value) Then
                     cellText = dtgparmodel.Rows(rowIndex).Cells(2).Value.ToString()
-                    If Trim(cellText) <> UiStrings.StrNull() Then
+                    If Trim(cellText) <> UiStrings.EmptyText() Then
                         ' Both alternative separators are folded into FieldSeparator so one Split
                         ' handles either notation.
                         cellText = Replace(cellText, UiStrings.SeparatorA(), UiStrings.FieldSeparator())
@@ -341,7 +341,7 @@ Partial Public Class frmMain
         InfoGrid.ClearSelection()
         If IsNothing(dtgSetAdd.CurrentRow) Then Exit Sub
         If IsNothing(dtgSetAdd.CurrentCell) Then Exit Sub
-        Dim cellText As String = UiStrings.StrNull()
+        Dim cellText As String = UiStrings.EmptyText()
         Dim curRow As Integer
         Dim curCol As Integer
 
@@ -434,8 +434,8 @@ Partial Public Class frmMain
 
                     ' Name and parameter are blanked so the copy does not carry the source row's
                     ' text.
-                    AppState.ScanRows(curRow).Comment = UiStrings.StrNull()
-                    AppState.ScanRows(curRow).BlockEnd = UiStrings.StrNull()
+                    AppState.ScanRows(curRow).Comment = UiStrings.EmptyText()
+                    AppState.ScanRows(curRow).BlockEnd = UiStrings.EmptyText()
 
                     PopulateGrid(curRow)
 
@@ -466,8 +466,8 @@ Partial Public Class frmMain
                 Dim cellTexts(1) As String
                 Dim valConfig As Integer = AppState.gChanConfig(curRow)
                 Dim conflictRow As Integer = -1
-                Dim secondText As String = UiStrings.StrNull()
-                Dim firstText As String = UiStrings.StrNull()
+                Dim secondText As String = UiStrings.EmptyText()
+                Dim firstText As String = UiStrings.EmptyText()
 
                 If curCol = 0 Then
                     _pendingRowIndex = curRow
@@ -496,17 +496,17 @@ Partial Public Class frmMain
                         End If
                     Next
 
-                    ' Empty cells become StrNull so the ToString calls below cannot hit Nothing.
-                    If IsNothing(dtgSetAdd.Rows(curRow).Cells(curCol).Value) Then dtgSetAdd.Rows(curRow).Cells(curCol).Value = UiStrings.StrNull()
+                    ' Empty cells become EmptyText so the ToString calls below cannot hit Nothing.
+                    If IsNothing(dtgSetAdd.Rows(curRow).Cells(curCol).Value) Then dtgSetAdd.Rows(curRow).Cells(curCol).Value = UiStrings.EmptyText()
 
                     ' A conflict prompts only when IsSetValue accepts the new value;
                     ' other values may differ across rows without notice.
                     If (conflictRow >= 0 And AppState.IsSetValue(Trim(dtgSetAdd.Rows(curRow).Cells(curCol).Value.ToString)) = True) Then
                         If AppState.gViewInforNotice = 0 Then
-                            firstText = UiStrings.ConflictNoticeStart() + dtgSetAdd.Rows(curRow).Cells(0).Value.ToString + UiStrings.ConflictNoticeColumn() + Replace(dtgSetAdd.Columns(curCol).HeaderCell.Value.ToString, UiStrings.HeaderSuffix(), UiStrings.StrNull()) + UiStrings.ConflictNoticeValue() + dtgSetAdd.Rows(curRow).Cells(curCol).Value.ToString + UiStrings.ConflictNoticeEnd()
+                            firstText = UiStrings.ConflictNoticeStart() + dtgSetAdd.Rows(curRow).Cells(0).Value.ToString + UiStrings.ConflictNoticeColumn() + Replace(dtgSetAdd.Columns(curCol).HeaderCell.Value.ToString, UiStrings.HeaderSuffix(), UiStrings.EmptyText()) + UiStrings.ConflictNoticeValue() + dtgSetAdd.Rows(curRow).Cells(curCol).Value.ToString + UiStrings.ConflictNoticeEnd()
                             secondText = UiStrings.ConflictNoticeTitle()
                         Else
-                            firstText = UiStrings.ConflictNoticeStart() + dtgSetAdd.Rows(curRow).Cells(0).Value.ToString + UiStrings.ConflictNoticeColumn() + Replace(dtgSetAdd.Columns(curCol).HeaderCell.Value.ToString, UiStrings.HeaderSuffix(), UiStrings.StrNull()) + UiStrings.ConflictNoticeValue() + dtgSetAdd.Rows(curRow).Cells(curCol).Value.ToString + UiStrings.ConflictNoticeEnd()
+                            firstText = UiStrings.ConflictNoticeStart() + dtgSetAdd.Rows(curRow).Cells(0).Value.ToString + UiStrings.ConflictNoticeColumn() + Replace(dtgSetAdd.Columns(curCol).HeaderCell.Value.ToString, UiStrings.HeaderSuffix(), UiStrings.EmptyText()) + UiStrings.ConflictNoticeValue() + dtgSetAdd.Rows(curRow).Cells(curCol).Value.ToString + UiStrings.ConflictNoticeEnd()
                             secondText = UiStrings.ConflictNoticeTitle()
                         End If
 
@@ -582,7 +582,7 @@ Partial Public Class frmMain
                         cbFunc.Style.ForeColor = Color.Navy
 
                         If IsNothing(dtgSetAdd.Rows(curRow).Cells(3).Value) Then
-                            dtgSetAdd.Rows(curRow).Cells(3).Value = UiStrings.StrNull()
+                            dtgSetAdd.Rows(curRow).Cells(3).Value = UiStrings.EmptyText()
                         End If
 
                         ' Marker and key texts come in two sets chosen by gViewInforNotice, and
@@ -598,7 +598,7 @@ Partial Public Class frmMain
                         ' A function list is offered only when column 3 holds a value without the
                         ' marker text; otherwise column 5 is fixed to the single BindingText
                         ' entry.
-                        If (dtgSetAdd.Rows(curRow).Cells(3).Value.ToString <> UiStrings.StrNull() And InStr(dtgSetAdd.Rows(curRow).Cells(3).Value.ToString, firstText) <= 0) Then
+                        If (dtgSetAdd.Rows(curRow).Cells(3).Value.ToString <> UiStrings.EmptyText() And InStr(dtgSetAdd.Rows(curRow).Cells(3).Value.ToString, firstText) <= 0) Then
                             If Not IsNothing(dtgSetAdd.Rows(curRow).Cells(1).Value) Then cellTexts(0) = dtgSetAdd.Rows(curRow).Cells(1).Value.ToString
 
                             If Not IsNothing(dtgSetAdd.Rows(curRow).Cells(3).Value) Then cellTexts(1) = dtgSetAdd.Rows(curRow).Cells(3).Value.ToString
@@ -625,14 +625,14 @@ Partial Public Class frmMain
 
                     ' The column 11 default is filled only after a column 3 edit and only while
                     ' column 11 is empty, so a value the user entered is kept.
-                    If (curCol = 3 And (IsNothing(dtgSetAdd.Rows(curRow).Cells(11).Value) OrElse dtgSetAdd.Rows(curRow).Cells(11).Value.ToString().Trim() = UiStrings.StrNull())) Then
+                    If (curCol = 3 And (IsNothing(dtgSetAdd.Rows(curRow).Cells(11).Value) OrElse dtgSetAdd.Rows(curRow).Cells(11).Value.ToString().Trim() = UiStrings.EmptyText())) Then
                         ' A nameIndex of exactly 10 still reaches these defaults, even though
                         ' it took the option-label branch above.
                         If nameIndex > 10 Then Exit Sub
-                        If IsNothing(dtgSetAdd.Rows(curRow).Cells(3).Value) Then dtgSetAdd.Rows(curRow).Cells(3).Value = UiStrings.StrNull()
+                        If IsNothing(dtgSetAdd.Rows(curRow).Cells(3).Value) Then dtgSetAdd.Rows(curRow).Cells(3).Value = UiStrings.EmptyText()
                         secondText = dtgSetAdd.Rows(curRow).Cells(3).Value.ToString
 
-                        If secondText = UiStrings.StrNull() Then Exit Sub
+                        If secondText = UiStrings.EmptyText() Then Exit Sub
 
                         ' Channels without a case here, such as 0, 8, 10, 13, 14 and 17 to 19,
                         ' leave column 11 empty.
@@ -661,7 +661,7 @@ Partial Public Class frmMain
                             Case 6
                                 dtgSetAdd.Rows(curRow).Cells(11).Value = 502
 
-                                If (IsNothing(dtgSetAdd.Rows(curRow).Cells(12).Value) OrElse dtgSetAdd.Rows(curRow).Cells(12).Value.ToString.Trim() = UiStrings.StrNull()) Then
+                                If (IsNothing(dtgSetAdd.Rows(curRow).Cells(12).Value) OrElse dtgSetAdd.Rows(curRow).Cells(12).Value.ToString.Trim() = UiStrings.EmptyText()) Then
                                     dtgSetAdd.Rows(curRow).Cells(12).Value = 1
                                 End If
 
@@ -683,7 +683,7 @@ Partial Public Class frmMain
                                 If InStr(secondText, firstText) <= 0 Then
                                     dtgSetAdd.Rows(curRow).Cells(11).Value = 502
 
-                                    If (IsNothing(dtgSetAdd.Rows(curRow).Cells(12).Value) OrElse dtgSetAdd.Rows(curRow).Cells(12).Value.ToString.Trim() = UiStrings.StrNull()) Then
+                                    If (IsNothing(dtgSetAdd.Rows(curRow).Cells(12).Value) OrElse dtgSetAdd.Rows(curRow).Cells(12).Value.ToString.Trim() = UiStrings.EmptyText()) Then
                                         dtgSetAdd.Rows(curRow).Cells(12).Value = 1
                                     End If
                                 Else
@@ -706,7 +706,7 @@ Partial Public Class frmMain
                     ' numCheck starts at -1, and column 5 changes only if it comes back
                     ' non-negative, where it then indexes strWrdNone.
                     If (curCol = 7 And channelIndex = 6) Then
-                        If (IsNothing(dtgSetAdd.CurrentCell.Value)) Then dtgSetAdd.CurrentCell.Value = UiStrings.StrNull()
+                        If (IsNothing(dtgSetAdd.CurrentCell.Value)) Then dtgSetAdd.CurrentCell.Value = UiStrings.EmptyText()
                         Dim numCheck As Integer = -1
 
                         secondText = dtgSetAdd.CurrentCell.Value.ToString

@@ -35,19 +35,19 @@ Partial Public Class frmMain
         End If
 
         If IsNothing(dtgSetAdd.Rows(i).Cells(0).Value) Then
-            AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrIndexMissing())
+            AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrIndexMissing())
             ValidateRow = -1 : Exit Function
         End If
         ' The index must be 1 to 255, so the Mod 256 below leaves a whole in-range value
         ' unchanged.
         If (Val(dtgSetAdd.Rows(i).Cells(0).Value) < 1) Or (Val(dtgSetAdd.Rows(i).Cells(0).Value) > 255) Then
-            AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrIndexRange())
+            AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrIndexRange())
             ValidateRow = -1 : Exit Function
         End If
         Ret.Number = Val(dtgSetAdd.Rows(i).Cells(0).Value) Mod 256
 
         If IsNothing(dtgSetAdd.Rows(i).Cells(1).Value) Then
-            AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrKindMissing())
+            AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrKindMissing())
             ValidateRow = -2 : Exit Function
         Else
             ' The first item with a matching name gives the kind. With no match, TypeIndex
@@ -59,7 +59,7 @@ Partial Public Class frmMain
         End If
 
         If IsNothing(dtgSetAdd.Rows(i).Cells(2).Value) Then
-            AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrDurationMissing())
+            AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrDurationMissing())
             ValidateRow = -6 : Exit Function
         End If
         Ret.NameIndex = AppState.InterfaceIndex(dtgSetAdd.Rows(i).Cells(2).Value)
@@ -70,7 +70,7 @@ Partial Public Class frmMain
             If (AppState.csCheckDefault = 0) Then
                 dtgSetAdd.Rows(i).Cells(3).Value = UiStrings.DefaultCount()
             Else
-                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrCountMissing())
+                AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrCountMissing())
                 ValidateRow = -4 : Exit Function
             End If
         End If
@@ -102,7 +102,7 @@ Partial Public Class frmMain
         dtgSetAdd.Rows(i).Cells(4).Value = Ret.Channel
 
         If IsNothing(dtgSetAdd.Rows(i).Cells(5).Value) Then
-            AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrOptionMissing())
+            AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrOptionMissing())
             ValidateRow = -7 : Exit Function
         Else
             If Ret.SubTypeIndex > 0 Then
@@ -143,10 +143,10 @@ Partial Public Class frmMain
         ' For kind 12, option 7 and count 2 go together. Option 7 needs count 2, and count 2 needs
         ' option 7 or above. Counts above 2 are not checked here.
         If (Ret.TypeIndex = 12) And (Ret.SubTypeIndex < 2) And (Ret.ParamIndex = 7) Then
-            AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrGroupMismatch())
+            AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrGroupMismatch())
             ValidateRow = -8 : Exit Function
         ElseIf (Ret.TypeIndex = 12) And (Ret.SubTypeIndex = 2) And (Ret.ParamIndex < 7) Then
-            AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrGroupMismatch())
+            AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrGroupMismatch())
             ValidateRow = -8 : Exit Function
         End If
 
@@ -172,7 +172,7 @@ Partial Public Class frmMain
             End If
             If ((Ret.TypeIndex = 4) Or (Ret.TypeIndex = 5) Or (Ret.TypeIndex = 7)) And (numericValue <= 0) Then
                 If Ret.ParamIndex = 4 Then
-                    AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrModifierMissing())
+                    AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrModifierMissing())
                     ValidateRow = -8 : Exit Function
                 Else
                     TmpStr = UiStrings.DefaultBlank()
@@ -205,12 +205,12 @@ Partial Public Class frmMain
         ' missing.
         If Ret.TypeIndex > 0 And Ret.SubTypeIndex > 0 Then
             If IsNothing(dtgSetAdd.Rows(i).Cells(7).Value) Then
-                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLinkMissing())
+                AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrLinkMissing())
                 ValidateRow = -9 : Exit Function
             End If
 
             If (Trim(dtgSetAdd.Rows(i).Cells(7).Value.ToString) = UiStrings.NotDefined()) Then
-                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLinkMissing())
+                AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrLinkMissing())
                 ValidateRow = -9 : Exit Function
             End If
 
@@ -275,7 +275,7 @@ Partial Public Class frmMain
                     tmpInt = 15
                     If Array.IndexOf(_smallRangeKinds, Ret.TypeIndex) >= 0 Then tmpInt = 7
                     If (Val(parts(1)) < 0) Or (Val(parts(1)) > tmpInt) Then
-                        AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrSubValueRange())
+                        AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrSubValueRange())
                         ValidateRow = -9 : Exit Function
                     Else
                         numericValue = -1
@@ -307,11 +307,11 @@ Partial Public Class frmMain
         If Ret.OffsetFlag > 0 Then numericValue = i Else numericValue = i - 1
 
         If IsNothing(dtgSetAdd.Rows(numericValue).Cells(8).Value) Then
-            AddInfor(2, i, UiStrings.ErrStart() & CStr(numericValue + 1) & UiStrings.ErrValueMissing())
+            AddInfor(2, i, UiStrings.RowPrefix() & CStr(numericValue + 1) & UiStrings.ErrValueMissing())
             ValidateRow = -10 : Exit Function
         End If
         If Trim(dtgSetAdd.Rows(numericValue).Cells(8).Value.ToString) = UiStrings.NotDefined() Then
-            AddInfor(2, i, UiStrings.ErrStart() & CStr(numericValue + 1) & UiStrings.ErrValueInvalid())
+            AddInfor(2, i, UiStrings.RowPrefix() & CStr(numericValue + 1) & UiStrings.ErrValueInvalid())
             ValidateRow = -10 : Exit Function
         End If
         TmpStr = Replace(dtgSetAdd.Rows(numericValue).Cells(8).Value.ToString, UiStrings.AltSeparator1(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
@@ -319,19 +319,19 @@ Partial Public Class frmMain
         Ret.Offset = Replace(TmpStr, UiStrings.AltSeparator3(), UiStrings.Separator(), 1, -1, vbBinaryCompare)
         parts = Split(Ret.Offset, UiStrings.Separator())
         If Val(parts(0)) < 0 Then
-            AddInfor(2, i, UiStrings.ErrStart() & CStr(numericValue + 1) & UiStrings.ErrValueInvalid())
+            AddInfor(2, i, UiStrings.RowPrefix() & CStr(numericValue + 1) & UiStrings.ErrValueInvalid())
             ValidateRow = -10 : Exit Function
         End If
 
         ' A primary option needs a value pair whose second part is 0 to 8, 10, 12 or 14.
         If isPrimaryOption Then
             If UBound(parts) <> 1 Then
-                AddInfor(2, i, UiStrings.ErrStart() & CStr(numericValue + 1) & UiStrings.ErrValuePairRequired())
+                AddInfor(2, i, UiStrings.RowPrefix() & CStr(numericValue + 1) & UiStrings.ErrValuePairRequired())
                 ValidateRow = -10 : Exit Function
             Else
                 tmpInt = Val(parts(1))
                 If (tmpInt < 0) Or ((tmpInt > 8) And (tmpInt <> 10) And (tmpInt <> 12) And (tmpInt <> 14)) Then
-                    AddInfor(2, i, UiStrings.ErrStart() & CStr(numericValue + 1) & UiStrings.ErrValuePairRange())
+                    AddInfor(2, i, UiStrings.RowPrefix() & CStr(numericValue + 1) & UiStrings.ErrValuePairRange())
                     ValidateRow = -10 : Exit Function
                 End If
             End If
@@ -385,7 +385,7 @@ Partial Public Class frmMain
         ' NotDefined in both cells.
         If Ret.NameIndex <= AppState.MaxEntryNameIndex Then
             If IsNothing(dtgSetAdd.Rows(i).Cells(10).Value) Then
-                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelInvalid())
+                AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrLevelInvalid())
                 ValidateRow = -17 : Exit Function
             End If
             ' GetLevel returns 0 for a valid list, -1 for an invalid list and -2 for a bad
@@ -393,10 +393,10 @@ Partial Public Class frmMain
             numericValue = AppState.GetLevel(dtgSetAdd.Rows(i).Cells(10).Value.ToString, Ret.EntryAddress)
             If numericValue <> 0 Then
                 If numericValue = -1 Then
-                    AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelInvalid())
+                    AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrLevelInvalid())
                     ValidateRow = -17 : Exit Function
                 ElseIf numericValue = -2 Then
-                    AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelSeparator())
+                    AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrLevelSeparator())
                     ValidateRow = -17 : Exit Function
                 End If
             End If
@@ -404,27 +404,27 @@ Partial Public Class frmMain
             ' The level list may never equal level 2 or 4 of group 0. The same levels of groups 1
             ' and 2 are refused only while level 0 of that group is above zero.
             If Ret.EntryAddress = Catalog.Groups(0).Entries(2).Value.ToString Then
-                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict1())
+                AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrLevelConflict1())
                 ValidateRow = -17 : Exit Function
             End If
             If Ret.EntryAddress = Catalog.Groups(0).Entries(4).Value.ToString Then
-                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict2())
+                AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrLevelConflict2())
                 ValidateRow = -17 : Exit Function
             End If
             If (Ret.EntryAddress = Catalog.Groups(1).Entries(2).Value.ToString) And (Val(Catalog.Groups(1).Entries(0).Value) > 0) Then
-                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict3())
+                AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrLevelConflict3())
                 ValidateRow = -17 : Exit Function
             End If
             If (Ret.EntryAddress = Catalog.Groups(1).Entries(4).Value.ToString) And (Val(Catalog.Groups(1).Entries(0).Value) > 0) Then
-                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict4())
+                AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrLevelConflict4())
                 ValidateRow = -17 : Exit Function
             End If
             If (Ret.EntryAddress = Catalog.Groups(2).Entries(2).Value.ToString) And (Val(Catalog.Groups(2).Entries(0).Value) > 0) Then
-                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict5())
+                AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrLevelConflict5())
                 ValidateRow = -17 : Exit Function
             End If
             If (Ret.EntryAddress = Catalog.Groups(2).Entries(4).Value.ToString) And (Val(Catalog.Groups(2).Entries(0).Value) > 0) Then
-                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLevelConflict6())
+                AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrLevelConflict6())
                 ValidateRow = -17 : Exit Function
             End If
             dtgSetAdd.Rows(i).Cells(10).Value = Ret.EntryAddress
@@ -433,7 +433,7 @@ Partial Public Class frmMain
                 dtgSetAdd.Rows(i).Cells(11).Value = UiStrings.DefaultMinutes()
             End If
             If Val(dtgSetAdd.Rows(i).Cells(11).Value) <= 0 Then
-                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrMinutesInvalid())
+                AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrMinutesInvalid())
                 ValidateRow = -18 : Exit Function
             End If
         Else
@@ -467,8 +467,8 @@ Partial Public Class frmMain
         If (Ret.TypeIndex = 4 Or Ret.TypeIndex = 5 Or Ret.TypeIndex = 7) AndAlso _
            (Trim(CStr(dtgSetAdd.Rows(i).Cells(13).Value)) = UiStrings.NotDefined()) Then
             If Not (Ret.TypeIndex = 4) Or Not (Ret.SubTypeIndex = 1) Then
-                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLeftMissing())
-            Else : AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrLeftCodeMissing())
+                AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrLeftMissing())
+            Else : AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrLeftCodeMissing())
             End If
             ValidateRow = -20 : Exit Function
         End If
@@ -494,8 +494,8 @@ Partial Public Class frmMain
         If Not (Not (Ret.TypeIndex = 4) And Not (Ret.TypeIndex = 5) And Not (Ret.TypeIndex = 7)) AndAlso _
            (Trim(CStr(dtgSetAdd.Rows(i).Cells(14).Value)) = UiStrings.NotDefined()) Then
             If Not (Ret.TypeIndex = 4) Or Not (Ret.SubTypeIndex = 1) Then
-                AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrRightMissing())
-            Else : AddInfor(2, i, UiStrings.ErrStart() & CStr(i + 1) & UiStrings.ErrRightCodeMissing())
+                AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrRightMissing())
+            Else : AddInfor(2, i, UiStrings.RowPrefix() & CStr(i + 1) & UiStrings.ErrRightCodeMissing())
             End If
             ValidateRow = -21 : Exit Function
         End If

@@ -111,7 +111,7 @@ Partial Public Class frmMain
                     Return -8
                 End If
                 If _detailValues(2) > 0 And _detailValues(3) <= 0 Then
-                    AddInfor(2, 0, UiStrings.UnmatchedRowPrefix & _detailValues(2).ToString & UiStrings.MatchingRowTypeMiddle2 & AppState.RowTypes(4) & UiStrings.MatchingRowTypeSuffix)
+                    AddInfor(2, 0, UiStrings.UnmatchedRowPrefix & _detailValues(2).ToString & UiStrings.MatchingRowTypeMiddle & AppState.RowTypes(4) & UiStrings.MatchingRowTypeSuffix)
                     Return -8
                 End If
 

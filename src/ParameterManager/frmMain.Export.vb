@@ -28,7 +28,7 @@ Partial Public Class frmMain
                 If (i = 0) And InStr(Catalog.Groups(i).Entries(j).Name, UiStrings.clsRecoilMode_Name, CompareMethod.Binary) <> 0 Then Continue For
 
                 If (Catalog.Groups(i).Name <> UiStrings.clsNamer1_Name) Then
-                    s = Catalog.Groups(i).Name & UiStrings.clsLstSpc & Catalog.Groups(i).Entries(j).Name
+                    s = Catalog.Groups(i).Name & UiStrings.DotSeparator & Catalog.Groups(i).Entries(j).Name
                 Else
                     s = UiStrings.clsNamer1_Prefix & Catalog.Groups(i).Entries(j).Name
                 End If
@@ -37,29 +37,29 @@ Partial Public Class frmMain
                 ' the base. For example, with a base of 100, a value of 103 is written as 14. Val
                 ' turns non-numeric text into 0.
                 If (InStr(Catalog.Groups(i).Entries(j).Name, UiStrings.clsHighSpOffset_Name, CompareMethod.Binary) <> 0 And Val(Catalog.Groups(i).Entries(j).Value) >= AppState.OffsetBase) Then
-                    s = s & UiStrings.clsAssignSym & (&HB + Val(Catalog.Groups(i).Entries(j).Value) - AppState.OffsetBase).ToString
+                    s = s & UiStrings.FieldSeparator & (&HB + Val(Catalog.Groups(i).Entries(j).Value) - AppState.OffsetBase).ToString
                 ElseIf s = UiStrings.clsNamer2_Name Then
                     s = s & UiStrings.clsNamer2_Prefix
                 ElseIf (Catalog.Groups(i).Name <> UiStrings.clsNamer3_Name) Then
                     ' A missing value is stored back into the catalog as the empty string so that
                     ' ToString and Split do not fail.
-                    If IsNothing(Catalog.Groups(i).Entries(j).Value) Then Catalog.Groups(i).Entries(j).Value = UiStrings.clsEmpty
+                    If IsNothing(Catalog.Groups(i).Entries(j).Value) Then Catalog.Groups(i).Entries(j).Value = UiStrings.EmptyText
 
-                    valueFields = Split(Catalog.Groups(i).Entries(j).Value.ToString, UiStrings.clsValueSplit)
+                    valueFields = Split(Catalog.Groups(i).Entries(j).Value.ToString, UiStrings.ValueSeparator)
                     ' Model 4 with at least six fields writes fields 2 to 5 converted by
                     ' GetHEXFromDEC. Fields after index 5 are not written.
                     If AppState.DeviceType = 4 And UBound(valueFields) >= &H5 Then
-                        s = s & UiStrings.clsAssignSym & valueFields(0) & UiStrings.clsValueSplit &
-                        valueFields(1) & UiStrings.clsValueSplit &
-                        ValueConverter.GetHEXFromDEC(valueFields(2)) & UiStrings.clsValueSplit &
-                        ValueConverter.GetHEXFromDEC(valueFields(3)) & UiStrings.clsValueSplit &
-                        ValueConverter.GetHEXFromDEC(valueFields(4)) & UiStrings.clsValueSplit &
+                        s = s & UiStrings.FieldSeparator & valueFields(0) & UiStrings.ValueSeparator &
+                        valueFields(1) & UiStrings.ValueSeparator &
+                        ValueConverter.GetHEXFromDEC(valueFields(2)) & UiStrings.ValueSeparator &
+                        ValueConverter.GetHEXFromDEC(valueFields(3)) & UiStrings.ValueSeparator &
+                        ValueConverter.GetHEXFromDEC(valueFields(4)) & UiStrings.ValueSeparator &
                         ValueConverter.GetHEXFromDEC(valueFields(5))
                     Else
-                        s = s & UiStrings.clsAssignSym & Catalog.Groups(i).Entries(j).Value
+                        s = s & UiStrings.FieldSeparator & Catalog.Groups(i).Entries(j).Value
                     End If
                 Else
-                    s = s & UiStrings.clsAssignSym & Catalog.Groups(i).Entries(j).Value
+                    s = s & UiStrings.FieldSeparator & Catalog.Groups(i).Entries(j).Value
                 End If
                 outBuf.Add(s)
             Next
@@ -67,11 +67,11 @@ Partial Public Class frmMain
 
         For i = 0 To UBound(FormTemplates.Templates)
             For j = 0 To UBound(FormTemplates.Templates(i).Entries)
-                s = FormTemplates.Templates(i).Name & UiStrings.clsLstSpc & FormTemplates.Templates(i).Entries(j).Name
+                s = FormTemplates.Templates(i).Name & UiStrings.DotSeparator & FormTemplates.Templates(i).Entries(j).Name
                 If (InStr(FormTemplates.Templates(i).Entries(j).Name, UiStrings.clsHighSpOffset_Name, CompareMethod.Binary) <> 0 And Val(FormTemplates.Templates(i).Entries(j).Value) >= AppState.OffsetBase) Then
-                    s = s & UiStrings.clsAssignSym & (&HB + Val(FormTemplates.Templates(i).Entries(j).Value) - AppState.OffsetBase).ToString
+                    s = s & UiStrings.FieldSeparator & (&HB + Val(FormTemplates.Templates(i).Entries(j).Value) - AppState.OffsetBase).ToString
                 Else
-                    s = s & UiStrings.clsAssignSym & FormTemplates.Templates(i).Entries(j).Value.ToString
+                    s = s & UiStrings.FieldSeparator & FormTemplates.Templates(i).Entries(j).Value.ToString
                 End If
                 outBuf.Add(s)
             Next
@@ -83,23 +83,23 @@ Partial Public Class frmMain
             ' lines: the 1-based option index, the option, the parameter and the value.
             For i = 0 To dtgsvparam.Rows.Count - 1
                 j = AppState.Relations(i).Kind
-                s = AppState.KindNames(j) & UiStrings.clsLstSpc & kindCounters(j).ToString & UiStrings.clsRelIndex & (AppState.Relations(i).OptionIndex + 1)
+                s = AppState.KindNames(j) & UiStrings.DotSeparator & kindCounters(j).ToString & UiStrings.clsRelIndex & (AppState.Relations(i).OptionIndex + 1)
                 outBuf.Add(s)
                 If AppState.Models(AppState.DeviceType).TextMode = 0 Then
-                    s = AppState.KindNames(j) & UiStrings.clsLstSpc & kindCounters(j).ToString & UiStrings.clsRelOption & AppState.OptionTables(AppState.DeviceType).Options(AppState.Relations(i).OptionIndex)
+                    s = AppState.KindNames(j) & UiStrings.DotSeparator & kindCounters(j).ToString & UiStrings.clsRelOption & AppState.OptionTables(AppState.DeviceType).Options(AppState.Relations(i).OptionIndex)
                 Else
-                    s = AppState.KindNames(j) & UiStrings.clsLstSpc & kindCounters(j).ToString & UiStrings.clsRelOption & Trim(AppState.Relations(i).OptionText.ToString)
+                    s = AppState.KindNames(j) & UiStrings.DotSeparator & kindCounters(j).ToString & UiStrings.clsRelOption & Trim(AppState.Relations(i).OptionText.ToString)
                 End If
                 outBuf.Add(s)
-                s = AppState.KindNames(j) & UiStrings.clsLstSpc & kindCounters(j).ToString & UiStrings.clsRelParam & Trim(AppState.Relations(i).Param.ToString)
+                s = AppState.KindNames(j) & UiStrings.DotSeparator & kindCounters(j).ToString & UiStrings.clsRelParam & Trim(AppState.Relations(i).Param.ToString)
                 outBuf.Add(s)
                 ' A missing value is stored back as the zero string before Trim and ToString are
                 ' called on it.
                 If IsNothing(AppState.Relations(i).Value) Then AppState.Relations(i).Value = UiStrings.clsZero
                 If AppState.DeviceType <> 19 Then
-                    s = AppState.KindNames(j) & UiStrings.clsLstSpc & kindCounters(j).ToString & UiStrings.clsRelValue & Trim(AppState.Relations(i).Value.ToString)
+                    s = AppState.KindNames(j) & UiStrings.DotSeparator & kindCounters(j).ToString & UiStrings.clsRelValue & Trim(AppState.Relations(i).Value.ToString)
                 Else
-                    s = AppState.KindNames(j) & UiStrings.clsLstSpc & kindCounters(j).ToString & UiStrings.clsRelValue & ValueConverter.GetHEXFromDEC(Trim(AppState.Relations(i).Value.ToString))
+                    s = AppState.KindNames(j) & UiStrings.DotSeparator & kindCounters(j).ToString & UiStrings.clsRelValue & ValueConverter.GetHEXFromDEC(Trim(AppState.Relations(i).Value.ToString))
                 End If
                 outBuf.Add(s)
                 ' The counter advances only after all four lines, so all four lines of a relation
@@ -109,11 +109,11 @@ Partial Public Class frmMain
         Else
             ' Item 8 of groups 0 to 2 was skipped by the 5..12 filter above, so it is appended
             ' here for non-type-1 files. Each of these groups needs at least 9 items.
-            s = Catalog.Groups(0).Name & UiStrings.clsLstSpc & Catalog.Groups(0).Entries(8).Name & UiStrings.clsAssignSym & Catalog.Groups(0).Entries(8).Value.ToString
+            s = Catalog.Groups(0).Name & UiStrings.DotSeparator & Catalog.Groups(0).Entries(8).Name & UiStrings.FieldSeparator & Catalog.Groups(0).Entries(8).Value.ToString
             outBuf.Add(s)
-            s = Catalog.Groups(1).Name & UiStrings.clsLstSpc & Catalog.Groups(1).Entries(8).Name & UiStrings.clsAssignSym & Catalog.Groups(1).Entries(8).Value.ToString
+            s = Catalog.Groups(1).Name & UiStrings.DotSeparator & Catalog.Groups(1).Entries(8).Name & UiStrings.FieldSeparator & Catalog.Groups(1).Entries(8).Value.ToString
             outBuf.Add(s)
-            s = Catalog.Groups(2).Name & UiStrings.clsLstSpc & Catalog.Groups(2).Entries(8).Name & UiStrings.clsAssignSym & Catalog.Groups(2).Entries(8).Value.ToString
+            s = Catalog.Groups(2).Name & UiStrings.DotSeparator & Catalog.Groups(2).Entries(8).Name & UiStrings.FieldSeparator & Catalog.Groups(2).Entries(8).Value.ToString
             outBuf.Add(s)
 
             ' The loop walks backward because RemoveAt shifts later entries down. Going from the
@@ -187,16 +187,16 @@ Partial Public Class frmMain
                     End If
                     ' Param10 is the last field, and its separators are replaced so it does not
                     ' split into extra fields when the line is read back.
-                    param10Text = Replace(AppState.Sequences(i).Param10, UiStrings.clsValueSplit, UiStrings.clsCommaSignReplace)
+                    param10Text = Replace(AppState.Sequences(i).Param10, UiStrings.ValueSeparator, UiStrings.clsCommaSignReplace)
                     ' The field order does not follow the parameter numbers: Param14 is third and
                     ' the modified Param10 is last.
-                    s = UiStrings.clsSequence_Cmt & AppState.Sequences(i).Param1 & UiStrings.clsValueSplit & AppState.Sequences(i).Param2 & UiStrings.clsValueSplit &
-                    AppState.Sequences(i).Param14 & UiStrings.clsValueSplit & AppState.Sequences(i).Param3 & UiStrings.clsValueSplit &
-                    AppState.Sequences(i).Param4 & UiStrings.clsValueSplit & AppState.Sequences(i).Param5 & UiStrings.clsValueSplit &
-                    seqVal & UiStrings.clsValueSplit & AppState.Sequences(i).Param7 & UiStrings.clsValueSplit &
-                    AppState.Sequences(i).Param8 & UiStrings.clsValueSplit & AppState.Sequences(i).Param9 & UiStrings.clsValueSplit &
-                    AppState.Sequences(i).Param11 & UiStrings.clsValueSplit & AppState.Sequences(i).Param12 & UiStrings.clsValueSplit &
-                    AppState.Sequences(i).Param13 & UiStrings.clsValueSplit & param10Text
+                    s = UiStrings.clsSequence_Cmt & AppState.Sequences(i).Param1 & UiStrings.ValueSeparator & AppState.Sequences(i).Param2 & UiStrings.ValueSeparator &
+                    AppState.Sequences(i).Param14 & UiStrings.ValueSeparator & AppState.Sequences(i).Param3 & UiStrings.ValueSeparator &
+                    AppState.Sequences(i).Param4 & UiStrings.ValueSeparator & AppState.Sequences(i).Param5 & UiStrings.ValueSeparator &
+                    seqVal & UiStrings.ValueSeparator & AppState.Sequences(i).Param7 & UiStrings.ValueSeparator &
+                    AppState.Sequences(i).Param8 & UiStrings.ValueSeparator & AppState.Sequences(i).Param9 & UiStrings.ValueSeparator &
+                    AppState.Sequences(i).Param11 & UiStrings.ValueSeparator & AppState.Sequences(i).Param12 & UiStrings.ValueSeparator &
+                    AppState.Sequences(i).Param13 & UiStrings.ValueSeparator & param10Text
                     outBuf.Add(s)
                 Next
             End If
@@ -204,40 +204,40 @@ Partial Public Class frmMain
             ' Only the row set matching SwitchMode 1 to 4 is written. Each one lists its fields in
             ' its own fixed order.
             If AppState.SwitchMode = 1 Then
-                s = UiStrings.clsRowSet1_Cmt & AppState.RowSet1.Param1 & UiStrings.clsValueSplit & AppState.RowSet1.Param6 & UiStrings.clsValueSplit &
-                AppState.RowSet1.Param3 & UiStrings.clsValueSplit & AppState.RowSet1.Param5 & UiStrings.clsValueSplit &
-                AppState.RowSet1.Param2 & UiStrings.clsValueSplit & AppState.RowSet1.Param4 & UiStrings.clsValueSplit &
-                AppState.RowSet1.Param16 & UiStrings.clsValueSplit & AppState.RowSet1.Param8 & UiStrings.clsValueSplit &
-                AppState.RowSet1.Param7 & UiStrings.clsValueSplit & AppState.RowSet1.Param9 & UiStrings.clsValueSplit &
-                AppState.RowSet1.Param12 & UiStrings.clsValueSplit & AppState.RowSet1.Param11 & UiStrings.clsValueSplit &
-                AppState.RowSet1.Param13 & UiStrings.clsValueSplit & AppState.RowSet1.Param14 & UiStrings.clsValueSplit &
-                AppState.RowSet1.Param15 & UiStrings.clsValueSplit & AppState.RowSet1.Param10
+                s = UiStrings.clsRowSet1_Cmt & AppState.RowSet1.Param1 & UiStrings.ValueSeparator & AppState.RowSet1.Param6 & UiStrings.ValueSeparator &
+                AppState.RowSet1.Param3 & UiStrings.ValueSeparator & AppState.RowSet1.Param5 & UiStrings.ValueSeparator &
+                AppState.RowSet1.Param2 & UiStrings.ValueSeparator & AppState.RowSet1.Param4 & UiStrings.ValueSeparator &
+                AppState.RowSet1.Param16 & UiStrings.ValueSeparator & AppState.RowSet1.Param8 & UiStrings.ValueSeparator &
+                AppState.RowSet1.Param7 & UiStrings.ValueSeparator & AppState.RowSet1.Param9 & UiStrings.ValueSeparator &
+                AppState.RowSet1.Param12 & UiStrings.ValueSeparator & AppState.RowSet1.Param11 & UiStrings.ValueSeparator &
+                AppState.RowSet1.Param13 & UiStrings.ValueSeparator & AppState.RowSet1.Param14 & UiStrings.ValueSeparator &
+                AppState.RowSet1.Param15 & UiStrings.ValueSeparator & AppState.RowSet1.Param10
                 outBuf.Add(s)
             End If
             If AppState.SwitchMode = 2 Then
-                s = UiStrings.clsRowSet2_Cmt & AppState.RowSet2.Param1 & UiStrings.clsValueSplit & AppState.RowSet2.Param2 & UiStrings.clsValueSplit &
-                AppState.RowSet2.Param4 & UiStrings.clsValueSplit & AppState.RowSet2.Param5 & UiStrings.clsValueSplit &
-                AppState.RowSet2.Param7.ToString & UiStrings.clsValueSplit & AppState.RowSet2.Param6.ToString & UiStrings.clsValueSplit &
-                AppState.RowSet2.Param3 & UiStrings.clsValueSplit & AppState.RowSet2.Param8 & UiStrings.clsValueSplit &
-                AppState.RowSet2.Param13 & UiStrings.clsValueSplit & AppState.RowSet2.Param10 & UiStrings.clsValueSplit &
-                AppState.RowSet2.Param11 & UiStrings.clsValueSplit & AppState.RowSet2.Param9.ToString & UiStrings.clsValueSplit &
+                s = UiStrings.clsRowSet2_Cmt & AppState.RowSet2.Param1 & UiStrings.ValueSeparator & AppState.RowSet2.Param2 & UiStrings.ValueSeparator &
+                AppState.RowSet2.Param4 & UiStrings.ValueSeparator & AppState.RowSet2.Param5 & UiStrings.ValueSeparator &
+                AppState.RowSet2.Param7.ToString & UiStrings.ValueSeparator & AppState.RowSet2.Param6.ToString & UiStrings.ValueSeparator &
+                AppState.RowSet2.Param3 & UiStrings.ValueSeparator & AppState.RowSet2.Param8 & UiStrings.ValueSeparator &
+                AppState.RowSet2.Param13 & UiStrings.ValueSeparator & AppState.RowSet2.Param10 & UiStrings.ValueSeparator &
+                AppState.RowSet2.Param11 & UiStrings.ValueSeparator & AppState.RowSet2.Param9.ToString & UiStrings.ValueSeparator &
                 AppState.RowSet2.Param12
                 outBuf.Add(s)
             End If
             If AppState.SwitchMode = 3 Then
-                s = UiStrings.clsRowSet3_Cmt & AppState.RowSet3.Param1 & UiStrings.clsValueSplit & AppState.RowSet3.Param2 & UiStrings.clsValueSplit &
-                AppState.RowSet3.Param4 & UiStrings.clsValueSplit & AppState.RowSet3.Param5 & UiStrings.clsValueSplit &
-                AppState.RowSet3.Param3 & UiStrings.clsValueSplit & AppState.RowSet3.Param7 & UiStrings.clsValueSplit &
-                AppState.RowSet3.Param6 & UiStrings.clsValueSplit & AppState.RowSet3.Param9 & UiStrings.clsValueSplit &
+                s = UiStrings.clsRowSet3_Cmt & AppState.RowSet3.Param1 & UiStrings.ValueSeparator & AppState.RowSet3.Param2 & UiStrings.ValueSeparator &
+                AppState.RowSet3.Param4 & UiStrings.ValueSeparator & AppState.RowSet3.Param5 & UiStrings.ValueSeparator &
+                AppState.RowSet3.Param3 & UiStrings.ValueSeparator & AppState.RowSet3.Param7 & UiStrings.ValueSeparator &
+                AppState.RowSet3.Param6 & UiStrings.ValueSeparator & AppState.RowSet3.Param9 & UiStrings.ValueSeparator &
                 AppState.RowSet3.Param8
                 outBuf.Add(s)
             End If
             If AppState.SwitchMode = 4 Then
-                s = UiStrings.clsRowSet4_Cmt & AppState.RowSet4.Param1 & UiStrings.clsValueSplit & AppState.RowSet4.Param2 & UiStrings.clsValueSplit &
-                AppState.RowSet4.Param3 & UiStrings.clsValueSplit & AppState.RowSet4.Param4.ToString & UiStrings.clsValueSplit &
-                AppState.RowSet4.Param5 & UiStrings.clsValueSplit & AppState.RowSet4.Param6 & UiStrings.clsValueSplit &
-                AppState.RowSet4.Param7.ToString & UiStrings.clsValueSplit & AppState.RowSet4.Param8.ToString & UiStrings.clsValueSplit &
-                AppState.RowSet4.Param9 & UiStrings.clsValueSplit & AppState.RowSet4.Param10 & UiStrings.clsValueSplit &
+                s = UiStrings.clsRowSet4_Cmt & AppState.RowSet4.Param1 & UiStrings.ValueSeparator & AppState.RowSet4.Param2 & UiStrings.ValueSeparator &
+                AppState.RowSet4.Param3 & UiStrings.ValueSeparator & AppState.RowSet4.Param4.ToString & UiStrings.ValueSeparator &
+                AppState.RowSet4.Param5 & UiStrings.ValueSeparator & AppState.RowSet4.Param6 & UiStrings.ValueSeparator &
+                AppState.RowSet4.Param7.ToString & UiStrings.ValueSeparator & AppState.RowSet4.Param8.ToString & UiStrings.ValueSeparator &
+                AppState.RowSet4.Param9 & UiStrings.ValueSeparator & AppState.RowSet4.Param10 & UiStrings.ValueSeparator &
                 AppState.RowSet4.Param11
                 outBuf.Add(s)
             End If
@@ -363,7 +363,7 @@ Partial Public Class frmMain
 
     Private Sub OnExportClick(sender As Object, e As EventArgs)
         If (ToolStripTextBox.Enabled = False) Then
-            MsgBox(UiStrings.clsNeed2DFileSelect, MsgBoxStyle.Exclamation, UiStrings.clsAppName)
+            MsgBox(UiStrings.clsNeed2DFileSelect, MsgBoxStyle.Exclamation, UiStrings.AppTitle)
             Exit Sub
         End If
 
@@ -390,7 +390,7 @@ Partial Public Class frmMain
 
     Private Sub OnSaveClick(sender As Object, e As EventArgs)
         If (ToolStripTextBox.Enabled = False) Then
-            MsgBox(UiStrings.clsNeed2DFileSelect, MsgBoxStyle.Exclamation, UiStrings.clsAppName)
+            MsgBox(UiStrings.clsNeed2DFileSelect, MsgBoxStyle.Exclamation, UiStrings.AppTitle)
             Exit Sub
         End If
 
@@ -417,23 +417,23 @@ Partial Public Class frmMain
     Private Function WriteExportFile(lines As List(Of String), saveAs As Boolean) As Integer
         ' The dialog opens when saveAs is set or the target file does not exist yet.
         If (saveAs) Or Not File.Exists(AppState.FilePath) Then
-            SaveFileDialog.FileName = UiStrings.clsEmpty
+            SaveFileDialog.FileName = UiStrings.EmptyText
             With SaveFileDialog
                 .Title = UiStrings.clsBrowse1_Content
                 .Filter = UiStrings.clsBrowse1_Filter
                 .FileName = UiStrings.clsBrowse1_FileName + ToolStripTextBox.Text
                 ' 修改初始目录
-                If (AppState.FilePath = UiStrings.clsEmpty) Then AppState.FilePath = Application.StartupPath()
+                If (AppState.FilePath = UiStrings.EmptyText) Then AppState.FilePath = Application.StartupPath()
                 .InitialDirectory = AppState.FilePath
             End With
             '弹出对话框
             If (SaveFileDialog.ShowDialog() <> DialogResult.OK) Then Return -1
             AppState.FilePath = SaveFileDialog.FileName
-            If (AppState.FilePath = UiStrings.clsEmpty) Then Return -2 '结束子过程
+            If (AppState.FilePath = UiStrings.EmptyText) Then Return -2 '结束子过程
         End If
 
         ' The gate name is derived only when it is still empty and a source path is known.
-        If (AppState.GateName = UiStrings.clsEmpty) And (AppState.SourcePath <> UiStrings.clsEmpty) Then
+        If (AppState.GateName = UiStrings.EmptyText) And (AppState.SourcePath <> UiStrings.EmptyText) Then
             AppState.GateName = GetGateName(AppState.SourcePath)
         End If
 
@@ -441,7 +441,7 @@ Partial Public Class frmMain
         ' Slot 0 holds the header and slots 1 to lines.Count hold the lines, so the array has
         ' lines.Count + 1 entries. For example, 3 lines give slots 0 to 3.
         Dim copyList(lines.Count) As String
-        copyList(0) = UiStrings.clsVer & AppState.FileType & UiStrings.clsValueSplit & AppState.DeviceType & UiStrings.clsHeader & ToolStripTextBox.Text & UiStrings.clsHeader &
+        copyList(0) = UiStrings.clsVer & AppState.FileType & UiStrings.ValueSeparator & AppState.DeviceType & UiStrings.clsHeader & ToolStripTextBox.Text & UiStrings.clsHeader &
             AppState.DeviceId & UiStrings.clsHeader & AppState.GateName & UiStrings.clsVer1 & Mid(My.Application.Info.Version.ToString(), 1, 3)
         '写数据
         Dim Expfile As New StreamWriter(AppState.FilePath, False, Encoding.UTF8)

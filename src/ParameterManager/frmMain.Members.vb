@@ -136,7 +136,7 @@ Partial Public Class frmMain
         For m As Integer = 0 To 2
             For Each p In Catalog.Groups(m).Entries
                 If p.Kind = UiStrings.ScanParamIp() Then ips(m) = CStr(p.Value)
-                If p.Kind = UiStrings.EthernetName() Then names(m) = Split(CStr(p.Value), UiStrings.SubSeparator())(0)
+                If p.Kind = UiStrings.EthernetName() Then names(m) = Split(CStr(p.Value), UiStrings.ValueSeparator())(0)
             Next
         Next
     End Sub
@@ -146,10 +146,10 @@ Partial Public Class frmMain
         Return IO.Path.GetFileNameWithoutExtension(sourcePath)
     End Function
 
-    ''' <summary>Scan row i as one export line: its fields joined by clsValueSplit, the note last.</summary>
+    ''' <summary>Scan row i as one export line: its fields joined by ValueSeparator, the note last.</summary>
     Private Function GetScanLine(ByVal i As Integer) As String
         With AppState.ScanRows(i)
-            Return String.Join(UiStrings.clsValueSplit, New Object() {.OffsetFlag, .Number, .TypeIndex, .NameIndex,
+            Return String.Join(UiStrings.ValueSeparator, New Object() {.OffsetFlag, .Number, .TypeIndex, .NameIndex,
                 .SubTypeIndex, .Channel, .ParamIndex, .BlockStart, .BlockEnd, .Offset, .OffsetLength, .EntryAddress,
                 .EntryType, .DisplayFlag, .HighValue, .LowValue, .BufferOffset, .BufferNumber, .Comment})
         End With
@@ -157,7 +157,7 @@ Partial Public Class frmMain
 
     ''' <summary>Reads a line written by GetScanLine into the channel row ScanRows(index), which PopulateGrid shows. Returns 0, or -1 for a line with too few fields.</summary>
     Private Function GetScanData(ByVal index As Integer, ByVal line As String) As Integer
-        Dim f() As String = Split(line, UiStrings.clsValueSplit, 19)
+        Dim f() As String = Split(line, UiStrings.ValueSeparator, 19)
         If UBound(f) < 18 Or index > UBound(AppState.ScanRows) Then Return -1
         With AppState.ScanRows(index)
             .OffsetFlag = Val(f(0)) : .Number = Val(f(1)) : .TypeIndex = Val(f(2)) : .NameIndex = Val(f(3)) : .SubTypeIndex = Val(f(4))
@@ -171,7 +171,7 @@ Partial Public Class frmMain
     ''' <summary>File > Import: reads a saved parameter file and shows what it holds in the grids.</summary>
     Private Sub OnImportClick(ByVal sender As Object, ByVal e As EventArgs)
         With GetOpenFileDialog()
-            .FileName = UiStrings.clsEmpty
+            .FileName = UiStrings.EmptyText
             .Title = UiStrings.ImportTitle
             .Filter = UiStrings.clsBrowse1_Filter
             If .ShowDialog() <> DialogResult.OK Then Exit Sub

@@ -39,7 +39,7 @@ Namespace ParameterManager
             '--- dinh dang so menu bat dau = 1
             dgv.Rows(rowIndex).Cells(0).Value = Format(rowIndex + 1, UiStrings.RowNumberFormat())
             If IsNothing(dgv.Rows(rowIndex).Cells(1).Value) Then
-                AddInfor(2, rowIndex, UiStrings.RowErrorPrefix() + CStr(rowIndex + 1) + UiStrings.MissingTypeSuffix())
+                AddInfor(2, rowIndex, UiStrings.RowPrefix() + CStr(rowIndex + 1) + UiStrings.MissingTypeSuffix())
                 Return -1
             End If
 
@@ -71,17 +71,17 @@ Namespace ParameterManager
             ElseIf rowType = AppState.ItemTypeNames(6) Then
                 mqttRecord.Direction = 1 : mqttRecord.Kind = 13
             Else
-                AddInfor(2, rowIndex, UiStrings.RowErrorPrefix() + CStr(rowIndex + 1) + UiStrings.InvalidTypeSuffix())
+                AddInfor(2, rowIndex, UiStrings.RowPrefix() + CStr(rowIndex + 1) + UiStrings.InvalidTypeSuffix())
                 Return -1
             End If
 
             If IsNothing(dgv.Rows(rowIndex).Cells(2).Value) Then
-                AddInfor(2, rowIndex, UiStrings.RowErrorPrefix() + CStr(rowIndex + 1) + UiStrings.MissingNameSuffix())
+                AddInfor(2, rowIndex, UiStrings.RowPrefix() + CStr(rowIndex + 1) + UiStrings.MissingNameSuffix())
                 Return -1
             End If
 
             If Trim(dgv.Rows(rowIndex).Cells(2).Value.ToString) = UiStrings.EmptyText() Then
-                AddInfor(2, rowIndex, UiStrings.RowErrorPrefix() + CStr(rowIndex + 1) + UiStrings.MissingNameSuffix())
+                AddInfor(2, rowIndex, UiStrings.RowPrefix() + CStr(rowIndex + 1) + UiStrings.MissingNameSuffix())
                 Return -1
             End If
             ' The name is trimmed and written back before the 64-character limit is checked, so
@@ -91,13 +91,13 @@ Namespace ParameterManager
             dgv.Rows(rowIndex).Cells(2).Value = mqttRecord.Src_Addr
 
             If Len(mqttRecord.Src_Addr) > 64 Then
-                AddInfor(2, rowIndex, UiStrings.RowErrorPrefix() + CStr(rowIndex + 1) + UiStrings.NameTooLongSuffix())
+                AddInfor(2, rowIndex, UiStrings.RowPrefix() + CStr(rowIndex + 1) + UiStrings.NameTooLongSuffix())
                 Return -12
             End If
 
             '--- Dia chi device
             If IsNothing(dgv.Rows(rowIndex).Cells(3).Value) = True Then
-                AddInfor(2, rowIndex, UiStrings.RowErrorPrefix() + CStr(rowIndex + 1) + UiStrings.MissingAddressSuffix())
+                AddInfor(2, rowIndex, UiStrings.RowPrefix() + CStr(rowIndex + 1) + UiStrings.MissingAddressSuffix())
                 Return -1
             End If
 
@@ -108,13 +108,13 @@ Namespace ParameterManager
                 dgv.Rows(rowIndex).Cells(3).Value = UiStrings.DefaultAddressPrefix() & (rowIndex + 1).ToString
             End If
             If AppState.IsValidIdentifier(Trim(dgv.Rows(rowIndex).Cells(3).Value.ToString)) = False Then
-                AddInfor(2, rowIndex, UiStrings.RowErrorPrefix() + CStr(rowIndex + 1) + UiStrings.InvalidAddressSuffix())
+                AddInfor(2, rowIndex, UiStrings.RowPrefix() + CStr(rowIndex + 1) + UiStrings.InvalidAddressSuffix())
                 Return -5
             End If
             mqttRecord.Name = Trim(dgv.Rows(rowIndex).Cells(3).Value)
             dgv.Rows(rowIndex).Cells(3).Value = mqttRecord.Name
             If Len(mqttRecord.Name) > 64 Then
-                AddInfor(2, rowIndex, UiStrings.RowErrorPrefix() + CStr(rowIndex + 1) + UiStrings.AddressTooLongSuffix())
+                AddInfor(2, rowIndex, UiStrings.RowPrefix() + CStr(rowIndex + 1) + UiStrings.AddressTooLongSuffix())
                 Return -12
             End If
 
@@ -128,7 +128,7 @@ Namespace ParameterManager
             End If
 
             If IsNothing(dgv.Rows(rowIndex).Cells(8).Value) = True Then
-                AddInfor(2, rowIndex, UiStrings.RowErrorPrefix() + CStr(rowIndex + 1) + UiStrings.MissingPropertySuffix())
+                AddInfor(2, rowIndex, UiStrings.RowPrefix() + CStr(rowIndex + 1) + UiStrings.MissingPropertySuffix())
                 Return -4
             End If
 
@@ -142,7 +142,7 @@ Namespace ParameterManager
             ' Only the last separated part of the object cell is kept and written back, so a cell
             ' holding "A<sep>B" becomes "B". Split of an empty string still returns one element,
             ' so the UBound test always passes.
-            parts = Split(dgv.Rows(rowIndex).Cells(9).Value.ToString, UiStrings.ListSeparator(), -1, CompareMethod.Binary)
+            parts = Split(dgv.Rows(rowIndex).Cells(9).Value.ToString, UiStrings.Separator(), -1, CompareMethod.Binary)
             If UBound(parts, 1) >= 0 Then
                 dgv.Rows(rowIndex).Cells(9).Value = parts(UBound(parts, 1))
             End If
@@ -170,7 +170,7 @@ Namespace ParameterManager
                 dgv.Rows(rowIndex).Cells(11).Value = UiStrings.EmptyText()
             End If
             If mqttRecord.Kind = 10 And Trim(CStr(dgv.Rows(rowIndex).Cells(11).Value)) = UiStrings.EmptyText() Then
-                AddInfor(2, rowIndex, UiStrings.RowErrorPrefix() + CStr(rowIndex + 1) + UiStrings.MissingExpressionSuffix())
+                AddInfor(2, rowIndex, UiStrings.RowPrefix() + CStr(rowIndex + 1) + UiStrings.MissingExpressionSuffix())
                 Return -11
             End If
 
@@ -301,18 +301,18 @@ Namespace ParameterManager
                 If Trim(GetListTextBox().Text) = UiStrings.EmptyText() Then GetListTextBox().Text = UiStrings.DefaultListText()
 
                 listText = Trim(GetListTextBox().Text)
-                ' All alternative separators become ListSeparator before splitting, so the
+                ' All alternative separators become Separator before splitting, so the
                 ' four-part count holds whichever separator the user typed.
-                listText = Replace(listText, UiStrings.AltSeparator1(), UiStrings.ListSeparator())
-                listText = Replace(listText, UiStrings.AltSeparator2(), UiStrings.ListSeparator())
-                listText = Replace(listText, UiStrings.AltSeparator3(), UiStrings.ListSeparator())
+                listText = Replace(listText, UiStrings.AltSeparator1(), UiStrings.Separator())
+                listText = Replace(listText, UiStrings.AltSeparator2(), UiStrings.Separator())
+                listText = Replace(listText, UiStrings.AltSeparator3(), UiStrings.Separator())
                 GetListTextBox().Text = listText
 
-                Dim listParts() As String = Split(listText, UiStrings.ListSeparator(), -1, CompareMethod.Binary)
+                Dim listParts() As String = Split(listText, UiStrings.Separator(), -1, CompareMethod.Binary)
                 ' The shape and conflict checks run only when IsServerList accepts listText. Otherwise listText
                 ' is stored as it is.
                 If AppState.IsServerList(listText) Then
-                    If InStr(listText, UiStrings.ListSeparator(), CompareMethod.Binary) <= 0 Or _
+                    If InStr(listText, UiStrings.Separator(), CompareMethod.Binary) <= 0 Or _
                         Len(listText) < 7 Then
                         AddInfor(2, 0, UiStrings.InvalidListMessage())
                         Return -17
@@ -414,7 +414,7 @@ Namespace ParameterManager
             dgv.Rows(rowIndex).Cells(0).Value = Format(rowIndex + 1, UiStrings.RowNumberFormat())
 
             If IsNothing(dgv.Rows(rowIndex).Cells(1).Value) Then
-                AddInfor(2, rowIndex, UiStrings.RowErrorPrefix() + CStr(rowIndex + 1) + UiStrings.MissingTypeSuffix())
+                AddInfor(2, rowIndex, UiStrings.RowPrefix() + CStr(rowIndex + 1) + UiStrings.MissingTypeSuffix())
                 Return -1
             End If
 
@@ -439,7 +439,7 @@ Namespace ParameterManager
                 detailRecord.Direction = 0
                 detailRecord.Kind = 10
             Else
-                AddInfor(2, rowIndex, UiStrings.RowErrorPrefix() + CStr(rowIndex + 1) + UiStrings.InvalidTypeSuffix())
+                AddInfor(2, rowIndex, UiStrings.RowPrefix() + CStr(rowIndex + 1) + UiStrings.InvalidTypeSuffix())
                 Return -1
             End If
 
@@ -450,7 +450,7 @@ Namespace ParameterManager
             ' 6.
             If Not (GetSmbModeComboBox().SelectedIndex = 4) And (detailRecord.Kind = 0 Or detailRecord.Kind = 1) _
                 AndAlso IsNothing(dgv.Rows(rowIndex).Cells(6).Value) Then
-                AddInfor(2, rowIndex, UiStrings.RowErrorPrefix() + CStr(rowIndex + 1) + UiStrings.MissingOptionSuffix())
+                AddInfor(2, rowIndex, UiStrings.RowPrefix() + CStr(rowIndex + 1) + UiStrings.MissingOptionSuffix())
                 Return -4
             End If
 
@@ -461,7 +461,7 @@ Namespace ParameterManager
                 If IsNothing(dgv.Rows(rowIndex).Cells(7).Value) Then
                     dgv.Rows(rowIndex).Cells(7).Value = UiStrings.DefaultDetailText()
                 End If
-                detailRecord.Name = Replace(dgv.Rows(rowIndex).Cells(7).Value.ToString, UiStrings.AltSeparator3(), UiStrings.ListSeparator())
+                detailRecord.Name = Replace(dgv.Rows(rowIndex).Cells(7).Value.ToString, UiStrings.AltSeparator3(), UiStrings.Separator())
                 dgv.Rows(rowIndex).Cells(7).Value = detailRecord.Name
             Else
                 ' Src_Addr takes the position of the first option name that matches the
@@ -478,26 +478,26 @@ Namespace ParameterManager
                 ' Outside mode index 4 an empty detail is an error rather than getting a default
                 ' value.
                 If Trim(dgv.Rows(rowIndex).Cells(7).Value.ToString) = UiStrings.EmptyText() Then
-                    AddInfor(2, rowIndex, UiStrings.RowErrorPrefix() + CStr(rowIndex + 1) + UiStrings.MissingDetailSuffix())
+                    AddInfor(2, rowIndex, UiStrings.RowPrefix() + CStr(rowIndex + 1) + UiStrings.MissingDetailSuffix())
                     Return -3
                 End If
-                dgv.Rows(rowIndex).Cells(7).Value = Replace(dgv.Rows(rowIndex).Cells(7).Value.ToString, UiStrings.AltSeparator2(), UiStrings.ListSeparator())
-                dgv.Rows(rowIndex).Cells(7).Value = Replace(dgv.Rows(rowIndex).Cells(7).Value.ToString, UiStrings.AltSeparator1(), UiStrings.ListSeparator())
-                detailRecord.Name = Replace(dgv.Rows(rowIndex).Cells(7).Value.ToString, UiStrings.AltSeparator3(), UiStrings.ListSeparator())
+                dgv.Rows(rowIndex).Cells(7).Value = Replace(dgv.Rows(rowIndex).Cells(7).Value.ToString, UiStrings.AltSeparator2(), UiStrings.Separator())
+                dgv.Rows(rowIndex).Cells(7).Value = Replace(dgv.Rows(rowIndex).Cells(7).Value.ToString, UiStrings.AltSeparator1(), UiStrings.Separator())
+                detailRecord.Name = Replace(dgv.Rows(rowIndex).Cells(7).Value.ToString, UiStrings.AltSeparator3(), UiStrings.Separator())
             End If
 
             ' Both values are limited to 64 characters after separator replacement.
             If Len(detailRecord.Src_Addr) > 64 Then
-                AddInfor(2, rowIndex, UiStrings.RowErrorPrefix() + CStr(rowIndex + 1) + UiStrings.AddressTooLongSuffix())
+                AddInfor(2, rowIndex, UiStrings.RowPrefix() + CStr(rowIndex + 1) + UiStrings.AddressTooLongSuffix())
                 Return -3
             End If
             If Len(detailRecord.Name.ToString) > 64 Then
-                AddInfor(2, rowIndex, UiStrings.RowErrorPrefix() + CStr(rowIndex + 1) + UiStrings.DetailTooLongSuffix())
+                AddInfor(2, rowIndex, UiStrings.RowPrefix() + CStr(rowIndex + 1) + UiStrings.DetailTooLongSuffix())
                 Return -3
             End If
 
             If IsNothing(dgv.Rows(rowIndex).Cells(8).Value) = True Then
-                AddInfor(2, rowIndex, UiStrings.RowErrorPrefix() + CStr(rowIndex + 1) + UiStrings.MissingPropertySuffix())
+                AddInfor(2, rowIndex, UiStrings.RowPrefix() + CStr(rowIndex + 1) + UiStrings.MissingPropertySuffix())
                 Return -4
             End If
 
@@ -508,7 +508,7 @@ Namespace ParameterManager
                 dgv.Rows(rowIndex).Cells(9).Value = UiStrings.EmptyText()
             End If
 
-            parts = Split(dgv.Rows(rowIndex).Cells(9).Value.ToString, UiStrings.ListSeparator(), -1, CompareMethod.Binary)
+            parts = Split(dgv.Rows(rowIndex).Cells(9).Value.ToString, UiStrings.Separator(), -1, CompareMethod.Binary)
             If UBound(parts, 1) >= 0 Then
                 dgv.Rows(rowIndex).Cells(9).Value = parts(UBound(parts, 1))
             End If
@@ -532,7 +532,7 @@ Namespace ParameterManager
                 dgv.Rows(rowIndex).Cells(11).Value = UiStrings.EmptyText()
             End If
             If detailRecord.Kind = 10 And Trim(CStr(dgv.Rows(rowIndex).Cells(11).Value)) = UiStrings.EmptyText() Then
-                AddInfor(2, rowIndex, UiStrings.RowErrorPrefix() + CStr(rowIndex + 1) + UiStrings.MissingExpressionSuffix())
+                AddInfor(2, rowIndex, UiStrings.RowPrefix() + CStr(rowIndex + 1) + UiStrings.MissingExpressionSuffix())
                 Return -11
             End If
 

@@ -54,7 +54,7 @@ Partial Public Class frmMain
                     ' Alternate separators are normalised before any splitting below, so the value
                     ' parsing sees only the standard separators.
                     dtgparmodel.Rows(m).Cells(2).Value = Replace(dtgparmodel.Rows(m).Cells(2).Value, UiStrings.AltSeparator(), UiStrings.Separator(), 1, -1, CompareMethod.Binary)
-                    dtgparmodel.Rows(m).Cells(2).Value = Replace(dtgparmodel.Rows(m).Cells(2).Value, UiStrings.AltSubSeparator(), UiStrings.SubSeparator(), 1, -1, CompareMethod.Binary)
+                    dtgparmodel.Rows(m).Cells(2).Value = Replace(dtgparmodel.Rows(m).Cells(2).Value, UiStrings.AltSubSeparator(), UiStrings.ValueSeparator(), 1, -1, CompareMethod.Binary)
 
                     If InStr(dtgparmodel.Rows(m).Cells(1).Value.ToString, UiStrings.ComputerNameKey(), CompareMethod.Binary) > 0 Then
                         If IsNothing(dtgparmodel.Rows(m).Cells(2).Value) Then dtgparmodel.Rows(m).Cells(2).Value = UiStrings.DefaultText()
@@ -206,7 +206,7 @@ Partial Public Class frmMain
 
                     If AppState.ServerOs <> 2 Then
                         If Catalog.Groups(m).Entries(n).Kind = UiStrings.EthernetName() And AppState.DeviceType = 4 Then
-                            parts = Split(Catalog.Groups(m).Entries(n).Value.ToString, UiStrings.SubSeparator())
+                            parts = Split(Catalog.Groups(m).Entries(n).Value.ToString, UiStrings.ValueSeparator())
                             ' For DeviceType 4 outside ServerOs 2, an Ethernet value whose second
                             ' field is 1 needs at least six fields.
                             If UBound(parts) >= 1 AndAlso Val(parts(1)) = 1 And UBound(parts) < 5 Then

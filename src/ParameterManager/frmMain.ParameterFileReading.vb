@@ -12,7 +12,7 @@ Partial Public Class frmMain
     ''' paths give 0, so the result carries no status.
     ''' </summary>
     Private Function ParseParameterLines(ByVal lines As List(Of String)) As Integer
-        Dim lineText As String = UiStrings.Blank()
+        Dim lineText As String = UiStrings.EmptyText()
         Dim lineLength As Integer
         Dim catalogNumber As Integer
         Dim groupNumber As Integer
@@ -33,7 +33,7 @@ Partial Public Class frmMain
         Array.Clear(AppState.ParamRows, 0, 12)
         For lineIndex = 0 To lines.Count - 1
             lineText = Trim(lines.Item(lineIndex))
-            If Not lineText = UiStrings.Blank() Then
+            If Not lineText = UiStrings.EmptyText() Then
                 lineLength = Len(lineText)
                 If lineLength > 0 Then
                     fields = Split(lineText, UiStrings.FieldSeparator())
@@ -46,10 +46,10 @@ Partial Public Class frmMain
                     Else
                         ' Count -1 removes every occurrence. The binary compare makes the match
                         ' case-sensitive.
-                        fields(1) = Replace(fields(1), UiStrings.StripText1(), UiStrings.Blank(), 1, -1, CompareMethod.Binary)
-                        fields(1) = Replace(fields(1), UiStrings.StripText2(), UiStrings.Blank(), 1, -1, CompareMethod.Binary)
+                        fields(1) = Replace(fields(1), UiStrings.StripText1(), UiStrings.EmptyText(), 1, -1, CompareMethod.Binary)
+                        fields(1) = Replace(fields(1), UiStrings.StripText2(), UiStrings.EmptyText(), 1, -1, CompareMethod.Binary)
                         ' in case 0 bytes returned, always reset data
-                        If IsNothing(fields(1)) Then fields(1) = UiStrings.Blank()
+                        If IsNothing(fields(1)) Then fields(1) = UiStrings.EmptyText()
                         ' The key is lower-cased and trimmed before comparison. Numeric headers
                         ' use Val, so non-numeric text gives 0 and "12abc" gives 12.
                         If LCase(fields(0).Trim) = UiStrings.HeaderKey1() Then
@@ -201,7 +201,7 @@ Partial Public Class frmMain
                                                                         rowDefinition.Code = Val(fields(1)) Mod 65536
                                                                     End If
 
-                                                                    If LCase(parts(2)).Trim = UiStrings.CodeTag() And rowDefinition.Code.ToString <> UiStrings.Blank() Then
+                                                                    If LCase(parts(2)).Trim = UiStrings.CodeTag() And rowDefinition.Code.ToString <> UiStrings.EmptyText() Then
 
                                                                         fields = Split(lines.Item(lineIndex + 3), UiStrings.FieldSeparator())
 
@@ -271,7 +271,7 @@ Partial Public Class frmMain
         ' are not scanned for them.
         For lineIndex = blockStart To lines.Count - 1
             lineText = lines(lineIndex)
-            parts = Split(lineText, UiStrings.BlockSeparator())
+            parts = Split(lineText, UiStrings.ValueSeparator())
             If UBound(parts) >= 1 Then
                 ' The record key is trimmed and upper-cased. The fields after it are taken by
                 ' position.

@@ -54,7 +54,7 @@ Partial Public Class frmMain
                 dtgparmodel.Rows(rowIndex).Height = 26
 
                 ' INSERT THE PARAMETER NAME
-                dtgparmodel.Rows(rowIndex).Cells(1).Value = Catalog.Groups(kk).Name & UiStrings.NameSeparator() & Catalog.Groups(kk).Entries(entryIndex).Name
+                dtgparmodel.Rows(rowIndex).Cells(1).Value = Catalog.Groups(kk).Name & UiStrings.Separator() & Catalog.Groups(kk).Entries(entryIndex).Name
 
                 ' INSERT THE PARAMETER STATE
                 If LCase(Catalog.Groups(kk).Entries(entryIndex).Kind).Trim = UiStrings.StateKind() Then
@@ -75,7 +75,7 @@ Partial Public Class frmMain
                         dtgparmodel.Rows(rowIndex).Visible = False
                     End If
                     If (groupState = 3) And (entryIndex = 2) Then
-                        dtgparmodel.Rows(rowIndex).Cells(1).Value = Catalog.Groups(kk).Name & UiStrings.NameSeparator() & Catalog.Groups(kk).Entries(entryIndex).Name & UiStrings.HiddenSuffix()
+                        dtgparmodel.Rows(rowIndex).Cells(1).Value = Catalog.Groups(kk).Name & UiStrings.Separator() & Catalog.Groups(kk).Entries(entryIndex).Name & UiStrings.HiddenSuffix()
                     End If
                 Else
                     ' Rules apply in order: version 2 shows entry 8, then hides entries 13 and 14,
@@ -177,7 +177,7 @@ Partial Public Class frmMain
                 dtgpartamodel.Rows(rowIndex).Height = 26
 
                 ' INSERT THE PARAMETER NAME
-                dtgpartamodel.Rows(rowIndex).Cells(1).Value = FormTemplates.Templates(kk).Name & UiStrings.NameSeparator() & FormTemplates.Templates(kk).Entries(entryIndex).Name
+                dtgpartamodel.Rows(rowIndex).Cells(1).Value = FormTemplates.Templates(kk).Name & UiStrings.Separator() & FormTemplates.Templates(kk).Entries(entryIndex).Name
 
                 ' INSERT THE PARAMETER STATE
                 If LCase(FormTemplates.Templates(kk).Entries(entryIndex).Kind).Trim = UiStrings.StateKind() Then

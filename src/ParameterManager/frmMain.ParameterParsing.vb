@@ -134,7 +134,7 @@ Namespace ParameterManager
                     And InStr(record.Text.ToString, UiStrings.ColonText()) <= 0 Then
                     ' The message shows the 1-based row number. The negative return identifies
                     ' which check failed.
-                    AddInfor(2, lineIndex, UiStrings.ParamTextRowPrefix() & (lineIndex + 1) & UiStrings.TextListNeedsPairsMessage())
+                    AddInfor(2, lineIndex, UiStrings.RowPrefix() & (lineIndex + 1) & UiStrings.TextListNeedsPairsMessage())
                     Return -1
                 End If
 
@@ -148,11 +148,11 @@ Namespace ParameterManager
                     ' YFormulaPrefix is accepted in any mode. The others are rejected when Kind is
                     ' below 1 or equal to 6.
                     If (paramText <> UiStrings.YFormulaPrefix()) And (record.Kind < 1 Or record.Kind = 6) Then
-                        AddInfor(2, lineIndex, UiStrings.ParamTextRowPrefix() & (lineIndex + 1) & UiStrings.FormulaNotAllowedMessage())
+                        AddInfor(2, lineIndex, UiStrings.RowPrefix() & (lineIndex + 1) & UiStrings.FormulaNotAllowedMessage())
                         Return -2
                     End If
                     If InStr(record.Text.ToString, UiStrings.FormulaVariableName()) <= 0 Then
-                        AddInfor(2, lineIndex, UiStrings.ParamTextRowPrefix() & (lineIndex + 1) & UiStrings.FormulaVariableMissingMessage())
+                        AddInfor(2, lineIndex, UiStrings.RowPrefix() & (lineIndex + 1) & UiStrings.FormulaVariableMissingMessage())
                         Return -3
                     End If
                 End If

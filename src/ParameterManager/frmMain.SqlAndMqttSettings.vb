@@ -181,7 +181,7 @@ Partial Public Class frmMain
         ' Column 0 is rewritten with the 1-based row number on every parse.
         dgv.Rows(rowIndex).Cells(0).Value = Format(rowIndex + 1, UiStrings.RowNumberFormat())
         If IsNothing(dgv.Rows(rowIndex).Cells(1).Value) Then
-            AddInfor(2, rowIndex, UiStrings.MsgRowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgNoRowType())
+            AddInfor(2, rowIndex, UiStrings.RowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgNoRowType())
             Return -1
         End If
 
@@ -235,7 +235,7 @@ Partial Public Class frmMain
                 rec.Direction = 0
                 rec.Kind = 10
             Case Else
-                AddInfor(2, rowIndex, UiStrings.MsgRowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgInvalidRowType())
+                AddInfor(2, rowIndex, UiStrings.RowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgInvalidRowType())
                 Return -1
         End Select
 
@@ -249,20 +249,20 @@ Partial Public Class frmMain
 
         'name---------------------------------------------------------------------------------------
         If IsNothing(dgv.Rows(rowIndex).Cells(6).Value) Then
-            AddInfor(2, rowIndex, UiStrings.MsgRowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgNoName())
+            AddInfor(2, rowIndex, UiStrings.RowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgNoName())
             Return -4
         ElseIf Trim(dgv.Rows(rowIndex).Cells(6).Value.ToString()) = UiStrings.EmptyText() Then
-            AddInfor(2, rowIndex, UiStrings.MsgRowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgNoName())
+            AddInfor(2, rowIndex, UiStrings.RowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgNoName())
             Return -5
         ElseIf Not AppState.IsValidName(Trim(dgv.Rows(rowIndex).Cells(6).Value.ToString())) Then
-            AddInfor(2, rowIndex, UiStrings.MsgRowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgInvalidName())
+            AddInfor(2, rowIndex, UiStrings.RowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgInvalidName())
             Return -5
         End If
 
         rec.Src_Addr = Trim(dgv.Rows(rowIndex).Cells(6).Value.ToString())
         dgv.Rows(rowIndex).Cells(6).Value = rec.Src_Addr
         If Len(rec.Src_Addr) > 64 Then
-            AddInfor(2, rowIndex, UiStrings.MsgRowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgNameTooLong())
+            AddInfor(2, rowIndex, UiStrings.RowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgNameTooLong())
             Return -12
         End If
 
@@ -274,27 +274,27 @@ Partial Public Class frmMain
         If Not SqlAutoColumnCheckBox.Checked Or rec.Direction = 1 Then
             cellText = Trim(dgv.Rows(rowIndex).Cells(7).Value.ToString())
             If cellText = UiStrings.EmptyText() Then
-                AddInfor(2, rowIndex, UiStrings.MsgRowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgNoColumnName())
+                AddInfor(2, rowIndex, UiStrings.RowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgNoColumnName())
                 Return -5
             End If
             ' Quotes are escaped before the validity and length checks, so the 64 limit counts the
             ' escaped text, not what the user typed.
             cellText = Replace(cellText, UiStrings.SingleQuote(), UiStrings.EscapedQuote())
             If Not AppState.IsValidName(cellText) Then
-                AddInfor(2, rowIndex, UiStrings.MsgRowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgInvalidColumnName())
+                AddInfor(2, rowIndex, UiStrings.RowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgInvalidColumnName())
                 Return -5
             End If
             rec.Name = cellText
         End If
 
         If Len(rec.Name) > 64 Then
-            AddInfor(2, rowIndex, UiStrings.MsgRowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgColumnNameTooLong())
+            AddInfor(2, rowIndex, UiStrings.RowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgColumnNameTooLong())
             Return -12
         End If
 
         'data type---------------------------------------------------------------------------------------
         If IsNothing(dgv.Rows(rowIndex).Cells(8).Value) Then
-            AddInfor(2, rowIndex, UiStrings.MsgRowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgNoDataType())
+            AddInfor(2, rowIndex, UiStrings.RowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgNoDataType())
             Return -4
         End If
         rec.Enable = AppState.ParseDataType(dgv.Rows(rowIndex).Cells(8).Value.ToString())
@@ -347,7 +347,7 @@ Partial Public Class frmMain
         If IsNothing(dgv.Rows(rowIndex).Cells(ret).Value) Then dgv.Rows(rowIndex).Cells(ret).Value = UiStrings.EmptyText()
         ' Kind 10 rows must have a parameter.
         If rec.Kind = 10 And Trim(CStr(dgv.Rows(rowIndex).Cells(ret).Value)) = UiStrings.EmptyText() Then
-            AddInfor(2, rowIndex, UiStrings.MsgRowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgNoParameter())
+            AddInfor(2, rowIndex, UiStrings.RowPrefix() & CStr(rowIndex + 1) & UiStrings.MsgNoParameter())
             Return -11
         End If
         cellText = Trim(dgv.Rows(rowIndex).Cells(ret).Value.ToString())

@@ -11,13 +11,13 @@ Partial Public Class frmMain
    Inherits Form
 
    Private Sub OpenTagFile_Click(sender As Object, e As EventArgs)
-      LoadFileDialog.FileName = UiStrings.ToolEmptyText
+      LoadFileDialog.FileName = UiStrings.EmptyText
       Try
          With LoadFileDialog
             .Title = UiStrings.TagFileDialogTitle
             .Filter = UiStrings.TagFileFilter
-            If (AppState.PRGR_Path = UiStrings.ToolEmptyText) Then AppState.PRGR_Path = UiStrings.Global_Path
-            If (AppState.PRJ_Path <> UiStrings.ToolEmptyText) Then _
+            If (AppState.PRGR_Path = UiStrings.EmptyText) Then AppState.PRGR_Path = UiStrings.Global_Path
+            If (AppState.PRJ_Path <> UiStrings.EmptyText) Then _
                                                   .InitialDirectory = AppState.PRJ_Path Else _
                                                   .InitialDirectory = AppState.PRGR_Path
          End With
@@ -112,7 +112,7 @@ Partial Public Class frmMain
       AppState.TagList.Clear()
       If (filter = 12) Then
          For i As Integer = 0 To lineCount - 1
-            lineText = Replace(fileLines(i), UiStrings.TagLineQuote, UiStrings.ToolEmptyText)
+            lineText = Replace(fileLines(i), UiStrings.TagLineQuote, UiStrings.EmptyText)
             fields = Split(lineText, UiStrings.FieldSeparator)
             lineText = LCase(fields(0).Trim())
             ' Lines whose first field starts with TagFileCommentMarker are skipped.
@@ -187,12 +187,12 @@ nexti:
    End Sub
    Private Sub LinkFirstGridRow_Click(sender As Object, e As EventArgs)
       Dim result As Integer
-      Dim s As String = UiStrings.ToolEmptyText
-      Dim linkMessage As String = UiStrings.ToolEmptyText
+      Dim s As String = UiStrings.EmptyText
+      Dim linkMessage As String = UiStrings.EmptyText
       Dim row As Integer = -1
       Dim c As Integer = -1
       Dim pointNumber As Integer = -1
-      Dim infoText As String = UiStrings.ToolEmptyText
+      Dim infoText As String = UiStrings.EmptyText
 
       'Check Connection
       If SqlPanel.Visible Then
@@ -236,12 +236,12 @@ nexti:
    End Sub
    Private Sub LinkSecondGridRow_Click(sender As Object, e As EventArgs)
       Dim result As Integer
-      Dim s As String = UiStrings.ToolEmptyText
-      Dim linkMessage As String = UiStrings.ToolEmptyText
+      Dim s As String = UiStrings.EmptyText
+      Dim linkMessage As String = UiStrings.EmptyText
       Dim row As Integer = -1
       Dim c As Integer = -1
       Dim pointNumber As Integer = -1
-      Dim infoText As String = UiStrings.ToolEmptyText
+      Dim infoText As String = UiStrings.EmptyText
       If MqttPanel.Visible Then
          If GetMqttGrid.SelectedRows.Count >= 1 Then
             row = GetMqttGrid.SelectedRows.Item(0).Index
@@ -277,13 +277,13 @@ nexti:
    End Sub
    Private Sub LinkThirdGridRow_Click(sender As Object, e As EventArgs)
       Dim result As Integer
-      Dim s As String = UiStrings.ToolEmptyText
-      Dim linkMessage As String = UiStrings.ToolEmptyText
+      Dim s As String = UiStrings.EmptyText
+      Dim linkMessage As String = UiStrings.EmptyText
       Dim row As Integer = -1
       Dim c As Integer = -1
       Dim pointNumber As Integer = -1
       Dim size As Integer = 0
-      Dim infoText As String = UiStrings.ToolEmptyText
+      Dim infoText As String = UiStrings.EmptyText
       Dim channel As Integer = 0
       If CustomPanel.Visible Then
          If CustomGrid.SelectedRows.Count >= 1 Then
@@ -335,12 +335,12 @@ nexti:
    End Sub
    Private Sub LinkFourthGridRow_Click(sender As Object, e As EventArgs)
       Dim result As Integer
-      Dim s As String = UiStrings.ToolEmptyText
-      Dim linkMessage As String = UiStrings.ToolEmptyText
+      Dim s As String = UiStrings.EmptyText
+      Dim linkMessage As String = UiStrings.EmptyText
       Dim row As Integer = -1
       Dim c As Integer = -1
       Dim pointNumber As Integer = -1
-      Dim infoText As String = UiStrings.ToolEmptyText
+      Dim infoText As String = UiStrings.EmptyText
       'Check Connection
       If GetUrlPanel.Visible Then
          If GetUrlGrid.SelectedRows.Count >= 1 Then
@@ -387,7 +387,7 @@ nexti:
          ' reached.
          If SqlGrid.RowCount <= 1 Then Return
          If (SqlGrid.SelectedRows.Count < 1) Then
-            MsgBox(UiStrings.MoveRowNoSelectionMessage, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.MoveRowSelectionTitle)
+            MsgBox(UiStrings.NoRowSelectedMessage, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.MoveRowSelectionTitle)
             Return
          End If
          selectedRow = SqlGrid.SelectedRows.Item(0).Index
@@ -410,7 +410,7 @@ nexti:
       If MqttPanel.Visible Then
          If GetMqttGrid.RowCount <= 1 Then Return
          If (GetMqttGrid.SelectedRows.Count < 1) Then
-            MsgBox(UiStrings.MoveRowNoSelectionMessage, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.MoveRowSelectionTitle)
+            MsgBox(UiStrings.NoRowSelectedMessage, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.MoveRowSelectionTitle)
             Return
          End If
          selectedRow = GetMqttGrid.SelectedRows.Item(0).Index
@@ -428,7 +428,7 @@ nexti:
       If CustomPanel.Visible Then
          If CustomGrid.RowCount <= 1 Then Return
          If (CustomGrid.SelectedRows.Count < 1) Then
-            MsgBox(UiStrings.MoveRowNoSelectionMessage, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.MoveRowSelectionTitle)
+            MsgBox(UiStrings.NoRowSelectedMessage, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.MoveRowSelectionTitle)
             Return
          End If
          selectedRow = CustomGrid.SelectedRows.Item(0).Index
@@ -446,7 +446,7 @@ nexti:
       If GetUrlPanel.Visible Then
          If GetUrlGrid.RowCount <= 1 Then Return
          If (GetUrlGrid.SelectedRows.Count < 1) Then
-            MsgBox(UiStrings.MoveRowNoSelectionMessage, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.MoveRowSelectionTitle)
+            MsgBox(UiStrings.NoRowSelectedMessage, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, UiStrings.MoveRowSelectionTitle)
             Return
          End If
          selectedRow = GetUrlGrid.SelectedRows.Item(0).Index

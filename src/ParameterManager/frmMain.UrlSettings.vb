@@ -38,7 +38,7 @@ Partial Public Class frmMain
             ' Integer division floors the size to whole KiB, so files up to 1,049,599 bytes pass
             ' and 1,049,600 bytes or more are rejected.
             If fi.Length \ 1024 > 1024 Then
-                AddInfor(2, 0, UiStrings.FileTooLargeMessage & AppState.UploadFilePath)
+                AddInfor(2, 0, UiStrings.MsgFileTooLarge & AppState.UploadFilePath)
             Else
                 fileName = AppState.GetFileName(AppState.UploadFilePath)
                 Dim lowerName As String = LCase(fileName)
@@ -58,7 +58,7 @@ Partial Public Class frmMain
                 InfoGrid.Rows.Clear()
 
                 Dim rtn As String = FileFtpToBox(AppState.UploadFilePath, targetFolder, UiStrings.EmptyText, False)
-                If rtn = UiStrings.SuccessResult Then
+                If rtn = UiStrings.ResultOk Then
                     AddInfor(0, 0, UiStrings.ImportMessagePrefix & fileName & UiStrings.ImportSucceededSuffix)
                 Else
                     AddInfor(2, 0, UiStrings.ImportMessagePrefix & fileName & UiStrings.ErrorSeparator & rtn)
@@ -69,7 +69,7 @@ Partial Public Class frmMain
 
     Private Sub OnClearFolderClick2(sender As Object, e As EventArgs)
         Dim rtn As String = FtpClearFolder(UiStrings.ClearFolderName, UiStrings.EmptyText, False)
-        If rtn = UiStrings.SuccessResult Then
+        If rtn = UiStrings.ResultOk Then
             AddInfor(0, 0, UiStrings.FolderClearedMessage)
         Else
             AddInfor(2, 0, UiStrings.FolderClearFailedMessage & rtn)
@@ -105,7 +105,7 @@ Partial Public Class frmMain
             Dim fi As FileInfo = New FileInfo(AppState.UploadFilePath)
 
             If fi.Length \ 1024 > 1024 Then
-                AddInfor(2, 0, UiStrings.FileTooLargeMessage & AppState.UploadFilePath)
+                AddInfor(2, 0, UiStrings.MsgFileTooLarge & AppState.UploadFilePath)
             Else
                 fileName = AppState.GetFileName(AppState.UploadFilePath)
                 Dim lowerName As String = LCase(fileName)
@@ -121,7 +121,7 @@ Partial Public Class frmMain
                 InfoGrid.Rows.Clear()
 
                 Dim rtn As String = FileFtpToBox(AppState.UploadFilePath, targetFolder, UiStrings.EmptyText, False)
-                If rtn = UiStrings.SuccessResult Then
+                If rtn = UiStrings.ResultOk Then
                     AddInfor(0, 0, UiStrings.AltImportMessagePrefix & fileName & UiStrings.ImportSucceededSuffix)
                 Else
                     AddInfor(2, 0, UiStrings.AltImportMessagePrefix & fileName & UiStrings.ErrorSeparator & rtn)
@@ -133,7 +133,7 @@ Partial Public Class frmMain
 
     Private Sub OnClearAltFolderClick(sender As Object, e As EventArgs)
         Dim rtn As String = FtpClearFolder(UiStrings.AltClearFolderName, UiStrings.EmptyText, False)
-        If rtn = UiStrings.SuccessResult Then
+        If rtn = UiStrings.ResultOk Then
             AddInfor(0, 0, UiStrings.AltFolderClearedMessage)
         Else
             AddInfor(2, 0, UiStrings.AltFolderClearFailedMessage & rtn)

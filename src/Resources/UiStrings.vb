@@ -2,23 +2,17 @@ Namespace Resources
 ''' <summary>
 ''' The program's table of UI texts: captions, messages, separators, format strings, file keys and
 ''' markers. Read-only; an alias reads the text it names, so texts that must agree stay equal.
-''' Where two texts are picked by language (TextHelper.Localize),
-''' the first is English and the second Korean.
+''' Where TextHelper.Localize picks one of two texts by language, the first is English and the
+''' second Korean.
 ''' </summary>
 Module UiStrings
     ' ---- basics, separators, formats
     Public ReadOnly Property EmptyText As String = ""
-    Public ReadOnly Property Blank As String = EmptyText
-    Public ReadOnly Property StrNull As String = EmptyText
-    Public ReadOnly Property ToolEmptyText As String = EmptyText
-    Public ReadOnly Property clsEmpty As String = EmptyText
     Public ReadOnly Property SkippedOptionText As String = ""
     Public ReadOnly Property DefaultBlank As String = ""
     Public ReadOnly Property NotDefined As String = ""
     ''' <summary>Parts of IP addresses, lists, value pairs and grid names ("net1.IP address").</summary>
     Public ReadOnly Property Separator As String = "."
-    Public ReadOnly Property NameSeparator As String = Separator
-    Public ReadOnly Property ListSeparator As String = Separator
     ''' <summary>Full-width period typed instead of Separator.</summary>
     Public ReadOnly Property AltSeparator As String = "．"
     Public ReadOnly Property AltSeparator1 As String = ","
@@ -26,19 +20,14 @@ Module UiStrings
     Public ReadOnly Property AltSeparator3 As String = "．"
     ''' <summary>Fields of one multi-field value, and of the block records of the parameter file.</summary>
     Public ReadOnly Property ValueSeparator As String = ","
-    Public ReadOnly Property SubSeparator As String = ValueSeparator
-    Public ReadOnly Property clsValueSplit As String = ValueSeparator
-    Public ReadOnly Property BlockSeparator As String = ValueSeparator
     Public ReadOnly Property AltSubSeparator As String = "，"
     Public ReadOnly Property clsCommaSignReplace As String = ";"
     ''' <summary>Key and value of a parameter-file line, and the fields of a tag-file line.</summary>
     Public ReadOnly Property FieldSeparator As String = "="
-    Public ReadOnly Property clsAssignSym As String = FieldSeparator
     Public ReadOnly Property SeparatorA As String = ","
     Public ReadOnly Property SeparatorB As String = ":"
     ''' <summary>Parts of a parameter-file key (prefix.name.sub).</summary>
     Public ReadOnly Property DotSeparator As String = "."
-    Public ReadOnly Property clsLstSpc As String = DotSeparator
     Public ReadOnly Property SeparatorChar As String = "/"
     Public ReadOnly Property ReplaceCharA As String = "\"
     Public ReadOnly Property ReplaceCharB As String = "¥"
@@ -77,7 +66,6 @@ Module UiStrings
 
     ' ---- application, settings, common dialogs
     Public ReadOnly Property AppTitle As String = "Parameter Manager"
-    Public ReadOnly Property clsAppName As String = AppTitle
     Public ReadOnly Property AccessSection As String = "Settings"
     Public ReadOnly Property AccessKey As String = "AccessLevel"
     Public ReadOnly Property DefaultAccessLevel As String = "0"
@@ -97,11 +85,6 @@ Module UiStrings
 
     ' ---- row message prefixes
     Public ReadOnly Property RowPrefix As String = "Row "
-    Public ReadOnly Property MsgRowPrefix As String = RowPrefix
-    Public ReadOnly Property RowErrorPrefix As String = RowPrefix
-    Public ReadOnly Property LinePrefix As String = RowPrefix
-    Public ReadOnly Property ErrStart As String = RowPrefix
-    Public ReadOnly Property ParamTextRowPrefix As String = RowPrefix
 
     ' ---- parameter file (write and read)
     Public ReadOnly Property CatalogPrefix As String = "net"
@@ -141,17 +124,17 @@ Module UiStrings
     Public ReadOnly Property clsSingleGrp_S_RELAY_Cmt As String = "Relays="
     Public ReadOnly Property clsSingleGrp_S_PWMCH_Cmt As String = "PwmChannels="
     Public ReadOnly Property clsSW_Num_Cmt As String = "SwitchMode="
-    ''' <summary>Block record keys; the writer puts BlockSeparator right after each key.</summary>
+    ''' <summary>Block record keys; the writer puts ValueSeparator right after each key.</summary>
     Public ReadOnly Property BlockKeyA As String = "ROWSET1="
     Public ReadOnly Property BlockKeyB As String = "ROWSET2="
     Public ReadOnly Property BlockKeyC As String = "ROWSET3="
     Public ReadOnly Property BlockKeyD As String = "ROWSET4="
     Public ReadOnly Property BlockListKey As String = "SEQUENCE="
-    Public ReadOnly Property clsRowSet1_Cmt As String = BlockKeyA & BlockSeparator
-    Public ReadOnly Property clsRowSet2_Cmt As String = BlockKeyB & BlockSeparator
-    Public ReadOnly Property clsRowSet3_Cmt As String = BlockKeyC & BlockSeparator
-    Public ReadOnly Property clsRowSet4_Cmt As String = BlockKeyD & BlockSeparator
-    Public ReadOnly Property clsSequence_Cmt As String = BlockListKey & BlockSeparator
+    Public ReadOnly Property clsRowSet1_Cmt As String = BlockKeyA & ValueSeparator
+    Public ReadOnly Property clsRowSet2_Cmt As String = BlockKeyB & ValueSeparator
+    Public ReadOnly Property clsRowSet3_Cmt As String = BlockKeyC & ValueSeparator
+    Public ReadOnly Property clsRowSet4_Cmt As String = BlockKeyD & ValueSeparator
+    Public ReadOnly Property clsSequence_Cmt As String = BlockListKey & ValueSeparator
     ''' <summary>Tags of the four lines of a row definition: kind.n.tag=value.</summary>
     Public ReadOnly Property LabelTag As String = "index"
     Public ReadOnly Property TargetTag As String = "option"
@@ -692,7 +675,6 @@ Module UiStrings
     Public ReadOnly Property NoEnabledRowMessage As String = "At least one row must be enabled."
     Public ReadOnly Property UnmatchedRowPrefix As String = "Row "
     Public ReadOnly Property MatchingRowTypeMiddle As String = " needs a matching row of type '"
-    Public ReadOnly Property MatchingRowTypeMiddle2 As String = MatchingRowTypeMiddle
     Public ReadOnly Property MatchingRowTypeSuffix As String = "'."
     Public ReadOnly Property DualSetpointLogPrefix As String = "Dual setpoint A: "
     Public ReadOnly Property DualSetpointLogMiddle As String = ", B: "
@@ -711,11 +693,9 @@ Module UiStrings
 
     ' ---- files to and from the box
     Public ReadOnly Property ResultOk As String = "OK"
-    Public ReadOnly Property SuccessResult As String = ResultOk
     Public ReadOnly Property BrowseFileTitle As String = "Select a file to upload"
     Public ReadOnly Property BrowseFileFilter As String = "Certificate files (*.crt;*.pem;*.cer;*.der;*.key)|*.crt;*.pem;*.cer;*.der;*.key|All files (*.*)|*.*"
     Public ReadOnly Property MsgFileTooLarge As String = "The file is larger than 1 MB: "
-    Public ReadOnly Property FileTooLargeMessage As String = MsgFileTooLarge
     Public ReadOnly Property FolderAFileKey1 As String = ".crt"
     Public ReadOnly Property FolderAFileKey2 As String = ".pem"
     Public ReadOnly Property FolderAFileKey3 As String = ".cer"
@@ -797,7 +777,6 @@ Module UiStrings
     Public ReadOnly Property genType_Double_Word As String = "Double Word"
     Public ReadOnly Property SelectWriteListMessage As String = "Choose a write list before moving rows."
     Public ReadOnly Property MoveRowTitle As String = "Move row"
-    Public ReadOnly Property MoveRowNoSelectionMessage As String = NoRowSelectedMessage
     Public ReadOnly Property MoveRowSelectionTitle As String = "Move row"
     ' Parameter catalog (Core.Catalog): entry names are saved as keys, so they are lower case.
     Public ReadOnly Property CatLan As String = "LAN "
